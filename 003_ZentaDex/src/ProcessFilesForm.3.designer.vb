@@ -1,0 +1,4 @@
+Partial Class ProcessFilesForm
+    Inherits System.Windows.Forms.Form
+
+End Class

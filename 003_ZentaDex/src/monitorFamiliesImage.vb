@@ -1,0 +1,32 @@
+''' <summary>
+''' Popup that closes itself after displayTime seconds, or on a click when shown modally.
+''' </summary>
+Public Class monitorFamiliesImage
+    Public Shared myLoc As Point = New Point
+    Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click
+        DialogResult = DialogResult.OK
+    End Sub
+
+    Public Sub New(Optional displayTime As Double = 3)
+
+        ' This call is required by the designer.
+        InitializeComponent()
+        Timer1.Enabled = True
+        ' Seconds become milliseconds, so the default 3 gives 3000 ms. The result must be at least
+        ' 1.
+        Timer1.Interval = CInt(displayTime * 1000)
+        Timer1.Start()
+    End Sub
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+        Me.Close()
+        Me.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' myLoc is shared by all instances, and it is applied only once the form is shown.
+    ''' </summary>
+    Private Sub imageForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        Me.Location = myLoc
+
+    End Sub
+End Class
