@@ -498,6 +498,7 @@ Partial Module ExtensionsModule
         Return list
     End Function
 
+#If False Then ' duplicate of ExtensionsModule.superSubFamily in ExtensionsElelment.vb (built there)
         Public Enum superSubFamily
             Unknown
             SuperFamily
@@ -505,6 +506,7 @@ Partial Module ExtensionsModule
             SubFamily
             NormalFamily
         End Enum
+#End If
 
     Public Function myIsSuperSubFamily(fi As FamilyInstance) As superSubFamily
         If fi Is Nothing Then Return superSubFamily.Unknown

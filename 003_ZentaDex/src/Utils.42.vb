@@ -43,6 +43,7 @@ Partial Public Class Utils
         isADirectory = 3
     End Enum
 
+#If False Then ' duplicate of Utils.includeImportedCategories in Utils.12.vb (built there)
     ''' <summary>
     ''' Values are implicit (0, 1, 2), so inserting or reordering members changes their numbers.
     ''' </summary>
@@ -51,6 +52,7 @@ Partial Public Class Utils
         Exclude_Imported_Categories
         Must_Be_Imported_Category
     End Enum
+#End If
 
     Enum tagRot
         Horizontal = 0

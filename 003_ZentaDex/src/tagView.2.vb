@@ -12,7 +12,9 @@ Imports Autodesk.Revit.DB.Ifc
 
 Partial Public Class tagView
 	Implements IExternalCommand
+#If False Then ' duplicate of tagView.tagViewClashDetect in TagView.vb (built there)
 	Public Shared tagViewClashDetect As Boolean
+#End If
 	''' <summary>
 	''' Tags all the given Categories of Elements in a given View
 	'''Tags Model Elements present
