@@ -12,12 +12,14 @@ Partial Public Class ProcessFiles
     ''' </summary>
     Public Shared familyDir As String
 
+#If False Then
     Dim cb3d, cbDet1, cbDet2, cbDet4, cbUpdCats,
         cbSaveNested, cbMatDel, cbMetric, cbimperial, cbRenMat As Boolean, tb3dView As String,
         cbrenNest, cbRepText, cbRenPar, cbRenParFileExists, cbSortAscending, cbSortByList As Boolean, cbResolveNames As CheckState, cbText, cbBuildTextname, cbDis As Boolean
 
     Public Shared errFiller, manualEditFile, harvestedParsFile As String,
         viewDoc As Document
+#End If
 
     Private Function processes(Optional doc As Document = Nothing, Optional noReport As Boolean = False, Optional processingCurrent As Boolean = False) As Boolean
 

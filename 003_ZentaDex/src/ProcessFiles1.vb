@@ -12,9 +12,11 @@ Imports Autodesk.Revit.DB.ExtensibleStorage
 
 Partial Public Class ProcessFiles
 
+#If False Then
     Private levels As SortedList
     Public Shared cntrlDirectory As String
     Public Shared harvestedParsFile As String
+#End If
 
 
     Public Shared Function nestSort(ByVal fname As String) As Boolean
