@@ -186,7 +186,7 @@ Partial Public Class ProcessFilesForm
     ''' Detail levels cascade. Checking cbDet2 also checks cbDet1. Unchecking it clears cbDet3,
     ''' cbDet4 and cbDetNull.
     ''' </summary>
-    Private Sub cbDetailsVery_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbDetailsVery_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbDet2.CheckedChanged
         If cbDet2.Checked Then
             cbDet1.Checked = True
         Else
@@ -200,7 +200,7 @@ Partial Public Class ProcessFilesForm
     ''' <summary>
     ''' Unchecking cbDet1 clears every higher detail level.
     ''' </summary>
-    Private Sub cbDetails_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbDetails_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbDet1.CheckedChanged
         If Not cbDet1.Checked Then
             'If canceling
             cbDet2.Checked = False
@@ -215,7 +215,7 @@ Partial Public Class ProcessFilesForm
     ''' Checking cbDet3 also checks the levels below it. Each Checked change raises that box's
     ''' CheckedChanged.
     ''' </summary>
-    Private Sub cbSuperDet_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbSuperDet_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbDet3.CheckedChanged
         If cbDet3.Checked Then
             cbDet1.Checked = True
             cbDet2.Checked = True
@@ -226,7 +226,7 @@ Partial Public Class ProcessFilesForm
     ''' List mode is on when either cbUpdFilePars or cbUpdFamPars is checked. It disables the
     ''' per-family options below.
     ''' </summary>
-    Private Sub cbUpdFilePars_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbUpdFilePars_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbUpdFilePars.CheckedChanged, cbUpdFamPars.CheckedChanged
         Dim clear As Boolean = True
         If cbUpdFilePars.Checked Or cbUpdFamPars.Checked Then
             clear = False
@@ -276,7 +276,7 @@ Partial Public Class ProcessFilesForm
     ''' Checked means scan mode. Unchecked means update mode, or list mode when either
     ''' parameter-value update is checked.
     ''' </summary>
-    Private Sub cbDisable_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbDisable_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbDisable.CheckedChanged
         Dim clear As Boolean = True
         If cbDisable.Checked Then
             clear = True
@@ -327,11 +327,11 @@ Partial Public Class ProcessFilesForm
         End If
     End Sub
 
-    Private Sub tbsharedParFile_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub tbsharedParFile_TextChanged(sender As System.Object, e As System.EventArgs) Handles tbsharedParFile.TextChanged
         ' Mirrored into ProcessFiles on every text change.
         ProcessFiles.tbSharedParFile = tbsharedParFile.Text
     End Sub
-    Private Sub tbDirControl_TextChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub tbDirControl_TextChanged(sender As System.Object, e As System.EventArgs) Handles tbDirControl.TextChanged
         If Directory.Exists(tbDirControl.Text) Then
             ' Assigning the text re-enters this handler. addSlashtoFolder must return its input
             ' unchanged once the folder already ends in a separator, or the handler keeps
@@ -347,7 +347,7 @@ Partial Public Class ProcessFilesForm
         End If
     End Sub
 
-    Private Sub cbExpert_CheckedChanged(sender As System.Object, e As System.EventArgs)
+    Private Sub cbExpert_CheckedChanged(sender As System.Object, e As System.EventArgs) Handles cbExpert.CheckedChanged
         If cbExpert.Checked Then
             ' Expert mode runs without watchers. They are recreated on leaving it.
             removeWatchers()
@@ -460,32 +460,32 @@ Partial Public Class ProcessFilesForm
 
     End Function
 
-    Private Sub ProcessFilesForm_FormClosed(sender As Object, e As FormClosedEventArgs)
+    Private Sub ProcessFilesForm_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         setvars(True, "Closing")
         removeWatchers()
     End Sub
 
-    Private Sub ProcessFilesForm_Shown(sender As Object, e As EventArgs)
+    Private Sub ProcessFilesForm_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         enButtons("processfilesform_shown")
 
     End Sub
 
-    Private Sub cmdSortedSavefolder_Click(sender As Object, e As EventArgs)
+    Private Sub cmdSortedSavefolder_Click(sender As Object, e As EventArgs) Handles cmdSortedSavefolder.Click
         tbSavefolder.Text = browseForFolder(tbSavefolder.Text, "Select the folder to be used", False)
     End Sub
 
-    Private Sub tbSavefolder_TextChanged(sender As Object, e As EventArgs)
+    Private Sub tbSavefolder_TextChanged(sender As Object, e As EventArgs) Handles tbSavefolder.DoubleClick
         ArExplorer(tbSavefolder.Text)
     End Sub
 
-    Private Sub tbDir_TextChanged(sender As Object, e As EventArgs)
+    Private Sub tbDir_TextChanged(sender As Object, e As EventArgs) Handles tbDir.TextChanged
         If Directory.Exists(tbDir.Text) Then
             tbDir.Text = addSlashtoFolder(tbDir.Text)
             familyDir = tbDir.Text
         End If
     End Sub
 
-    Private Sub cmdOpenReplaceText_Click(sender As Object, e As EventArgs)
+    Private Sub cmdOpenReplaceText_Click(sender As Object, e As EventArgs) Handles cmdOpenReplaceText.Click
         ' Seeds the replacement workbook from the template on first use. File.Copy without
         ' overwrite throws if the target exists, hence the check.
         If Not File.Exists(tbDirControl.Text & excelFileName("fixtext")) Then
@@ -504,13 +504,13 @@ Partial Public Class ProcessFilesForm
                 cbResolveNames.Text = "Resolve All"
         End Select
     End Sub
-    Private Sub cbMetric_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbMetric_CheckedChanged(sender As Object, e As EventArgs) Handles cbMetric.Click
         If cbImperial.Checked Then cbImperial.Checked = False
     End Sub
-    Private Sub cbImperial_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbImperial_CheckedChanged(sender As Object, e As EventArgs) Handles cbImperial.Click
         If cbMetric.Checked Then cbMetric.Checked = False
     End Sub
-    Private Sub cbUpdPar_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbUpdPar_CheckedChanged(sender As Object, e As EventArgs) Handles cbUpdPar.CheckedChanged
         If cbUpdPar.Checked Then
             cbResolveNames.Enabled = True
         Else
