@@ -45,7 +45,7 @@ Public Class AnalyseForm
     ''' loads first and saves at once when it fills in a missing Excel path.
     ''' </summary>
     Sub setvars(ByVal mode As Boolean)
-        getsetForm(Me, mode, setFormLocationType.resizeAndLoadData, True, False, False, "", False, Nothing)
+        formControls.getsetForm(Me, mode, formControls.setFormLocationType.resizeAndLoadData, True, False, False, "", False, Nothing)
         getSetStrVar("TimeTracker", cbDailyHours.Checked, "Daily", mode, True)
         getSetStrVar("TimeTracker", cbWeeklyHours.Checked, "Weekly", mode, True)
         getSetStrVar("TimeTracker", cbTotalHours.Checked, "TotalHours", mode, True)

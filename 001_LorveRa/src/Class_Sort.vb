@@ -90,7 +90,7 @@ Public Class sortByRecordTime
     ''' 10:00:30 and y at 10:00:00 gives 30. Entries within the same second compare equal.
     ''' </summary>
     Function Compare(ByVal x As myProjectTimerClass, ByVal y As myProjectTimerClass) As Integer Implements IComparer(Of myProjectTimerClass).Compare
-        Return DateDiff(DateInterval.Second, y.RecordTime, x.RecordTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        Return DateDiff(DateInterval.Second, y.RecordTime, x.RecordTime, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
     End Function
 
 End Class
