@@ -94,7 +94,7 @@ Public Class AnalyseForm
                         LorveRa.AnalyseForm.ExcelProg = findExcel()
                         setvars(True)
                     End If
-                    If String.IsNullOrWhiteSpace(LorveRa.AnalyseForm.ExcelProg) Then
+                    If String.IsNullOrWhiteSpace(LorveRa.AnalyseForm.ExcelProg) OrElse LorveRa.AnalyseForm.ExcelProg = "NONE" Then
                         Me.cbExcel.Checked = False
                         Me.cbExcel.Enabled = False
                         Me.ToolTip1.SetToolTip(Me.cbExcel, "Excel.exe not found")
@@ -157,7 +157,7 @@ Public Class AnalyseForm
                         End If
                     Next
                 Else
-                    procDat.FilePaths.Add(procDat.FilePath)
+                    procDat.FilePaths = New List(Of String) From {procDat.FilePath}
                     procDat.TotalTime = procDat.RunTime
                     copylis.Add(procDat)
                 End If
@@ -191,7 +191,7 @@ Public Class AnalyseForm
                         End If
                     Next
                 Else
-                    procDat.FilePaths.Add(procDat.FilePath)
+                    procDat.FilePaths = New List(Of String) From {procDat.FilePath}
                     procDat.TotalTime = procDat.RunTime
                     copylis.Add(procDat)
                 End If
@@ -222,7 +222,7 @@ Public Class AnalyseForm
                         End If
                     Next
                 Else
-                    procDat.FilePaths.Add(procDat.FilePath)
+                    procDat.FilePaths = New List(Of String) From {procDat.FilePath}
                     procDat.TotalTime = procDat.RunTime
                     copylis.Add(procDat)
                 End If
@@ -263,7 +263,7 @@ Public Class AnalyseForm
                     Next
                 Else
 
-                    procDat.FilePaths.Add(procDat.FilePath)
+                    procDat.FilePaths = New List(Of String) From {procDat.FilePath}
                     procDat.TotalTime = procDat.RunTime
                     copylis.Add(procDat)
                 End If
