@@ -50,7 +50,7 @@ Public Class KeynoteFinderForm
         If cmds.Count = 2 Then
             file1 = cmds(0)
             file2 = cmds(1)
-
+            f2 = Utils.stringToArray(Utils.textFileRead(file2), False, vbCrLf, vbTab, -1, -1, True)
             extSet = True
         End If
 
@@ -64,7 +64,8 @@ Public Class KeynoteFinderForm
         ' and no TextChanged was raised.
         Label1_TextChanged(Nothing, Nothing)
         tbSearch1_TextChanged(Nothing, Nothing)
-
+        ' With two files, dgv2 shows file 2, compared with file 1.
+        If cmds.Count = 2 Then Label2_Click(Nothing, Nothing)
 
     End Sub
     ''' <summary>
@@ -356,6 +357,15 @@ Public Class KeynoteFinderForm
                 End If
             End If
         Next
+        ' Each entry is then compared with the first row of f2 that has its code.
+        If f2 Is Nothing Then Exit Function
+        For i As Integer = 0 To f2.GetUpperBound(0)
+            If mList.ContainsKey(f2(i, 0)) AndAlso Not mList(f2(i, 0)).KeyMatched Then
+                Dim kRow As myKeyClass = mList(f2(i, 0))
+                kRow.KeyMatched = True
+                kRow.matched = kRow.Des1 = f2(i, 1) AndAlso kRow.grp1 = If(f2.GetUpperBound(1) = 2, f2(i, 2), "")
+            End If
+        Next
 
     End Function
     ''' <summary>
@@ -400,8 +410,12 @@ Public Class KeynoteFinderForm
                     tmpRow.Cells(x).Value = impList(i, x)
                     If Not kMatched Then
                         If kNotChanged Then
+                            tmpRow.Cells(x).Style.BackColor = colVaries
+                        ElseIf f2 IsNot Nothing Then
+                            tmpRow.Cells(x).Style.BackColor = colUnique
                         End If
-
+                    Else
+                        tmpRow.Cells(x).Style.BackColor = colMatch
                     End If
                 Next
                 dGrid.Rows.AddRange(tmpRow)
@@ -737,7 +751,7 @@ Public Class KeynoteFinderForm
     Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         Dim locStr As String = Nothing
-        Utils.getSetStrVar("KeyNoteFind", locStr, "Loc", False, "")
+        Utils.getSetStrVar("KeyNoteFind", locStr, "Loc", False, getloc(Me))
         Dim locs() As String = getloc(Me, locStr)
         Dim loc As Point = New Point(CInt(locs(0)), CInt(locs(1)))
         Me.Location = loc
@@ -750,7 +764,7 @@ Public Class KeynoteFinderForm
         Dim dg1str As String = Nothing
         Utils.getSetStrVar("KeyNoteFind", dg1str, "DG2", False, "")
         getDGVColWidths(dgv2, dg1str)
-
+        Utils.advancedErrorlogbox(errlog, "Keynote File Errors", "OK", "{", vbCrLf, "Code{Error{Description{Group")
 
     End Sub
 End Class
