@@ -130,14 +130,15 @@ Namespace Global.Microsoft.Office.Interop.Excel
 
     Public Class Workbook
         Friend ReadOnly Book As XLWorkbook
-        Private fileName As String
+        Private savedAs As String
+        Private package As MemoryStream
         Public ReadOnly Property Application As Application
         Public ReadOnly Property Worksheets As Sheets
 
         Friend Sub New(app As Application, book As XLWorkbook, file As String)
             Application = app
             Me.Book = book
-            fileName = file
+            savedAs = file
             Worksheets = New Sheets(app, book.Worksheets.Select(Function(s) New Worksheet(s)))
         End Sub
 
@@ -154,8 +155,8 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Public Sub Save()
-            If fileName Is Nothing Then Throw New COMException("The workbook has no file name yet; use SaveAs.", &H800A03EC)
-            SaveAs(fileName)
+            If savedAs Is Nothing Then Throw New COMException("The workbook has no file name yet; use SaveAs.", &H800A03EC)
+            SaveAs(savedAs)
         End Sub
 
         ''' <summary>Writes the active sheet as comma-separated text when Filename ends in .csv, else
@@ -177,14 +178,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
                 Next
                 File.WriteAllText(Filename, text.ToString())
             Else
-                ' ClosedXML reads the file it loaded from while saving, so the package is built in
-                ' memory before that file is overwritten.
-                Using ms As New MemoryStream()
-                    Book.SaveAs(ms)
-                    File.WriteAllBytes(Filename, ms.ToArray())
-                End Using
+                ' ClosedXML reads the package it was loaded from, or last saved to, while it saves, so
+                ' the package is built in memory (and kept there) before any file is overwritten.
+                package = New MemoryStream()
+                Book.SaveAs(package)
+                File.WriteAllBytes(Filename, package.ToArray())
             End If
-            fileName = Filename
+            savedAs = Filename
         End Sub
 
         ''' <summary>Saves first only when SaveChanges is True; unsaved changes are otherwise dropped.</summary>

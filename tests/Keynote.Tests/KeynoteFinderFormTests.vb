@@ -11,13 +11,18 @@ Imports Xunit
 Imports zentadex
 
 Public Class KeynoteFinderFormTests
+    Implements IDisposable
     Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "keynote-tests")).FullName
     Private ReadOnly fileA As String = Keynotes("a.txt", "Division 01" & vbTab & "General", "01 10 00" & vbTab & "Summary" & vbTab & "Division 01",
         "01 20 00" & vbTab & "Price and Payment" & vbTab & "Division 01", "Division 08" & vbTab & "Openings",
         "08 11 13" & vbTab & "Hollow Metal Doors and Frames" & vbTab & "Division 08", "08 14 16" & vbTab & "Flush Wood Doors" & vbTab & "Division 08")
 
+    ''' <summary>Each test starts as a first start, with no saved settings, and leaves none.</summary>
     Public Sub New()
-        ' Each test starts as a first start: no saved settings.
+        Dispose()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
         Try
             DeleteSetting("ZentaDex", "KeyNoteFind")
         Catch ex As ArgumentException
