@@ -179,7 +179,7 @@ Partial Public Class RoomDataForm
         OpenViews_Click(Nothing, Nothing, False, Nothing, True)
     End Sub
 
-    Private Sub OpenViews_Click(sender As Object, e As EventArgs, Optional toDump As Boolean = False, Optional ByRef allViews As List(Of View) = Nothing, Optional byRoomNum As Boolean = False)
+    Private Sub OpenViews_Click(sender As Object, e As EventArgs, Optional toDump As Boolean = False, Optional ByRef allViews As List(Of View) = Nothing, Optional byRoomNum As Boolean = False) Handles OpenViews.Click
 
         ' Rooms not in the host document are searched for in linked documents, in the order
         ' returned.
