@@ -1,0 +1,43 @@
+' Plain stand-in for the host API's View, Level and Reference, only their core (others add members in their own
+' Partial files), written from the plug-in's calls.
+Namespace Autodesk.Revit.DB
+
+    Partial Public Class View : Inherits Element
+        Friend Sub New()
+        End Sub
+
+        ' What a collector over this view holds: the elements it owns, and the model elements (not types,
+        ' not views, with a category) that are not hidden in it (bag "hidden": list of ids).
+        Friend Overridable Function Shows(e As Element) As Boolean
+            If e.OwnerViewIdValue <> ElementId.InvalidElementId Then Return e.OwnerViewIdValue = Id
+            If TypeOf e Is ElementType OrElse TypeOf e Is View OrElse e.CategoryId = ElementId.InvalidElementId Then Return False
+            Dim hidden = TryCast(GetProp("hidden"), IEnumerable(Of ElementId))
+            Return hidden Is Nothing OrElse Not hidden.Contains(e.Id)
+        End Function
+    End Class
+
+    ' A level's elevation is kept in its bag ("elevation").
+    Partial Public Class Level : Inherits Element
+        Friend Sub New()
+        End Sub
+
+        Public Property Elevation As Double
+            Get
+                Return GetProp(Of Double)("elevation", 0.0)
+            End Get
+            Set(value As Double)
+                SetProp("elevation", value)
+            End Set
+        End Property
+    End Class
+
+    ' A reference to (a part of) an element; others add the geometry side.
+    Partial Public Class Reference
+        Public ReadOnly Property ElementId As ElementId
+
+        Friend Sub New(elementId As ElementId)
+            Me.ElementId = elementId
+        End Sub
+    End Class
+
+End Namespace

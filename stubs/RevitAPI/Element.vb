@@ -1,0 +1,375 @@
+' Plain stand-in for the host API's Element, ElementType and ElementSet, written from the plug-in's calls.
+'
+' DESIGN NOTE (for everyone adding to this stand-in)
+' - Files declare their namespace (Autodesk.Revit.DB, .UI, ...); the project has no root namespace.
+' - Core classes are Partial: add members to them in your own file (Partial Public Class Element ...).
+' - An element class (Wall, Architecture.Room, View, ...) inherits Element (or ElementType) and keeps a
+'   parameterless constructor (Friend or Public): the model file creates elements by class name through
+'   reflection. All of an element's state must live in what the model file saves, so that Save/Open and
+'   transaction rollback (which re-reads each element's saved line) keep it:
+'     Name, CategoryId, TypeId, LevelIdValue, HostId, OwnerViewIdValue, Location, Pinned,
+'     its parameters (SetParameter / ParamValue) and its property bag (GetProp / SetProp).
+'   A named API property that is a parameter (Room.Number...) reads and writes that parameter; other
+'   subclass data (Level.Elevation...) goes into the bag. Don't keep element state in private fields.
+' - Elements enter a document through Document.AddElement(element) (gives the id) and leave through
+'   Document.Delete. Categories come from Document.Settings.Categories; built-in ones exist for every
+'   BuiltInCategory value.
+' - Element.Parameter(BuiltInParameter) asks BoundParameter(bip) when the element holds no stored
+'   parameter of that name: override it to expose a property as a built-in parameter (see ELEM_TYPE_PARAM).
+Namespace Autodesk.Revit.DB
+
+    Partial Public Class Element
+        Implements IDisposable
+
+        Friend IdValue As ElementId = ElementId.InvalidElementId
+        Friend Doc As Document
+        Friend ElementName As String = ""
+        Friend CategoryId As ElementId = ElementId.InvalidElementId
+        Friend TypeId As ElementId = ElementId.InvalidElementId
+        Friend LevelIdValue As ElementId = ElementId.InvalidElementId
+        Friend HostId As ElementId = ElementId.InvalidElementId
+        Friend OwnerViewIdValue As ElementId = ElementId.InvalidElementId
+        Friend LocationValue As Location
+        Friend UniqueIdValue As String
+        Friend Params As New List(Of Parameter)
+        Friend Bag As New Dictionary(Of String, Object)(StringComparer.Ordinal)
+        Private ReadOnly bound As New Dictionary(Of BuiltInParameter, Parameter)
+
+        Friend Sub New()
+        End Sub
+
+        Public ReadOnly Property Id As ElementId
+            Get
+                Return IdValue
+            End Get
+        End Property
+
+        Public ReadOnly Property Document As Document
+            Get
+                Return Doc
+            End Get
+        End Property
+
+        Public Overridable Property Name As String
+            Get
+                Return ElementName
+            End Get
+            Set(value As String)
+                ElementName = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Category As Category
+            Get
+                If Doc Is Nothing OrElse CategoryId = ElementId.InvalidElementId Then Return Nothing
+                Return Doc.Settings.Categories.ById(CategoryId)
+            End Get
+        End Property
+
+        Public Function GetTypeId() As ElementId
+            Return TypeId
+        End Function
+
+        Public Function ChangeTypeId(typeId As ElementId) As ElementId
+            Me.TypeId = typeId
+            Return IdValue
+        End Function
+
+        Public ReadOnly Property LevelId As ElementId
+            Get
+                Return LevelIdValue
+            End Get
+        End Property
+
+        Public ReadOnly Property OwnerViewId As ElementId
+            Get
+                Return OwnerViewIdValue
+            End Get
+        End Property
+
+        Public ReadOnly Property ViewSpecific As Boolean
+            Get
+                Return OwnerViewIdValue <> ElementId.InvalidElementId
+            End Get
+        End Property
+
+        Public ReadOnly Property Location As Location
+            Get
+                Return LocationValue
+            End Get
+        End Property
+
+        Public Property Pinned As Boolean
+
+        Public ReadOnly Property UniqueId As String
+            Get
+                If UniqueIdValue Is Nothing Then UniqueIdValue = "uid-" & IdValue.IntegerValue.ToString()
+                Return UniqueIdValue
+            End Get
+        End Property
+
+        Public ReadOnly Property IsValidObject As Boolean
+            Get
+                Return Doc IsNot Nothing AndAlso Doc.Contains(Me)
+            End Get
+        End Property
+
+        ' Box from the saved bag values "bbmin"/"bbmax", else around the location; Nothing without either.
+        Public Function BoundingBox(view As View) As BoundingBoxXYZ
+            Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
+            If mn Is Nothing Then
+                Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
+                If lp IsNot Nothing Then
+                    mn = lp.Point : mx = lp.Point
+                ElseIf lc IsNot Nothing Then
+                    Dim a = lc.Curve.GetEndPoint(0), b = lc.Curve.GetEndPoint(1)
+                    mn = New XYZ(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Min(a.Z, b.Z))
+                    mx = New XYZ(Math.Max(a.X, b.X), Math.Max(a.Y, b.Y), Math.Max(a.Z, b.Z))
+                Else
+                    Return Nothing
+                End If
+            End If
+            Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+        End Function
+
+        Public Function get_BoundingBox(view As View) As BoundingBoxXYZ
+            Return BoundingBox(view)
+        End Function
+
+        ' The workset is kept in the bag ("workset"); none is set unless the model file gives one.
+        Public ReadOnly Property WorksetId As WorksetId
+            Get
+                Return New WorksetId(GetProp(Of Integer)("workset", WorksetId.InvalidWorksetId.IntegerValue))
+            End Get
+        End Property
+
+        ' ---- parameters ----
+
+        Public ReadOnly Property Parameters As ParameterSet
+            Get
+                Dim s As New ParameterSet()
+                For Each p In Params
+                    s.Insert(p)
+                Next
+                Return s
+            End Get
+        End Property
+
+        Public Function GetOrderedParameters() As IList(Of Parameter)
+            Return New List(Of Parameter)(Params)
+        End Function
+
+        Public Function LookupParameter(name As String) As Parameter
+            Return Params.FirstOrDefault(Function(p) p.Definition.Name = name)
+        End Function
+
+        Public Function GetParameters(name As String) As IList(Of Parameter)
+            Return Params.Where(Function(p) p.Definition.Name = name).ToList()
+        End Function
+
+        ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.
+        Public Function Parameter(bip As BuiltInParameter) As Parameter
+            Dim p = Params.FirstOrDefault(Function(x) x.Def.BuiltInParameter = bip AndAlso bip <> BuiltInParameter.INVALID)
+            If p IsNot Nothing Then Return p
+            If Not bound.TryGetValue(bip, p) Then
+                p = BoundParameter(bip)
+                If p IsNot Nothing Then bound(bip) = p
+            End If
+            Return p
+        End Function
+
+        Public Function Parameter(builtInParameterValue As Integer) As Parameter
+            Return Parameter(CType(builtInParameterValue, BuiltInParameter))
+        End Function
+
+        Public Function Parameter(name As String) As Parameter
+            Return LookupParameter(name)
+        End Function
+
+        Public Function Parameter(sharedGuid As Guid) As Parameter
+            Return Params.FirstOrDefault(Function(x) x.Def.SharedGuid = sharedGuid AndAlso sharedGuid <> Guid.Empty)
+        End Function
+
+        Public Function Parameter(definition As Definition) As Parameter
+            If definition Is Nothing Then Return Nothing
+            Dim p = Params.FirstOrDefault(Function(x) x.Definition Is definition)
+            If p Is Nothing AndAlso TypeOf definition Is InternalDefinition Then
+                Dim bip = DirectCast(definition, InternalDefinition).BuiltInParameter
+                If bip <> BuiltInParameter.INVALID Then p = Parameter(bip)
+            End If
+            Return If(p, LookupParameter(definition.Name))
+        End Function
+
+        Public Function get_Parameter(bip As BuiltInParameter) As Parameter
+            Return Parameter(bip)
+        End Function
+
+        Public Function get_Parameter(sharedGuid As Guid) As Parameter
+            Return Parameter(sharedGuid)
+        End Function
+
+        Public Function get_Parameter(definition As Definition) As Parameter
+            Return Parameter(definition)
+        End Function
+
+        ' Properties that the plug-in reads as built-in parameters. Subclasses add theirs (call MyBase last).
+        Friend Overridable Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.ELEM_TYPE_PARAM, BuiltInParameter.ELEM_FAMILY_AND_TYPE_PARAM, BuiltInParameter.SYMBOL_ID_PARAM
+                    If TypeOf Me Is ElementType Then Return Nothing
+                    Return MakeBound(bip, StorageType.ElementId, Function() TypeId, Function(v) ChangeTypeId(DirectCast(v, ElementId)) IsNot Nothing)
+                Case BuiltInParameter.ELEM_CATEGORY_PARAM, BuiltInParameter.ELEM_CATEGORY_PARAM_MT
+                    Return MakeBound(bip, StorageType.ElementId, Function() CategoryId, Nothing)
+                Case BuiltInParameter.ALL_MODEL_TYPE_NAME, BuiltInParameter.SYMBOL_NAME_PARAM
+                    If TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.String, Function() Name, Nothing)
+            End Select
+            Return Nothing
+        End Function
+
+        ' A parameter that reads (and, with a setter, writes) a property instead of a stored value.
+        Friend Function MakeBound(bip As BuiltInParameter, storage As StorageType, getter As Func(Of Object), setter As Func(Of Object, Boolean)) As Parameter
+            Return New Parameter(Me, Doc.GetDefinition(bip), storage, Nothing, False) With {.Getter = getter, .Setter = setter}
+        End Function
+
+        ' Stored parameters: found by built-in parameter or by name, made when missing.
+        Friend Function SetParameter(bip As BuiltInParameter, storage As StorageType, value As Object, Optional isReadOnly As Boolean = False) As Parameter
+            Return PutParameter(Doc.GetDefinition(bip), storage, value, isReadOnly)
+        End Function
+
+        Friend Function SetParameter(name As String, storage As StorageType, value As Object, Optional isReadOnly As Boolean = False) As Parameter
+            Return PutParameter(Doc.GetDefinition(name), storage, value, isReadOnly)
+        End Function
+
+        Friend Function PutParameter(def As InternalDefinition, storage As StorageType, value As Object, isReadOnly As Boolean) As Parameter
+            Dim p = Params.FirstOrDefault(Function(x) x.Definition Is def)
+            If p IsNot Nothing AndAlso p.StorageType <> storage Then Params.Remove(p) : p = Nothing
+            If p Is Nothing Then
+                p = New Parameter(Me, def, storage, value, isReadOnly)
+                Params.Add(p)
+            Else
+                p.Value = value
+                p.ReadOnlyFlag = isReadOnly
+            End If
+            Return p
+        End Function
+
+        Friend Function ParamValue(bip As BuiltInParameter) As Object
+            Dim p = Parameter(bip)
+            Return If(p Is Nothing, Nothing, p.CurrentValue)
+        End Function
+
+        ' ---- property bag (saved with the element; values String, Integer, Double, Boolean, ElementId or XYZ) ----
+
+        Friend Function GetProp(key As String) As Object
+            Dim v As Object = Nothing
+            Bag.TryGetValue(key, v)
+            Return v
+        End Function
+
+        Friend Function GetProp(Of T)(key As String, fallback As T) As T
+            Dim v As Object = Nothing
+            If Bag.TryGetValue(key, v) AndAlso TypeOf v Is T Then Return DirectCast(v, T)
+            Return fallback
+        End Function
+
+        Friend Sub SetProp(key As String, value As Object)
+            If value Is Nothing Then Bag.Remove(key) Else Bag(key) = value
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
+    Partial Public Class ElementType : Inherits Element
+        Friend Sub New()
+        End Sub
+
+        ' The family name is kept in the bag ("family"), unless a subclass knows its family.
+        Public Overridable ReadOnly Property FamilyName As String
+            Get
+                Return GetProp(Of String)("family", "")
+            End Get
+        End Property
+    End Class
+
+    ' Sets of items with Insert/Erase/Contains/Size and an iterator (ElementSet, and the other sets).
+    Public Class ItemSet(Of T)
+        Implements IEnumerable(Of T)
+        Friend ReadOnly Items As New List(Of T)
+
+        Public ReadOnly Property Size As Integer
+            Get
+                Return Items.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Items.Count = 0
+            End Get
+        End Property
+
+        Public Function Insert(item As T) As Boolean
+            If Items.Contains(item) Then Return False
+            Items.Add(item)
+            Return True
+        End Function
+
+        Public Function [Erase](item As T) As Integer
+            Return If(Items.Remove(item), 1, 0)
+        End Function
+
+        Public Function Contains(item As T) As Boolean
+            Return Items.Contains(item)
+        End Function
+
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    Public Class ItemSetIterator(Of T)
+        Private ReadOnly items As List(Of T)
+        Private index As Integer = -1
+
+        Friend Sub New(items As IEnumerable(Of T))
+            Me.items = items.ToList()
+        End Sub
+
+        Public Function MoveNext() As Boolean
+            index += 1
+            Return index < items.Count
+        End Function
+
+        Public ReadOnly Property Current As T
+            Get
+                Return items(index)
+            End Get
+        End Property
+
+        Public Sub Reset()
+            index = -1
+        End Sub
+    End Class
+
+    Public Class ElementSet : Inherits ItemSet(Of Element)
+        Public Function ForwardIterator() As ElementSetIterator
+            Return New ElementSetIterator(Items)
+        End Function
+    End Class
+
+    Public Class ElementSetIterator : Inherits ItemSetIterator(Of Element)
+        Friend Sub New(items As IEnumerable(Of Element))
+            MyBase.New(items)
+        End Sub
+    End Class
+
+End Namespace
