@@ -34,7 +34,6 @@ Namespace Autodesk.Revit.ApplicationServices
         Public Sub New()
         End Sub
 
-        Public ReadOnly Property VersionNumber As String = "2023"
         Public ReadOnly Property VersionName As String = "CAD host stand-in 2023"
         Public ReadOnly Property VersionBuild As String = "23.0.1.318"
         Public ReadOnly Property Language As LanguageType = LanguageType.English_USA
@@ -92,12 +91,6 @@ Namespace Autodesk.Revit.ApplicationServices
         Friend Sub New(app As Application)
             Me.App = app
         End Sub
-
-        Public ReadOnly Property VersionNumber As String
-            Get
-                Return App.VersionNumber
-            End Get
-        End Property
 
         Public ReadOnly Property VersionName As String
             Get

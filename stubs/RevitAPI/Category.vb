@@ -7,7 +7,7 @@ Namespace Autodesk.Revit.DB
 
     Partial Public Class Category
         Public ReadOnly Property Id As ElementId
-        Public Property Name As String
+        Friend NameValue As String
         Public ReadOnly Property Parent As Category
         Public ReadOnly Property SubCategories As New CategoryNameMap()
         Friend ReadOnly Doc As Document
@@ -16,10 +16,16 @@ Namespace Autodesk.Revit.DB
         Friend Sub New(doc As Document, id As ElementId, name As String, parent As Category)
             Me.Doc = doc
             Me.Id = id
-            Me.Name = name
+            NameValue = name
             Me.Parent = parent
             If parent IsNot Nothing Then parent.SubCategories.Insert(name, Me)
         End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return NameValue
+            End Get
+        End Property
 
         Friend ReadOnly Property IsBuiltIn As Boolean
             Get
@@ -147,7 +153,7 @@ Namespace Autodesk.Revit.DB
             Dim m = If(c.Parent Is Nothing, Map, c.Parent.SubCategories.Map)
             m.Remove(c.Name)
             m(name) = c
-            c.Name = name
+            c.NameValue = name
         End Sub
     End Class
 

@@ -63,25 +63,14 @@ Namespace Autodesk.Revit.DB
             Return Where(Function(e) e.OwnerViewIdValue = ElementId.InvalidElementId)
         End Function
 
-        Public Function OwnedByView(viewId As ElementId) As FilteredElementCollector
-            Return Where(Function(e) e.OwnerViewIdValue = viewId)
-        End Function
-
         Public Function Excluding(ids As ICollection(Of ElementId)) As FilteredElementCollector
             Dim skip = New HashSet(Of ElementId)(ids)
             Return Where(Function(e) Not skip.Contains(e.Id))
         End Function
 
-        ' Union/intersection with another collector: this one becomes the combined set, fixed at this moment.
+        ' Union with another collector: this one becomes the combined set, fixed at this moment.
         Public Function UnionWith(other As FilteredElementCollector) As FilteredElementCollector
-            Return Combine(ToElements().Union(other.ToElements()).ToList())
-        End Function
-
-        Public Function IntersectWith(other As FilteredElementCollector) As FilteredElementCollector
-            Return Combine(ToElements().Intersect(other.ToElements()).ToList())
-        End Function
-
-        Private Function Combine(result As List(Of Element)) As FilteredElementCollector
+            Dim result = ToElements().Union(other.ToElements()).ToList()
             tests.Clear()
             source = Function() result.Where(Function(e) doc.Contains(e))
             Return Me
@@ -116,10 +105,6 @@ Namespace Autodesk.Revit.DB
             Return If(e Is Nothing, ElementId.InvalidElementId, e.Id)
         End Function
 
-        Public Function GetElementCount() As Integer
-            Return Results().Count()
-        End Function
-
         Public Function GetElementIterator() As FilteredElementIterator
             Return New FilteredElementIterator(Results())
         End Function
@@ -133,7 +118,7 @@ Namespace Autodesk.Revit.DB
 
     Partial Public MustInherit Class ElementFilter
         Implements IDisposable
-        Public ReadOnly Property Inverted As Boolean
+        Friend ReadOnly Inverted As Boolean
 
         Friend Sub New(inverted As Boolean)
             Me.Inverted = inverted
@@ -141,13 +126,8 @@ Namespace Autodesk.Revit.DB
 
         Friend MustOverride Function Passes(e As Element) As Boolean
 
-        Public Function PassesFilter(element As Element) As Boolean
+        Friend Function PassesFilter(element As Element) As Boolean
             Return Passes(element) Xor Inverted
-        End Function
-
-        Public Function PassesFilter(document As Document, id As ElementId) As Boolean
-            Dim e = document.GetElement(id)
-            Return e IsNot Nothing AndAlso PassesFilter(e)
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -16,7 +16,8 @@ Namespace Autodesk.Revit.DB
         End Function
     End Class
 
-    ' A level's elevation is kept in its bag ("elevation").
+    ' A level's elevation is kept in its bag ("elevation"); its project elevation ("projectelevation")
+    ' is the same unless the model file gives it.
     Partial Public Class Level : Inherits Element
         Friend Sub New()
         End Sub
@@ -29,11 +30,21 @@ Namespace Autodesk.Revit.DB
                 SetProp("elevation", value)
             End Set
         End Property
+
+        Public ReadOnly Property ProjectElevation As Double
+            Get
+                Return GetProp(Of Double)("projectelevation", Elevation)
+            End Get
+        End Property
     End Class
 
     ' A reference to (a part of) an element; others add the geometry side.
     Partial Public Class Reference
         Public ReadOnly Property ElementId As ElementId
+
+        Public Sub New(element As Element)
+            Me.New(element.Id)
+        End Sub
 
         Friend Sub New(elementId As ElementId)
             Me.ElementId = elementId

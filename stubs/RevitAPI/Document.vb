@@ -56,12 +56,6 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        Public ReadOnly Property IsModified As Boolean
-            Get
-                Return Modified
-            End Get
-        End Property
-
         Public ReadOnly Property IsModifiable As Boolean
             Get
                 Return OpenTransactions > 0
@@ -241,6 +235,15 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class DocumentSet : Inherits ItemSet(Of Document)
+        Public Function ForwardIterator() As DocumentSetIterator
+            Return New DocumentSetIterator(Items)
+        End Function
+    End Class
+
+    Public Class DocumentSetIterator : Inherits ItemSetIterator(Of Document)
+        Friend Sub New(items As IEnumerable(Of Document))
+            MyBase.New(items)
+        End Sub
     End Class
 
     Public Class SaveOptions

@@ -7,7 +7,7 @@
 '   parameterless constructor (Friend or Public): the model file creates elements by class name through
 '   reflection. All of an element's state must live in what the model file saves, so that Save/Open and
 '   transaction rollback (which re-reads each element's saved line) keep it:
-'     Name, CategoryId, TypeId, LevelIdValue, HostId, OwnerViewIdValue, Location, Pinned,
+'     Name, CategoryId, TypeId, LevelIdValue, HostId, OwnerViewIdValue, LocationValue, UniqueIdValue,
 '     its parameters (SetParameter / ParamValue) and its property bag (GetProp / SetProp).
 '   A named API property that is a parameter (Room.Number...) reads and writes that parameter; other
 '   subclass data (Level.Elevation...) goes into the bag. Don't keep element state in private fields.
@@ -99,8 +99,6 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        Public Property Pinned As Boolean
-
         Public ReadOnly Property UniqueId As String
             Get
                 If UniqueIdValue Is Nothing Then UniqueIdValue = "uid-" & IdValue.IntegerValue.ToString()
@@ -136,6 +134,25 @@ Namespace Autodesk.Revit.DB
             Return BoundingBox(view)
         End Function
 
+        ' The group the element belongs to is kept in the bag ("group"); none unless the model file gives one.
+        Public ReadOnly Property GroupId As ElementId
+            Get
+                Return GetProp(Of ElementId)("group", ElementId.InvalidElementId)
+            End Get
+        End Property
+
+        ' Hidden in a view: listed in the view's bag ("hidden"), as View.Shows reads it.
+        Public Function IsHidden(view As View) As Boolean
+            Dim hidden = TryCast(view.GetProp("hidden"), IEnumerable(Of ElementId))
+            Return hidden IsNot Nothing AndAlso hidden.Contains(IdValue)
+        End Function
+
+        ' Elements with a category that are not types and belong to no other view.
+        Public Function CanBeHidden(view As View) As Boolean
+            Return Not TypeOf Me Is ElementType AndAlso CategoryId <> ElementId.InvalidElementId AndAlso
+                   (OwnerViewIdValue = ElementId.InvalidElementId OrElse OwnerViewIdValue = view.Id)
+        End Function
+
         ' The workset is kept in the bag ("workset"); none is set unless the model file gives one.
         Public ReadOnly Property WorksetId As WorksetId
             Get
@@ -152,6 +169,16 @@ Namespace Autodesk.Revit.DB
                     s.Insert(p)
                 Next
                 Return s
+            End Get
+        End Property
+
+        Public ReadOnly Property ParametersMap As ParameterMap
+            Get
+                Dim m As New ParameterMap()
+                For Each p In Params
+                    m.Insert(p.Definition.Name, p)
+                Next
+                Return m
             End Get
         End Property
 

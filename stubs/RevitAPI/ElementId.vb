@@ -8,20 +8,15 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property IntegerValue As Integer
 
-        Public ReadOnly Property Value As Long
-            Get
-                Return IntegerValue
-            End Get
-        End Property
-
         Public Shared ReadOnly Property InvalidElementId As New ElementId(-1)
 
         Public Sub New(id As Integer)
             IntegerValue = id
         End Sub
 
-        Public Sub New(id As Long)
-            IntegerValue = CInt(id)
+        ' The plug-in also passes ids as text (from its tables and forms).
+        Public Sub New(id As String)
+            IntegerValue = Integer.Parse(id, CultureInfo.InvariantCulture)
         End Sub
 
         Public Sub New(bic As BuiltInCategory)

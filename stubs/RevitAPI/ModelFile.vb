@@ -10,7 +10,7 @@
 '       (built-in categories always exist: a line only renames one or adds bag values; a line with a
 '        parent and a numeric id adds a subcategory)
 '   <class>   id=<n>  name=<text>  cat=<BuiltInCategory name or id>  type=<id>  level=<id>  host=<id>
-'             ownerview=<id>  loc=<location>  uid=<text>  pinned=1  sel=1  x.<key>:<t>=<value> ...
+'             ownerview=<id>  loc=<location>  uid=<text>  sel=1  x.<key>:<t>=<value> ...
 '             p.<BuiltInParameter>[@<display name>]:<t>[!]=<value>  p:<name>[#<shared guid>]:<t>[!]=<value>
 '   <class> is the element's class in this assembly, relative to Autodesk.Revit.DB (Wall,
 '       Architecture.Room, ...), created through its parameterless constructor.
@@ -134,7 +134,6 @@ Namespace Autodesk.Revit.DB
             AddId(sb, "ownerview", e.OwnerViewIdValue)
             If e.LocationValue IsNot Nothing Then Add(sb, "loc", LocationText(e.LocationValue))
             If e.UniqueIdValue IsNot Nothing Then Add(sb, "uid", e.UniqueIdValue)
-            If e.Pinned Then Add(sb, "pinned", "1")
             AddBag(sb, e.Bag)
             For Each p In e.Params
                 Dim d = p.Def
@@ -161,7 +160,6 @@ Namespace Autodesk.Revit.DB
             e.OwnerViewIdValue = IdField(f, "ownerview")
             e.LocationValue = If(f.ContainsKey("loc"), ParseLocation(f("loc")), Nothing)
             e.UniqueIdValue = If(f.ContainsKey("uid"), f("uid"), Nothing)
-            e.Pinned = Field(f, "pinned") = "1"
             e.Bag = ReadBag(f)
             Dim old = e.Params
             e.Params = New List(Of Parameter)

@@ -1,4 +1,4 @@
-' Plain stand-in for the host API's parameters (Parameter, ParameterSet, Definition, InternalDefinition,
+' Plain stand-in for the host API's parameters (Parameter, ParameterSet, ParameterMap, Definition, InternalDefinition,
 ' StorageType), written from the plug-in's calls.
 ' A Parameter belongs to one element and keeps its value (String, Integer, Double or ElementId, after its
 ' StorageType) in memory; the model file saves it (see ModelFile.vb). Definitions are kept once per document
@@ -84,6 +84,12 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property IsReadOnly As Boolean
             Get
                 Return ReadOnlyFlag OrElse (Getter IsNot Nothing AndAlso Setter Is Nothing)
+            End Get
+        End Property
+
+        Public ReadOnly Property UserModifiable As Boolean
+            Get
+                Return Not IsReadOnly
             End Get
         End Property
 
@@ -206,6 +212,44 @@ Namespace Autodesk.Revit.DB
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.GetEnumerator()
+        End Function
+    End Class
+
+    ' Parameters by name (the first of each name).
+    Public Class ParameterMap
+        Implements IEnumerable(Of Parameter)
+        Private ReadOnly map As New Dictionary(Of String, Parameter)(StringComparer.Ordinal)
+
+        Public ReadOnly Property Size As Integer
+            Get
+                Return map.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(name As String) As Parameter
+            Get
+                Dim p As Parameter = Nothing
+                map.TryGetValue(name, p)
+                Return p
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return map.ContainsKey(name)
+        End Function
+
+        Public Function Insert(name As String, p As Parameter) As Boolean
+            If map.ContainsKey(name) Then Return False
+            map(name) = p
+            Return True
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator(Of Parameter) Implements IEnumerable(Of Parameter).GetEnumerator
+            Return map.Values.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
         End Function
     End Class
 

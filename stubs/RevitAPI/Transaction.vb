@@ -76,12 +76,6 @@ Namespace Autodesk.Revit.DB
             Return Status = TransactionStatus.Committed OrElse Status = TransactionStatus.RolledBack
         End Function
 
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
-        End Property
-
         ' An unfinished transaction is rolled back when it is disposed.
         Public Sub Dispose() Implements IDisposable.Dispose
             If Status = TransactionStatus.Started Then RollBack()

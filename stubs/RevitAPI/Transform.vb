@@ -51,11 +51,7 @@ Namespace Autodesk.Revit.DB
             Return New Transform() With {.Origin = OfPoint(o.Origin), .BasisX = OfVector(o.BasisX), .BasisY = OfVector(o.BasisY), .BasisZ = OfVector(o.BasisZ)}
         End Function
 
-        Public Shared Operator *(a As Transform, b As Transform) As Transform
-            Return a.Multiply(b)
-        End Operator
-
-        Public ReadOnly Property Determinant As Double
+        Friend ReadOnly Property Determinant As Double
             Get
                 Return BasisX.TripleProduct(BasisY, BasisZ)
             End Get
@@ -65,12 +61,6 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property Scale As Double
             Get
                 Return BasisX.GetLength()
-            End Get
-        End Property
-
-        Public ReadOnly Property IsIdentity As Boolean
-            Get
-                Return Origin.IsZeroLength() AndAlso BasisX.IsAlmostEqualTo(XYZ.BasisX) AndAlso BasisY.IsAlmostEqualTo(XYZ.BasisY) AndAlso BasisZ.IsAlmostEqualTo(XYZ.BasisZ)
             End Get
         End Property
 
@@ -85,10 +75,6 @@ Namespace Autodesk.Revit.DB
                 Return inv
             End Get
         End Property
-
-        Public Function AlmostEqual(o As Transform) As Boolean
-            Return Origin.IsAlmostEqualTo(o.Origin) AndAlso BasisX.IsAlmostEqualTo(o.BasisX) AndAlso BasisY.IsAlmostEqualTo(o.BasisY) AndAlso BasisZ.IsAlmostEqualTo(o.BasisZ)
-        End Function
     End Class
 
     Partial Public Class BoundingBoxXYZ
@@ -108,17 +94,6 @@ Namespace Autodesk.Revit.DB
         Public Sub New(minimumPoint As XYZ, maximumPoint As XYZ)
             Me.MinimumPoint = minimumPoint
             Me.MaximumPoint = maximumPoint
-        End Sub
-
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return MinimumPoint.X > MaximumPoint.X OrElse MinimumPoint.Y > MaximumPoint.Y OrElse MinimumPoint.Z > MaximumPoint.Z
-            End Get
-        End Property
-
-        Public Sub AddPoint(p As XYZ)
-            MinimumPoint = New XYZ(Math.Min(MinimumPoint.X, p.X), Math.Min(MinimumPoint.Y, p.Y), Math.Min(MinimumPoint.Z, p.Z))
-            MaximumPoint = New XYZ(Math.Max(MaximumPoint.X, p.X), Math.Max(MaximumPoint.Y, p.Y), Math.Max(MaximumPoint.Z, p.Z))
         End Sub
 
         Public Function Contains(p As XYZ, tolerance As Double) As Boolean

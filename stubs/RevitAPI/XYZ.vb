@@ -20,17 +20,6 @@ Namespace Autodesk.Revit.DB
         Public Shared ReadOnly Property BasisY As XYZ = New XYZ(0, 1, 0)
         Public Shared ReadOnly Property BasisZ As XYZ = New XYZ(0, 0, 1)
 
-        Default Public ReadOnly Property Item(index As Integer) As Double
-            Get
-                Select Case index
-                    Case 0 : Return X
-                    Case 1 : Return Y
-                    Case 2 : Return Z
-                End Select
-                Throw New ArgumentOutOfRangeException(NameOf(index))
-            End Get
-        End Property
-
         Public Function Add(v As XYZ) As XYZ
             Return New XYZ(X + v.X, Y + v.Y, Z + v.Z)
         End Function
@@ -59,11 +48,11 @@ Namespace Autodesk.Revit.DB
             Return New XYZ(Y * v.Z - Z * v.Y, Z * v.X - X * v.Z, X * v.Y - Y * v.X)
         End Function
 
-        Public Function TripleProduct(b As XYZ, c As XYZ) As Double
+        Friend Function TripleProduct(b As XYZ, c As XYZ) As Double
             Return DotProduct(b.CrossProduct(c))
         End Function
 
-        Public Function GetLength() As Double
+        Friend Function GetLength() As Double
             Return Math.Sqrt(X * X + Y * Y + Z * Z)
         End Function
 
@@ -71,14 +60,6 @@ Namespace Autodesk.Revit.DB
         Public Function Normalize() As XYZ
             Dim l = GetLength()
             Return If(l < Tolerance, Zero, Divide(l))
-        End Function
-
-        Public Function IsZeroLength() As Boolean
-            Return GetLength() < Tolerance
-        End Function
-
-        Public Function IsUnitLength() As Boolean
-            Return Math.Abs(GetLength() - 1) < Tolerance
         End Function
 
         Public Function DistanceTo(p As XYZ) As Double
@@ -148,46 +129,6 @@ Namespace Autodesk.Revit.DB
         Public Sub New(u As Double, v As Double)
             Me.U = u : Me.V = v
         End Sub
-
-        Public Shared ReadOnly Property Zero As UV = New UV(0, 0)
-        Public Shared ReadOnly Property BasisU As UV = New UV(1, 0)
-        Public Shared ReadOnly Property BasisV As UV = New UV(0, 1)
-
-        Public Function Add(o As UV) As UV
-            Return New UV(U + o.U, V + o.V)
-        End Function
-
-        Public Function Subtract(o As UV) As UV
-            Return New UV(U - o.U, V - o.V)
-        End Function
-
-        Public Function Multiply(f As Double) As UV
-            Return New UV(U * f, V * f)
-        End Function
-
-        Public Function GetLength() As Double
-            Return Math.Sqrt(U * U + V * V)
-        End Function
-
-        Public Function DistanceTo(o As UV) As Double
-            Return Subtract(o).GetLength()
-        End Function
-
-        Public Function IsAlmostEqualTo(o As UV) As Boolean
-            Return DistanceTo(o) <= XYZ.Tolerance
-        End Function
-
-        Public Shared Operator +(a As UV, b As UV) As UV
-            Return a.Add(b)
-        End Operator
-
-        Public Shared Operator -(a As UV, b As UV) As UV
-            Return a.Subtract(b)
-        End Operator
-
-        Public Shared Operator *(a As UV, f As Double) As UV
-            Return a.Multiply(f)
-        End Operator
 
         Public Overrides Function ToString() As String
             Return "(" & ModelFile.Num(U) & ", " & ModelFile.Num(V) & ")"
