@@ -117,7 +117,6 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public MustInherit Class ElementFilter
-        Implements IDisposable
         Friend ReadOnly Inverted As Boolean
 
         Friend Sub New(inverted As Boolean)
@@ -129,9 +128,6 @@ Namespace Autodesk.Revit.DB
         Friend Function PassesFilter(element As Element) As Boolean
             Return Passes(element) Xor Inverted
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     ' The element is an instance of the class (or of a class derived from it).

@@ -215,10 +215,9 @@ Namespace Autodesk.Revit.DB
 
         Public Sub SaveAs(path As String, options As SaveAsOptions)
             If IO.File.Exists(path) AndAlso Not options.OverwriteExistingFile Then Throw New IO.IOException("The file exists: " & path)
-            ModelFile.Write(Me, path)
             PathNameValue = IO.Path.GetFullPath(path)
             TitleValue = IO.Path.GetFileNameWithoutExtension(path)
-            Modified = False
+            Save()
         End Sub
 
         Public Function Close() As Boolean

@@ -16,6 +16,13 @@
 '   BuiltInCategory value.
 ' - Element.Parameter(BuiltInParameter) asks BoundParameter(bip) when the element holds no stored
 '   parameter of that name: override it to expose a property as a built-in parameter (see ELEM_TYPE_PARAM).
+' - Other pieces to follow: sets with an iterator inherit ItemSet(Of T) and ItemSetIterator(Of T) (see
+'   ElementSet); filters inherit ElementFilter and override Passes; curves inherit Curve (Location.vb);
+'   Document.Create / Application.Create return Creation.DocumentCreation / ApplicationCreation, to which
+'   others add the factory methods; a bag value type the model file lacks gets a code in ModelFile.vb.
+' - BuiltInCategory/BuiltInParameter (BuiltIn.vb): add a name at the end of its list with the next value.
+' - Only what the plug-in calls, in the forms it calls; what has no plain meaning does nothing and returns
+'   an empty collection or False.
 Namespace Autodesk.Revit.DB
 
     Partial Public Class Element
