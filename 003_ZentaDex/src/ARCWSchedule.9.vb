@@ -30,7 +30,7 @@ Partial Public Class ARCWSchedule
         tg.Start()
 
 
-        Using pbar As ProgressForm = progressBar(cwl.Count, "Curtain Wall View Builder", True)
+        Using pbar As ProgressForm = Utils.progressBar(cwl.Count, "Curtain Wall View Builder", True)
 
             Dim rotlist As List(Of myCropBoxRotatorClass) = New List(Of myCropBoxRotatorClass)
             Dim viewstoadd As List(Of View) = New List(Of View)

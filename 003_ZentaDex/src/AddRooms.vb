@@ -175,7 +175,7 @@ Public Class AddRooms
         ' Trailing blank rows are removed so the progress bar matches the rows that remain.
         data = myRemoveTailingBlankRows(data, 0)
 
-        Dim myProg As ProgressForm = progressBar(data.GetUpperBound(0), "Creating Rooms", True)
+        Dim myProg As ProgressForm = Utils.progressBar(data.GetUpperBound(0), "Creating Rooms", True)
 
         Dim unexportabletype As Boolean = False
 
@@ -356,7 +356,7 @@ Public Class AddRooms
         End If
 
         Dim myi As String = ""
-        Dim myProg As ProgressForm = progressBar(existingdata.GetUpperBound(0), "Importing Room Data", True)
+        Dim myProg As ProgressForm = Utils.progressBar(existingdata.GetUpperBound(0), "Importing Room Data", True)
 
         Dim failcnt As Integer = 0
         Dim paramcnt As Integer = 0

@@ -956,7 +956,7 @@ Public Class FamilyReloader
         '===========
         Command.suspendUpdater = True
         transStart("FamilyReLoader", False)
-        Dim p = progressBar(FamiliesInProject.Count, "Checking Families", True)
+        Dim p = Utils.progressBar(FamiliesInProject.Count, "Checking Families", True)
 
         For Each revFam As Family In FamiliesInProject
             fam = revFam

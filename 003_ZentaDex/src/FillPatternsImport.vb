@@ -74,7 +74,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
             Else
                 ' There is one progress step per data row, since the upper bound excludes header
                 ' row 0.
-                Dim pBar1 As ProgressForm = progressBar(patternArray.GetUpperBound(0), "Importing Fill Patterns")
+                Dim pBar1 As ProgressForm = Utils.progressBar(patternArray.GetUpperBound(0), "Importing Fill Patterns")
                 transStart("Importing Patterns")
                 'each pattern check for delete or update by name. if name not exists add new
                 For X = 1 To patternArray.GetUpperBound(0) 'row
@@ -325,7 +325,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
         Dim collector = New FilteredElementCollector(doc)
         collector.WherePasses(filter)
         Dim collection As ICollection(Of Element) = collector.ToElements()
-        Dim pbar1 As ProgressForm = progressBar(collection.Count, "Processing Fill Patterns")
+        Dim pbar1 As ProgressForm = Utils.progressBar(collection.Count, "Processing Fill Patterns")
 
 
         Dim fillpatternlist As New SortedList(Of String, FillPatternElement)

@@ -678,7 +678,7 @@ writeExport:
         OldL = ""
         L = ""
 
-        Dim progforms As ProgressForm = progressBar(allTypes.Count, "Exporting Type Parameters")
+        Dim progforms As ProgressForm = Utils.progressBar(allTypes.Count, "Exporting Type Parameters")
         cols = ""
         For Each et As Element In allTypes
             progforms.label.Text = et.Name.ToString
@@ -799,7 +799,7 @@ writeExport:
                                      "Location", "Rotation", "Axis",
                                      "Mirrored", "ID"}
         Dim pStep As Integer = 0
-        Dim formsT As ProgressForm = progressBar(items.Count, "Tabling Parameters")
+        Dim formsT As ProgressForm = Utils.progressBar(items.Count, "Tabling Parameters")
 
         If pickTypes Then
             Dim filterString As String = ""
@@ -1299,7 +1299,7 @@ writeExport:
                                      "Location", "Rotation", "Axis",
                                      "Mirrored", "ID"}
         Dim pStep As Integer = 0
-        Dim formsT As ProgressForm = progressBar(items.Count, "Tabling Parameters")
+        Dim formsT As ProgressForm = Utils.progressBar(items.Count, "Tabling Parameters")
 
         ' Builds one "Family{Type{ID}" record per distinct type id for the chooser, e.g.
         ' "Panel{Tall{1001}". The third field is the id that is read back from column 2 below.
@@ -1959,7 +1959,7 @@ firstItemExport:
             Next
         End If
 
-        Dim formsI As ProgressForm = progressBar(temp.GetUpperBound(0), "Updating parameters from Excel")
+        Dim formsI As ProgressForm = Utils.progressBar(temp.GetUpperBound(0), "Updating parameters from Excel")
 
         Dim s1 As String = ""
         Dim functioname As String = ""

@@ -836,7 +836,7 @@ startAgain:
                     allrows(row) = trimEnd(str, totStringSep)
                 Next
                 Dim tblPars() As String = New String(6) {}
-                Dim progress As ProgressForm = progressBar(dt3.GetUpperBound(0), "Generating headers and totals for formatted Excel file", True)
+                Dim progress As ProgressForm = Utils.progressBar(dt3.GetUpperBound(0), "Generating headers and totals for formatted Excel file", True)
                 Dim newRows As String = ""
                 Dim rowVals() As String = Nothing
                 ' The extra last iteration has no data row of its own. It closes every open

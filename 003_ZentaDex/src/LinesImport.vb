@@ -81,7 +81,7 @@ Public Class LinesImport
 
 
         Dim wset0 As New ElementSet
-        Dim myprogressbar As ProgressForm = progressBar(items.GetUpperBound(0), "Import line patterns", True)
+        Dim myprogressbar As ProgressForm = Utils.progressBar(items.GetUpperBound(0), "Import line patterns", True)
 
         Dim tlinePatternSource As Autodesk.Revit.DB.LinePatternElement
         Dim tlinePatternTarget As Autodesk.Revit.DB.LinePattern
@@ -337,7 +337,7 @@ Public Class LinesImport
         collector2.WhereElementIsNotElementType()
         collector2.WherePasses(pfilter)
         Dim myElements As ICollection(Of Element) = collector2.ToElements
-        Dim myProgressBar As ProgressForm = progressBar(myElements.Count, "Processing Line Patterns", True)
+        Dim myProgressBar As ProgressForm = Utils.progressBar(myElements.Count, "Processing Line Patterns", True)
 
 
         Dim tcounter As Integer = 0

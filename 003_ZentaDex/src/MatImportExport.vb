@@ -104,7 +104,7 @@ Public Class MatImportExport
         Dim dcol = findColumn(matvals, "delete")
 
         ' Setup Progress Bar
-        Dim pb = progressBar(matvals.GetUpperBound(0), "Importing Materials")
+        Dim pb = Utils.progressBar(matvals.GetUpperBound(0), "Importing Materials")
 
         Dim tg As New Transaction(localDoc, "Modify Matetrials")
         ' The transaction starts only when the document is not already modifiable. A caller that
@@ -869,7 +869,7 @@ getout3:
         Dim pb As ProgressForm
 
         If Not externalCall Then
-            pb = progressBar(mslist.Count, "Exporting materials")
+            pb = Utils.progressBar(mslist.Count, "Exporting materials")
             ' One PerformStep is made per material, so the bar reaches its maximum on the last
             ' one.
             pb.pBar.Maximum = mslist.Count - 1

@@ -157,7 +157,7 @@ Public Class Text
                         Else
                             grpLst = myList
                         End If
-                        Dim pF As ProgressForm = progressBar(grpLst.Count, "Processing Text Elements", True)
+                        Dim pF As ProgressForm = Utils.progressBar(grpLst.Count, "Processing Text Elements", True)
                         pF.label.Text = "Processing Text Elements"
                         For Each elem As Element In grpLst
                             pF.pBar.PerformStep()
@@ -208,7 +208,7 @@ Public Class Text
                         Else
                             rList = myList
                         End If
-                        Dim pRF As ProgressForm = progressBar(rList.Count, "Processing Room Items", True)
+                        Dim pRF As ProgressForm = Utils.progressBar(rList.Count, "Processing Room Items", True)
                         pRF.label.Text = "Processing Room Items"
                         For Each rm As Element In rList
                             Dim r As Room = TryCast(rm, Room)
@@ -265,7 +265,7 @@ Public Class Text
                         End If
 
                         replacenum = 0
-                        Dim pF As ProgressForm = progressBar(grpLst.Count, "Processing Views", True)
+                        Dim pF As ProgressForm = Utils.progressBar(grpLst.Count, "Processing Views", True)
                         pF.label.Text = "Processing Views"
                         For Each elem As Element In grpLst
                             Dim v As View = TryCast(elem, View)
@@ -396,7 +396,7 @@ Public Class Text
                             grpLst = myList
                         End If
                         replacenum = 0
-                        Dim pF As ProgressForm = progressBar(grpLst.Count, "Processing Element Types", True)
+                        Dim pF As ProgressForm = Utils.progressBar(grpLst.Count, "Processing Element Types", True)
                         pF.label.Text = "Processing Element Types"
                         For Each elem As Element In grpLst
                             Dim fi As ElementType = TryCast(elem, ElementType)
@@ -452,7 +452,7 @@ Public Class Text
                             grpLst = myList
                         End If
                         replacenum = 0
-                        Dim pF As ProgressForm = progressBar(grpLst.Count, "Processing Family Names", True)
+                        Dim pF As ProgressForm = Utils.progressBar(grpLst.Count, "Processing Family Names", True)
                         pF.label.Text = "Processing Family Names"
                         For Each elem As Element In grpLst
                             Dim eF As Family = TryCast(elem, Family)
@@ -506,7 +506,7 @@ Public Class Text
                         If getWSIsEditable("Materials", False, Nothing) <> "True" Then
                             failLog = failLog & "Materials workset is not available for editting. Currently owned by " & getWSIsEditable("Materials", True, Nothing) & rowSplit
                         Else
-                            Dim pF As ProgressForm = progressBar(getAllMats(Nothing).Count, "Processing Materials", True)
+                            Dim pF As ProgressForm = Utils.progressBar(getAllMats(Nothing).Count, "Processing Materials", True)
                             pF.label.Text = "Processing Materials"
 
                             Dim myLst As New List(Of Element)
@@ -571,7 +571,7 @@ Public Class Text
                                 prefixBNSpace = addPrefix
                                 addPrefix = False
 
-                                Dim pFm As ProgressForm = progressBar(getAllMats(Nothing).Count, "Processing Material Parameters", True)
+                                Dim pFm As ProgressForm = Utils.progressBar(getAllMats(Nothing).Count, "Processing Material Parameters", True)
                                 pF.label.Text = "Processing Material Parameters"
 
                                 Dim ii As New List(Of Element)
@@ -630,7 +630,7 @@ Public Class Text
 
                         If iLst IsNot Nothing Then rec = iLst.Count
                         If fpamsets IsNot Nothing Then rec += fpamsets.Count
-                        Dim pFm As ProgressForm = progressBar(rec, "Processing Parameters", True)
+                        Dim pFm As ProgressForm = Utils.progressBar(rec, "Processing Parameters", True)
                         ' The apply pass sets only the picked parameter rows. The preview pass
                         ' instead lists string parameters of every element collected by the steps
                         ' above.
@@ -957,7 +957,7 @@ Public Class Text
         Dim iLst As IList(Of ElementId) = New List(Of ElementId)
         Dim tRF As IList(Of ElementId) = New List(Of ElementId)
 
-        Using pF As ProgressForm = progressBar(vLst.Count, "Processing Text Elements in Views", True)
+        Using pF As ProgressForm = Utils.progressBar(vLst.Count, "Processing Text Elements in Views", True)
             For Each bv As View In vLst
                 pF.label.Text = bv.Name
                 pF.pBar.PerformStep()
@@ -1045,7 +1045,7 @@ Public Class Text
         grpLst = New FilteredElementCollector(mdoc.Document, mdoc.Document.ActiveView.Id).OfClass(GetType(TextElement)).ToElements
 
         If cbNotes Then
-            Using pF As ProgressForm = progressBar(grpLst.Count, "Processing Text Elements", True)
+            Using pF As ProgressForm = Utils.progressBar(grpLst.Count, "Processing Text Elements", True)
 
                 For Each elem As Element In grpLst
                     pF.pBar.PerformStep()
@@ -1089,7 +1089,7 @@ Public Class Text
         If cbRooms Then
             Dim filter As New RoomFilter
             Dim rF As IList(Of Element) = New FilteredElementCollector(mdoc.Document, mdoc.Document.ActiveView.Id).WherePasses(filter).ToElements()
-            Dim pRF As ProgressForm = progressBar(rF.Count, "Processing Room Items", True)
+            Dim pRF As ProgressForm = Utils.progressBar(rF.Count, "Processing Room Items", True)
             For Each rm As Element In rF
                 Dim r As Room = DirectCast(rm, Room)
                 pRF.pBar.PerformStep()
@@ -1131,7 +1131,7 @@ Public Class Text
             ' the parameter step.
             Dim grpLst2 As ICollection(Of Element) = New FilteredElementCollector(mdoc.Document, mdoc.Document.ActiveView.Id).OfClass(GetType(FamilyInstance)).ToElements
             replacenum = 0
-            Using pF As ProgressForm = progressBar(grpLst2.Count, "Processing Family Instances", True)
+            Using pF As ProgressForm = Utils.progressBar(grpLst2.Count, "Processing Family Instances", True)
 
                 For Each elem As Element In grpLst2
                     Dim fi As FamilyInstance = DirectCast(elem, FamilyInstance)
@@ -1161,7 +1161,7 @@ Public Class Text
             ' their types.
             Dim grpLst3 As ICollection(Of Element) = New FilteredElementCollector(mdoc.Document, mdoc.Document.ActiveView.Id).OfClass(GetType(HostObject)).ToElements
             replacenum = 0
-            Using pF As ProgressForm = progressBar(grpLst3.Count, "Processing HostObjects", True)
+            Using pF As ProgressForm = Utils.progressBar(grpLst3.Count, "Processing HostObjects", True)
 
                 For Each fi As Element In grpLst3
                     pF.pBar.PerformStep()
@@ -1186,7 +1186,7 @@ Public Class Text
         End If
 
         If cbPars Then
-            Using pF As ProgressForm = progressBar(iLst.Count, "Processing Parameters", True)
+            Using pF As ProgressForm = Utils.progressBar(iLst.Count, "Processing Parameters", True)
                 For Each ip As ElementId In iLst
                     pF.pBar.PerformStep()
                     Dim elem As Element = MYactiveDoc.doc.GetElement(ip)
@@ -1242,7 +1242,7 @@ Public Class Text
     Function processGroups(grps As List(Of ElementId)) As Boolean
         Dim iLst As IList(Of ElementId) = New List(Of ElementId)
         Dim tRF As IList(Of ElementId) = New List(Of ElementId)
-        Using pF As ProgressForm = progressBar(grps.Count, "Processing Groups", True)
+        Using pF As ProgressForm = Utils.progressBar(grps.Count, "Processing Groups", True)
             For Each gid As ElementId In grps
                 Dim Gp As GroupType = mdoc.Document.GetElement(gid)
 
@@ -1304,7 +1304,7 @@ Public Class Text
             Next
         End Using
 
-        Using pF As ProgressForm = progressBar(iLst.Count, "Processing Parameters", True)
+        Using pF As ProgressForm = Utils.progressBar(iLst.Count, "Processing Parameters", True)
             For Each ip As ElementId In iLst
                 pF.pBar.PerformStep()
                 Dim elem As Element = MYactiveDoc.doc.GetElement(ip)

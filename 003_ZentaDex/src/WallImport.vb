@@ -92,7 +92,7 @@ Public Class WallImport : Implements IExternalCommand
                 errorText = ""
                 Log = ""
 
-                prog = progressBar(dataArray.GetUpperBound(0), "Importing Walls", True)
+                prog = Utils.progressBar(dataArray.GetUpperBound(0), "Importing Walls", True)
                 headrow = 0
 
                 Dim paramChanged As Boolean = False
@@ -616,7 +616,7 @@ showLog:
             'Step through each Row and add a column for each parameter in the list.
             Dim matret(allTypes.Count, headrec.Count() + CS.Count + 5) As String
 
-            Dim prog As ProgressForm = progressBar(allTypes.Count, "Export Walls", True)
+            Dim prog As ProgressForm = Utils.progressBar(allTypes.Count, "Export Walls", True)
 
             For iii = 0 To allTypes.Count - 1
                 prog.pBar.PerformStep()

@@ -211,7 +211,7 @@ Public Class AddViews : Implements IExternalCommand
 
         Dim pStr As String = ""
         Dim ctr As Integer = 0
-        Dim pBar As ProgressForm = progressBar(td.Count, "Exporting Views", True)
+        Dim pBar As ProgressForm = Utils.progressBar(td.Count, "Exporting Views", True)
         For Each v As View In td
             pBar.pBar.PerformStep()
             ' Skips views whose type id is invalid (not positive).

@@ -246,7 +246,7 @@ Pick:
 
                 Dim massnames As New List(Of String)
                 Dim massareaNames As New List(Of String)
-                Using pb As ProgressForm = progressBar(areas2Mass.Count, "Area Mass Generation", True)
+                Using pb As ProgressForm = Utils.progressBar(areas2Mass.Count, "Area Mass Generation", True)
                     For Each a As Area In areas2Mass
                         Dim masslevel As Double = 0
 

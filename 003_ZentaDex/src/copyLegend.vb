@@ -1787,7 +1787,7 @@ Public Class copyLegend
                         ' origin.
                         padOrigin = leftPt
 
-                        Dim its As ProgressForm = progressBar(spaceports.GetUpperBound(0), "Placing Views on sheets", True)
+                        Dim its As ProgressForm = Utils.progressBar(spaceports.GetUpperBound(0), "Placing Views on sheets", True)
                         For c As Integer = 0 To spaceports.GetUpperBound(0)
 
                             Dim vwRef As View = getViewByName(myValidViewName(generateParameterisedName(roomInstance, bldVPclasses(c).bldName, False, False), "-", True, True), Nothing, bldVPclasses(c).assocView.ViewType, False, False)
@@ -2277,7 +2277,7 @@ Public Class copyLegend
         Dim padOrigin As XYZ = XYZMath.FindOriPoint(vtblock.BoundingBox(newSheet), 7)
         padOrigin = leftPt
 
-        Dim its As ProgressForm = progressBar(spaceports.GetUpperBound(0), "Placing Views on sheets", True)
+        Dim its As ProgressForm = Utils.progressBar(spaceports.GetUpperBound(0), "Placing Views on sheets", True)
         Dim pickError As Boolean = False
         For c As Integer = 0 To spaceports.GetUpperBound(0)
 

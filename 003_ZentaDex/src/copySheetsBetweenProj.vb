@@ -122,7 +122,7 @@ Public Class copySheetsBetweenProj
         Command.suspendUpdater = True
 
 
-        Using PF1 As ProgressForm = progressBar(Step1, "View Duplication Progress", True)
+        Using PF1 As ProgressForm = Utils.progressBar(Step1, "View Duplication Progress", True)
 
             Try
                 For Each v As ViewSheet In s

@@ -16,7 +16,7 @@ Public Class dblinkAuto
         Dim mydialog As New dbAutoForm
         Do While mydialog.ShowDialog = Windows.Forms.DialogResult.OK
             Dim myres = ""
-            Dim myprojInfo = GetProjectInfoElem(doc, app)
+            Dim myprojInfo = GetProjectInfoElem(doc, MYactiveApp.app)
 
             ' Export or import is chosen by which button has focus when the dialog closes. Any
             ' other control returns without launching.

@@ -203,7 +203,7 @@ Partial Public Class findfamForm
                 ' The progress form exists only above 150 files. The same test guards PerformStep
                 ' and Close below.
                 If fi.Count > 150 Then
-                    pf = progressBar(fi.Count, "Generating Images", True)
+                    pf = Utils.progressBar(fi.Count, "Generating Images", True)
                 End If
                 For Each fn As IO.FileInfo In fi
                     Dim fp As String = fn.FullName

@@ -31,7 +31,7 @@ Public Class healthCheckForm
     ''' </summary>
     Private Sub healthCheckForm_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles tabBars.Paint
         pea = e
-        drawBars(e)
+        healthCheck.drawBars(e)
     End Sub
 
     Private Sub healthCheckForm_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
@@ -63,7 +63,7 @@ Public Class healthCheckForm
     End Sub
 
     Private Sub cmdRooms_Click(sender As Object, e As EventArgs) Handles cmdRooms.Click
-        deleteRooms(Nothing)
+        healthCheck.deleteRooms(Nothing)
     End Sub
 
     Private Sub healthCheckForm_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
@@ -71,26 +71,26 @@ Public Class healthCheckForm
     End Sub
 
     Private Sub cmdModel_Click(sender As Object, e As EventArgs) Handles cmdModel.Click
-        modelLineViewCreator(Nothing)
+        healthCheck.modelLineViewCreator(Nothing)
     End Sub
 
     Private Sub cmdWarnings_Click(sender As Object, e As EventArgs) Handles cmdWarnings.Click
-        listWarnings(Nothing, False)
+        healthCheck.listWarnings(Nothing, False)
     End Sub
 
     Private Sub cmdCatOver_Click(sender As Object, e As EventArgs) Handles cmdCatOver.Click
-        openIDsofData("CatOver", False, True)
+        healthCheck.openIDsofData("CatOver", False, True)
     End Sub
     Private Sub cmdElOver_Click(sender As Object, e As EventArgs) Handles cmdElOver.Click
-        openIDsofData("ElOver", True, False)
+        healthCheck.openIDsofData("ElOver", True, False)
     End Sub
 
     Private Sub cmdTypeMark_Click(sender As Object, e As EventArgs) Handles cmdTypeMark.Click
-        listTypeMarks("TypeMark")
+        healthCheck.listTypeMarks("TypeMark")
     End Sub
 
     Private Sub cmdFamilies_Click(sender As Object, e As EventArgs) Handles cmdFamilies.Click
-        openFamiliesFolder()
+        healthCheck.openFamiliesFolder()
     End Sub
 
     ''' <summary>
@@ -124,13 +124,13 @@ Public Class healthCheckForm
                 Next
             End If
             ' Reached when no user workset matches, or when no worksets come back.
-            openFamily(s)
+            healthCheck.openFamily(s)
         End If
 
     End Sub
 
     Private Sub cmdViewsNoTemplate_Click(sender As Object, e As EventArgs) Handles cmdViewsNoTemplate.Click
-        openIDsofData("ViewsNoTemplate", False, False)
+        healthCheck.openIDsofData("ViewsNoTemplate", False, False)
     End Sub
 
 End Class

@@ -547,7 +547,7 @@ Public Class importExportSettings
 		Dim n As Integer = 0
 		Dim ty As String = ""
 		Dim typeOld As String = ""
-		Dim bar = progressBar(types.Count, "Exporting Type Parameters", True)
+		Dim bar = Utils.progressBar(types.Count, "Exporting Type Parameters", True)
 		Dim typeHdr As String = ""
 		For Each ty2 As Element In types
 			bar.label.Text = ty2.Name.ToString
@@ -756,7 +756,7 @@ Public Class importExportSettings
 				End If
 			Next
 		End If
-		Dim bar = progressBar(rr.GetUpperBound(0), "Updating parameters from Excel", True)
+		Dim bar = Utils.progressBar(rr.GetUpperBound(0), "Updating parameters from Excel", True)
 		Dim errors As String = ""
 		For i2 = headerRowNo + 1 To rr.GetUpperBound(0)
 			bar.pBar.PerformStep()

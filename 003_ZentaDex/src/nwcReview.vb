@@ -149,7 +149,7 @@ Public Class nwcRequestHandler
                     Dim prgBar As ProgressForm
                     ' viewGen stops after its first clash, so only viewFind shows a progress bar.
                     If chkAuto = False Then
-                        prgBar = progressBar(nwcDataTrimmed.GetUpperBound(0), "Generating Views", True)
+                        prgBar = Utils.progressBar(nwcDataTrimmed.GetUpperBound(0), "Generating Views", True)
                     End If
 
                     For i As Integer = 1 To nwcDataTrimmed.GetUpperBound(0) 'for each item
@@ -390,7 +390,7 @@ Public Class nwcRequestHandler
                     ' stay in the same order as new2DviewsList. Column 2 and column 3 give the
                     ' position, column 4 the page, column 6 the top margin, and column 7 the sheet
                     ' number.
-                    ptSize = arrayItemsToPages(ptSize, sheetWidth * 0.9, sheetHeight * 0.9, (sheetWidth * 0.05), 0, numViews)
+                    ptSize = Utils.arrayItemsToPages(ptSize, sheetWidth * 0.9, sheetHeight * 0.9, (sheetWidth * 0.05), 0, numViews)
                     Dim sheetCnt As Integer = CInt(ptSize(0, 7))
                     Dim pages As Integer = CInt(ptSize(0, 4))
                     Dim topMargin As Double = CDbl(ptSize(0, 6))
@@ -407,7 +407,7 @@ Public Class nwcRequestHandler
                     Dim viewMargin As Double = sheetWidth * 0.05
 
 
-                    Dim pBar As ProgressForm = progressBar(ptSize.GetUpperBound(0), "Placing Views on sheets", True)
+                    Dim pBar As ProgressForm = Utils.progressBar(ptSize.GetUpperBound(0), "Placing Views on sheets", True)
 
                     For i As Integer = 0 To ptSize.GetUpperBound(0)
                         pBar.label.Text = "Sheet " & newSheet.Name &

@@ -79,7 +79,7 @@ Public Class objectStyles
         ' accepted.
         trn.Start()
 
-        Dim pBar = progressBar(d.GetUpperBound(0), "Importing Category Information")
+        Dim pBar = Utils.progressBar(d.GetUpperBound(0), "Importing Category Information")
 
         ' The Delete column is found by its header text. If the sheet is too narrow to reach
         ' delColIndex, Delete is read from linePatColIndex and -1 switches off line pattern
@@ -404,7 +404,7 @@ Public Class objectStyles
         Dim d(RowM, 11) As String
 
         initArray(d)
-        Dim pBar = progressBar(d.GetUpperBound(0), "Exporting Category Information")
+        Dim pBar = Utils.progressBar(d.GetUpperBound(0), "Exporting Category Information")
 
 
         For i As Integer = 0 To RowM

@@ -1242,7 +1242,7 @@ exitExecute:
         Dim errstr As String = ""
         Dim A1 As String = ""
         Dim newpickedFams As New List(Of ElementId)
-        Using pb As ProgressForm = progressBar(fpl.Count, "Merge parameters into Families", True)
+        Using pb As ProgressForm = Utils.progressBar(fpl.Count, "Merge parameters into Families", True)
             For Each fam As Family In fpl
                 pb.label.Text = "Processing " & fam.Name
                 pb.pBar.PerformStep()
@@ -1549,7 +1549,7 @@ timetoabandenship:
         Dim A1 As String = ""
         If deletedPars Is Nothing Then deletedPars = New List(Of String)
 
-        Using pb As ProgressForm = progressBar(fpl.Count, "Delete parameter from Families", True)
+        Using pb As ProgressForm = Utils.progressBar(fpl.Count, "Delete parameter from Families", True)
             For Each fam As Family In fpl
                 ' A family reloaded earlier in this loop may no longer be valid.
                 If fam.IsValidObject Then
@@ -2166,7 +2166,7 @@ finishFamily:
             End If
         End If
         Dim all1 As New List(Of projParClass)
-        With progressBar(de.Count, "Processing Families: " & de.Count.ToString, True)
+        With Utils.progressBar(de.Count, "Processing Families: " & de.Count.ToString, True)
             Dim i As Integer = 0
             For Each fam As Family In de
                 i += 1
@@ -2390,7 +2390,7 @@ killparj:
         Dim v As BindingMap = localdoc.ParameterBindings()
         Dim it As DefinitionBindingMapIterator = v.ForwardIterator
         Dim sList As New List(Of projParClass)
-        With progressBar(v.Size, "Finding Project Parameters", True)
+        With Utils.progressBar(v.Size, "Finding Project Parameters", True)
             Dim pFailurelist As String = ""
             While (it.MoveNext())
                 Dim parri As New projParClass

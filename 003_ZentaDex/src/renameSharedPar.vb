@@ -317,7 +317,7 @@ Public Class renameSharedPar
         Dim parDefs As List(Of Definition) = parameterRenamer.getAllSharedParameterDefinitionsFromCurrentSharedParFile()
         Dim allSpes As List(Of SharedParameterElement) = getallSharedparameterelements("", Nothing)
         Dim flist As New List(Of Family)
-        Dim pBar As ProgressForm = progressBar(8, "Sync Progress", True)
+        Dim pBar As ProgressForm = Utils.progressBar(8, "Sync Progress", True)
         pBar.label.Text = "Checking for conflicts"
         myPerformStep(pBar.pBar)
 

@@ -159,9 +159,9 @@ getRooms:
             dgvSetSelectedRows(roomDataF.dgv, dgvRowFilter)
             ' handlersEnabled is cleared around the programmatic column reorder so that handlers
             ' gated on it do not react. It has to be set back afterwards.
-            handlersEnabled = False
+            dgAddFilters.handlersEnabled = False
             dgvOrderColumns(roomDataF.dgv, selectedRoomPars)
-            handlersEnabled = True
+            dgAddFilters.handlersEnabled = True
             ' Re-applies the sort captured before the grid was refilled.
             roomDataF.dgv.SortedColumns = sortedColumns
         End If
@@ -186,7 +186,7 @@ getRooms:
 RESHOW:
         ' Filters and row colours are re-applied on every pass, because actions below can change
         ' rows, names and templates.
-        addFilters(roomDataF.dgv, allRoomData, False, True, 24, True)
+        dgAddFilters.addFilters(roomDataF.dgv, allRoomData, False, True, 24, True)
         colorDataGridRows(roomDataF.dgv, roomDataF.lbPlanTemplate.Text, roomDataF.tbPlanName.Text, roomDataF.tbSheetName.Text)
 
         ' Clears any abort left by a previous action so that the next button press is not cut
@@ -222,9 +222,9 @@ RESHOW:
                 allRoomData = getAllRoomData(selectedRoomPars, roomDataF.cbIgnoreZeroAreaRooms.Checked, rooms, roomDataF.cbIncLinks.Checked)
 
                 dataGridViewStuffer(allRoomData, roomDataF.dgv, , , True, selectedRoomPars)
-                handlersEnabled = False
+                dgAddFilters.handlersEnabled = False
                 dgvOrderColumns(roomDataF.dgv, selectedRoomPars)
-                handlersEnabled = True
+                dgAddFilters.handlersEnabled = True
                 roomDataF.dgv.defaultSort()
 
                 roomDataF.lbKeyTemplate.Items.Clear()
@@ -406,10 +406,10 @@ RESHOW:
                     Dim planLineIsModel As Boolean = False
                     Dim elevLineIsModel As Boolean = False
                     Dim d3LineIsModel As Boolean = False
-                    Dim keyLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboKeyLineStyle.Text, Nothing, keyLineIsModel)
-                    Dim planLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboPlanLineStyle.Text, Nothing, planLineIsModel)
-                    Dim elevLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboElevLineStyle.Text, Nothing, elevLineIsModel)
-                    Dim d3DLineStyles As GraphicsStyle = getLineStyle(roomDataF.combo3DLineStyle.Text, Nothing, d3LineIsModel)
+                    Dim keyLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboKeyLineStyle.Text, Nothing, keyLineIsModel)
+                    Dim planLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboPlanLineStyle.Text, Nothing, planLineIsModel)
+                    Dim elevLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboElevLineStyle.Text, Nothing, elevLineIsModel)
+                    Dim d3DLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.combo3DLineStyle.Text, Nothing, d3LineIsModel)
 
                     Dim tagElevCats As New List(Of Category)
                     If roomDataF.cbAutoTagElev.Checked Then
@@ -461,10 +461,10 @@ RESHOW:
                 Dim planLineIsModel As Boolean = False
                 Dim elevLineIsModel As Boolean = False
                 Dim d3LineIsModel As Boolean = False
-                Dim keyLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboKeyLineStyle.Text, Nothing, keyLineIsModel)
-                Dim planLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboPlanLineStyle.Text, Nothing, planLineIsModel)
-                Dim elevLineStyles As GraphicsStyle = getLineStyle(roomDataF.comboElevLineStyle.Text, Nothing, elevLineIsModel)
-                Dim d3DLineStyles As GraphicsStyle = getLineStyle(roomDataF.combo3DLineStyle.Text, Nothing, d3LineIsModel)
+                Dim keyLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboKeyLineStyle.Text, Nothing, keyLineIsModel)
+                Dim planLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboPlanLineStyle.Text, Nothing, planLineIsModel)
+                Dim elevLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.comboElevLineStyle.Text, Nothing, elevLineIsModel)
+                Dim d3DLineStyles As GraphicsStyle = Utils.getLineStyle(roomDataF.combo3DLineStyle.Text, Nothing, d3LineIsModel)
 
                 Dim tagElevCats As New List(Of Category)
                 If roomDataF.cbAutoTagElev.Checked Then
@@ -554,9 +554,9 @@ RESHOW:
                     selectedRoomPars = setFirstVal(selectedRoomPars)
                     allRoomData = getAllRoomData(selectedRoomPars, True, rooms, roomDataF.cbIncLinks.Checked)
                     dataGridViewStuffer(allRoomData, roomDataF.dgv, , , True, selectedRoomPars)
-                    handlersEnabled = False
+                    dgAddFilters.handlersEnabled = False
                     dgvOrderColumns(roomDataF.dgv, selectedRoomPars)
-                    handlersEnabled = True
+                    dgAddFilters.handlersEnabled = True
                     roomDataF.dgv.defaultSort()
                 End If
 

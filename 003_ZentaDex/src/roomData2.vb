@@ -1877,7 +1877,7 @@ x:
     ''' array is returned with value in front, even when value also appears further on. Nothing or
     ''' empty gives a one-item array.
     ''' </summary>
-    Public Shared Function setFirstVal(str() As String, value As String) As String()
+    Public Shared Function setFirstVal(str() As String, Optional value As String = "UniqueID") As String()
         If str Is Nothing OrElse str.Count = 0 Then
             Return {value}
         ElseIf str(0).Equals(value) Then

@@ -146,7 +146,7 @@ finishme:
         setActiveView(Nothing, Nothing)
         Dim flrSymb As FamilySymbol = Nothing
         Dim cnt As Integer = 0
-        Dim pbar As ProgressForm = progressBar(rms.Count, "Floor Creation", True)
+        Dim pbar As ProgressForm = Utils.progressBar(rms.Count, "Floor Creation", True)
         Dim rmsforRetry As New List(Of Element)
         Dim isRetry As Boolean = False
         Command.batchMode = True

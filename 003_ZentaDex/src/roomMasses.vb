@@ -264,7 +264,7 @@ repick:
                 Dim massotalviewID As ElementId = ElementId.InvalidElementId
 
 #Region "rooms loop"
-                Using pbar As ProgressForm = progressBar(sels.Count, "Room Mass Generation", True)
+                Using pbar As ProgressForm = Utils.progressBar(sels.Count, "Room Mass Generation", True)
 
                     For Each r As Room In sels
                         Dim FamilyName As String = myIsNull(GetSetParVal(r, colourBy, "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False), "Null")

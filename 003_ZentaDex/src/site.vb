@@ -218,7 +218,7 @@ Sel0:
                 Dim tessdist As Double = Utils.unitsProjtoNative(dlogSite.tbMinDist.Text, Nothing)
                 If nearlyequals(tessdist, 0, 0.00000001) Then tessdist = 0
                 Dim flrTop = dlogSite.cbFlrTop.Checked
-                Dim plstyle As GraphicsStyle = getLineStyle(dlogSite.comboLStyle.Text, Nothing, False)
+                Dim plstyle As GraphicsStyle = Utils.getLineStyle(dlogSite.comboLStyle.Text, Nothing, False)
                 If plstyle Is Nothing Then
                     MsgBox("Unable to get line style " & dlogSite.comboLStyle.Text &
                          vbCrLf & "Choose another style and try again.")
