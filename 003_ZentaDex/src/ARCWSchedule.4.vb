@@ -413,14 +413,14 @@ Partial Public Class ARCWSchedule
             End If
 
             If filterElement = True Then
-                If complexRule(wall, filterRule) Then
+                If ImportExportFormatted.complexRule(wall, filterRule) Then
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(idType)
                     wallcolmod.Add(wall)
                     nanMod.Add(wallRef)
                 End If
             Else
-                If complexRule(myGetElement(wall.GetTypeId), filterRule) Then
+                If ImportExportFormatted.complexRule(myGetElement(wall.GetTypeId), filterRule) Then
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(wall.Id)
                     wallcolmod.Add(wall)
@@ -462,13 +462,13 @@ Partial Public Class ARCWSchedule
             End If
 
             If filterElement = True Then
-                If complexRule(wall, filterRule) Then
+                If ImportExportFormatted.complexRule(wall, filterRule) Then
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(idType)
                     wallcolmod.Add(wall)
                 End If
             Else
-                If complexRule(myGetElement(wall.GetTypeId), filterRule) Then
+                If ImportExportFormatted.complexRule(myGetElement(wall.GetTypeId), filterRule) Then
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(wall.Id)
                     wallcolmod.Add(wall)

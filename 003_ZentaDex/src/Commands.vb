@@ -204,7 +204,7 @@ Public Class Application_Idling
 
                                 Dim uiapp = TryCast(sender, UIApplication)
                                 RemoveHandler uiapp.Idling, New EventHandler(Of IdlingEventArgs)(AddressOf idling)
-                                processScript(totalScript, logRes)
+                                outofhours.processScript(totalScript, logRes)
 
                                 writelog("Completed", completedTextFile)
                                 writelog(logCode & logRes, scriptLogFileName)
@@ -342,7 +342,7 @@ Public Class Application_Idling
                     "#####" & vbCrLf & totalScript & vbCrLf &
                     "#####" & vbCrLf & vbCrLf &
                     "Entering ProcessScript routine")
-                processScript(totalScript)
+                outofhours.processScript(totalScript)
             End If
 
         Next ii
@@ -436,7 +436,7 @@ Public Class Application_Idling
                     "#####" & vbCrLf & totalScript & vbCrLf &
                     "#####" & vbCrLf & vbCrLf &
                     "Entering ProcessScript routine")
-                processScript(totalScript)
+                outofhours.processScript(totalScript)
             End If
 
         Next ii
@@ -501,8 +501,8 @@ Public Class Application_DocumentSynced
         batchMode = False
         suspendUpdater = False
         revisionMonitor.StartRevisionAndFamilyTrigger(args.Document, sender, Nothing)
-        If getProtectedIDs(args.Document, sender) Then
-            StartProtectionTrigger(args.Document, sender, False)
+        If deleteProtect.getProtectedIDs(args.Document, sender) Then
+            deleteProtect.StartProtectionTrigger(args.Document, sender, False)
         End If
     End Sub
 End Class

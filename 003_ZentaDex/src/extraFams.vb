@@ -362,7 +362,7 @@ Public Class extraFams
                                     If Not grm Is Nothing Then
                                         Dim famIDs As List(Of ElementId) = New List(Of ElementId)
                                         Dim fis As SortedList(Of FamilySymbol, Integer) = New SortedList(Of FamilySymbol, Integer)(New familySymbolComparer)
-                                        Dim fil As SortedList(Of String, FamilyInstance) = getfamiliesInRoom(grm, "", fis)
+                                        Dim fil As SortedList(Of String, FamilyInstance) = roomData.getfamiliesInRoom(grm, "", fis)
 
                                         For Each fi As FamilyInstance In fil.Values
                                             ' Grouped instances are copied through their group,
