@@ -114,7 +114,7 @@ Partial Public Class RoomDataForm
             tbTagCatsPlanString.Text = arrayToString(tagCatsPlan.ToArray, "\", False)
             tbTagMultiCatFamPlan.Text = tRoomDataForm.lbMultiCat.Text
             tbTagRotationPlan.Text = CInt(tagViewForm.tagRotation)
-            tbTagOriginPlan.Text = tagView.textOrigin.lower_left
+            tbTagOriginPlan.Text = tagView.textOrigin.BottomLeft
             tbTagClashDetectPlan.Text = tagViewForm.clashDetect
             tbwithLeaderPlan.Text = False
             tbTagSubFamsPlan.Text = tagViewForm.subFams
