@@ -48,7 +48,7 @@ Partial Public Class Utils
 
     Public Shared Function findAllFamilyInstances(ByVal famName As String, Optional ByVal typeName As String = "", Optional ByVal document As Document = Nothing) As List(Of Element)
 
-        If document Is Nothing Then document = Utils.MYactiveDoc.doc
+        If document Is Nothing Then document = MYactiveDoc.doc
 
         Dim collector As New FilteredElementCollector(document)
         collector = collector.OfClass(GetType(FamilySymbol))
@@ -79,7 +79,7 @@ Partial Public Class Utils
 
     Public Shared Function findAllFamilyInstancesA(ByVal famName As String, Optional ByVal typeName As String = "", Optional ByVal document As Document = Nothing) As List(Of Element)
 
-        If document Is Nothing Then document = Utils.MYactiveDoc.doc
+        If document Is Nothing Then document = MYactiveDoc.doc
 
         Dim collector As New FilteredElementCollector(document)
         collector = collector.OfClass(GetType(FamilyInstance))
@@ -456,8 +456,8 @@ Partial Public Class Utils
 
     'returns the annotation categories whose visibility can be controlled in a floor plan (or the first view), optionally with their sub categories
     Public Shared Function getAllAnnotationCats(Optional ByVal ListSubCats As Boolean = False) As CategorySet
-        If Utils.MYactiveDoc.doc Is Nothing Then Return Nothing
-        Dim x As Settings = Utils.MYactiveDoc.doc.Settings
+        If MYactiveDoc.doc Is Nothing Then Return Nothing
+        Dim x As Settings = MYactiveDoc.doc.Settings
 
         Dim annoCat As CategorySet = MYactiveUIDoc.uidoc.Document.Application.Create.NewCategorySet
         ' Visibility control is tested against the first floor plan, or the first view of any kind
@@ -482,7 +482,7 @@ Partial Public Class Utils
         Return annoCat
     End Function
     Public Shared Function getAllAppearanceAssetsInDocument(Optional ByVal doc As Document = Nothing) As List(Of AppearanceAssetElement)
-        If doc Is Nothing Then doc = Utils.MYactiveDoc.doc
+        If doc Is Nothing Then doc = MYactiveDoc.doc
         Dim a As FilteredElementCollector = New FilteredElementCollector(doc)
         Dim e As ICollection(Of Element) = a.OfClass(GetType(AppearanceAssetElement)).ToElements()
 

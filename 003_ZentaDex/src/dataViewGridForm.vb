@@ -124,7 +124,7 @@ Public Class dataViewGridForm
         Dim outputArr(,) As String = dataGridViewtoStringArray(Me.DataGridView, False, True, False)
         Dim cancelled As Boolean = False
 
-        Dim filename As String = ZentaDex.browseForExcelFile("Export", Nothing, False, "File to export to", False, False, cancelled)
+        Dim filename As String = Utils.browseForExcelFile("Export", Nothing, False, "File to export to", False, False, cancelled)
         ' The file is skipped when the browse is cancelled or returns no name, and opened only
         ' after a successful write.
         If filename IsNot Nothing AndAlso Not cancelled Then

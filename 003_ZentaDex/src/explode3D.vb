@@ -47,7 +47,7 @@ Autodesk.Revit.UI.IExternalCommand.Execute
         Dim myfrm As New explode3DForm
         If myfrm.ShowDialog <> System.Windows.Forms.DialogResult.OK Then Exit Function
         Dim mlevels As SortedList(Of Double, Level) = getLevels(Nothing, Nothing, False, False, False)
-        Dim allele = ZentaDex.getAllElements(Nothing, True, False)
+        Dim allele = Utils.getAllElements(Nothing, True, False)
         Dim trOut As Boolean = transStart("Displace", False)
 
         Dim baseElev = mlevels(0).Elevation 'get the elevation of the lowest level
@@ -81,7 +81,7 @@ Autodesk.Revit.UI.IExternalCommand.Execute
             For j = 1 To mlevels.Count - 1
                 Dim lvl = mlevels.ElementAt(j).Value
                 ' lvl is the current level
-                Dim leveldistance = baseElev + j * ZentaDex.unitsProjtoNative(myfrm.tbDistance.Text, Nothing)
+                Dim leveldistance = baseElev + j * Utils.unitsProjtoNative(myfrm.tbDistance.Text, Nothing)
                 ' leveldistance is the proposed new level elevation
 
                 Dim theseEle As List(Of Autodesk.Revit.DB.ElementId) = getEleOfLevel(lvl)

@@ -402,7 +402,7 @@ Public Class myParFilElement
             Dim RecList As List(Of DB.CurveLoop) = parameterValueColoriser.createCrvLoopList(offsetLegend, adjustSwatchSize, widthSwatchSize)
 
             Dim frTypeName As String = filterEl.Name
-            If fillpatName = parameterValueColoriser.fillPatType.SolidFill Then
+            If fillpatName = parameterValueColoriser.fillPatType.Simple Then
                 ' With solid fill, the type name is built from the RGB values, for example
                 ' "Solid-255-0-0", so filters with the same colour share one name.
                 frTypeName = "Solid" & "-" & primarycolor.Red & "-" & primarycolor.Green & "-" & primarycolor.Blue
