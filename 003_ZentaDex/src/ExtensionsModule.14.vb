@@ -132,10 +132,10 @@ Partial Module ExtensionsModule
     Public Function CropBoxMidPoint(ByVal v As ViewSection) As XYZ
         Return (v.CropBox.Max.Add(v.CropBox.Min)) / 2
     End Function
-    Public Function CropBoxHeight(ByVal v As ViewSection) As Double
+    <System.Runtime.CompilerServices.Extension()> Public Function CropBoxHeight(ByVal v As ViewSection) As Double
         Return Math.Abs(v.CropBox.Max.Y - v.CropBox.Min.Y)
     End Function
-    Public Function CropBoxWidth(ByVal v As ViewSection) As Double
+    <System.Runtime.CompilerServices.Extension()> Public Function CropBoxWidth(ByVal v As ViewSection) As Double
         Return Math.Abs(v.CropBox.Max.X - v.CropBox.Min.X)
     End Function
     Public Function mycopyElevSectCropBox(v As View, vs As View) As Boolean
@@ -161,7 +161,7 @@ Partial Module ExtensionsModule
         End If
         Return True
     End Function
-    Public Function myZeroAnnotationCrop(ByRef v1 As View, Optional cropOffset As Double = 0.0001) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myZeroAnnotationCrop(ByRef v1 As View, Optional cropOffset As Double = 0.0001) As Boolean
         ' Negative margins are rejected and zero is replaced by the minimum default. Views that
         ' cannot have an annotation crop fall through and return False.
         If cropOffset < 0 Then Return False
@@ -194,7 +194,7 @@ Partial Module ExtensionsModule
     ''' <summary>
     ''' Unlike myZeroAnnotationCrop, this opens no transaction, so the caller must hold one.
     ''' </summary>
-    Public Function myEnableAnnotationCrop(ByRef v1 As View) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myEnableAnnotationCrop(ByRef v1 As View) As Boolean
         If v1 Is Nothing Then Return False
         If Not v1.CropBoxActive Then Exit Function
         Dim shapeMan As ViewCropRegionShapeManager = v1.GetCropRegionShapeManager
@@ -202,7 +202,7 @@ Partial Module ExtensionsModule
         v1.Parameter(BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE).Set(1)
 
     End Function
-    Public Function myDisableAnnotationCrop(ByRef v1 As View) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myDisableAnnotationCrop(ByRef v1 As View) As Boolean
         If v1 Is Nothing Then Return False
         If Not v1.CropBoxActive Then Exit Function
         Dim shapeMan As ViewCropRegionShapeManager = v1.GetCropRegionShapeManager
@@ -213,7 +213,7 @@ Partial Module ExtensionsModule
     ''' This also switches the annotation crop on, so even reading needs an open transaction. With
     ''' no active crop box, or no annotation crop, the default cropValues is returned.
     ''' </summary>
-    Public Function myGetAnnotationCrop(ByRef v1 As View) As cropValues
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetAnnotationCrop(ByRef v1 As View) As cropValues
         myGetAnnotationCrop = New cropValues
         If Not v1.CropBoxActive Then Exit Function
         Dim shapeMan As ViewCropRegionShapeManager = v1.GetCropRegionShapeManager
@@ -227,7 +227,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Public Function mySetAnnotationCrop(ByRef v1 As View, Optional left As Double = 0, Optional right As Double = 0, Optional top As Double = 0, Optional bot As Double = 0, Optional atLeast As Boolean = False, Optional increment As Boolean = False, Optional limitMax As Boolean = True) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function mySetAnnotationCrop(ByRef v1 As View, Optional left As Double = 0, Optional right As Double = 0, Optional top As Double = 0, Optional bot As Double = 0, Optional atLeast As Boolean = False, Optional increment As Boolean = False, Optional limitMax As Boolean = True) As Boolean
         If v1 Is Nothing Then Return False
 
         ' Each margin is capped at 10 / scale. At scale 100 the cap is 0.1. Capping runs before
@@ -473,7 +473,7 @@ Partial Module ExtensionsModule
     ''' Only the start of each curve is taken, so a closed loop yields each vertex once and an arc
     ''' contributes only its start.
     ''' </summary>
-    Public Function curveloopPtsasPts(cl As CurveLoop) As List(Of XYZ)
+    <System.Runtime.CompilerServices.Extension()> Public Function curveloopPtsasPts(cl As CurveLoop) As List(Of XYZ)
         Dim clcl As List(Of Curve) = faceUtils.curveloopAscurveList(cl)
         Dim loopPts As New List(Of XYZ)
 
@@ -483,7 +483,7 @@ Partial Module ExtensionsModule
         Return loopPts
     End Function
 
-    Public Function curveloopPts(cl As CurveLoop) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function curveloopPts(cl As CurveLoop) As String
         Dim clcl As List(Of Curve) = faceUtils.curveloopAscurveList(cl)
         Dim loopPtsString As String = ""
 

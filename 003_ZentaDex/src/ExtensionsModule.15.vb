@@ -2,7 +2,7 @@ Imports Autodesk.Revit.DB
 
 Partial Module ExtensionsModule
 
-    Public Function myTesselateForSiteByDist(cl As CurveLoop, Optional dist As Double = 4, Optional ByRef pts As List(Of XYZ) = Nothing) As List(Of XYZ)
+    <System.Runtime.CompilerServices.Extension()> Public Function myTesselateForSiteByDist(cl As CurveLoop, Optional dist As Double = 4, Optional ByRef pts As List(Of XYZ) = Nothing) As List(Of XYZ)
 
         Dim divisions As Integer
 
@@ -37,7 +37,7 @@ Partial Module ExtensionsModule
         Return pts
     End Function
 
-    Public Function myActivate(fs As FamilySymbol) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myActivate(fs As FamilySymbol) As Boolean
         If fs.IsActive Then Return True
 
         ' Activation needs an open transaction, so it runs inside the caller's transaction if
@@ -54,7 +54,7 @@ Partial Module ExtensionsModule
         End If
     End Function
 
-    Public Function myGetAnnotationSymbolTypes(doc As Document) As List(Of AnnotationSymbolType)
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetAnnotationSymbolTypes(doc As Document) As List(Of AnnotationSymbolType)
 
         ' A Nothing document falls back to MYactiveDoc.doc.
         If doc Is Nothing Then doc = MYactiveDoc.doc
@@ -87,7 +87,7 @@ Partial Module ExtensionsModule
         Return Nothing
     End Function
 
-    Public Function myGetFamilyName(elem As Element, Optional ByVal newValue As String = "NotSet", Optional ByRef updated As Boolean = False) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetFamilyName(elem As Element, Optional ByVal newValue As String = "NotSet", Optional ByRef updated As Boolean = False) As String
         If elem Is Nothing Then Return Nothing
 
         Dim fi As FamilyInstance = TryCast(elem, FamilyInstance)
@@ -204,7 +204,7 @@ Partial Module ExtensionsModule
         End If
     End Function
 
-    Public Function myGETFamilySymbolIds(fam As Family) As List(Of ElementId)
+    <System.Runtime.CompilerServices.Extension()> Public Function myGETFamilySymbolIds(fam As Family) As List(Of ElementId)
 
         ' A missing family gives Nothing, not an empty list.
         If fam Is Nothing Then Return Nothing
@@ -237,7 +237,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Public Function Symbols(fam As Family) As List(Of ElementId)
+    <System.Runtime.CompilerServices.Extension()> Public Function Symbols(fam As Family) As List(Of ElementId)
         Dim ids As New List(Of ElementId)
 
         For Each id As ElementId In fam.GetFamilySymbolIds.ToList()
@@ -246,7 +246,7 @@ Partial Module ExtensionsModule
         Return ids
     End Function
 
-    Public Function myGetMaterials(fi As FamilyInstance) As List(Of Material)
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetMaterials(fi As FamilyInstance) As List(Of Material)
         If fi Is Nothing Then Return Nothing
 
         Dim materials As New List(Of Material)
@@ -260,7 +260,7 @@ Partial Module ExtensionsModule
         Return materials
     End Function
 
-    Public Function getElevSectViewPlaneAsBoundingBox(v As ViewSection) As BoundingBoxXYZ
+    <System.Runtime.CompilerServices.Extension()> Public Function getElevSectViewPlaneAsBoundingBox(v As ViewSection) As BoundingBoxXYZ
         If v Is Nothing Then Return Nothing
         ' The crop box is in view coordinates; its Min at Z 0 lies on the view plane, and its
         ' Transform maps it to model space.
@@ -351,7 +351,7 @@ Partial Module ExtensionsModule
     End Function
 
 
-    Public Function myFacesListContains(fl As List(Of Autodesk.Revit.DB.Face), f As Autodesk.Revit.DB.Face, Optional ByRef matchedFace As Autodesk.Revit.DB.Face = Nothing) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myFacesListContains(fl As List(Of Autodesk.Revit.DB.Face), f As Autodesk.Revit.DB.Face, Optional ByRef matchedFace As Autodesk.Revit.DB.Face = Nothing) As Boolean
         ' A Nothing list or face counts as contained, unlike myContainsFamily.
         If fl Is Nothing OrElse f Is Nothing Then Return True
         For Each flf As Autodesk.Revit.DB.Face In fl

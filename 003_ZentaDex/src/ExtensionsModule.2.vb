@@ -57,7 +57,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Function myContainsShortLines(mrll As List(Of myRoomLines), minL As Double) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Function myContainsShortLines(mrll As List(Of myRoomLines), minL As Double) As Boolean
 
         Dim CLL As List(Of Curve) = myMainCurves(mrll)
 
@@ -69,7 +69,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Function myLinesToRoomLines(ll As List(Of Line), r As Room) As List(Of myRoomLines)
+    <System.Runtime.CompilerServices.Extension()> Function myLinesToRoomLines(ll As List(Of Line), r As Room) As List(Of myRoomLines)
 
         Dim retLst As New List(Of myRoomLines)
         For Each l As Line In ll
@@ -82,7 +82,7 @@ Partial Module ExtensionsModule
         Return retLst
     End Function
 
-    Function myAsList(l As Line) As List(Of Line)
+    <System.Runtime.CompilerServices.Extension()> Function myAsList(l As Line) As List(Of Line)
 
         If l IsNot Nothing Then
 
@@ -111,7 +111,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Function myLongestMainLine(wallsegs As List(Of myRoomLines)) As Line
+    <System.Runtime.CompilerServices.Extension()> Function myLongestMainLine(wallsegs As List(Of myRoomLines)) As Line
 
         If wallsegs Is Nothing OrElse wallsegs.Count = 0 Then Return Nothing
         ' Starting at 0 means zero-length lines are never picked.
@@ -215,7 +215,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Function myCanAlterParameter(v As View, bip As Integer) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Function myCanAlterParameter(v As View, bip As Integer) As Boolean
         If v Is Nothing Then Return False
         Dim viewisTemplate As Boolean = v.IsTemplate
 
@@ -393,7 +393,7 @@ Partial Module ExtensionsModule
     End Function
 
 
-    Function myDelete(e As Element) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Function myDelete(e As Element) As Boolean
         If e Is Nothing OrElse Not e.IsValidObject Then Return False
 
         Dim eId As ElementId = e.Id
@@ -408,7 +408,7 @@ Partial Module ExtensionsModule
     End Function
 
 
-    Function myMidPoint(l As Line) As XYZ
+    <System.Runtime.CompilerServices.Extension()> Function myMidPoint(l As Line) As XYZ
         If l Is Nothing Then Return Nothing
         Return XYZMath.FindMidPoint(l.GetEndPoint(0), l.GetEndPoint(1))
 
@@ -431,7 +431,7 @@ Partial Module ExtensionsModule
         Return Nothing
     End Function
 
-    Function mySplitCount(vsch As ViewSchedule) As Integer
+    <System.Runtime.CompilerServices.Extension()> Function mySplitCount(vsch As ViewSchedule) As Integer
         ' An unsplit schedule counts as one segment.
         If vsch.IsSplit Then
             Return vsch.GetSegmentCount

@@ -45,7 +45,7 @@ nxt:        Next
     ''' <summary>
     ''' Both checks must hold for the category's visibility to be changeable in this view.
     ''' </summary>
-    Public Function myCatVisCanBeChanged(view As View, cat As Category) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myCatVisCanBeChanged(view As View, cat As Category) As Boolean
         Return cat.AllowsVisibilityControl(view) And view.CanCategoryBeHidden(cat.Id)
     End Function
 
@@ -53,7 +53,7 @@ nxt:        Next
     ''' A template controls the view unless it leaves VIS_GRAPHICS_MODEL uncontrolled.
     ''' retNotControlled is filled only when True is returned.
     ''' </summary>
-    Public Function isControlledByTemplate(vtemp As View, Optional ByRef retNotControlled As String = "") As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function isControlledByTemplate(vtemp As View, Optional ByRef retNotControlled As String = "") As Boolean
         ' -1 is the invalid element id, meaning no template is assigned.
         If vtemp.ViewTemplateId.IntegerValue <> -1 Then
             Dim parT As List(Of ElementId) = CType(myGetElement(vtemp.ViewTemplateId, vtemp.Document), View).GetNonControlledTemplateParameterIds
@@ -71,7 +71,7 @@ nxt:        Next
         Return False
     End Function
 
-    Public Function myDuplicate(ll As List(Of Line)) As List(Of Line)
+    <System.Runtime.CompilerServices.Extension()> Public Function myDuplicate(ll As List(Of Line)) As List(Of Line)
         If ll Is Nothing Then Return Nothing
         Dim ll2 As New List(Of Line)
         For Each l In ll
@@ -92,14 +92,14 @@ nxt:        Next
         Return val
     End Function
 
-    Public Function myOutLineCheck(ol As Outline) As Outline
+    <System.Runtime.CompilerServices.Extension()> Public Function myOutLineCheck(ol As Outline) As Outline
         If ol Is Nothing Then Return Nothing
         ' Outlines 100 wide or more are rejected as Nothing.
         If myOutLineWidth(ol) < 100.0 Then Return ol
         Return Nothing
     End Function
 
-    Public Function myOutLineWidth(ol As Outline) As Double
+    <System.Runtime.CompilerServices.Extension()> Public Function myOutLineWidth(ol As Outline) As Double
         ' Nothing returned as Double becomes 0, so a null outline measures 0.
         If ol Is Nothing Then Return Nothing
         Return Math.Abs(ol.MaximumPoint.X - ol.MinimumPoint.X)
@@ -115,13 +115,13 @@ nxt:        Next
         Return Math.Abs(ol.MaximumPoint.Z - ol.MinimumPoint.Z)
     End Function
 
-    Public Function myCurveloop(vs As ViewSection) As CurveLoop
+    <System.Runtime.CompilerServices.Extension()> Public Function myCurveloop(vs As ViewSection) As CurveLoop
         Dim csm = vs.GetCropRegionShapeManager
         If vs.CropBoxActive Then Return csm.GetCropShape.First
         Return Nothing
     End Function
 
-    Public Function myCentroid(pf As PlanarFace) As XYZ
+    <System.Runtime.CompilerServices.Extension()> Public Function myCentroid(pf As PlanarFace) As XYZ
         If pf Is Nothing Then Return Nothing
         Return pf.ComputeDerivatives(New UV(0.5, 0.5)).Origin
     End Function
@@ -130,7 +130,7 @@ nxt:        Next
     ''' Keys are doubles, so matching within a tolerance needs a linear scan instead of a key
     ''' lookup.
     ''' </summary>
-    Public Function myNearlyContainsKey(ld As SortedList(Of Double, Face), val As Double, Optional diff As Double = 0.001) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myNearlyContainsKey(ld As SortedList(Of Double, Face), val As Double, Optional diff As Double = 0.001) As Boolean
         For Each d As Double In ld.Keys
             If nearlyequals(d, val, diff) Then Return True
         Next
@@ -169,7 +169,7 @@ nxt:        Next
         Return myGetLinkInstance(ref).GetTotalTransform.OfPoint(pt)
     End Function
 
-    Public Function myLocation(ele As Element) As XYZ
+    <System.Runtime.CompilerServices.Extension()> Public Function myLocation(ele As Element) As XYZ
         Dim loc = ele.Location
         If loc IsNot Nothing Then
             Dim lp = TryCast(loc, LocationPoint)
@@ -250,7 +250,7 @@ nxt:        Next
     ''' Links are matched by document path, so two instances of the same file count as the same
     ''' link.
     ''' </summary>
-    Public Function myContains(rlil As List(Of RevitLinkInstance), rli As RevitLinkInstance) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myContains(rlil As List(Of RevitLinkInstance), rli As RevitLinkInstance) As Boolean
         For Each rl In rlil
             If rl.Document.PathName = rli.Document.PathName Then Return True
         Next
@@ -265,7 +265,7 @@ nxt:        Next
     ''' A linked element needs a link reference. Without a given instance, the first instance found
     ''' in the active document is used, and Nothing is returned if none exists.
     ''' </summary>
-    Public Function myGetReference(e As Element, Optional rli As RevitLinkInstance = Nothing) As Reference
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetReference(e As Element, Optional rli As RevitLinkInstance = Nothing) As Reference
         If myIsLinked(e) Then
             Dim ref = New Reference(e)
             If rli Is Nothing Then
@@ -289,7 +289,7 @@ nxt:        Next
         Return TypeOf v Is ViewSection
     End Function
 
-    Public Function myGetFamilyInstances(eles As List(Of Element)) As List(Of FamilyInstance)
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetFamilyInstances(eles As List(Of Element)) As List(Of FamilyInstance)
         Dim fil As New List(Of FamilyInstance)
         For Each e In eles
             Dim fi As FamilyInstance = TryCast(e, FamilyInstance)
@@ -301,7 +301,7 @@ nxt:        Next
     ''' <summary>
     ''' The caller's list variable is replaced with a new list of transformed points.
     ''' </summary>
-    Public Function myApplyTransform(ByRef pts As List(Of XYZ), trans As Transform) As List(Of XYZ)
+    <System.Runtime.CompilerServices.Extension()> Public Function myApplyTransform(ByRef pts As List(Of XYZ), trans As Transform) As List(Of XYZ)
         Dim newpts As New List(Of XYZ)
         For Each pt In pts
             newpts.Add(trans.OfPoint(pt))
@@ -314,7 +314,7 @@ nxt:        Next
     ''' Merges into ref1 in place and returns it. Duplicates are judged by the
     ''' "ElementId:LinkedElementId" string, so repeats within ref2 are also skipped once added.
     ''' </summary>
-    Public Function myAdd(ByRef ref1 As List(Of Reference), ref2 As List(Of Reference)) As List(Of Reference)
+    <System.Runtime.CompilerServices.Extension()> Public Function myAdd(ByRef ref1 As List(Of Reference), ref2 As List(Of Reference)) As List(Of Reference)
         Dim refla As New List(Of Reference)
         For Each fi In ref2
             If myContains(ref1, fi) = False Then ref1.Add(fi)
@@ -322,7 +322,7 @@ nxt:        Next
         Return ref1
     End Function
 
-    Public Function myContains(ByRef ref1 As List(Of Reference), ref As Reference) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myContains(ByRef ref1 As List(Of Reference), ref As Reference) As Boolean
         Dim strref = myrefasstring(ref)
         For Each r In ref1
             If myrefasstring(r) = strref Then Return True
@@ -335,7 +335,7 @@ nxt:        Next
     ''' An offset becomes absolute only when its level resolves. For example, level 10 with cut
     ''' offset 4 gives X = 14.
     ''' </summary>
-    Public Function myViewPlanTopandBottomRL(vp As ViewPlan) As XYZ
+    <System.Runtime.CompilerServices.Extension()> Public Function myViewPlanTopandBottomRL(vp As ViewPlan) As XYZ
         Dim bvr = vp.GetViewRange
         Dim levId = bvr.GetLevelId(PlanViewPlane.CutPlane)
         Dim cutoff = bvr.GetOffset(PlanViewPlane.CutPlane)
@@ -355,7 +355,7 @@ nxt:        Next
     ''' <summary>
     ''' Merges into fi1 in place and returns it.
     ''' </summary>
-    Public Function myAdd(ByRef fi1 As List(Of Element), fi2 As List(Of Element)) As List(Of Element)
+    <System.Runtime.CompilerServices.Extension()> Public Function myAdd(ByRef fi1 As List(Of Element), fi2 As List(Of Element)) As List(Of Element)
         Dim fila As New List(Of Element)
         For Each fi In fi2
             If myContainsElement(fi1, fi) = False Then fi1.Add(fi)
@@ -366,7 +366,7 @@ nxt:        Next
     ''' <summary>
     ''' Elements match by integer id alone, regardless of document. Null list entries are ignored.
     ''' </summary>
-    Public Function myContainsElement(fl As List(Of Element), fi As Element) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myContainsElement(fl As List(Of Element), fi As Element) As Boolean
         If fl Is Nothing OrElse fi Is Nothing Then Return False
         For Each f In fl
             If f IsNot Nothing Then If f.Id.IntegerValue = fi.Id.IntegerValue Then Return True
@@ -374,7 +374,7 @@ nxt:        Next
         Return False
     End Function
 
-    Public Function myAdd(ByRef fi1 As List(Of FamilyInstance), fi2 As List(Of FamilyInstance)) As List(Of FamilyInstance)
+    <System.Runtime.CompilerServices.Extension()> Public Function myAdd(ByRef fi1 As List(Of FamilyInstance), fi2 As List(Of FamilyInstance)) As List(Of FamilyInstance)
         Dim fila As New List(Of FamilyInstance)
         For Each fi In fi2
             If myContainsFamily(fi1, fi) = False Then fi1.Add(fi)
@@ -441,7 +441,7 @@ nxt:        Next
     ''' An inactive symbol must be activated before instances of it can be placed. Activation
     ''' changes the document, so it needs an open transaction.
     ''' </summary>
-    Public Function myActivateAndReturn(famsym As FamilySymbol) As FamilySymbol
+    <System.Runtime.CompilerServices.Extension()> Public Function myActivateAndReturn(famsym As FamilySymbol) As FamilySymbol
         If famsym Is Nothing Then Return Nothing
         If Not famsym.IsActive Then famsym.Activate()
         Return famsym

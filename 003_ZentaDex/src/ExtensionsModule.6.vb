@@ -92,7 +92,7 @@ Partial Module ExtensionsModule
         l = l1
         Return l1
     End Function
-    Public Function myReplaceCaseInsensitive(s As String, old As String, repWith As String) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function myReplaceCaseInsensitive(s As String, old As String, repWith As String) As String
         If String.IsNullOrWhiteSpace(s) Then Return s
         If s.ToLower.Contains(old.ToLower) = False Then Return s
 
@@ -121,7 +121,7 @@ Partial Module ExtensionsModule
         Return trimEnd(s2, sepChar)
     End Function
 
-    Public Function myControlParent(cntrl As System.Windows.Forms.Control, Optional ByRef ultimateParent As System.Windows.Forms.Form = Nothing) As String
+    <System.Runtime.CompilerServices.Extension()> Public Function myControlParent(cntrl As System.Windows.Forms.Control, Optional ByRef ultimateParent As System.Windows.Forms.Form = Nothing) As String
 
         Do While cntrl.Parent IsNot Nothing
 
@@ -143,7 +143,7 @@ Partial Module ExtensionsModule
         End If
         Return Nothing
     End Function
-    Public Function myVisible(cat As Category, v As View) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myVisible(cat As Category, v As View) As Boolean
         If Not cat.Visible(v) Then Return False
         ' Only one parent level is checked.
         If cat.Parent IsNot Nothing Then
@@ -251,7 +251,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Function myFindFirstItemIndex(sl As SortedList(Of String, List(Of ElementId)), find As String) As Integer
+    <System.Runtime.CompilerServices.Extension()> Function myFindFirstItemIndex(sl As SortedList(Of String, List(Of ElementId)), find As String) As Integer
         ' Finds the first key not sorting before find. If none is found, 0 is returned, the same
         ' as a match on the first key.
         Dim s As String = sl.Keys.ToList().Find(Function(z) z >= find)
@@ -259,7 +259,7 @@ Partial Module ExtensionsModule
         Return 0
     End Function
 
-    Public Function myHasSharedParameterElements(ByVal fdoc As Document) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myHasSharedParameterElements(ByVal fdoc As Document) As Boolean
         Dim spes = getallSharedparameterelements("", fdoc)
         Return (spes.Count > 0)
     End Function
@@ -271,12 +271,12 @@ Partial Module ExtensionsModule
     End Function
 
     ' retrieve the room from the element which could be so many different things
-    Public Function myGetRoom(e As Element, roomType As roomType, Optional anyRoomType As Boolean = False) As Room
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetRoom(e As Element, roomType As roomType, Optional anyRoomType As Boolean = False) As Room
         If e Is Nothing Then Return Nothing
         Return myGetRoom(TryCast(e, FamilyInstance), roomType, anyRoomType, True)
     End Function
 
-    Public Function myGetSpace(e As Element, Optional ByRef log As String = Nothing) As Mechanical.Space
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetSpace(e As Element, Optional ByRef log As String = Nothing) As Mechanical.Space
         If e Is Nothing Then Return Nothing
         Return myGetSpace(TryCast(e, FamilyInstance), log)
     End Function
@@ -285,7 +285,7 @@ Partial Module ExtensionsModule
     ''' Tries fi.Space, then the space for the element's phase, then the space at the bounding box
     ''' midpoint without and then with that phase. Each failed try is only added to log.
     ''' </summary>
-    Public Function myGetSpace(fi As FamilyInstance, Optional ByRef log As String = Nothing) As Mechanical.Space
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetSpace(fi As FamilyInstance, Optional ByRef log As String = Nothing) As Mechanical.Space
         If fi Is Nothing Then Return Nothing
         ' View-specific instances never get a space.
         If fi.ViewSpecific Then Return Nothing
@@ -325,7 +325,7 @@ Partial Module ExtensionsModule
 
     End Function
 
-    Public Function myGetLastItem(ByRef s As String, Optional split As String = ".") As String
+    <System.Runtime.CompilerServices.Extension()> Public Function myGetLastItem(ByRef s As String, Optional split As String = ".") As String
         If String.IsNullOrWhiteSpace(s) Then Return s
         If Not s.Contains(split) Then Return s
         ' CChar keeps only the first character of split. For example "a.b.c" gives "c".
@@ -333,7 +333,7 @@ Partial Module ExtensionsModule
         Return s2(s2.GetUpperBound(0))
     End Function
 
-    Public Function myContains(ByRef cats As List(Of Category), cat As Category) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myContains(ByRef cats As List(Of Category), cat As Category) As Boolean
         If cats Is Nothing Then Return False
         If cats.Count = 0 Then Return False
         ' A Nothing category counts as contained whenever the list is non-empty.
@@ -345,7 +345,7 @@ Partial Module ExtensionsModule
 
 
     End Function
-    Public Function myAsElements(ByRef ids As List(Of ElementId), Optional doc As Document = Nothing) As List(Of Element)
+    <System.Runtime.CompilerServices.Extension()> Public Function myAsElements(ByRef ids As List(Of ElementId), Optional doc As Document = Nothing) As List(Of Element)
         setToMyActiveDocIfNothing(doc)
 
         Dim l As New List(Of Element)
@@ -358,7 +358,7 @@ Partial Module ExtensionsModule
     ''' <summary>
     ''' Removes any template from a view
     ''' </summary>
-    Public Function myClearTemplate(ByRef v As View) As Boolean
+    <System.Runtime.CompilerServices.Extension()> Public Function myClearTemplate(ByRef v As View) As Boolean
         ' Returns True only when the view had no template to remove.
         If v.ViewTemplateId = Nothing OrElse v.ViewTemplateId = ElementId.InvalidElementId Then Return True
         Dim t As New Transaction(v.Document, "Remove Template")

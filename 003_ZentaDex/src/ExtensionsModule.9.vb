@@ -531,7 +531,7 @@ Partial Module ExtensionsModule
             myCompareViewSketchyLines = myCompareViewSketchyLines
         End Function
 
-        Public Function myContains(ByVal fpl As List(Of FamilyParameter), ByVal fp As FamilyParameter) As Boolean
+        <System.Runtime.CompilerServices.Extension()> Public Function myContains(ByVal fpl As List(Of FamilyParameter), ByVal fp As FamilyParameter) As Boolean
             For Each fps As FamilyParameter In fpl
                 ' Parameters are matched by Id, not by object reference.
                 If fps.Id = fp.Id Then Return True
@@ -539,7 +539,7 @@ Partial Module ExtensionsModule
             Return False
         End Function
 
-        Public Function myContains(ByVal iesList As List(Of impExpSetClass), ByVal name As String) As Boolean
+        <System.Runtime.CompilerServices.Extension()> Public Function myContains(ByVal iesList As List(Of impExpSetClass), ByVal name As String) As Boolean
             ' An empty or missing list, or a blank name, always returns False.
             If iesList Is Nothing OrElse iesList.Count = 0 Then Return False
             If String.IsNullOrWhiteSpace(name) Then Return False
