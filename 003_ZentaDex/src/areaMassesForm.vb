@@ -28,11 +28,11 @@ Public Class areaMassesForm
             If mode = False Then
                 Dim cat As Category = getCat("areas")
                 Dim pars() As String = tableParVals(New List(Of Category) From {cat},
-                    includeEmpty:=True,
-                    includeNonParameter:=True,
-                    includeTypeParameter:=False,
-                    forImportSchedules:=True,
-                    inclLinkedDocs:=cbLinks.Checked
+                    commonParsOnly:=False,
+                    staticAndRev:=True,
+                    byInstance:=True,
+                    writeableonly:=True, parsOnly:=True,
+                    includeLinks:=cbLinks.Checked
                 )
                 pars = pars.myAddValue("Level", )
 

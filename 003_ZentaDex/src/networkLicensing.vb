@@ -8,7 +8,7 @@ Imports Autodesk.Revit.UI
 Imports Autodesk.Revit.Attributes
 Imports Autodesk.Revit.DB
 Imports System.Threading
-Public Class networkLicensing
+Partial Public Class networkLicensing
     Public Shared zentadexOptFile As String = "zentadex.options"
 
     Public Shared Function getReservedLicenses() As String(,)
