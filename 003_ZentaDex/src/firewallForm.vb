@@ -46,7 +46,7 @@ Public Class firewallForm
             If Not mode Then
                 ' The list depends on the restored instance/type choice, so this must follow the
                 ' getSetStrVar calls.
-                Dim sa1 As String() = tableParVals(Utils.getCats2("Walls"), True, rbInstance.Checked, False, Nothing, True, Nothing, False, False, ":")
+                Dim sa1 As String() = tableParVals(New List(Of Category) From {Utils.getCat("Walls", "", Nothing, BuiltInCategory.INVALID)}, True, rbInstance.Checked, False, Nothing, True, Nothing, False, False, ":")
                 For jj As Integer = 0 To sa1.GetUpperBound(0)
                     Me.comboPar.Items.Add(sa1(jj))
                 Next

@@ -50,28 +50,28 @@ Partial Public Class tagView
 
                     rPt = pt.Add(vecx).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x))
 
-                Case textOrigin.TopRightCorner
+                Case textOrigin.TopRight
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = rightPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.TopLeftCorner
+                Case textOrigin.TopLeft
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = leftPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.BottomRightCorner
+                Case textOrigin.BottomRight
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = rightPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.BottomLeftCorner
+                Case textOrigin.BottomLeft
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = leftPt.Subtract(topPt)
@@ -107,28 +107,28 @@ Partial Public Class tagView
 
                     rPt = pt.Add(vecx).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x))
 
-                Case textOrigin.TopRightCorner
+                Case textOrigin.TopRight
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = leftPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.TopLeftCorner
+                Case textOrigin.TopLeft
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = rightPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.BottomRightCorner
+                Case textOrigin.BottomRight
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = leftPt.Subtract(topPt)
 
                     rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
 
-                Case textOrigin.BottomLeftCorner
+                Case textOrigin.BottomLeft
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
                     Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
                     Dim vecy As XYZ = rightPt.Subtract(topPt)
