@@ -145,8 +145,8 @@ Public Class AddViews : Implements IExternalCommand
                 Dim sv As ViewSection = CType(createSect(vBox, mdoc.Document), ViewSection)
                 ' vFarDist holds the native value from the conversion above, so it goes back to
                 ' project units for this call.
-                sv.GetSetParVal("Far Clip Offset", unitsNativetoProj(vFarDist, Nothing, True, True, Nothing), False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                sv.GetSetParVal("Far Clipping", vFarClipActive, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(sv, "Far Clip Offset", unitsNativetoProj(vFarDist, Nothing, True, True, Nothing), False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(sv, "Far Clipping", vFarClipActive, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                 sv.Scale = CInt(vScale)
                 vName = myUndoWrap(vName)
                 ' Keeps incrementing the name until no existing view uses it. The Catch retries
@@ -223,19 +223,19 @@ Public Class AddViews : Implements IExternalCommand
 
                     'Set far clip distance before getting the far cllip value because far clip value
                     'depends on far clip offset
-                    Dim vFarClipActive As String = v.GetSetParVal("Far Clipping", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                    Dim vFarClipActive As String = Utils.GetSetParVal(v, "Far Clipping", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
 
                     ' Far clipping is switched on so that the offset can be read and set. The
                     ' exported on/off value is the one read before this change.
                     Select Case vFarClipActive
                         Case "0"
-                            v.GetSetParVal("Far Clipping", "1", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                            Utils.GetSetParVal(v, "Far Clipping", "1", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                     End Select
 
-                    Dim vFarClipDist As String = v.GetSetParVal("Far Clip Offset", "NotSet", False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
+                    Dim vFarClipDist As String = Utils.GetSetParVal(v, "Far Clip Offset", "NotSet", False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
                     ' If the offset cannot be set to 0.2 and read back as "0.2", the view is
                     ' skipped.
-                    If v.GetSetParVal("Far Clip Offset", 0.2, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False) <> "0.2" Then Continue For
+                    If Utils.GetSetParVal(v, "Far Clip Offset", 0.2, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False) <> "0.2" Then Continue For
                     pStr = ""
                     pStr += fT & ":" & v.GetTypeId.ToString & ","
 
@@ -253,8 +253,8 @@ Public Class AddViews : Implements IExternalCommand
                     printstring += wrap(v.Name, True, False, "}")
                     ' Restores the view's own offset and clipping state. main also rolls back the
                     ' whole export transaction.
-                    v.GetSetParVal("Far Clip Offset", vFarClipDist, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
-                    v.GetSetParVal("Far Clipping", vFarClipActive, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                    Utils.GetSetParVal(v, "Far Clip Offset", vFarClipDist, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
+                    Utils.GetSetParVal(v, "Far Clipping", vFarClipActive, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                     ctr += 1
 
 

@@ -30,7 +30,7 @@ Public Class listimportsRequestHandler
             ' The request string becomes a 2D array. Row 0 holds the command code in column 0 and
             ' one option in column 1. Rows 1 and up hold one listed item each: 0 name, 1 ID, 2
             ' linked, 3 loaded, 6 view ID, 8 file path.
-            listImports(listimportsRequest.Take().stringToArray(False, "}", "{"))
+            listImports(Utils.stringToArray(listimportsRequest.Take(), False, "}", "{"))
         Finally
             ' The form is woken in Finally so it recovers even when listImports returns early or
             ' throws.
