@@ -554,7 +554,7 @@ Partial Module ExtensionsModule
                 If curPh IsNot Nothing Then Return curPh
                 If TypeOf elem Is Room Then
                     Return TryCast(myGetElement(elem.Parameter(BuiltInParameter.ROOM_PHASE).AsElementId, elem.Document), Phase)
-                ElseIf TypeOf elem Is View Then
+                ElseIf TypeOf elem Is Autodesk.Revit.DB.View Then
                     Dim par As Parameter = elem.Parameter(BuiltInParameter.VIEW_PHASE)
                     If par Is Nothing Then Return Nothing
                     Return TryCast(myGetElement(par.AsElementId, elem.Document), Phase)
@@ -582,7 +582,7 @@ Partial Module ExtensionsModule
                         elem.Parameter(BuiltInParameter.ROOM_PHASE).Set(setToPhase.Id)
                         updated = True
                     End If
-                ElseIf TypeOf elem Is View Then
+                ElseIf TypeOf elem Is Autodesk.Revit.DB.View Then
                     If elem.Parameter(BuiltInParameter.VIEW_PHASE).AsElementId <> setToPhase.Id Then
                         If elem.Document.IsModifiable = False Then tr.Start()
                         elem.Parameter(BuiltInParameter.VIEW_PHASE).Set(setToPhase.Id)

@@ -494,7 +494,7 @@ Partial Module ExtensionsModule
             End While
             Return oList
         Else
-            Dim oList As New List(Of View)
+            Dim oList As New List(Of Autodesk.Revit.DB.View)
             Dim vssIterator As ViewSetIterator = vss.ForwardIterator()
             vssIterator.Reset()
             While vssIterator.MoveNext()

@@ -237,10 +237,10 @@ Partial Public Class Utils
         End Try
     End Function
 
-    Public Shared Function getFirstView(Optional ByVal localdoc As Document = Nothing, Optional ByVal vType As ViewType = CType(-1, ViewType), Optional ByVal anyView As Boolean = False, Optional ByVal anyPlanView As Boolean = False) As View
+    Public Shared Function getFirstView(Optional ByVal localdoc As Document = Nothing, Optional ByVal vType As ViewType = CType(-1, ViewType), Optional ByVal anyView As Boolean = False, Optional ByVal anyPlanView As Boolean = False) As Autodesk.Revit.DB.View
         If localdoc Is Nothing Then localdoc = MYactiveDoc.doc
         Dim objects_iterator As FilteredElementIterator
-        Dim oneFilter As New ElementClassFilter(GetType(View))
+        Dim oneFilter As New ElementClassFilter(GetType(Autodesk.Revit.DB.View))
         Dim allViews As New FilteredElementCollector(localdoc)
 
         objects_iterator = allViews.WherePasses(oneFilter).GetElementIterator()
@@ -249,7 +249,7 @@ Partial Public Class Utils
 
         While objects_iterator.MoveNext()
 
-            Dim v As View = TryCast(objects_iterator.Current, View)
+            Dim v As Autodesk.Revit.DB.View = TryCast(objects_iterator.Current, Autodesk.Revit.DB.View)
             If v.CanBePrinted Then
                 ' The default vType of -1 returns the first printable view of any type.
                 If vType = -1 Then
@@ -268,7 +268,7 @@ Partial Public Class Utils
         If anyView Then
             objects_iterator.Reset()
             While objects_iterator.MoveNext()
-                Dim v As View = TryCast(objects_iterator.Current, View)
+                Dim v As Autodesk.Revit.DB.View = TryCast(objects_iterator.Current, Autodesk.Revit.DB.View)
                 If v.CanBePrinted Then
                     Return v
                 End If

@@ -12,7 +12,7 @@ Imports ZentaDex.FilesFolders
 
 Partial Public Class Utils
     'Overrides projection and cut line Color, Pattern and Weight for Elements in the given View
-    Public Shared Function overrideElements(v As View,
+    Public Shared Function overrideElements(v As Autodesk.Revit.DB.View,
                                      es As ElementSet,
                                      Optional color() As Color = Nothing,
                                      Optional pattern As LinePatternElement = Nothing,

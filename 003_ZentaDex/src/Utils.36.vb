@@ -269,8 +269,8 @@ getViews:
                                                 Optional ByVal buttonTxt As String = "Select",
                                                 Optional ByVal singView As Boolean = False,
                                                 Optional helpIDString As String = Nothing,
-                                                Optional ByVal showAllPars As Boolean = False, Optional ByRef selectedPars() As String = Nothing, Optional ByVal saveSuffix As String = "default", Optional ByVal selectAll As Boolean = False) As List(Of View)
-        Dim out As New List(Of View)
+                                                Optional ByVal showAllPars As Boolean = False, Optional ByRef selectedPars() As String = Nothing, Optional ByVal saveSuffix As String = "default", Optional ByVal selectAll As Boolean = False) As List(Of Autodesk.Revit.DB.View)
+        Dim out As New List(Of Autodesk.Revit.DB.View)
         For Each id In vl
             out.Add(myGetElement(id, Nothing))
         Next
@@ -278,11 +278,11 @@ getViews:
         Return selectViews(out, mess, buttonTxt, singView, helpIDString, showAllPars, selectedPars, saveSuffix, selectAll)
     End Function
 
-    Public Shared Function selectViews(vl As List(Of View), Optional mess As String = "Select views",
+    Public Shared Function selectViews(vl As List(Of Autodesk.Revit.DB.View), Optional mess As String = "Select views",
                                                 Optional ByVal buttonTxt As String = "Select",
                                                 Optional ByVal singView As Boolean = False,
                                                 Optional helpIDString As String = Nothing,
-                                                Optional ByVal showAllPars As Boolean = False, Optional ByRef selectedPars() As String = Nothing, Optional ByVal saveSuffix As String = "default", Optional ByVal selectAll As Boolean = False) As List(Of View)
+                                                Optional ByVal showAllPars As Boolean = False, Optional ByRef selectedPars() As String = Nothing, Optional ByVal saveSuffix As String = "default", Optional ByVal selectAll As Boolean = False) As List(Of Autodesk.Revit.DB.View)
 
         ' An empty list gives Nothing rather than an empty list, the same result as a cancelled
         ' dialog.
@@ -329,7 +329,7 @@ getViews:
             End If
         Next
         sPars = trimEnd(sPars, "{")
-        For Each v As View In vl
+        For Each v As Autodesk.Revit.DB.View In vl
             For Each par In selectedPars
                 userSelectedPar &= GETSETPARVAL(v, par, "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False) & "{"
             Next
@@ -358,13 +358,13 @@ getViews:
         ' rebuilt from scratch at the label.
         If viewStrings = "4" Then showAllPars = True : GoTo getViews
         Dim views2Change As String(,) = Utils.stringToArray(viewStrings, False, "}", "{", -1, -1)
-        Dim out As New List(Of View)
+        Dim out As New List(Of Autodesk.Revit.DB.View)
         Dim doc = vl(0).Document
         For i = 0 To views2Change.GetUpperBound(0)
             Try
                 ' Column 0 is read as the UniqueID, as in the column lists built above. Rows that
                 ' do not resolve to a view are skipped.
-                Dim v As View = doc.GetElement(views2Change(i, 0))
+                Dim v As Autodesk.Revit.DB.View = doc.GetElement(views2Change(i, 0))
                 If v IsNot Nothing Then out.Add(v)
             Catch
             End Try
@@ -390,7 +390,7 @@ getViews:
             MYactiveUIDoc.uidoc = New UIDocument(d)
         End If
     End Function
-    Public Shared Function setActiveView(Optional doc As Autodesk.Revit.DB.Document = Nothing, Optional uidoc As UIDocument = Nothing) As View
+    Public Shared Function setActiveView(Optional doc As Autodesk.Revit.DB.Document = Nothing, Optional uidoc As UIDocument = Nothing) As Autodesk.Revit.DB.View
         If doc Is Nothing Then doc = MYactiveDoc.doc
 
         ' The active view cannot be changed while a transaction is open, so the current view is
@@ -403,7 +403,7 @@ getViews:
         If uidoc Is Nothing Then uidoc = MYactiveUIDoc.uidoc
 
 
-        Dim v As View = doc.ActiveView
+        Dim v As Autodesk.Revit.DB.View = doc.ActiveView
         ' If the given document has no active view, the stored active document's view is returned,
         ' and the passed uidoc is not used.
         If v Is Nothing Then
