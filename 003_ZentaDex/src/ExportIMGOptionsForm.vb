@@ -147,7 +147,7 @@ Public Class ExportIMGOptionsForm
     End Sub
     Private Function bldName()
         Dim ss As String = namPrefix
-        printNameTemplate = getSetStrVar("ExportName", printNameTemplate, "comboDrop", False)
+        getSetStrVar("ExportName", printNameTemplate, "comboDrop", False)
         Dim i As Integer = 1
         ' Index 0 is never used; slots 1 to 6 are read until the first "None" or blank. Example:
         ' prefix "A-", par(1) "Sheet Number", suf(1) "_" and par(2) "None" give "A-<Sheet
