@@ -891,7 +891,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
                                 el2.Parameter(BuiltInParameter.LEGEND_COMPONENT).Set(ParValID)
                                 Debug.Print(ParValID.myGetElement(Nothing).Name)
                                 mdoc.Document.Regenerate()
-                                Dim maxX = el2.BoundingBox(myview).Max.X
+                                Dim compMaxX = el2.BoundingBox(myview).Max.X
                                 Dim minX = el2.BoundingBox(myview).Min.X
                                 If Not el2.Name.Contains("(Elevation") Then
 

@@ -2795,7 +2795,7 @@ proceed:
                     If Not Directory.Exists(candidateFolder) Then Continue For
                     xmls = findfiles(candidateFolder, wild & "*.xml")
                     If xmls IsNot Nothing Then
-                        For Each xml In xmls
+                        For Each xml As FileInfo In xmls
                             fileList.Add(xml)
                         Next
                     End If

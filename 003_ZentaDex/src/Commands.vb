@@ -276,26 +276,26 @@ Public Class Application_Idling
             Dim tmpFileName As String = arData & "autoOutofHours.tmp"
             If File.Exists(tmpFileName) Then
                 Try
-                    writelog("Deleting " & wrap(tmpFileName), ignoreChk:=False)
+                    writelog("Deleting " & wrap(tmpFileName))
                     File.Delete(tmpFileName)
                 Catch ex As Exception
                     'handle error
                     'can't delete clean up file, but next time program is run it will be deleted.
                     writelog("Failed to delete temporary automation file " & wrap(tmpFileName) & vbCrLf &
-                             ex.Message, ignoreChk:=False)
+                             ex.Message)
                     MsgBox("Failed to delete temporary automation file " & wrap(tmpFileName) & vbCrLf & ex.Message)
                 End Try
             Else
-                writelog("Temp automation file does not exist", ignoreChk:=False)
+                writelog("Temp automation file does not exist")
             End If
             Try
                 'create temp copy
-                writelog("Moving " & wrap(outOfHoursFile) & " to " & wrap(tmpFileName), ignoreChk:=False)
+                writelog("Moving " & wrap(outOfHoursFile) & " to " & wrap(tmpFileName))
                 File.Move(outOfHoursFile, tmpFileName)
             Catch ex As Exception
                 'handle error
                 writelog("Failed to move automation file " & wrap(outOfHoursFile) & " to temporary file " & wrap(tmpFileName) & vbCrLf &
-                         ex.Message, ignoreChk:=False)
+                         ex.Message)
                 MsgBox("Failed to MOVE automation file " & wrap(outOfHoursFile) & " to temporary file " & wrap(tmpFileName) & vbCrLf &
                          ex.Message & vbCrLf & vbCrLf &
                          "Attempting to delete " & wrap(outOfHoursFile))
@@ -304,7 +304,7 @@ Public Class Application_Idling
                 Catch ex2 As Exception
                     writelog("Failed to DELETE automation file " & wrap(outOfHoursFile) & vbCrLf & vbCrLf &
                              "You MUST delete the file manually. Check permissions on the zentadex\data folder." & vbCrLf & vbCrLf &
-                             "ROUTINE ABORTED.", ignoreChk:=False)
+                             "ROUTINE ABORTED.")
                     MsgBox("Failed to DELETE automation file " & wrap(outOfHoursFile) & vbCrLf & vbCrLf &
                              "You MUST DELETE the file manually. Check permissions on the zentadex\data folder." & vbCrLf & vbCrLf &
                              "ROUTINE ABORTED.")
@@ -369,26 +369,26 @@ Public Class Application_Idling
         Dim tmpFileName As String = arData & "autoOutofHours.tmp"
         If File.Exists(tmpFileName) Then
             Try
-                writelog("Deleting " & wrap(tmpFileName), ignoreChk:=False)
+                writelog("Deleting " & wrap(tmpFileName))
                 File.Delete(tmpFileName)
             Catch ex As Exception
                 'handle error
                 'can't delete clean up file, but next time program is run it will be deleted.
                 writelog("Failed to delete temporary automation file " & wrap(tmpFileName) & vbCrLf &
-                         ex.Message, ignoreChk:=False)
+                         ex.Message)
                 MsgBox("Failed to delete temporary automation file " & wrap(tmpFileName) & vbCrLf & ex.Message)
             End Try
         Else
-            writelog("Temp automation file does not exist", ignoreChk:=False)
+            writelog("Temp automation file does not exist")
         End If
         Try
             'create temp copy
-            writelog("Moving " & wrap(outOfHoursFile) & " to " & wrap(tmpFileName), ignoreChk:=False)
+            writelog("Moving " & wrap(outOfHoursFile) & " to " & wrap(tmpFileName))
             File.Move(outOfHoursFile, tmpFileName)
         Catch ex As Exception
             'handle error
             writelog("Failed to move automation file " & wrap(outOfHoursFile) & " to temporary file " & wrap(tmpFileName) & vbCrLf &
-                         ex.Message, ignoreChk:=False)
+                         ex.Message)
             MsgBox("Failed to MOVE automation file " & wrap(outOfHoursFile) & " to temporary file " & wrap(tmpFileName) & vbCrLf &
                          ex.Message & vbCrLf & vbCrLf &
                          "Attempting to delete " & wrap(outOfHoursFile))
@@ -397,7 +397,7 @@ Public Class Application_Idling
             Catch ex2 As Exception
                 writelog("Failed to DELETE automation file " & wrap(outOfHoursFile) & vbCrLf & vbCrLf &
                          "You MUST delete the file manually. Check permissions on the zentadex\data folder." & vbCrLf & vbCrLf &
-                         "ROUTINE ABORTED.", ignoreChk:=False)
+                         "ROUTINE ABORTED.")
                 MsgBox("Failed to DELETE automation file " & wrap(outOfHoursFile) & vbCrLf & vbCrLf &
                          "You MUST DELETE the file manually. Check permissions on the zentadex\data folder." & vbCrLf & vbCrLf &
                          "ROUTINE ABORTED.")

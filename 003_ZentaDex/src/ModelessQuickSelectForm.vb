@@ -475,7 +475,7 @@ Public Class modelessQuickSelectForm
             pProg.pBar.Minimum = 0
             pProg.pBar.Maximum = paramVals.Count
             pProg.pBar.Step = 1
-            myBringToFront(pProg)
+            pProg.myBringToFront()
             pProg.label.Text = "Adding ...."
             pProg.Text = "Populating tree"
             ' The progress window only appears for more than 250 parameter keys. Smaller trees are
@@ -716,7 +716,7 @@ Public Class modelessQuickSelectForm
         pProg.pBar.Minimum = 0
         pProg.pBar.Maximum = eles.Count
         pProg.pBar.Step = 1
-        myBringToFront(pProg)
+        pProg.myBringToFront()
         pProg.label.Text = "Searching ...."
         pProg.Text = "Gathering Parameter Values"
         Dim i1 As Integer = 0 : Dim showPBAR As Boolean = eles.Count > 250 : If showPBAR Then pProg.Show()

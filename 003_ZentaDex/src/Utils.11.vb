@@ -360,7 +360,7 @@ Partial Public Class Utils
                 indx += 1
             Next
             Dim x = GetSetParVal(view, "Current Revision", "NotSet",,,, , False,,, False, , , False)
-            If IsNumeric(x) Then x = padNum(x)
+            If IsNumeric(x) Then x = padNum(CInt(x), 2)
             Dim res As String = Prefix
             For j As Integer = 0 To 6
                 If varDelim(j) IsNot Nothing Then
@@ -391,7 +391,7 @@ Partial Public Class Utils
         Dim addinsLoc = ""
         ' Pass 0 reads the current-user add-ins folder and pass 1 the all-users folder, so
         ' current-user entries claim the plain names first.
-        For loc = 0 To 1
+        For loc As Integer = 0 To 1
             If loc = 0 Then
                 addinsLoc = MYactiveApp.app.CurrentUserAddinsLocation
             End If

@@ -129,7 +129,7 @@ skip:
         Dim uiViews As List(Of UIView) = uiDoc.GetOpenUIViews()
         Dim v As UIView = Nothing
 
-        For Each openView In uiViews
+        For Each openView As UIView In uiViews
             If openView.ViewId = viewID Then
                 v = openView
                 Exit For

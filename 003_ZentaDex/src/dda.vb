@@ -168,7 +168,7 @@ nextDoor:
             MsgBox("No DDA doors found")
             Exit Sub
         End If
-        log = "Processed doors = " & ccount & myAddRet() & log
+        log = "Processed doors = " & ccount & myAddRet("") & log
         advancedErrorlogbox(log, "DDA Doors Report", "OK", "{", vbCr, "Item{Mode{D{L{WH{WL", , "PROCESS DDA DOORS")
     End Sub
 

@@ -1396,7 +1396,7 @@ skipLevel:
             transform.Origin = sectionOrig.Origin  'cannot parse origin
             bbox2.Transform = transform
 
-            Dim result As View3D = Utils.CreateView3d(bldTempViewName(av), MYactiveUIDoc.uidoc, activate:=activate, cropbox:=bbox2, visibleInView:=True)
+            Dim result As View3D = Utils.CreateView3d(bldTempViewName(av), MYactiveUIDoc.uidoc, activate:=activate, exBB:=bbox2)
 
             If showAll Then
                 Utils.transStart("ZentaDex")
@@ -1474,7 +1474,7 @@ skipLevel:
         ' Renaming is suppressed while the temporary view is made, then set back to the user's
         ' rename setting.
         Command.skipViewRename = True
-        Dim av3d As View3D = Utils.CreateView3d(bldTempViewName(av), MYactiveUIDoc.uidoc, activate:=activate, cropbox:=bbox, visibleInView:=True)
+        Dim av3d As View3D = Utils.CreateView3d(bldTempViewName(av), MYactiveUIDoc.uidoc, activate:=activate, exBB:=bbox)
         Command.skipViewRename = Command.viewRenameEnabled
 
         ' Ceiling plans are seen from below, so the 3D view is reoriented to look up at the same

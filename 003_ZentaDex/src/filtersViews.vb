@@ -202,7 +202,7 @@ Public Class viewportOutline
 		End If
 		If Not cropBoxActive Then
 			Dim userresult As System.Windows.Forms.DialogResult
-			getSetStrVar("olLW", lw, "Weight")
+			getSetStrVar("olLW", lw, "Weight", False)
 			' Revit projection line weights range from 1 to 16.
 			lw = Utils.getUserInput("Change Crop Line Weight", "Select line weight", lw, userresult, True, 1, 16)
 			If userresult = DialogResult.OK Then

@@ -60,7 +60,7 @@ torestart:
                 If Utils.isWorksetOpen(ecRevitLink.WorksetId, ecRevitLink.Document) = False Then
                     logger &= "Information{Link in Closed Workset. Opening all worksets for{" & fullpathname & "}"
                     doc.Close(False)
-                    doc = sharedFileOpen.openDocWithWorksets(fullpathname)
+                    doc = sharedFileOpen.openDocWithWorksets(fullpathname, "", "")
                     GoTo torestart
                 End If
             Next

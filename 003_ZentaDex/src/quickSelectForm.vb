@@ -293,7 +293,7 @@ Public Class quickSelectForm
                         Next
                     End If
 
-                    For Each val In getAllUsedParameters(eleset)
+                    For Each val As KeyValuePair(Of String, List(Of String)) In getAllUsedParameters(eleset)
                         Dim ar() As String = val.Key.Split(CChar("|"))
                         Dim catnm As String = ar(0)
                         Dim parnm As String = ar(1)

@@ -309,7 +309,7 @@ RESHOW:
                 Next
                 roomDataF.lbGridFam.Items.Clear()
                 roomDataF.lbGridFam.Items.Insert(0, "<None>")
-                Dim GridViewFam As FamilySymbol() = getFamilySymbols(gridFam, MYactiveDoc.doc)
+                Dim GridViewFam As FamilySymbol() = getFamilySymbols(gridFam, MYactiveDoc.doc, False)
                 If GridViewFam IsNot Nothing Then
                     For Each fri As FamilySymbol In GridViewFam
                         roomDataF.lbGridFam.Items.Add(fri.Name)

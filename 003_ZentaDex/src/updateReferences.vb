@@ -47,8 +47,8 @@ Public Class updateReferences
 
         ' Last folder and file name are kept under the "UpdRef" key. They are written back only
         ' after files are chosen, so a cancelled browse leaves the stored values unchanged.
-        getSetStrVar("UpdRef", lastFolderPath, "FileFolder")
-        getSetStrVar("UpdRef", lastFileName, "FileName")
+        getSetStrVar("UpdRef", lastFolderPath, "FileFolder", False)
+        getSetStrVar("UpdRef", lastFileName, "FileName", False)
 
         Dim UpdateFiles As String()
         lastFileName = browseForFile(lastFileName, lastFolderPath, "Select File(s) to have Links updated", True, False, "Revit", "rvt", True, UpdateFiles)
@@ -65,7 +65,7 @@ Public Class updateReferences
         getSetStrVar("UpdRef", lastFileName, "FileName", True)
 
         Dim newPath As String = ""
-        getSetStrVar("UpdRef", newPath, "NewPath")
+        getSetStrVar("UpdRef", newPath, "NewPath", False)
         newPath = browseForFolder(newPath, "Select folder containing missing links", bCancel)
 
         If bCancel Then Exit Sub

@@ -355,7 +355,7 @@ nextSymbol:
 
     End Function
 
-    Private Shared Function reloadCombos(ByRef dialog As wallPaintForm) As Boolean
+    Public Shared Function reloadCombos(ByRef dialog As wallPaintForm) As Boolean
         'reload the comboboxes including setting the default to the generic family
         famName = dialog.ComboFam.Text
         famType = dialog.comboType.Text
