@@ -653,7 +653,7 @@ writeExport:
         ' Without pars, the columns come from the first element only, with quotes stripped.
         ' parsOnly returns them here, before any rows are built.
         If pars Is Nothing Then
-            cols = ListPars(allTypes(0).Parameters, writeableonly:=writeableonly).replace(Chr(34), "")
+            cols = ListPars(allTypes(0).Parameters, MustBeWritable:=writeableonly).replace(Chr(34), "")
             If useNames Then
                 cols = "Type,Name," & cols
             Else
@@ -683,7 +683,7 @@ writeExport:
         For Each et As Element In allTypes
             progforms.label.Text = et.Name.ToString
             progforms.pBar.PerformStep()
-            cols = ListPars(et.Parameters, writeableonly:=writeableonly).Replace(Chr(34), "")
+            cols = ListPars(et.Parameters, MustBeWritable:=writeableonly).Replace(Chr(34), "")
             Dim f As String = ""
 
             ' FamilySymbol rows get an extra Family column after Name, so classes that mix this
@@ -922,7 +922,7 @@ writeExport:
                             uid &= AddtlList(i) & ","
                         Next
                         If cbType Then
-                            Dim temp As String = ",Name," & ListPars(a.Symbol.Parameters, writeableonly:=writeableonly).ToString
+                            Dim temp As String = ",Name," & ListPars(a.Symbol.Parameters, MustBeWritable:=writeableonly).ToString
                             uid &= trimEnd(temp.Replace(",", ",Type:").Replace(Chr(34), ""), ",Type:").TrimStart(",")
                         End If
                         If Not a.Host Is Nothing And (cbHost Or cbHostType) Then
@@ -972,7 +972,7 @@ writeExport:
                     ElseIf TypeOf item Is HostObject Then
                         If cbType Then
                             heads = "UniqueID,Name,"
-                            Dim temp As String = ",Name," & ListPars(item.GetTypeId.myGetElement.Parameters, writeableonly:=writeableonly).ToString
+                            Dim temp As String = ",Name," & ListPars(item.GetTypeId.myGetElement.Parameters, MustBeWritable:=writeableonly).ToString
                             uid &= trimEnd(temp.Replace(",", ",Type:").Replace(Chr(34), ""), ",Type:").TrimStart(",")
                         End If
                     Else
@@ -1484,7 +1484,7 @@ writeExport:
                         ' "Type:Name,Type:Width,Type:Height". importMulti switches on the prefix
                         ' before the first ":".
                         If cbType Then
-                            Dim temp As String = ",Name," & ListPars(a.Symbol.Parameters, writeableonly:=writeableonly).ToString
+                            Dim temp As String = ",Name," & ListPars(a.Symbol.Parameters, MustBeWritable:=writeableonly).ToString
                             uid &= trimEnd(temp.Replace(",", ",Type:").Replace(Chr(34), ""), ",Type:").TrimStart(",")
                         End If
                         ' Host parameters get a "Host:" prefix and host type parameters a
@@ -1547,7 +1547,7 @@ writeExport:
                             heads = "UniqueID,Name,"
                             ' The type is resolved in item.Document, so a linked element reads the
                             ' type from its own document.
-                            Dim temp As String = ",Name," & ListPars(item.GetTypeId.myGetElement(item.Document).Parameters, writeableonly:=writeableonly).ToString
+                            Dim temp As String = ",Name," & ListPars(item.GetTypeId.myGetElement(item.Document).Parameters, MustBeWritable:=writeableonly).ToString
                             uid &= trimEnd(temp.Replace(",", ",Type:").Replace(Chr(34), ""), ",Type:").TrimStart(",")
                         End If
                     ElseIf itemTypeName.Equals("TextNote") Then

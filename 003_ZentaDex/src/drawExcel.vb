@@ -1561,12 +1561,12 @@ Public Class drawExcel
                 Dim ntnt As TextNoteType = CType(atns.FirstOrDefault.Duplicate(tName), TextNoteType)
                 names.Add(tName)
 
-                Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Text Font", font.Name, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Text Size", font.HeightMM, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(ntnt, "Text Font", font.Name, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(ntnt, "Text Size", font.HeightMM, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
 
-                Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Bold", font.Bold, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Italic", font.Italic, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Underline", font.Underline, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(ntnt, "Bold", font.Bold, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(ntnt, "Italic", font.Italic, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                Utils.GetSetParVal(ntnt, "Underline", font.Underline, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
 
                 ntnt.get_Parameter(BuiltInParameter.LEADER_LINE_COMPOUND_STYLE).Set(1)
 
@@ -1575,7 +1575,7 @@ Public Class drawExcel
                     ' Revit stores the colour as red + green * 256 + blue * 65536.
                     Dim myInteger As Integer = rgbtoInteger(font.Red, font.Green, font.Blue)
 
-                    Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(ntnt, "Color", myInteger, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                    Utils.GetSetParVal(ntnt, "Color", myInteger, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
 
 
                 End If
@@ -1652,15 +1652,15 @@ Public Class drawExcel
             Return Nothing
         End If
 
-        Dim fnt As String = Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(tnt, "Text Font", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-        Dim ht As String = Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(tnt, "Text Size", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+        Dim fnt As String = Utils.GetSetParVal(tnt, "Text Font", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+        Dim ht As String = Utils.GetSetParVal(tnt, "Text Size", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         If ht.Contains("mm") Then
 
             Dim num As Double = ht.Substring(0, ht.Length - 3)
             ht = String.Format("{0:N2}", num) & " mm"
 
         End If
-        Dim blded As String = Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(tnt, "Bold", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+        Dim blded As String = Utils.GetSetParVal(tnt, "Bold", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         If blded = "1" Then
             blded = " Bold"
 
@@ -1669,7 +1669,7 @@ Public Class drawExcel
         End If
 
 
-        Dim iped As String = Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(tnt, "Italic", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+        Dim iped As String = Utils.GetSetParVal(tnt, "Italic", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         If iped = "1" Then
             iped = " Italic"
 
@@ -1679,7 +1679,7 @@ Public Class drawExcel
         End If
 
 
-        Dim uped As String = Utils.GetSetParVal(Of Autodesk.Revit.DB.Element)(tnt, "Underline", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+        Dim uped As String = Utils.GetSetParVal(tnt, "Underline", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         If uped = "1" Then
             uped = " Underline"
         Else

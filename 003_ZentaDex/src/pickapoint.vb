@@ -21,7 +21,7 @@ Public Class pickapointclass : Implements IExternalCommand
         mdoc = commandData.Application.ActiveUIDocument
         Dim vL As List(Of Viewport) = Nothing
         ' Point picking runs only when the active view yields no viewports on sheets.
-        If Utils.getAllViewsOnSheets(mdoc.Document, vL, Utils.setActiveView(mdoc.Document, mdoc.ActiveView)).Count > 0 Then
+        If Utils.getAllViewsOnSheets(mdoc.Document, vL, Utils.setActiveView(mdoc.Document, mdoc)).Count > 0 Then
             Dim sheetSortFirst As New pageSorterClass With {.viewPort = vL.First}
             Dim sheetSortLast As New pageSorterClass With {.viewPort = vL.Last}
             Dim vp2 = sheetSortLast.viewPort
