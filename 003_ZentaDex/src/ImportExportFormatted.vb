@@ -790,7 +790,7 @@ startAgain:
                         ' Each room table adds GetUpperBound(0) + 1 rows, and the widest table
                         ' sets the column bound.
                         rmct += 1 + dt.GetUpperBound(0)
-                        colCt = Math.Max(dt.GetUpperBound(1), colCt)
+                        colCt = System.Math.Max(dt.GetUpperBound(1), colCt)
                     Next
                     Dim masterdt(rmct, colCt) As String
                     Dim rowCT As Integer = 0
@@ -1196,7 +1196,7 @@ startAgain:
                         Else
                             Dim qchanged As Boolean = False
                             ' Only columns present in both tables can be compared.
-                            Dim toCount As Integer = Math.Min(dt3.GetUpperBound(1), exiVals.GetUpperBound(1))
+                            Dim toCount As Integer = System.Math.Min(dt3.GetUpperBound(1), exiVals.GetUpperBound(1))
                             Dim qnumericadded As Boolean = False
                             For chk As Integer = 0 To lastpar - 1
                                 If chk <= toCount Then

@@ -225,7 +225,7 @@ Public Class drawExcel
             ' Rows 1 to 90 of 90 in pages of 30 give Truncate(89 / 30) = 2, and 90 / 30 - 2 =
             ' 1 is not zero, so 3 pages. autoSplitRows must be above zero: zero makes the
             ' division infinite or NaN, and the conversion to Integer throws.
-            totalPages = Math.Truncate((endrow - startRow) / autoSplitRows)
+            totalPages = System.Math.Truncate((endrow - startRow) / autoSplitRows)
             If (lastrow / autoSplitRows) - totalPages <> 0 Then
                 totalPages = totalPages + 1
             End If
@@ -683,7 +683,7 @@ Public Class drawExcel
 
     End Function
     Public Shared Function roundDouble(num As Double, Optional places As Integer = 2) As String
-        Return Math.Round(num, places).ToString
+        Return System.Math.Round(num, places).ToString
     End Function
     ''' <summary>
     ''' Draws the plain grid as detail lines for rows startRow to endRow in its own transaction,
@@ -1209,7 +1209,7 @@ Public Class drawExcel
 
         For Each col As Column In cols
 
-            For i As Integer = col.Min To col.Max
+            For i As Integer = col.Min.Value To col.Max.Value
 
                 If SSColumnWidths.Count >= i Then
                     SSColumnWidths(i - 1) = cellWidthCharstoMM(col.Width)
@@ -1229,7 +1229,7 @@ Public Class drawExcel
         For Each row As Row In rows
 
             If Not row.Height Is Nothing Then
-                SSRowHeights(row.RowIndex - 1) = cellHeighttoMM(row.Height)
+                SSRowHeights(row.RowIndex.Value - 1) = cellHeighttoMM(row.Height)
 
             End If
 
@@ -2182,7 +2182,7 @@ Public Class drawExcel
     ''' above zero.
     ''' </summary>
     Public Shared Function cellWidthCharstoPoints(cellWidth As Double)
-        Return (Math.Truncate(((256 * cellWidth + Math.Truncate(128 / ssMaxCharWidth)) / 256) * ssMaxCharWidth)) * 72 / 100
+        Return (System.Math.Truncate(((256 * cellWidth + System.Math.Truncate(128 / ssMaxCharWidth)) / 256) * ssMaxCharWidth)) * 72 / 100
     End Function
     ''' <summary>
     ''' 20 characters give about 39.0 mm.

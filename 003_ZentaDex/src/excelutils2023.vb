@@ -85,7 +85,7 @@ Partial Public Class ExcelUtils
         Next
 
         ' The text does not exist in the part. Create the SharedStringItem.
-        shareStringPart.SharedStringTable.AppendChild(New SharedStringItem(New Text(text)))
+        shareStringPart.SharedStringTable.AppendChild(New SharedStringItem(New DocumentFormat.OpenXml.Spreadsheet.Text(text)))
         shareStringPart.SharedStringTable.Save()
         ' return the index of the inserted text.
         Return i

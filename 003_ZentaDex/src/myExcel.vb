@@ -228,7 +228,7 @@ Public Class myColour
 
     End Function
     Public Sub RGB2HTMLHex() ' Convert RGB to Web (HTML) hex value
-        Dim dummy As System.Drawing.Color = Drawing.Color.FromArgb(CInt(lRed), CInt(lGreen), CInt(lBlue))
+        Dim dummy As System.Drawing.Color = System.Drawing.Color.FromArgb(CInt(lRed), CInt(lGreen), CInt(lBlue))
         ' Colours made with FromArgb are not named, so ToHtml gives the #RRGGBB form. Trimming the
         ' # leaves the six digits htmlHex2RGB expects, e.g. 255, 128, 0 gives FF8000.
         lHex = System.Drawing.ColorTranslator.ToHtml(dummy).TrimStart("#"c)
