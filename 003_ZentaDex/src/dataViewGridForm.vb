@@ -81,7 +81,7 @@ Public Class dataViewGridForm
         ctrlList.Add(Me.cmdOK)
         ctrlList.Add(Me.cmdPickPars)
         Dim grow As growForm = New growForm(Me, Me.DataGridView, False, ctrlList, True)
-        Call New dynamicCMS(Me.DataGridView, "cmsPurge", True, True)
+        Dim cms As New dynamicCMS(Me.DataGridView, "cmsPurge", True, True)
 
         m_basicLoad = commonForm
         m_SortSel = sortSelection
@@ -124,7 +124,7 @@ Public Class dataViewGridForm
         Dim outputArr(,) As String = dataGridViewtoStringArray(Me.DataGridView, False, True, False)
         Dim cancelled As Boolean = False
 
-        Dim filename As String = ZentaDex.browseForExcelFile("Export", Nothing, False, "File to export to", False, False, cancelled)
+        Dim filename As String = Utils.browseForExcelFile("Export", Nothing, False, "File to export to", False, False, cancelled)
         ' The file is skipped when the browse is cancelled or returns no name, and opened only
         ' after a successful write.
         If filename IsNot Nothing AndAlso Not cancelled Then
