@@ -18,7 +18,7 @@ Namespace Autodesk.Revit.DB
 
     ' A level's elevation is kept in its bag ("elevation"); its project elevation ("projectelevation")
     ' is the same unless the model file gives it.
-    Partial Public Class Level : Inherits Element
+    Partial Public Class Level : Inherits DatumPlane
         Friend Sub New()
         End Sub
 
