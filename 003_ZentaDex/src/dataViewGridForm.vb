@@ -81,7 +81,7 @@ Public Class dataViewGridForm
         ctrlList.Add(Me.cmdOK)
         ctrlList.Add(Me.cmdPickPars)
         Dim grow As growForm = New growForm(Me, Me.DataGridView, False, ctrlList, True)
-        Call New dynamicCMS(Me.DataGridView, "cmsPurge", True, True)
+        Dim cms As New dynamicCMS(Me.DataGridView, "cmsPurge", True, True)
 
         m_basicLoad = commonForm
         m_SortSel = sortSelection
