@@ -1001,7 +1001,7 @@ Public Class modelessQuickSelectForm
     End Function
     Public Shared Function getRoomItemsInElements(el As List(Of Element), Optional extended As Boolean = False) As List(Of Architecture.Room)
         Dim roomNames As List(Of String) = New List(Of String)
-        If el Is Nothing Then Return New SortedList(Of String, Architecture.Room).Values.ToList
+        If el Is Nothing Then Return New SortedList(Of String, Architecture.Room)().Values.ToList
 
         Dim sL As SortedList(Of String, Architecture.Room) = New SortedList(Of String, Architecture.Room)
         For Each e As Element In el 'get the rooms in document
@@ -1024,7 +1024,7 @@ Public Class modelessQuickSelectForm
     End Function
     Public Shared Function getLevelItemsInElements(el As List(Of Element), Optional extended As Boolean = False) As List(Of Level)
         Dim levelNames As List(Of String) = New List(Of String)
-        If el Is Nothing Then Return New SortedList(Of String, Level).Values.ToList
+        If el Is Nothing Then Return New SortedList(Of String, Level)().Values.ToList
 
         Dim sL As SortedList(Of String, Level) = New SortedList(Of String, Level)
         For Each e As Element In el 'get the levels in document

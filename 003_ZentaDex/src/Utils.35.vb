@@ -467,7 +467,7 @@ line1:
             revitColor2String = "Invalid"
         End If
     End Function
-    Public Shared Function drawingColor2String(col As Drawing.Color, Optional sep As String = ":") As String
+    Public Shared Function drawingColor2String(col As System.Drawing.Color, Optional sep As String = ":") As String
         ' Alpha is not written.
         Return col.R.ToString & sep & col.G.ToString & sep & col.B.ToString
     End Function

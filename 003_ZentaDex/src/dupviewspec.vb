@@ -74,7 +74,7 @@ Public Class dupviewspec
                     Case GetType(FilledRegion)
                         If dialog.cbFills.Checked Then GoTo AddEl
                         Continue For
-                    Case GetType(Group)
+                    Case GetType(Autodesk.Revit.DB.Group)
                         If dialog.cbGroups.Checked Then GoTo AddEl
                         Continue For
                     ' Revision clouds are never deleted or copied.
@@ -462,7 +462,7 @@ AddEl:
                             Case GetType(FilledRegion)
                                 If dialog.cbFills.Checked Then GoTo AddEl
                                 Continue For
-                            Case GetType(Group)
+                            Case GetType(Autodesk.Revit.DB.Group)
                                 If dialog.cbGroups.Checked Then GoTo AddEl
                                 Continue For
                             Case GetType(RevisionCloud)
