@@ -37,6 +37,6 @@ ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvGen.ColumnClick
     End Sub
 
     Private Sub pickList_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        Me.myBringToFront()
+        myBringToFront(Me)
     End Sub
 End Class
