@@ -106,7 +106,7 @@ torestart:
 
                                     logger &= "Information{Nested Link Opened{" & linkFilePath & "}"
 
-                                    Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, backup:=(Not backup), openWorksetConfOption:=WorksetConfigurationOption.OpenLastViewed)
+                                    Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=WorksetConfigurationOption.OpenLastViewed)
 
                                     logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
                                     ' Recorded only after the recursive call has saved and closed
@@ -136,7 +136,7 @@ torestart:
                                 If processedFiles.Contains(linkFilePath) = False Then
                                     logger &= "Information{Nested Link Opened{" & linkFilePath & "}"
 
-                                    Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, backup:=(Not backup), openWorksetConfOption:=openWorksetConfOption)
+                                    Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=openWorksetConfOption)
 
                                     logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
                                     processedFiles.Add(linkFilePath)
@@ -310,7 +310,7 @@ torestart:
                     ' Added before opening, so circular links stop at the second visit.
                     processedFiles.Add(link)
 
-                    doc = sharedFileOpen.openDocWithWorksets(link, backup:=(Not backup), openWorksetConfOption:=WorksetConfigurationOption.OpenLastViewed)
+                    doc = sharedFileOpen.openDocWithWorksets(link, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=WorksetConfigurationOption.OpenLastViewed)
 
                     ' Purge is passed as False, so only the first model is ever purged.
                     logger &= linkcompact(doc, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks:=False, purgeFile:=False)

@@ -37,6 +37,6 @@ ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles lvGen.ColumnClick
     End Sub
 
     Private Sub pickList_Shown(sender As Object, e As EventArgs) Handles Me.Shown
-        myBringToFront(Me)
+        ExtensionsModule.myBringToFront(Me)
     End Sub
 End Class
