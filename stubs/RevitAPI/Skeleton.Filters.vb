@@ -1,6 +1,5 @@
 ' Plain stand-in for the host API's element filters that the plug-in creates (Autodesk.Revit.DB and its Architecture
-' and Mechanical namespaces), written from its calls: the declarations only. Each filter decides in Passes, which the
-' filters' area fills in together with the constructors that the plug-in calls; until then Passes throws.
+' and Mechanical namespaces), written from its calls: the declarations only; their constructors and Passes are in Filters.vb.
 
 Namespace Autodesk.Revit.DB
 
@@ -9,120 +8,72 @@ Namespace Autodesk.Revit.DB
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class BoundingBoxIntersectsFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class BoundingBoxIsInsideFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class ElementLevelFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class FamilyInstanceFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class FamilySymbolFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class ElementWorksetFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class ElementDesignOptionFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class ElementIntersectsElementFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class ElementIntersectsSolidFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class CurveElementFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
     Partial Public Class VisibleInViewFilter : Inherits ElementFilter
         Friend Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
 End Namespace
@@ -133,10 +84,6 @@ Namespace Autodesk.Revit.DB.Architecture
         Public Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
 End Namespace
@@ -147,10 +94,6 @@ Namespace Autodesk.Revit.DB.Mechanical
         Public Sub New()
             MyBase.New(False)
         End Sub
-
-        Friend Overrides Function Passes(e As Element) As Boolean
-            Throw New NotImplementedException()
-        End Function
     End Class
 
 End Namespace
