@@ -298,4 +298,75 @@ Namespace Autodesk.Revit.DB
         End Property
     End Class
 
+    ' A view's sun: its angles, times (bag texts, round-trip format), kind and interval as the bag keeps them.
+    Partial Public Class SunAndShadowSettings
+        Public Property Altitude As Double
+            Get
+                Return GetProp(Of Double)("altitude", 0.0)
+            End Get
+            Set(value As Double)
+                SetProp("altitude", value)
+            End Set
+        End Property
+
+        Public Property Azimuth As Double
+            Get
+                Return GetProp(Of Double)("azimuth", 0.0)
+            End Get
+            Set(value As Double)
+                SetProp("azimuth", value)
+            End Set
+        End Property
+
+        Public Property StartDateAndTime As Date
+            Get
+                Return Time("start")
+            End Get
+            Set(value As Date)
+                SetProp("start", value.ToString("o", CultureInfo.InvariantCulture))
+            End Set
+        End Property
+
+        Public Property EndDateAndTime As Date
+            Get
+                Return Time("end")
+            End Get
+            Set(value As Date)
+                SetProp("end", value.ToString("o", CultureInfo.InvariantCulture))
+            End Set
+        End Property
+
+        Private Function Time(key As String) As Date
+            Dim t = GetProp(Of String)(key, Nothing)
+            Return If(t Is Nothing, Date.MinValue, Date.Parse(t, CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind))
+        End Function
+
+        Public Property RelativeToView As Boolean
+            Get
+                Return GetProp(Of Boolean)("relativetoview", False)
+            End Get
+            Set(value As Boolean)
+                SetProp("relativetoview", value)
+            End Set
+        End Property
+
+        Public Property SunAndShadowType As Integer
+            Get
+                Return GetProp(Of Integer)("type", 0)
+            End Get
+            Set(value As Integer)
+                SetProp("type", value)
+            End Set
+        End Property
+
+        Public Property TimeInterval As Integer
+            Get
+                Return GetProp(Of Integer)("interval", 0)
+            End Get
+            Set(value As Integer)
+                SetProp("interval", value)
+            End Set
+        End Property
+    End Class
+
 End Namespace

@@ -727,6 +727,15 @@ Namespace Autodesk.Revit.DB
             Return ViewUtil.AddView(document, v, type, ViewUtil.FreeName(document, level.Name, False), viewFamilyTypeId)
         End Function
 
+        ' An area plan of the area scheme (bag "areascheme") on the level.
+        Public Shared Function CreateAreaPlan(document As Document, areaSchemeId As ElementId, levelId As ElementId) As ViewPlan
+            Dim level = TryCast(document.GetElement(levelId), Level)
+            If level Is Nothing OrElse Not TypeOf document.GetElement(areaSchemeId) Is AreaScheme Then Throw New ArgumentException("The ids are not an area scheme and a level.")
+            Dim v = ViewUtil.AddView(document, New ViewPlan() With {.LevelIdValue = levelId}, ViewType.AreaPlan, ViewUtil.FreeName(document, level.Name, False), ElementId.InvalidElementId)
+            v.SetProp("areascheme", areaSchemeId)
+            Return v
+        End Function
+
         ' Bag "viewrange"; planes without a level of their own are measured from the view's level.
         Public Function GetViewRange() As PlanViewRange
             Return New PlanViewRange() With {.Values = SettingsText.Decode(GetProp(Of String)("viewrange", "")), .Level = LevelIdValue}
@@ -854,6 +863,12 @@ Namespace Autodesk.Revit.DB
             Dim v = ViewUtil.AddView(document, New View3D(), ViewType.ThreeD, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
             Dim forward = New XYZ(-1, 1, -1).Normalize()
             v.SetOrientation(New ViewOrientation3D(XYZ.Zero, XYZ.BasisZ.Subtract(forward.Multiply(forward.Z)).Normalize(), forward))
+            Return v
+        End Function
+
+        Public Shared Function CreatePerspective(document As Document, viewFamilyTypeId As ElementId) As View3D
+            Dim v = CreateIsometric(document, viewFamilyTypeId)
+            v.ToggleToPerspective()
             Return v
         End Function
 
@@ -1011,6 +1026,13 @@ Namespace Autodesk.Revit.DB
             Next
             Return True
         End Function
+
+        ' Any shape for plans, sections, elevations, details and callouts; a rectangle for 3D views.
+        Public ReadOnly Property CanHaveShape As Boolean
+            Get
+                Return View Is Nothing OrElse CanHaveAnnotationCrop
+            End Get
+        End Property
 
         Public ReadOnly Property CanHaveAnnotationCrop As Boolean
             Get
