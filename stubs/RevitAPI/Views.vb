@@ -278,9 +278,9 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function CanViewBeDuplicated(duplicateOption As ViewDuplicateOption) As Boolean
-            If IsTemplate OrElse {ViewType.Undefined, ViewType.Internal, ViewType.ProjectBrowser, ViewType.DrawingSheet}.Contains(ViewType) Then Return False
+            If {ViewType.Undefined, ViewType.Internal, ViewType.ProjectBrowser, ViewType.DrawingSheet}.Contains(ViewType) Then Return False
             If duplicateOption <> ViewDuplicateOption.AsDependent Then Return True
-            Return GetPrimaryViewId() = ElementId.InvalidElementId AndAlso CanCrop AndAlso ViewType <> ViewType.ThreeD
+            Return Not IsTemplate AndAlso GetPrimaryViewId() = ElementId.InvalidElementId AndAlso CanCrop AndAlso ViewType <> ViewType.ThreeD
         End Function
 
         ' A copy with the view's settings under a new name; WithDetailing copies the view's own elements too, and a
@@ -1114,6 +1114,13 @@ Namespace Autodesk.Revit.UI
             If doc.ActiveViewId <> DB.ElementId.InvalidElementId AndAlso Not l.Contains(doc.ActiveViewId) Then l.Insert(0, doc.ActiveViewId)
             Return l.Where(Function(i) TypeOf doc.GetElement(i) Is DB.View).ToList()
         End Function
+
+        ' Opens the view (as activating it does).
+        Friend Shared Sub Open(doc As DB.Document, viewId As DB.ElementId)
+            Dim l = OpenViewIds(doc)
+            If Not l.Contains(viewId) Then l.Add(viewId)
+            doc.SetProp("openviews", l)
+        End Sub
 
         ' The last open view of a document stays open; closing the active view activates another one.
         Public Function Close() As Boolean
