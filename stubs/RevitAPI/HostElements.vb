@@ -1,0 +1,213 @@
+' Plain stand-in for the host API's host elements (Wall, Floor, RoofBase, FootPrintRoof) and curtain grids
+' (CurtainGrid, CurtainGridLine, CurtainCell), written from the plug-in's calls.
+' A wall's location curve is its location line; its width is its type's WALL_ATTR_WIDTH_PARAM (or its own); the
+' bag holds "flipped", "curtain" (a curtain wall without grid elements yet), "sketch" (profile sketch id) and
+' "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
+' line running level (its ends at one height) is a U line. Floors and roofs keep their outline in the bag
+' ("boundary", loops as in Rooms.vb).
+Namespace Autodesk.Revit.DB
+
+    Partial Public Class Wall
+        ' A wall of the document's first wall type.
+        Public Shared Function Create(document As Document, curve As Curve, levelId As ElementId, structural As Boolean) As Wall
+            Dim t = document.Elements.OfType(Of WallType)().FirstOrDefault()
+            Return Place(document, curve, If(t Is Nothing, ElementId.InvalidElementId, t.Id), levelId, structural)
+        End Function
+
+        Public Shared Function Create(document As Document, curve As Curve, wallTypeId As ElementId, levelId As ElementId, height As Double,
+                                      offset As Double, flip As Boolean, structural As Boolean) As Wall
+            Dim w = Place(document, curve, wallTypeId, levelId, structural)
+            w.SetParameter("Unconnected Height", StorageType.Double, height)
+            w.SetParameter("Base Offset", StorageType.Double, offset)
+            If flip Then w.SetProp("flipped", True)
+            Return w
+        End Function
+
+        Private Shared Function Place(document As Document, curve As Curve, typeId As ElementId, levelId As ElementId, structural As Boolean) As Wall
+            Dim w = document.AddElement(New Wall() With {.CategoryId = New ElementId(BuiltInCategory.OST_Walls), .TypeId = typeId, .LevelIdValue = levelId,
+                                        .LocationValue = New LocationCurve(curve)})
+            If structural Then w.SetProp("structural", True)
+            Return w
+        End Function
+
+        Public ReadOnly Property WallType As WallType
+            Get
+                Return TryCast(Doc.GetElement(TypeId), WallType)
+            End Get
+        End Property
+
+        Public ReadOnly Property Width As Double
+            Get
+                Dim t = Doc.GetElement(TypeId)
+                Dim p = If(t Is Nothing, Nothing, t.Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM))
+                If p Is Nothing Then p = Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)
+                Return If(p Is Nothing, 0.0, p.AsDouble())
+            End Get
+        End Property
+
+        Public ReadOnly Property Flipped As Boolean
+            Get
+                Return GetProp(Of Boolean)("flipped", False)
+            End Get
+        End Property
+
+        ' The exterior side: to the right of the location line (seen from above, along its direction), the other side
+        ' when flipped.
+        Public ReadOnly Property Orientation As XYZ
+            Get
+                Dim c = DirectCast(LocationValue, LocationCurve).Curve
+                Dim d = (c.GetEndPoint(1) - c.GetEndPoint(0)).Normalize()
+                Dim o = New XYZ(d.Y, -d.X, 0).Normalize()
+                Return If(Flipped, o.Negate(), o)
+            End Get
+        End Property
+
+        Public ReadOnly Property SketchId As ElementId
+            Get
+                Return GetProp(Of ElementId)("sketch", ElementId.InvalidElementId)
+            End Get
+        End Property
+
+        Public ReadOnly Property DemolishedPhaseId As ElementId
+            Get
+                Return GetProp(Of ElementId)("demolished", ElementId.InvalidElementId)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Hosted As IEnumerable(Of Element)
+            Get
+                Return Doc.Elements.Where(Function(e) e.HostId = Id)
+            End Get
+        End Property
+
+        ' Nothing for a wall that is not a curtain wall.
+        Public ReadOnly Property CurtainGrid As CurtainGrid
+            Get
+                If GetProp(Of Boolean)("curtain", False) OrElse Hosted.Any(Function(e) TypeOf e Is CurtainGridLine OrElse TypeOf e Is Panel OrElse TypeOf e Is Mullion) Then
+                    Return New CurtainGrid(Me)
+                End If
+                Return Nothing
+            End Get
+        End Property
+
+        ' The family instances (doors, windows ...) that the wall hosts, and the walls embedded in it when asked.
+        Public Function FindInserts(addRectOpenings As Boolean, includeShadows As Boolean, includeEmbeddedWalls As Boolean, includeSharedEmbeddedInserts As Boolean) As IList(Of ElementId)
+            Return Hosted.Where(Function(e) (TypeOf e Is FamilyInstance AndAlso Not TypeOf e Is Panel AndAlso Not TypeOf e Is Mullion) OrElse
+                                    (includeEmbeddedWalls AndAlso TypeOf e Is Wall)).Select(Function(e) e.Id).ToList()
+        End Function
+    End Class
+
+    Partial Public Class CurtainGrid
+        Private ReadOnly wall As Wall
+
+        Friend Sub New(wall As Wall)
+            Me.wall = wall
+        End Sub
+
+        Private Function Ids(Of T As Element)(Optional test As Func(Of T, Boolean) = Nothing) As IList(Of ElementId)
+            Return wall.Hosted.OfType(Of T)().Where(Function(e) test Is Nothing OrElse test(e)).Select(Function(e) e.Id).ToList()
+        End Function
+
+        Public Function GetPanelIds() As ICollection(Of ElementId)
+            Return Ids(Of Panel)()
+        End Function
+
+        Public Function GetMullionIds() As ICollection(Of ElementId)
+            Return Ids(Of Mullion)()
+        End Function
+
+        Public Function GetUGridLineIds() As ICollection(Of ElementId)
+            Return Ids(Of CurtainGridLine)(Function(g) g.IsU)
+        End Function
+
+        Public Function GetVGridLineIds() As ICollection(Of ElementId)
+            Return Ids(Of CurtainGridLine)(Function(g) Not g.IsU)
+        End Function
+
+        Public ReadOnly Property NumULines As Integer
+            Get
+                Return GetUGridLineIds().Count
+            End Get
+        End Property
+
+        Public ReadOnly Property NumVLines As Integer
+            Get
+                Return GetVGridLineIds().Count
+            End Get
+        End Property
+
+        ' One cell between each pair of neighbouring lines both ways.
+        Public Function GetCurtainCells() As ICollection(Of CurtainCell)
+            Return Enumerable.Range(0, (NumULines + 1) * (NumVLines + 1)).Select(Function(i) New CurtainCell()).ToList()
+        End Function
+    End Class
+
+    Public Class CurtainCell
+        Friend Sub New()
+        End Sub
+    End Class
+
+    Partial Public Class CurtainGridLine
+        Public ReadOnly Property FullCurve As Curve
+            Get
+                Return DirectCast(LocationValue, LocationCurve).Curve
+            End Get
+        End Property
+
+        Friend ReadOnly Property IsU As Boolean
+            Get
+                Dim c = FullCurve
+                Return Math.Abs(c.GetEndPoint(0).Z - c.GetEndPoint(1).Z) < XYZ.Tolerance
+            End Get
+        End Property
+    End Class
+
+    Partial Public Class Floor
+        Public Shared Function Create(document As Document, profile As IList(Of CurveLoop), floorTypeId As ElementId, levelId As ElementId) As Floor
+            Dim f = document.AddElement(New Floor() With {.CategoryId = New ElementId(BuiltInCategory.OST_Floors), .TypeId = floorTypeId, .LevelIdValue = levelId})
+            f.SetProp("boundary", Loops.Format(profile.Select(Function(l) CType(Loops.ItemsOf(Of Curve)(l), IEnumerable(Of Curve)))))
+            Return f
+        End Function
+
+        Public ReadOnly Property FloorType As FloorType
+            Get
+                Return TryCast(Doc.GetElement(TypeId), FloorType)
+            End Get
+        End Property
+
+        ' Shape editing needs the floor's faces, which are not modelled here.
+        Public ReadOnly Property SlabShapeEditor As SlabShapeEditor
+            Get
+                Return Nothing
+            End Get
+        End Property
+    End Class
+
+    Partial Public Class RoofBase
+        Public ReadOnly Property RoofType As RoofType
+            Get
+                Return TryCast(Doc.GetElement(TypeId), RoofType)
+            End Get
+        End Property
+    End Class
+
+End Namespace
+
+Namespace Autodesk.Revit.Creation
+    Partial Public Class DocumentCreation
+        ' A roof over the footprint on the level; the mapping receives the roof's sketch lines (model lines it hosts).
+        Public Function NewFootPrintRoof(footPrint As DB.CurveArray, level As DB.Level, roofType As DB.RoofType,
+                                         ByRef footPrintToModelCurvesMapping As DB.ModelCurveArray) As DB.FootPrintRoof
+            Dim curves = DB.Loops.ItemsOf(Of DB.Curve)(footPrint)
+            Dim roof = Doc.AddElement(New DB.FootPrintRoof() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Roofs), .TypeId = roofType.Id, .LevelIdValue = level.Id})
+            roof.SetProp("boundary", DB.Loops.Format({CType(curves, IEnumerable(Of DB.Curve))}))
+            footPrintToModelCurvesMapping = New DB.ModelCurveArray()
+            For Each c In curves
+                Dim line = NewModelCurve(c, Nothing)
+                line.HostId = roof.Id
+                footPrintToModelCurvesMapping.Insert(line)
+            Next
+            Return roof
+        End Function
+    End Class
+End Namespace
