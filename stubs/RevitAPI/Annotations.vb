@@ -39,8 +39,6 @@ Namespace Autodesk.Revit.DB
                                          .OwnerViewIdValue = viewId, .LocationValue = New LocationPoint(position, options.Rotation)})
             tn.Text = text
             tn.SetParameter(BuiltInParameter.TEXT_ALIGN_HORZ, StorageType.Integer, CInt(options.HorizontalAlignment))
-            tn.SetProp("keepreadable", options.KeepRotatedTextReadable)
-            tn.Width = Math.Max(MinWidth, Math.Min(MaxWidth, tn.Lines.Max(Function(l) l.Length) * tn.Size))
             Return tn
         End Function
 
@@ -64,9 +62,10 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' Unless set, wide enough for the longest line at one text size a character.
         Public Property Width As Double
             Get
-                Return GetProp(Of Double)("width", MinWidth)
+                Return GetProp(Of Double)("width", Math.Max(MinWidth, Math.Min(MaxWidth, Lines.Max(Function(l) l.Length) * Size)))
             End Get
             Set(value As Double)
                 If value < MinWidth OrElse value > MaxWidth Then Throw New ArgumentOutOfRangeException(NameOf(value))
