@@ -1,7 +1,8 @@
 ' Plain stand-in for the host API's line elements (CurveElement, ModelCurve, ModelLine, DetailCurve, DetailLine,
 ' SymbolicCurve, CurveByPoints, ModelCurveArray) and Document.Create.NewDetailCurve/NewModelCurve, written from the
 ' plug-in's calls. The curve is the element's location curve; its line style (a GraphicsStyle element, also its
-' subcategory) and sketch plane are kept in the bag ("linestyle", "sketchplane"). Detail lines belong to their view.
+' subcategory; by default the style with the line's category) and sketch plane are kept in the bag ("linestyle",
+' "sketchplane"). Detail lines belong to their view.
 Namespace Autodesk.Revit.DB
 
     Partial Public Class CurveElement
@@ -15,9 +16,12 @@ Namespace Autodesk.Revit.DB
             End Set
         End Property
 
+        ' Unless set, the graphics style of the line's category.
         Public Property LineStyle As Element
             Get
-                Return Doc.GetElement(GetProp(Of ElementId)("linestyle", ElementId.InvalidElementId))
+                Dim id = GetProp(Of ElementId)("linestyle", Nothing)
+                If id Is Nothing Then Return Doc.Elements.OfType(Of GraphicsStyle)().FirstOrDefault(Function(g) g.CategoryId = CategoryId)
+                Return Doc.GetElement(id)
             End Get
             Set(value As Element)
                 SetProp("linestyle", If(value Is Nothing, Nothing, value.Id))
