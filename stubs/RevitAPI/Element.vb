@@ -119,9 +119,11 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Box from the saved bag values "bbmin"/"bbmax", else around the location; Nothing without either.
+        ' Box from the saved bag values "bbmin"/"bbmax", else around the geometry (Geometry.Elements.vb), else around
+        ' the location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
+            If mn Is Nothing AndAlso GeometryBox() IsNot Nothing Then Return GeometryBox()
             If mn Is Nothing Then
                 Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
                 If lp IsNot Nothing Then

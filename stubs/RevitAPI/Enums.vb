@@ -342,6 +342,8 @@ Namespace Autodesk.Revit.DB
     Public Enum ElementReferenceType
         REFERENCE_TYPE_INSTANCE
         REFERENCE_TYPE_SURFACE
+        REFERENCE_TYPE_NONE
+        REFERENCE_TYPE_LINEAR
     End Enum
 
     Public Enum DisplayStyle
@@ -386,6 +388,7 @@ Namespace Autodesk.Revit.DB
     Public Enum SlabShapeVertexType
         Corner
         Edge
+        Interior
     End Enum
 
     Public Enum ParametersOrder

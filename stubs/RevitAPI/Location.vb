@@ -1,7 +1,8 @@
 ' Plain stand-in for the host API's element locations (Location, LocationPoint, LocationCurve) and the
 ' core of its curves (GeometryObject, Curve, Line), written from the plug-in's calls.
 ' A curve is saved in the model file as its class name and the numbers of Numbers()/SetNumbers(); a new
-' curve class (Arc, ...) keeps a parameterless constructor and overrides those two, PointAt and Length.
+' curve class (Arc, ...) keeps a parameterless constructor and overrides those two, PointAt, Length and
+' Transformed; the other curve members are in Geometry.Curves.vb.
 Namespace Autodesk.Revit.DB
 
     Partial Public Class Location
@@ -70,7 +71,7 @@ Namespace Autodesk.Revit.DB
         ' The point at a normalized parameter (0 = start, 1 = end).
         Friend MustOverride Function PointAt(t As Double) As XYZ
         Public MustOverride ReadOnly Property Length As Double
-        Public MustOverride Function CreateTransformed(transform As Transform) As Curve
+        Friend MustOverride Function Transformed(transform As Transform) As Curve
         Friend MustOverride Function Numbers() As Double()
         Friend MustOverride Sub SetNumbers(n As Double())
 
@@ -92,9 +93,9 @@ Namespace Autodesk.Revit.DB
             Return PointAt(index)
         End Function
 
-        ' A raw parameter is a length along the curve from its start.
+        ' A raw parameter maps linearly onto the normalized one (see Geometry.Curves.vb).
         Public Function Evaluate(parameter As Double, normalized As Boolean) As XYZ
-            Return PointAt(If(normalized OrElse Not Bound, parameter, parameter / Length))
+            Return PointAt(If(normalized, parameter, ToNormalized(parameter)))
         End Function
     End Class
 
@@ -137,7 +138,7 @@ Namespace Autodesk.Revit.DB
             Return Start + ([End] - Start).Multiply(t)
         End Function
 
-        Public Overrides Function CreateTransformed(transform As Transform) As Curve
+        Friend Overrides Function Transformed(transform As Transform) As Curve
             Return New Line() With {.Start = transform.OfPoint(Start), .[End] = transform.OfPoint([End]), .Bound = Bound}
         End Function
 
