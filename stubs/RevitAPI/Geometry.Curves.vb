@@ -205,7 +205,7 @@ Namespace Autodesk.Revit.DB
         ' Origin: the point; BasisX and BasisY: first and second derivative by the raw parameter (BasisZ zero).
         Public Function ComputeDerivatives(parameter As Double, normalized As Boolean) As Transform
             Dim t = If(normalized, parameter, ToNormalized(parameter))
-            Const h = 0.001
+            Const h = 0.0001
             Dim c = If(Bound, Math.Min(Math.Max(t, h), 1 - h), t)
             Dim s = RawEnd - RawStart
             Dim pm = PointAt(c - h), p0 = PointAt(c), pp = PointAt(c + h)

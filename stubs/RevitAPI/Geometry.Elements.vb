@@ -114,7 +114,8 @@ Namespace Autodesk.Revit.DB
         End Function
 
         ' The face, curve or edge that a reference names; Nothing for a reference to the element itself.
-        ' "-9999:<n>" names a wall's layer faces as the plug-in builds them: 2 and 6 its left side, 3 and 5 its right.
+        ' "-9999:<n>" names a wall's layer faces as the plug-in builds them: 2 and 6 its left (interior) side, 3 and 5 its
+        ' right (exterior) side (see HostObjectUtils.GetSideFaces).
         Public Function GetGeometryObjectFromReference(reference As Reference) As GeometryObject
             Dim tokens = reference.Geo.Split(":"c)
             If tokens.Length < 2 Then Return Nothing
@@ -300,6 +301,18 @@ Namespace Autodesk.Revit.DB
             Dim shape = TryCast(GetProp("shape"), String)
             If shape IsNot Nothing Then SetProp("shape", SlabShapeEditor.Text(SlabShapeEditor.Points(shape).Select(AddressOf t.OfPoint)))
         End Sub
+    End Class
+
+    ' A wall's side faces: the exterior is the right side of its location curve (face 2 of its geometry), the
+    ' interior its left side (face 4); other hosts have none here.
+    Partial Public NotInheritable Class HostObjectUtils
+        Public Shared Function GetSideFaces(hostObject As HostObject, side As ShellLayerType) As IList(Of Reference)
+            Dim out As New List(Of Reference)
+            If TypeOf hostObject Is Wall AndAlso hostObject.GeometryObjects(False).OfType(Of Solid).Any() Then
+                out.Add(New Reference(hostObject.Id, If(side = ShellLayerType.Exterior, "2", "4") & ":SURFACE", Nothing))
+            End If
+            Return out
+        End Function
     End Class
 
     ' Moves, rotates and copies elements in their document; the elements hosted by them go along.
