@@ -123,7 +123,8 @@ Namespace Autodesk.Revit.DB
         ' the location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
-            If mn Is Nothing AndAlso GeometryBox() IsNot Nothing Then Return GeometryBox()
+            Dim box = If(mn Is Nothing, GeometryBox(), Nothing)
+            If box IsNot Nothing Then Return box
             If mn Is Nothing Then
                 Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
                 If lp IsNot Nothing Then
