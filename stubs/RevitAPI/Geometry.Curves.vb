@@ -660,7 +660,7 @@ Namespace Autodesk.Revit.DB
 
         Friend Overrides Sub SetNumbers(n As Double())
             Periodic = n(0) <> 0
-            Pts = Points(n, 1)
+            Pts = SplineParts.Points(n, 1)
         End Sub
     End Class
 
@@ -730,7 +730,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Friend Overrides Sub SetNumbers(n As Double())
-            Pts = Points(n, 0)
+            Pts = SplineParts.Points(n, 0)
         End Sub
     End Class
 
