@@ -32,6 +32,7 @@ Namespace Autodesk.Revit.ApplicationServices
         Friend ActiveDocument As DB.Document
 
         Public Sub New()
+            Current = Me
         End Sub
 
         Public ReadOnly Property VersionName As String = "CAD host stand-in 2023"
@@ -68,6 +69,9 @@ Namespace Autodesk.Revit.ApplicationServices
             Dim doc = DocumentList.FirstOrDefault(Function(d) String.Equals(d.PathName, full, StringComparison.OrdinalIgnoreCase))
             If doc Is Nothing Then
                 doc = DB.ModelFile.Read(full, Me)
+                Dim opening As New DB.Events.DocumentOpeningEventArgs(full, If(doc.IsFamily, DB.DocumentType.Family, DB.DocumentType.Project))
+                Raise("DocumentOpening", Me, opening)
+                If opening.Cancelled Then Throw New Exceptions.OperationCanceledException("Opening " & full & " was cancelled.")
                 DocumentList.Add(doc)
             End If
             ActiveDocument = doc

@@ -226,6 +226,7 @@ Namespace Autodesk.Revit.DB
 
         ' Closes the document, saving it first when asked and it has a file and changes.
         Public Function Close(saveModified As Boolean) As Boolean
+            app.Raise("DocumentClosing", app, New Events.DocumentClosingEventArgs())
             If saveModified AndAlso Modified AndAlso PathNameValue <> "" Then Save()
             Closed = True
             app.DocumentList.Remove(Me)

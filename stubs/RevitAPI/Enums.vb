@@ -461,6 +461,7 @@ Namespace Autodesk.Revit.DB
 
     Public Enum DocumentType
         Project
+        Family
     End Enum
 
     Public Enum FamilySource

@@ -59,6 +59,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Private Sub Finish(s As TransactionStatus)
+            If TypeOf Me Is Transaction Then Doc.EndTransaction(snapshot, s = TransactionStatus.Committed)
             Status = s
             snapshot = Nothing
             If Opens Then Doc.OpenTransactions -= 1

@@ -83,13 +83,16 @@ Namespace Autodesk.Revit.UI
             End Get
         End Property
 
-        ' Setting the active view makes it the document's active view.
+        ' Setting another view makes it the document's active view, between ViewActivating and ViewActivated.
         Public Property ActiveView As DB.View
             Get
                 Return Document.ActiveView
             End Get
             Set(value As DB.View)
+                If value.Id = Document.ActiveViewId Then Return
+                Document.Application.Raise("ViewActivating", Application, New Events.ViewActivatingEventArgs(value))
                 Document.ActiveViewId = value.Id
+                Document.Application.Raise("ViewActivated", Application, New Events.ViewActivatedEventArgs())
             End Set
         End Property
 

@@ -1,0 +1,189 @@
+' Plain stand-in for the rest of the host's application and user interface members that the plug-in calls
+' (Autodesk.Revit.ApplicationServices and .UI): the running add-in's id, the add-in folders, the journal,
+' picking from the selection, open views, dockable panes and posted commands. There is no user, so a pick
+' answers with the document's selected elements that the caller's filter allows (none: the pick is
+' cancelled, as when the user presses Esc), a point pick is always cancelled, and what asks the user to
+' place something cannot be done.
+Namespace Autodesk.Revit.ApplicationServices
+
+    Partial Public Class Application
+        ' The add-in being run; the host program sets it from the add-in's manifest before calling it.
+        Public Property ActiveAddInId As DB.AddInId
+
+        ' The stand-in's add-in folders, under the user's and the machine's application data.
+        Public ReadOnly Property CurrentUserAddinsLocation As String
+            Get
+                Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CADHostStandIn", "Addins", "2023")
+            End Get
+        End Property
+
+        Public ReadOnly Property AllUsersAddinsLocation As String
+            Get
+                Return IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "CADHostStandIn", "Addins", "2023")
+            End Get
+        End Property
+
+        ' The session's journal: the stand-in records nothing, so it is an empty file in the temporary folder.
+        Public ReadOnly Property RecordingJournalFilename As String
+            Get
+                Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "CADHostStandIn-journal-" & System.Diagnostics.Process.GetCurrentProcess().Id & ".txt")
+                If Not IO.File.Exists(path) Then IO.File.WriteAllText(path, "")
+                Return path
+            End Get
+        End Property
+    End Class
+
+    Partial Public Class ControlledApplication
+        Public ReadOnly Property ActiveAddInId As DB.AddInId
+            Get
+                Return App.ActiveAddInId
+            End Get
+        End Property
+    End Class
+
+End Namespace
+
+Namespace Autodesk.Revit.DB
+    Partial Public Class Element
+        ' Copy/monitor links are saved in the bag: "monitors" lists the monitored elements of this document,
+        ' "monitorslink" (Boolean) marks an element that monitors one in a linked model.
+        Public Function IsMonitoringLocalElement() As Boolean
+            Dim ids = TryCast(GetProp("monitors"), IEnumerable(Of ElementId))
+            Return ids IsNot Nothing AndAlso ids.Any()
+        End Function
+
+        Public Function IsMonitoringLinkElement() As Boolean
+            Return GetProp(Of Boolean)("monitorslink", False)
+        End Function
+    End Class
+End Namespace
+
+Namespace Autodesk.Revit.UI
+
+    Partial Public Class UIControlledApplication
+        Public ReadOnly Property ActiveAddInId As DB.AddInId
+            Get
+                Return App.ActiveAddInId
+            End Get
+        End Property
+    End Class
+
+    Partial Public Class UIApplication
+        ' No dockable pane is registered here.
+        Public Function GetDockablePane(id As DockablePaneId) As DockablePane
+            Throw New Exceptions.InvalidOperationException("No dockable pane is registered with the id " & id.Guid.ToString() & ".")
+        End Function
+
+        ' The host would run its command after the add-in returns; the stand-in has no commands of its own.
+        Public Sub PostCommand(commandId As RevitCommandId)
+        End Sub
+    End Class
+
+    Partial Public Class DockablePaneId
+        Public ReadOnly Property Guid As Guid
+
+        Public Sub New(guid As Guid)
+            Me.Guid = guid
+        End Sub
+    End Class
+
+    Public Class DockablePane
+        Private Sub New()
+        End Sub
+
+        Public Sub Show()
+        End Sub
+
+        Public Sub Hide()
+        End Sub
+    End Class
+
+    Partial Public Class RevitCommandId
+        Private ReadOnly id As Integer
+
+        Private Sub New(id As Integer)
+            Me.id = id
+        End Sub
+
+        Public Shared Function LookupPostableCommandId(postableCommand As Integer) As RevitCommandId
+            Return New RevitCommandId(postableCommand)
+        End Function
+    End Class
+
+    Partial Public Class UIDocument
+        ' The active view is the one open view; a UIView for it is not made here yet, so the list is empty.
+        Public Function GetOpenUIViews() As IList(Of UIView)
+            Return New List(Of UIView)
+        End Function
+
+        ' Placing an element type needs the user, so it cannot be done.
+        Public Function CanPlaceElementType(elementType As DB.ElementType) As Boolean
+            Return False
+        End Function
+
+        Public Sub PostRequestForElementTypePlacement(elementType As DB.ElementType)
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Autodesk.Revit.UI.Selection
+
+    Partial Public Class Selection
+        ' Some callers write Selection.ObjectType.Element where Selection names this class.
+        Public NotInheritable Class ObjectType
+            Private Sub New()
+            End Sub
+
+            Public Const Element As UI.Selection.ObjectType = UI.Selection.ObjectType.Element
+            Public Const PointOnElement As UI.Selection.ObjectType = UI.Selection.ObjectType.PointOnElement
+            Public Const Face As UI.Selection.ObjectType = UI.Selection.ObjectType.Face
+            Public Const LinkedElement As UI.Selection.ObjectType = UI.Selection.ObjectType.LinkedElement
+        End Class
+
+        ' The selected (and preselected) elements that the filter allows, as references; only whole elements of
+        ' this document can be picked.
+        Private Function Picks(objectType As UI.Selection.ObjectType, filter As ISelectionFilter, Optional preSelected As IList(Of DB.Reference) = Nothing) As List(Of DB.Reference)
+            Dim found As New List(Of DB.Reference)
+            If objectType = UI.Selection.ObjectType.Element Then
+                Dim ids = Doc.SelectedIds.AsEnumerable()
+                If preSelected IsNot Nothing Then ids = ids.Concat(preSelected.Select(Function(r) r.ElementId))
+                For Each id In ids.Distinct()
+                    Dim e = Doc.GetElement(id)
+                    If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e))
+                Next
+            End If
+            If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
+            Return found
+        End Function
+
+        Public Function PickObject(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As DB.Reference
+            Return Picks(objectType, Nothing)(0)
+        End Function
+
+        Public Function PickObject(objectType As UI.Selection.ObjectType, selectionFilter As ISelectionFilter, Optional statusPrompt As String = "") As DB.Reference
+            Return Picks(objectType, selectionFilter)(0)
+        End Function
+
+        Public Function PickObjects(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As IList(Of DB.Reference)
+            Return Picks(objectType, Nothing)
+        End Function
+
+        Public Function PickObjects(objectType As UI.Selection.ObjectType, selectionFilter As ISelectionFilter, Optional statusPrompt As String = "") As IList(Of DB.Reference)
+            Return Picks(objectType, selectionFilter)
+        End Function
+
+        Public Function PickObjects(objectType As UI.Selection.ObjectType, selectionFilter As ISelectionFilter, statusPrompt As String, pPreSelected As IList(Of DB.Reference)) As IList(Of DB.Reference)
+            Return Picks(objectType, selectionFilter, pPreSelected)
+        End Function
+
+        Public Function PickPoint(Optional statusPrompt As String = "") As DB.XYZ
+            Throw New Exceptions.OperationCanceledException("The point pick was cancelled.")
+        End Function
+
+        Public Function PickPoint(snapSettings As ObjectSnapTypes, statusPrompt As String) As DB.XYZ
+            Return PickPoint(statusPrompt)
+        End Function
+    End Class
+
+End Namespace
