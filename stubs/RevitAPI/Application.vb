@@ -5,7 +5,8 @@
 ' FOR A HOST PROGRAM (stubs/RevitHost): Dim app As New Application(), doc = app.OpenDocumentFile(path),
 ' uiapp As New UIApplication(app) (its ActiveUIDocument is the last opened document), then
 ' New ExternalCommandData(uiapp) for IExternalCommand.Execute and New UIControlledApplication(app) for
-' IExternalApplication.OnStartup/OnShutdown.
+' IExternalApplication.OnStartup/OnShutdown; app.ActiveAddInId = New AddInId(guid, name) from the add-in's
+' manifest first. The ribbon it built is listed as Ribbon.vb says; the events it handles, as Events.vb says.
 Namespace Autodesk.Revit.ApplicationServices
 
     Public Enum LanguageType
