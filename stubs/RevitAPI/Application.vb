@@ -5,7 +5,8 @@
 ' FOR A HOST PROGRAM (stubs/RevitHost): Dim app As New Application(), doc = app.OpenDocumentFile(path),
 ' uiapp As New UIApplication(app) (its ActiveUIDocument is the last opened document), then
 ' New ExternalCommandData(uiapp) for IExternalCommand.Execute and New UIControlledApplication(app) for
-' IExternalApplication.OnStartup/OnShutdown.
+' IExternalApplication.OnStartup/OnShutdown; app.ActiveAddInId = New AddInId(guid, name) from the add-in's
+' manifest first. The ribbon it built is listed as Ribbon.vb says; the events it handles, as Events.vb says.
 Namespace Autodesk.Revit.ApplicationServices
 
     Public Enum LanguageType
@@ -32,6 +33,7 @@ Namespace Autodesk.Revit.ApplicationServices
         Friend ActiveDocument As DB.Document
 
         Public Sub New()
+            Current = Me
         End Sub
 
         Public ReadOnly Property VersionName As String = "CAD host stand-in 2023"
@@ -68,6 +70,9 @@ Namespace Autodesk.Revit.ApplicationServices
             Dim doc = DocumentList.FirstOrDefault(Function(d) String.Equals(d.PathName, full, StringComparison.OrdinalIgnoreCase))
             If doc Is Nothing Then
                 doc = DB.ModelFile.Read(full, Me)
+                Dim opening As New DB.Events.DocumentOpeningEventArgs(full, If(doc.IsFamily, DB.DocumentType.Family, DB.DocumentType.Project))
+                Raise("DocumentOpening", Me, opening)
+                If opening.Cancelled Then Throw New Exceptions.OperationCanceledException("Opening " & full & " was cancelled.")
                 DocumentList.Add(doc)
             End If
             ActiveDocument = doc
