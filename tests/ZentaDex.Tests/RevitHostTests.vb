@@ -1,0 +1,56 @@
+''' <summary>
+''' The plug-in as the host runs it: RevitHost (stubs/RevitHost) opens the sample model, starts ZentaDex through its
+''' manifest and runs a command as its ribbon button does, in a process of its own, as the host's session is.
+''' </summary>
+Public Class RevitHostTests
+    Implements IDisposable
+    Private Shared ReadOnly bin As String = Path.GetDirectoryName(GetType(RevitHostTests).Assembly.Location)
+    Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "revithost-" & Guid.NewGuid.ToString("N"))).FullName
+
+    ''' <summary>
+    ''' A fresh install: RevitHost.exe, the plug-in, its manifest and dependencies in a folder of their own, with the
+    ''' request file that the registration dialog leaves in its data folder and no licence, so that the plug-in starts
+    ''' unlicensed (authlevel -2) instead of showing the dialog. Returns what RevitHost printed.
+    ''' </summary>
+    Private Function runHost(model As String, ParamArray commands() As String) As String
+        For Each f In Directory.GetFiles(bin).Where(Function(x) {".dll", ".exe", ".config", ".addin"}.Contains(Path.GetExtension(x)))
+            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+        Next
+        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "data")).FullName, "request.xml"), "<license />")
+        Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "RevitHost.exe"), model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p = Process.Start(start)
+            Dim output = p.StandardOutput.ReadToEndAsync()
+            If Not p.WaitForExit(180000) Then
+                p.Kill()
+                Assert.Fail("RevitHost did not end (a dialog left open?):" & vbLf & output.Result)
+            End If
+            Return output.Result
+        End Using
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dir, True)
+    End Sub
+
+    Private Shared Function param(doc As Document, id As Integer, name As String) As String
+        Return doc.GetElement(New ElementId(id)).LookupParameter(name).AsString()
+    End Function
+
+    <Fact>
+    Public Sub RemovesTheRevisionMarksOfThePickedElements()
+        Dim model = Path.Combine(dir, "sample.model")
+        File.Copy(Path.Combine(bin, "sample.model"), model)
+        Dim output = runHost(model, "ZentaDex.RemoveRevisionMarker")
+        ' Unlicensed, the plug-in goes on to its ribbon (until the first icon, which needs WPF).
+        Assert.Contains("Tab ZentaDex" & vbLf & "  Panel Find" & vbLf, output)
+        Assert.Contains("ZentaDex.RemoveRevisionMarker: Succeeded", output)
+        ' The model file marks rooms 101 (id 14) and 102 (id 15) selected: the picks clear both marks on them; room 201
+        ' (id 16), not picked, keeps its own.
+        Dim doc = New Autodesk.Revit.ApplicationServices.Application().OpenDocumentFile(model)
+        Assert.Equal({"", "", "", ""}, {param(doc, 14, "Revised_ZentaDex"), param(doc, 14, "RevisedBy_ZentaDex"), param(doc, 15, "Revised_ZentaDex"), param(doc, 15, "RevisedBy_ZentaDex")})
+        Assert.Equal("2024/05/15 09:12", param(doc, 16, "Revised_ZentaDex"))
+        Assert.Equal("akhan", param(doc, 16, "RevisedBy_ZentaDex"))
+    End Sub
+End Class
