@@ -5,7 +5,7 @@
 '                  x.owner (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
 '                  family document's model-file text, from which EditFamily opens it), x.instparams (its instance
 '                  parameters, "<name> <storage number> <shared guid or ->" a line)
-'   FamilySymbol   cat (the family's category), x.familyid (its family), x.active
+'   FamilySymbol   cat (the family's category), host (its family, so that deleting a family deletes its types), x.active
 '   FamilyInstance type (its symbol), host, level, ownerview (view-based), loc (point and rotation, or a line),
 '                  x.room / x.fromroom / x.toroom / x.space (as the model holds them), x.super (the instance it is
 '                  nested in), x.handflipped, x.facingflipped, x.mirrored
@@ -35,10 +35,9 @@ Namespace Autodesk.Revit.DB
             Return Transform.Identity
         End Function
 
-        ' Nested in another instance: the host instance's transform applied after this one's.
+        ' Locations are model coordinates, nested instances' too: the total transform is the instance's own.
         Public Function GetTotalTransform() As Transform
-            Dim super = TryCast(Doc?.GetElement(GetProp(Of ElementId)("super", ElementId.InvalidElementId)), Instance)
-            Return If(super Is Nothing, GetTransform(), super.GetTotalTransform().Multiply(GetTransform()))
+            Return GetTransform()
         End Function
     End Class
 
@@ -262,7 +261,7 @@ Namespace Autodesk.Revit.DB
         End Property
 
         Friend Function SymbolList() As List(Of FamilySymbol)
-            Return Doc.Elements.OfType(Of FamilySymbol)().Where(Function(s) Id.Equals(s.GetProp("familyid"))).ToList()
+            Return Doc.Elements.OfType(Of FamilySymbol)().Where(Function(s) s.HostId = Id).ToList()
         End Function
 
         Public Function GetFamilySymbolIds() As ISet(Of ElementId)
@@ -279,7 +278,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class FamilySymbol
         Public ReadOnly Property Family As Family
             Get
-                Return TryCast(Doc?.GetElement(GetProp(Of ElementId)("familyid", ElementId.InvalidElementId)), Family)
+                Return TryCast(Doc?.GetElement(HostId), Family)
             End Get
         End Property
 
@@ -309,7 +308,7 @@ Namespace Autodesk.Revit.DB
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
                 Case BuiltInParameter.ELEM_FAMILY_PARAM
-                    Return MakeBound(bip, StorageType.ElementId, Function() GetProp(Of ElementId)("familyid", ElementId.InvalidElementId), Nothing)
+                    Return MakeBound(bip, StorageType.ElementId, Function() HostId, Nothing)
                 Case BuiltInParameter.SYMBOL_FAMILY_NAME_PARAM
                     Return MakeBound(bip, StorageType.String, Function() FamilyName, Nothing)
             End Select

@@ -94,7 +94,7 @@ Namespace Autodesk.Revit.DB
             Dim overwrite = False
             If fam IsNot Nothing Then
                 If options Is Nothing Then Return fam
-                Dim inUse = Store.Values.OfType(Of FamilyInstance)().Any(Function(i) fam.Id.Equals(i.Symbol?.GetProp("familyid")))
+                Dim inUse = Store.Values.OfType(Of FamilyInstance)().Any(Function(i) i.Symbol IsNot Nothing AndAlso i.Symbol.HostId = fam.Id)
                 If Not options.OnFamilyFound(inUse, overwrite) Then Return fam
             Else
                 fam = AddElement(New Family() With {.ElementName = name})
@@ -115,7 +115,7 @@ Namespace Autodesk.Revit.DB
                     sym = FamilyFiles.NewSymbolFor(cat)
                     sym.ElementName = symName
                     sym.CategoryId = cat
-                    sym.SetProp("familyid", fam.Id)
+                    sym.HostId = fam.Id
                     AddElement(sym)
                 End If
                 For Each p In fm.GetParameters().Where(Function(x) Not x.IsInstance AndAlso x.StorageType <> StorageType.None)
@@ -123,7 +123,7 @@ Namespace Autodesk.Revit.DB
                     If isNew OrElse overwrite OrElse sym.Parameter(def) Is Nothing Then sym.PutParameter(def, p.StorageType, t.Value(p), False)
                 Next
             Next
-            For Each i In Store.Values.OfType(Of FamilyInstance)().Where(Function(x) fam.Id.Equals(x.Symbol?.GetProp("familyid"))).ToList()
+            For Each i In Store.Values.OfType(Of FamilyInstance)().Where(Function(x) x.Symbol IsNot Nothing AndAlso x.Symbol.HostId = fam.Id).ToList()
                 FamilyFiles.AddInstanceParameters(fam, i)
             Next
             loaded = True
