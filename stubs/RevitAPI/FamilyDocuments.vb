@@ -259,7 +259,11 @@ Namespace Autodesk.Revit.DB
 
         ' Drops the types whose names are not listed.
         Friend Sub KeepTypes(names As IEnumerable(Of String))
-            Doc.SetProp("ft.ids", TypeObjects().Where(Function(t) names.Contains(t.Name)).Select(Function(t) New ElementId(t.IdNumber)).ToList())
+            Dim keep = TypeObjects().ToLookup(Function(t) names.Contains(t.Name))
+            For Each t In keep(False)
+                DropKeys(Function(k) k.StartsWith(t.Key("")))
+            Next
+            Doc.SetProp("ft.ids", keep(True).Select(Function(t) New ElementId(t.IdNumber)).ToList())
         End Sub
     End Class
 

@@ -17,6 +17,7 @@ Namespace Autodesk.Revit.DB
             Get
                 If Not IsFamily Then Return Nothing
                 If familyManagerValue Is Nothing Then familyManagerValue = New FamilyManager(Me)
+                familyManagerValue.ReserveIds()
                 Return familyManagerValue
             End Get
         End Property
@@ -33,15 +34,26 @@ Namespace Autodesk.Revit.DB
 
         ' ---- the bag ----
 
+        Friend Sub DropKeys(test As Func(Of String, Boolean))
+            For Each k In Doc.Bag.Keys.Where(test).ToList()
+                Doc.Bag.Remove(k)
+            Next
+        End Sub
+
         Friend Function IdList(key As String) As List(Of ElementId)
             Dim v = TryCast(Doc.GetProp(key), IEnumerable(Of ElementId))
             Return If(v Is Nothing, New List(Of ElementId), v.ToList())
         End Function
 
-        ' A new id above every id in use, also those of parameters and types read from a model file.
-        Private Function NewId() As Integer
+        ' Keeps the document's next id above the ids of the parameters and types (a model file gives only the
+        ' elements' ids).
+        Friend Sub ReserveIds()
             Dim used = IdList("fp.ids").Concat(IdList("ft.ids")).Select(Function(i) i.IntegerValue)
             If used.Any() Then Doc.NextIdValue = Math.Max(Doc.NextIdValue, used.Max() + 1)
+        End Sub
+
+        Private Function NewId() As Integer
+            ReserveIds()
             Return Doc.NewId()
         End Function
 
@@ -197,6 +209,7 @@ Namespace Autodesk.Revit.DB
         Private Function Replace(old As FamilyParameter, name As String, group As String, spec As ForgeTypeId, isInstance As Boolean, sharedGuid As Guid) As FamilyParameter
             If Not Contains(old) Then Throw New ArgumentException("The parameter is not in this family.")
             Dim p = Add(name, group, spec, isInstance, sharedGuid, old)
+            If spec Is Nothing Then p.Data("storage") = old.Data("storage")
             p.Data("formula") = old.Formula
             p.Data("assoc") = old.Data("assoc")
             For Each t In TypeObjects()
@@ -407,11 +420,9 @@ Namespace Autodesk.Revit.DB
             End Set
         End Property
 
-        ' A parameter that left the family drops its data (its values stay with the types until they are saved).
+        ' A parameter that left the family drops its data and its values.
         Friend Sub Forget()
-            For Each k In Manager.Doc.Bag.Keys.Where(Function(x) x.StartsWith("fp." & IdNumber & ".")).ToList()
-                Manager.Doc.Bag.Remove(k)
-            Next
+            Manager.DropKeys(Function(k) k.StartsWith("fp." & IdNumber & ".") OrElse (k.StartsWith("ft.") AndAlso k.EndsWith(".v" & IdNumber)))
         End Sub
 
         Public ReadOnly Property Id As ElementId
