@@ -4,11 +4,13 @@
 '   Family         x.familycategory (category id), x.placement (FamilyPlacementType number), x.inplace, x.editable,
 '                  x.owner (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
 '                  family document's model-file text, from which EditFamily opens it), x.instparams (its instance
-'                  parameters, "<name> <storage number> <shared guid or ->" a line)
+'                  parameters, "<name> TAB <storage number> TAB <shared guid or -> TAB <value>" a line)
 '   FamilySymbol   cat (the family's category), host (its family, so that deleting a family deletes its types), x.active
 '   FamilyInstance type (its symbol), host, level, ownerview (view-based), loc (point and rotation, or a line),
 '                  x.room / x.fromroom / x.toroom / x.space (as the model holds them), x.super (the instance it is
-'                  nested in), x.handflipped, x.facingflipped, x.mirrored
+'                  nested in), x.handflipped, x.facingflipped, x.mirrored (X reversed)
+'   GenericForm    x.subcategory, x.solid (0: a void), x.coarse / x.medium / x.fine (0: hidden at that detail level)
+'   DesignOption x.primary; ImportInstance x.linked
 '   Element        x.designoption (the design option it belongs to)
 '   Group members  x.group (the group's id, as Element.GroupId reads it); a group's type is its type
 ' An instance's hand direction is X and its facing direction Y turned by its rotation (flips reverse them); a

@@ -169,11 +169,15 @@ Namespace Autodesk.Revit.DB
             Return IO.Path.GetFileNameWithoutExtension(path.Split("\"c, "/"c).Last())
         End Function
 
-        ' The family document in a family file; Nothing when there is none.
+        ' The family document in a family file; Nothing when there is none (no file, or not a model file of one).
         Friend Function ReadFamilyFile(path As String, app As ApplicationServices.Application) As Document
             If String.IsNullOrEmpty(path) OrElse Not IO.File.Exists(path) Then Return Nothing
-            Dim fd = ModelFile.Read(path, app)
-            Return If(fd.IsFamily, fd, Nothing)
+            Try
+                Dim fd = ModelFile.Read(path, app)
+                Return If(fd.IsFamily, fd, Nothing)
+            Catch ex As FormatException
+                Return Nothing
+            End Try
         End Function
 
         Friend Function ModelText(doc As Document) As String
