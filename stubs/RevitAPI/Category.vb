@@ -136,6 +136,7 @@ Namespace Autodesk.Revit.DB
             If parent.SubCategories.Contains(name) Then Throw New ArgumentException("Subcategory exists: " & name)
             Dim c = New Category(doc, New ElementId(doc.NewId()), name, parent)
             Add(c)
+            c.GetGraphicsStyle(GraphicsStyleType.Projection)
             Return c
         End Function
 
