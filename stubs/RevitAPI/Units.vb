@@ -181,6 +181,10 @@ Namespace Autodesk.Revit.DB
             Return Words(bip.ToString())
         End Function
 
+        Public Shared Function GetLabelFor(builtInCategory As BuiltInCategory) As String
+            Return Category.DefaultName(builtInCategory)
+        End Function
+
         Public Shared Function GetLabelForSpec(spec As ForgeTypeId) As String
             If Not Kind(spec).StartsWith("autodesk.spec") Then Throw New ArgumentException("Not a spec: " & If(spec Is Nothing, "", spec.TypeId))
             Return If(IdName(spec) = "yesNo", "Yes/No", Words(IdName(spec)))
