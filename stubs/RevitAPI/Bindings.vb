@@ -16,21 +16,13 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public Class InstanceBinding
-        Public Sub New()
-            MyBase.New(Nothing)
-        End Sub
-
-        Public Sub New(categories As CategorySet)
+        Friend Sub New(categories As CategorySet)
             MyBase.New(categories)
         End Sub
     End Class
 
     Partial Public Class TypeBinding
-        Public Sub New()
-            MyBase.New(Nothing)
-        End Sub
-
-        Public Sub New(categories As CategorySet)
+        Friend Sub New(categories As CategorySet)
             MyBase.New(categories)
         End Sub
     End Class
@@ -88,12 +80,6 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return Size = 0
-            End Get
-        End Property
-
         Public Function Contains(definition As Definition) As Boolean
             Return Find(definition) IsNot Nothing
         End Function
@@ -104,10 +90,6 @@ Namespace Autodesk.Revit.DB
                 Return If(d Is Nothing, Nothing, BindingOf(d))
             End Get
         End Property
-
-        Public Function Insert(definition As Definition, binding As Binding) As Boolean
-            Return Insert(definition, binding, BuiltInParameterGroup.INVALID)
-        End Function
 
         Public Function Insert(definition As Definition, binding As Binding, parameterGroup As BuiltInParameterGroup) As Boolean
             If definition Is Nothing OrElse Contains(definition) Then Return False
@@ -130,11 +112,6 @@ Namespace Autodesk.Revit.DB
             Return ReInsert(definition, binding, GroupOf(groupTypeId))
         End Function
 
-        Public Function ReInsert(definition As Definition, binding As Binding) As Boolean
-            Dim d = Find(definition)
-            Return ReInsert(definition, binding, If(d Is Nothing, BuiltInParameterGroup.INVALID, d.ParameterGroup))
-        End Function
-
         Public Function Remove(definition As Definition) As Boolean
             Dim d = Find(definition)
             If d Is Nothing Then Return False
@@ -145,12 +122,6 @@ Namespace Autodesk.Revit.DB
             Next
             Return True
         End Function
-
-        Public Sub Clear()
-            For Each d In Keys()
-                Remove(d)
-            Next
-        End Sub
 
         Private Sub Bind(d As InternalDefinition, binding As ElementBinding, group As BuiltInParameterGroup)
             doc.SetProp("bind|" & d.Key, If(TypeOf binding Is TypeBinding, "type", "instance"))
@@ -167,12 +138,6 @@ Namespace Autodesk.Revit.DB
 
         Public Function ForwardIterator() As DefinitionBindingMapIterator
             Return New DefinitionBindingMapIterator(Me, Keys())
-        End Function
-
-        Public Function ReverseIterator() As DefinitionBindingMapIterator
-            Dim k = Keys()
-            k.Reverse()
-            Return New DefinitionBindingMapIterator(Me, k)
         End Function
     End Class
 
@@ -254,16 +219,8 @@ Namespace Autodesk.Revit.Creation
             Return New DB.InstanceBinding(categorySet)
         End Function
 
-        Public Function NewInstanceBinding() As DB.InstanceBinding
-            Return New DB.InstanceBinding()
-        End Function
-
         Public Function NewTypeBinding(categorySet As DB.CategorySet) As DB.TypeBinding
             Return New DB.TypeBinding(categorySet)
-        End Function
-
-        Public Function NewTypeBinding() As DB.TypeBinding
-            Return New DB.TypeBinding()
         End Function
     End Class
 End Namespace

@@ -187,10 +187,6 @@ Namespace Autodesk.Revit.DB
         Public Function ForwardIterator() As CategorySetIterator
             Return New CategorySetIterator(Items)
         End Function
-
-        Public Function ReverseIterator() As CategorySetIterator
-            Return New CategorySetIterator(Enumerable.Reverse(Items))
-        End Function
     End Class
 
     ' The projection or cut style of a category (a line style is that of a subcategory of Lines).

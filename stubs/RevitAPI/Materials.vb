@@ -289,16 +289,6 @@ Namespace Autodesk.Revit.DB
         Public Function GetThermalAsset() As ThermalAsset
             Return If(GetProp(Of String)("aspect", "") = "Thermal", Load(Of ThermalAsset)(), Nothing)
         End Function
-
-        Public Sub SetStructuralAsset(structuralAsset As StructuralAsset)
-            SetProp("aspect", "Structural")
-            Store(structuralAsset)
-        End Sub
-
-        Public Sub SetThermalAsset(thermalAsset As ThermalAsset)
-            SetProp("aspect", "Thermal")
-            Store(thermalAsset)
-        End Sub
     End Class
 
     ' The rendering asset of a material; its properties are kept as "asset.<name>", its own name as "assetname".
@@ -343,12 +333,6 @@ Namespace Autodesk.Revit.DB
         Friend Sub New(values As IEnumerable(Of Double))
             Me.values = values.ToList()
         End Sub
-
-        Public ReadOnly Property Size As Integer
-            Get
-                Return values.Count
-            End Get
-        End Property
 
         Default Public ReadOnly Property Item(index As Integer) As Double
             Get

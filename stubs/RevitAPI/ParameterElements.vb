@@ -25,10 +25,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class DoubleParameterValue
         Public Property Value As Double
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(value As Double)
+        Friend Sub New(value As Double)
             Me.Value = value
         End Sub
     End Class
@@ -36,10 +33,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class IntegerParameterValue
         Public Property Value As Integer
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(value As Integer)
+        Friend Sub New(value As Integer)
             Me.Value = value
         End Sub
     End Class
@@ -47,10 +41,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class StringParameterValue
         Public Property Value As String = ""
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(value As String)
+        Friend Sub New(value As String)
             Me.Value = value
         End Sub
     End Class
@@ -58,10 +49,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class ElementIdParameterValue
         Public Property Value As ElementId = ElementId.InvalidElementId
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(value As ElementId)
+        Friend Sub New(value As ElementId)
             Me.Value = value
         End Sub
     End Class

@@ -9,9 +9,6 @@ Namespace Autodesk.Revit.DB
         Public Property Angle As Double
         Public Property Offset As Double
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(angle As Double, offset As Double)
             Me.Angle = angle
             Me.Offset = offset
@@ -24,9 +21,6 @@ Namespace Autodesk.Revit.DB
         Public Property Target As FillPatternTarget
         Public Property HostOrientation As FillPatternHostOrientation
         Private grids As New List(Of FillGrid)
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(name As String, target As FillPatternTarget, orientation As FillPatternHostOrientation)
             Me.Name = name
@@ -135,9 +129,6 @@ Namespace Autodesk.Revit.DB
     Partial Public Class LinePattern
         Public Property Name As String
         Private segments As New List(Of LinePatternSegment)
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(name As String)
             Me.Name = name

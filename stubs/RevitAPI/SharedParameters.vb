@@ -110,8 +110,6 @@ Namespace Autodesk.Revit.DB
         Friend ReadOnly Spec As ForgeTypeId
         Public Property Visible As Boolean = True
         Public Property Description As String = ""
-        Public Property GUID As Guid = Guid.Empty
-        Public Property UserModifiable As Boolean = True
 
         Public Sub New(name As String, dataType As ForgeTypeId)
             Me.Name = name
@@ -130,21 +128,11 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return Items.Count = 0
-            End Get
-        End Property
-
         Default Public ReadOnly Property Item(name As String) As Definition
             Get
                 Return Items.FirstOrDefault(Function(d) d.Name = name)
             End Get
         End Property
-
-        Public Function Contains(definition As Definition) As Boolean
-            Return Items.Contains(definition)
-        End Function
 
         Public Function GetEnumerator() As IEnumerator(Of Definition) Implements IEnumerable(Of Definition).GetEnumerator
             Return Items.GetEnumerator()
@@ -171,9 +159,8 @@ Namespace Autodesk.Revit.DB
                 Throw New ArgumentException("Not a parameter data type: " & If(options.Spec Is Nothing, "", options.Spec.TypeId))
             End If
             Dim d As New ExternalDefinition(options.Name) With {
-                .GUID = If(options.GUID = Guid.Empty, Guid.NewGuid(), options.GUID), .Spec = options.Spec,
-                .Visible = options.Visible, .Description = If(options.Description, ""), .UserModifiable = options.UserModifiable,
-                .GroupValue = Group}
+                .GUID = Guid.NewGuid(), .Spec = options.Spec, .Visible = options.Visible,
+                .Description = If(options.Description, ""), .GroupValue = Group}
             Items.Add(d)
             If Group IsNot Nothing Then Group.File.Write()
             Return d

@@ -35,9 +35,6 @@ Namespace Autodesk.Revit.DB
         Public Property LayerCapFlag As Boolean = True
         Public Property LayerId As Integer = -1
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(width As Double, [function] As MaterialFunctionAssignment, materialId As ElementId)
             Me.Width = width
             Me.Function = [function]

@@ -252,11 +252,11 @@ Namespace Autodesk.Revit.DB
         Friend SymbolValue As ForgeTypeId
         Public Property UseDefault As Boolean
 
-        Public Sub New()
+        Friend Sub New()
             UseDefault = True
         End Sub
 
-        Public Sub New(unitTypeId As ForgeTypeId)
+        Friend Sub New(unitTypeId As ForgeTypeId)
             UnitValue = unitTypeId
         End Sub
 
@@ -273,10 +273,6 @@ Namespace Autodesk.Revit.DB
             UnitValue = unitTypeId
             UseDefault = False
         End Sub
-
-        Public Function GetSymbolTypeId() As ForgeTypeId
-            Return If(SymbolValue, New ForgeTypeId())
-        End Function
     End Class
 
     ' A set of display units: one FormatOptions per spec, starting from the unit system's defaults.
