@@ -198,7 +198,7 @@ Namespace Autodesk.Revit.DB
 
         ' How values of a spec are stored.
         Friend Shared Function StorageOf(spec As ForgeTypeId) As StorageType
-            Select Case Kind(spec)
+            Select Case TypeIdKind(spec)
                 Case "autodesk.spec.aec" : Return StorageType.Double
                 Case "autodesk.spec.int", "autodesk.spec.boolean" : Return StorageType.Integer
                 Case "autodesk.spec.reference", "autodesk.revit.category.family" : Return StorageType.ElementId

@@ -9,12 +9,12 @@ Namespace Autodesk.Revit.DB
 
     ' Colors are kept as 0xRRGGBB numbers; a Color is made and read through its constructor and Red/Green/Blue.
     Friend Module ColorValues
-        Friend Function ToColor(v As Object) As Color
+        Friend Function ColorOfBag(v As Object) As Color
             Dim n = If(TypeOf v Is Integer, CInt(v), 0)
             Return DirectCast(Activator.CreateInstance(GetType(Color), CByte((n >> 16) And 255), CByte((n >> 8) And 255), CByte(n And 255)), Color)
         End Function
 
-        Friend Function FromColor(c As Color) As Object
+        Friend Function BagOfColor(c As Color) As Object
             If c Is Nothing Then Return Nothing
             Dim o As Object = c
             Return (CInt(o.Red) << 16) Or (CInt(o.Green) << 8) Or CInt(o.Blue)
@@ -111,10 +111,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property LineColor As Color
             Get
-                Return ToColor(Bag.GetValueOrNothing("color"))
+                Return ColorOfBag(Bag.GetValueOrNothing("color"))
             End Get
             Set(value As Color)
-                SetBag("color", FromColor(value))
+                SetBag("color", BagOfColor(value))
             End Set
         End Property
 
@@ -169,7 +169,7 @@ Namespace Autodesk.Revit.DB
 
         Public Shared Function GetBuiltInCategory(typeId As ForgeTypeId) As BuiltInCategory
             Dim bic As BuiltInCategory
-            If Kind(typeId) = "autodesk.revit.category.family" AndAlso [Enum].TryParse(IdName(typeId), bic) Then Return bic
+            If TypeIdKind(typeId) = "autodesk.revit.category.family" AndAlso [Enum].TryParse(IdName(typeId), bic) Then Return bic
             Return BuiltInCategory.INVALID
         End Function
     End Class

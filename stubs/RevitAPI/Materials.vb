@@ -24,10 +24,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property Color As Color
             Get
-                Return ToColor(GetProp("color"))
+                Return ColorOfBag(GetProp("color"))
             End Get
             Set(value As Color)
-                SetProp("color", FromColor(value))
+                SetProp("color", BagOfColor(value))
             End Set
         End Property
 
@@ -114,37 +114,37 @@ Namespace Autodesk.Revit.DB
 
         Public Property CutForegroundPatternColor As Color
             Get
-                Return ToColor(GetProp("cutfgcolor"))
+                Return ColorOfBag(GetProp("cutfgcolor"))
             End Get
             Set(value As Color)
-                SetProp("cutfgcolor", FromColor(value))
+                SetProp("cutfgcolor", BagOfColor(value))
             End Set
         End Property
 
         Public Property CutBackgroundPatternColor As Color
             Get
-                Return ToColor(GetProp("cutbgcolor"))
+                Return ColorOfBag(GetProp("cutbgcolor"))
             End Get
             Set(value As Color)
-                SetProp("cutbgcolor", FromColor(value))
+                SetProp("cutbgcolor", BagOfColor(value))
             End Set
         End Property
 
         Public Property SurfaceForegroundPatternColor As Color
             Get
-                Return ToColor(GetProp("surffgcolor"))
+                Return ColorOfBag(GetProp("surffgcolor"))
             End Get
             Set(value As Color)
-                SetProp("surffgcolor", FromColor(value))
+                SetProp("surffgcolor", BagOfColor(value))
             End Set
         End Property
 
         Public Property SurfaceBackgroundPatternColor As Color
             Get
-                Return ToColor(GetProp("surfbgcolor"))
+                Return ColorOfBag(GetProp("surfbgcolor"))
             End Get
             Set(value As Color)
-                SetProp("surfbgcolor", FromColor(value))
+                SetProp("surfbgcolor", BagOfColor(value))
             End Set
         End Property
 

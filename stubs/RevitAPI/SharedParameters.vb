@@ -155,7 +155,7 @@ Namespace Autodesk.Revit.DB
             If Items.Any(Function(x) String.Equals(x.Name, options.Name, StringComparison.OrdinalIgnoreCase)) Then
                 Throw New ArgumentException("A parameter of this name is already in the group: " & options.Name)
             End If
-            If Not Kind(options.Spec).StartsWith("autodesk.spec") AndAlso Not Category.IsBuiltInCategory(options.Spec) Then
+            If Not TypeIdKind(options.Spec).StartsWith("autodesk.spec") AndAlso Not Category.IsBuiltInCategory(options.Spec) Then
                 Throw New ArgumentException("Not a parameter data type: " & If(options.Spec Is Nothing, "", options.Spec.TypeId))
             End If
             Dim d As New ExternalDefinition(options.Name) With {

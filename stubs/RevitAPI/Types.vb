@@ -186,19 +186,19 @@ Namespace Autodesk.Revit.DB
     Partial Public Class FilledRegionType
         Public Property ForegroundPatternColor As Color
             Get
-                Return ToColor(GetProp("fgcolor"))
+                Return ColorOfBag(GetProp("fgcolor"))
             End Get
             Set(value As Color)
-                SetProp("fgcolor", FromColor(value))
+                SetProp("fgcolor", BagOfColor(value))
             End Set
         End Property
 
         Public Property BackgroundPatternColor As Color
             Get
-                Return ToColor(GetProp("bgcolor"))
+                Return ColorOfBag(GetProp("bgcolor"))
             End Get
             Set(value As Color)
-                SetProp("bgcolor", FromColor(value))
+                SetProp("bgcolor", BagOfColor(value))
             End Set
         End Property
 
@@ -223,7 +223,7 @@ Namespace Autodesk.Revit.DB
 
     ' The settings elements each document has one of: the one in the document, else a new one added to it.
     Friend Module SettingsElements
-        Friend Function OneOf(Of T As Element)(doc As Document) As T
+        Friend Function SettingsElement(Of T As Element)(doc As Document) As T
             Dim e = doc.Elements.OfType(Of T)().FirstOrDefault()
             If e Is Nothing Then e = doc.AddElement(DirectCast(Activator.CreateInstance(GetType(T), True), T))
             Return e
@@ -232,7 +232,7 @@ Namespace Autodesk.Revit.DB
 
     Partial Public Class EnergyDataSettings
         Public Shared Function GetFromDocument(document As Document) As EnergyDataSettings
-            Return OneOf(Of EnergyDataSettings)(document)
+            Return SettingsElement(Of EnergyDataSettings)(document)
         End Function
     End Class
 
@@ -241,7 +241,7 @@ End Namespace
 Namespace Autodesk.Revit.DB.Mechanical
     Partial Public Class DuctSettings
         Public Shared Function GetDuctSettings(document As Document) As DuctSettings
-            Return OneOf(Of DuctSettings)(document)
+            Return SettingsElement(Of DuctSettings)(document)
         End Function
 
         ' No calculation server is registered here.
@@ -261,7 +261,7 @@ Namespace Autodesk.Revit.DB.Mechanical
     ' Duct sizes by shape; the stand-in's documents list none.
     Partial Public Class DuctSizeSettings
         Public Shared Function GetDuctSizeSettings(document As Document) As DuctSizeSettings
-            Return OneOf(Of DuctSizeSettings)(document)
+            Return SettingsElement(Of DuctSizeSettings)(document)
         End Function
 
         Default Public ReadOnly Property Item(shape As DuctShape) As DuctSizes
@@ -309,7 +309,7 @@ End Namespace
 Namespace Autodesk.Revit.DB.Plumbing
     Partial Public Class PipeSettings
         Public Shared Function GetPipeSettings(document As Document) As PipeSettings
-            Return OneOf(Of PipeSettings)(document)
+            Return SettingsElement(Of PipeSettings)(document)
         End Function
     End Class
 End Namespace
@@ -317,7 +317,7 @@ End Namespace
 Namespace Autodesk.Revit.DB.Electrical
     Partial Public Class ElectricalSetting
         Public Shared Function GetElectricalSettings(document As Document) As ElectricalSetting
-            Return OneOf(Of ElectricalSetting)(document)
+            Return SettingsElement(Of ElectricalSetting)(document)
         End Function
     End Class
 End Namespace
@@ -325,7 +325,7 @@ End Namespace
 Namespace Autodesk.Revit.DB.Structure
     Partial Public Class StructuralSettings
         Public Shared Function GetStructuralSettings(document As Document) As StructuralSettings
-            Return OneOf(Of StructuralSettings)(document)
+            Return SettingsElement(Of StructuralSettings)(document)
         End Function
     End Class
 End Namespace

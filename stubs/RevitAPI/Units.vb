@@ -51,13 +51,13 @@ Namespace Autodesk.Revit.DB
             Return s
         End Function
 
-        Friend Function Kind(fid As ForgeTypeId) As String
+        Friend Function TypeIdKind(fid As ForgeTypeId) As String
             If fid Is Nothing OrElse Not fid.TypeId.Contains(":") Then Return ""
             Return fid.TypeId.Substring(0, fid.TypeId.IndexOf(":"c))
         End Function
 
         ' "multilineText" -> "Multiline Text", "PG_IDENTITY_DATA" (after the prefix) -> "Identity Data".
-        Friend Function Words(name As String) As String
+        Friend Function LabelWords(name As String) As String
             If name.Contains("_") OrElse name = name.ToUpperInvariant() Then
                 Return String.Join(" ", name.Split({"_"c}, StringSplitOptions.RemoveEmptyEntries).
                                    Select(Function(w) w.Substring(0, 1) & w.Substring(1).ToLowerInvariant()))
@@ -84,7 +84,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Friend Function IsMeasurable(fid As ForgeTypeId) As Boolean
-            Return Kind(fid) = "autodesk.spec.aec"
+            Return TypeIdKind(fid) = "autodesk.spec.aec"
         End Function
 
         Friend Function UnitOf(fid As ForgeTypeId) As Tuple(Of String, Double)
@@ -134,7 +134,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Shared Function IsSymbol(fid As ForgeTypeId) As Boolean
-            Return Kind(fid) = "autodesk.symbol"
+            Return TypeIdKind(fid) = "autodesk.symbol"
         End Function
 
         Public Shared Function IsMeasurableSpec(fid As ForgeTypeId) As Boolean
@@ -156,7 +156,7 @@ Namespace Autodesk.Revit.DB
 
         ' The upper-case name, as the shared parameter file's DATATYPE column holds it ("AREA", "YESNO").
         Public Shared Function GetTypeCatalogStringForSpec(spec As ForgeTypeId) As String
-            If Not Kind(spec).StartsWith("autodesk.spec") Then Throw New ArgumentException("Not a spec: " & If(spec Is Nothing, "", spec.TypeId))
+            If Not TypeIdKind(spec).StartsWith("autodesk.spec") Then Throw New ArgumentException("Not a spec: " & If(spec Is Nothing, "", spec.TypeId))
             Return IdName(spec).ToUpperInvariant()
         End Function
 
@@ -174,11 +174,11 @@ Namespace Autodesk.Revit.DB
 
     Partial Public NotInheritable Class LabelUtils
         Public Shared Function GetLabelFor(group As BuiltInParameterGroup) As String
-            Return Words(If(group = BuiltInParameterGroup.INVALID, "OTHER", group.ToString().Substring(3)))
+            Return LabelWords(If(group = BuiltInParameterGroup.INVALID, "OTHER", group.ToString().Substring(3)))
         End Function
 
         Public Shared Function GetLabelFor(bip As BuiltInParameter) As String
-            Return Words(bip.ToString())
+            Return LabelWords(bip.ToString())
         End Function
 
         Public Shared Function GetLabelFor(builtInCategory As BuiltInCategory) As String
@@ -186,13 +186,13 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Shared Function GetLabelForSpec(spec As ForgeTypeId) As String
-            If Not Kind(spec).StartsWith("autodesk.spec") Then Throw New ArgumentException("Not a spec: " & If(spec Is Nothing, "", spec.TypeId))
-            Return If(IdName(spec) = "yesNo", "Yes/No", Words(IdName(spec)))
+            If Not TypeIdKind(spec).StartsWith("autodesk.spec") Then Throw New ArgumentException("Not a spec: " & If(spec Is Nothing, "", spec.TypeId))
+            Return If(IdName(spec) = "yesNo", "Yes/No", LabelWords(IdName(spec)))
         End Function
 
         Public Shared Function GetLabelForUnit(unit As ForgeTypeId) As String
             UnitOf(unit)
-            Return Words(IdName(unit))
+            Return LabelWords(IdName(unit))
         End Function
 
         Public Shared Function GetLabelForSymbol(symbol As ForgeTypeId) As String
@@ -201,17 +201,17 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Shared Function GetLabelForGroup(group As ForgeTypeId) As String
-            If Kind(group) <> "autodesk.group" Then Throw New ArgumentException("Not a group: " & If(group Is Nothing, "", group.TypeId))
-            Return Words(IdName(group))
+            If TypeIdKind(group) <> "autodesk.group" Then Throw New ArgumentException("Not a group: " & If(group Is Nothing, "", group.TypeId))
+            Return LabelWords(IdName(group))
         End Function
 
         Public Shared Function GetLabelForDiscipline(discipline As ForgeTypeId) As String
-            Return Words(IdName(discipline))
+            Return LabelWords(IdName(discipline))
         End Function
 
         Public Shared Function GetLabelForBuiltInParameter(parameter As ForgeTypeId) As String
             If Not ParameterUtils.IsBuiltInParameter(parameter) Then Throw New ArgumentException("Not a built-in parameter: " & parameter.TypeId)
-            Return Words(IdName(parameter))
+            Return LabelWords(IdName(parameter))
         End Function
     End Class
 
@@ -221,11 +221,11 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Shared Function IsBuiltInParameter(fid As ForgeTypeId) As Boolean
-            Return Kind(fid) = "autodesk.revit.parameter" AndAlso [Enum].IsDefined(GetType(BuiltInParameter), IdName(fid))
+            Return TypeIdKind(fid) = "autodesk.revit.parameter" AndAlso [Enum].IsDefined(GetType(BuiltInParameter), IdName(fid))
         End Function
 
         Public Shared Function IsBuiltInGroup(fid As ForgeTypeId) As Boolean
-            Return Kind(fid) = "autodesk.group" AndAlso GroupOf(fid) <> BuiltInParameterGroup.INVALID
+            Return TypeIdKind(fid) = "autodesk.group" AndAlso GroupOf(fid) <> BuiltInParameterGroup.INVALID
         End Function
 
         Public Shared Function GetAllBuiltInParameters() As IList(Of ForgeTypeId)
