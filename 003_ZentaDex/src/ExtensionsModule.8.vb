@@ -162,14 +162,14 @@ Partial Module ExtensionsModule
             If nearlyequals(v, 180, 0.00000001) Then v = 180
             Return v
         End If
-        Do Until v <= Math.PI
-            v -= Math.PI
+        Do Until v <= System.Math.PI
+            v -= System.Math.PI
         Loop
         Do Until v >= -0.0000001
-            v += Math.PI
+            v += System.Math.PI
         Loop
         If nearlyequals(v, 0, 0.00000001) Then v = 0
-        If nearlyequals(v, Math.PI, 0.00000001) Then v = Math.PI
+        If nearlyequals(v, System.Math.PI, 0.00000001) Then v = System.Math.PI
         Return v
     End Function
 
@@ -180,21 +180,21 @@ Partial Module ExtensionsModule
     ''' <param name="v">angle in radians</param>
     ''' <returns>xyz</returns>
     <Extension> Public Function angletoVector(v As Double, Optional asDegrees As Boolean = False) As Xyz
-        If asDegrees Then v = v * Math.PI / 180
+        If asDegrees Then v = v * System.Math.PI / 180
         ' The angle is normalised into 0 to 2π before it becomes a unit vector in the XY plane.
-        Do While v > Math.PI * 2
-            v -= Math.PI * 2
+        Do While v > System.Math.PI * 2
+            v -= System.Math.PI * 2
         Loop
         Do While v < -0.0000001
-            v += Math.PI * 2
+            v += System.Math.PI * 2
         Loop
         ' Axis directions return exact vectors, so the cos and sin rounding near zero never leaks
         ' into them.
         If nearlyequals(v, 0, 0.00000001) Then Return New Xyz(1, 0, 0)
-        If nearlyequals(v, Math.PI / 2, 0.00000001) Then Return New Xyz(0, 1, 0)
-        If nearlyequals(v, Math.PI, 0.00000001) Then Return New Xyz(-1, 0, 0)
-        If nearlyequals(v, Math.PI * 1.5, 0.00000001) Then Return New Xyz(0, -1, 0)
-        Return New Xyz(Math.Cos(v), Math.Sin(v), 0)
+        If nearlyequals(v, System.Math.PI / 2, 0.00000001) Then Return New Xyz(0, 1, 0)
+        If nearlyequals(v, System.Math.PI, 0.00000001) Then Return New Xyz(-1, 0, 0)
+        If nearlyequals(v, System.Math.PI * 1.5, 0.00000001) Then Return New Xyz(0, -1, 0)
+        Return New Xyz(System.Math.Cos(v), System.Math.Sin(v), 0)
     End Function
 
     ' Given a Row object, insert a copy of the row object before the provided reference row, rename all the
@@ -234,15 +234,15 @@ Partial Module ExtensionsModule
     ''' </returns>
     <Extension> Public Function decimalFeettoFeetandInches(value As Double) As String
 
-        Dim feet As Integer = Math.Floor(value)
+        Dim feet As Integer = System.Math.Floor(value)
         Dim remainderInches As Double = value - feet
-        Dim inches As Integer = Math.Floor(remainderInches / (1 / 12))
+        Dim inches As Integer = System.Math.Floor(remainderInches / (1 / 12))
         Dim remainderFt As Double = remainderInches - inches * 1.0 / 12
         Dim fraction As Double = 2
         If remainderFt > 0.000000000001 Then
             ' The leftover is rounded to the nearest 1/256 inch. The loop then finds the largest
             ' power of two that divides it, which reduces the fraction.
-            Dim fr As Integer = Math.Round(remainderFt / (1 / 12 / 256))
+            Dim fr As Integer = System.Math.Round(remainderFt / (1 / 12 / 256))
             Do Until fr Mod fraction <> 0 Or fraction > 256
                 fraction *= 2
             Loop
@@ -378,8 +378,8 @@ Partial Module ExtensionsModule
     <Extension> Public Function integerMatches(x As Double, y As Double) As Boolean
         ' Both values are truncated toward zero, so 2.1 and 2.9 match, and so do -0.5 and 0.5.
         ' Values outside the Integer range throw.
-        Dim a As Integer = CInt(Math.Truncate(x))
-        Dim b As Integer = CInt(Math.Truncate(y))
+        Dim a As Integer = CInt(System.Math.Truncate(x))
+        Dim b As Integer = CInt(System.Math.Truncate(y))
         Return a = b
     End Function
 
@@ -411,7 +411,7 @@ Partial Module ExtensionsModule
         v2a = vectorToAngle(v2, True, False, True, Nothing, False)
         If nearlyequals(v1a, v2a, 0.00000001) Then Return True
         ' Only a difference of 90 is accepted here.
-        If nearlyequals(Math.Abs(v1a - v2a), 90, 0.00000001) Then Return True
+        If nearlyequals(System.Math.Abs(v1a - v2a), 90, 0.00000001) Then Return True
         Debug.Print(v1a & " : " & v2a)
         Return False
 
@@ -440,17 +440,17 @@ Partial Module ExtensionsModule
     <Extension()> Public Function isSquareRadianAngle(ByVal rad As Double,
                                                   Optional ByVal tol As Double = 0.001) As Boolean
         Do While rad < 0
-            rad += Math.PI * 2
+            rad += System.Math.PI * 2
         Loop
-        Do While rad > Math.PI * 2
-            rad -= Math.PI * 2
+        Do While rad > System.Math.PI * 2
+            rad -= System.Math.PI * 2
         Loop
         ' Zero is matched with a fixed tight tolerance, while the other quarter turns use tol.
         If nearlyequals(rad, 0, 0.00000001) Then Return True
-        If nearlyequals(rad, Math.PI / 2, tol) Then Return True
-        If nearlyequals(rad, Math.PI, tol) Then Return True
-        If nearlyequals(rad, Math.PI * 1.5, tol) Then Return True
-        If nearlyequals(rad, Math.PI * 2, tol) Then Return True
+        If nearlyequals(rad, System.Math.PI / 2, tol) Then Return True
+        If nearlyequals(rad, System.Math.PI, tol) Then Return True
+        If nearlyequals(rad, System.Math.PI * 1.5, tol) Then Return True
+        If nearlyequals(rad, System.Math.PI * 2, tol) Then Return True
         Return False
     End Function
 
@@ -650,9 +650,9 @@ Partial Module ExtensionsModule
         If isPlan = False Then
             ' The box Transform is ignored, so the values are in box coordinates. In plan, the Y
             ' extent counts as the height.
-            Return Math.Abs(bb.Max.Z - bb.Min.Z)
+            Return System.Math.Abs(bb.Max.Z - bb.Min.Z)
         End If
-        Return Math.Abs(bb.Max.Y - bb.Min.Y)
+        Return System.Math.Abs(bb.Max.Y - bb.Min.Y)
     End Function
 
     ''' <summary>
@@ -668,7 +668,7 @@ Partial Module ExtensionsModule
             ' Outside plan, width is the XY diagonal taken at the bottom of the box.
             Return bb.Min.FindDistance(New XYZ(bb.Max.X, bb.Max.Y, bb.Min.Z), False)
         Else
-            Return Math.Abs(bb.Max.X - bb.Min.X)
+            Return System.Math.Abs(bb.Max.X - bb.Min.X)
         End If
     End Function
 

@@ -257,8 +257,8 @@ Partial Public Class Utils
             If native = False Then borderN = unitsProjtoNative(border.ToString)
             ' A nonzero absolute border smaller than 1 in size becomes 1 with its sign kept:
             ' 0.3 gives 1 and -0.5 gives -1. A negative border shrinks the box.
-            If Math.Abs(borderN) < 1 And Not borderN.nearlyequals(0, 0.00000001) Then
-                borderN = borderN / Math.Abs(borderN)
+            If System.Math.Abs(borderN) < 1 And Not borderN.nearlyequals(0, 0.00000001) Then
+                borderN = borderN / System.Math.Abs(borderN)
             End If
             borderx = borderN
             bordery = borderN
@@ -298,14 +298,14 @@ Partial Public Class Utils
             borderz = (ppt2z - ppt1z) * border
             ' The cap applies only to percent borders: an extent of 200 with 0.1 gives 20 per
             ' side, capped to 10. minBorder is not read.
-            borderx = Math.Min(borderx, maxBorder)
-            bordery = Math.Min(bordery, maxBorder)
-            borderz = Math.Min(borderz, maxBorder)
+            borderx = System.Math.Min(borderx, maxBorder)
+            bordery = System.Math.Min(bordery, maxBorder)
+            borderz = System.Math.Min(borderz, maxBorder)
         Else
             Dim borderN = border
             If native = False Then borderN = unitsProjtoNative(border.ToString)
-            If Math.Abs(borderN) < 1 And Not borderN.nearlyequals(0, 0.00000001) Then
-                borderN = borderN / Math.Abs(borderN)
+            If System.Math.Abs(borderN) < 1 And Not borderN.nearlyequals(0, 0.00000001) Then
+                borderN = borderN / System.Math.Abs(borderN)
             End If
             borderx = borderN
             bordery = borderN

@@ -158,7 +158,7 @@ Partial Public Class Utils
         If widths IsNot Nothing Then
             ' Widths are applied only up to the smaller of the array length and the column count.
             ' CInt throws on a non-numeric entry.
-            For i = 0 To Math.Min(widths.GetUpperBound(0), dialogForm.DataGridView.ColumnCount - 1)
+            For i = 0 To System.Math.Min(widths.GetUpperBound(0), dialogForm.DataGridView.ColumnCount - 1)
                 dialogForm.DataGridView.Columns(i).Width = CInt(widths(i))
             Next
         End If
