@@ -217,6 +217,7 @@ Namespace Autodesk.Revit.DB
             If IO.File.Exists(path) AndAlso Not options.OverwriteExistingFile Then Throw New IO.IOException("The file exists: " & path)
             PathNameValue = IO.Path.GetFullPath(path)
             TitleValue = IO.Path.GetFileNameWithoutExtension(path)
+            ApplySaveAsOptions(options)
             Save()
         End Sub
 

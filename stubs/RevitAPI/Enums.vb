@@ -394,6 +394,7 @@ Namespace Autodesk.Revit.DB
 
     Public Enum PathType
         Relative
+        Absolute
     End Enum
 
     Public Enum LeaderEndCondition
@@ -424,10 +425,13 @@ Namespace Autodesk.Revit.DB
 
     Public Enum DetachFromCentralOption
         DetachAndPreserveWorksets
+        DoNotDetach
     End Enum
 
     Public Enum CheckoutStatus
         OwnedByOtherUser
+        OwnedByCurrentUser
+        NotOwned
     End Enum
 
     Public Enum ScheduleHorizontalAlignment
