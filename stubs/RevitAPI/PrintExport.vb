@@ -1,0 +1,484 @@
+' Plain stand-in for the host API's printing and exporting (PrintManager, PrintSetup, PrintSetting, PrintParameters,
+' PaperSize, ViewSheetSetting, ViewSheetSet, the export options, ExportPDFSettings, Document.Export/ExportImage,
+' ExporterIFCUtils), written from the plug-in's calls.
+' Printing and exporting to the host's formats (images, PDF, DWG, DXF, DGN, DWF, FBX, SAT, IFC, Navisworks, gbXML)
+' have no plain meaning here: nothing is written and the exports answer False. No printer driver is installed, so
+' there are no paper sizes. The print manager's settings are kept in the Document line's bag: print.range (i),
+' print.printer (s), print.tofile (b), print.tofilename (s), print.combined (b), print.copies (i), print.papersize
+' (s), print.setting (e: the current named print setting), print.viewsheetset (e: the current view/sheet set),
+' print.insession (E: the in-session views). Named print settings (PrintSetting: papersize (s)), view/sheet sets
+' (ViewSheetSet: views (E)) and PDF export setups (ExportPDFSettings: rules (i), rule.<n>.param (s: BuiltInParameter
+' name or id), rule.<n>.prefix/.suffix/.separator/.sample (s)) are elements. The predefined DWG and DXF export
+' setups are named in the Document line's bag: dwgsetups, dxfsetups (s: one name a line).
+Namespace Autodesk.Revit.DB
+
+    Partial Public Class Document
+        Public ReadOnly Property PrintManager As PrintManager
+            Get
+                Return New PrintManager(Me)
+            End Get
+        End Property
+
+        Public Function GetPrintSettingIds() As ICollection(Of ElementId)
+            Return Elements.OfType(Of PrintSetting)().Select(Function(s) s.Id).ToList()
+        End Function
+
+        Public Function Export(folder As String, name As String, options As NavisworksExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, options As GBXMLExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, options As IFCExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, viewIds As IList(Of ElementId), options As PDFExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DWGExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DXFExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DGNExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As SATExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, views As ViewSet, options As DWFExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Function Export(folder As String, name As String, views As ViewSet, options As FBXExportOptions) As Boolean
+            Return False
+        End Function
+
+        Public Sub ExportImage(options As ImageExportOptions)
+        End Sub
+
+        ' The named export setups listed in the bag.
+        Friend Function SetupNames(key As String) As List(Of String)
+            Return If(TryCast(GetProp(key), String), "").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).ToList()
+        End Function
+    End Class
+
+    ' ViewSet belongs to the views area: it is filled through its Insert and read through its enumerator.
+    Friend Module ViewSets
+        Friend Function ToViewSet(doc As Document, ids As IEnumerable(Of ElementId)) As ViewSet
+            Dim s As Object = New ViewSet()
+            For Each v In If(ids, {}).Select(Function(id) TryCast(doc.GetElement(id), View)).Where(Function(x) x IsNot Nothing)
+                s.Insert(v)
+            Next
+            Return DirectCast(s, ViewSet)
+        End Function
+
+        Friend Function IdsOf(views As ViewSet) As List(Of ElementId)
+            Dim ids As New List(Of ElementId)
+            If views IsNot Nothing Then
+                For Each v As View In CType(views, IEnumerable)
+                    ids.Add(v.Id)
+                Next
+            End If
+            Return ids
+        End Function
+    End Module
+
+    ' ---- printing ----
+
+    Partial Public Class PrintManager
+        Private ReadOnly doc As Document
+
+        Friend Sub New(doc As Document)
+            Me.doc = doc
+        End Sub
+
+        Private Function Prop(Of T)(key As String, fallback As T) As T
+            Dim v = doc.GetProp("print." & key)
+            Return If(TypeOf v Is T, DirectCast(v, T), fallback)
+        End Function
+
+        Public Property PrintRange As PrintRange
+            Get
+                Return CType(Prop(Of Integer)("range", 0), PrintRange)
+            End Get
+            Set(value As PrintRange)
+                doc.SetProp("print.range", CInt(value))
+            End Set
+        End Property
+
+        Public ReadOnly Property PrinterName As String
+            Get
+                Return Prop(Of String)("printer", "")
+            End Get
+        End Property
+
+        Public Sub SelectNewPrintDriver(printerName As String)
+            doc.SetProp("print.printer", printerName)
+        End Sub
+
+        ' The settings are kept as they are set.
+        Public Sub Apply()
+        End Sub
+
+        Public Function SubmitPrint() As Boolean
+            Return False
+        End Function
+
+        Public ReadOnly Property IsVirtual As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Property PrintToFile As Boolean
+            Get
+                Return Prop(Of Boolean)("tofile", False)
+            End Get
+            Set(value As Boolean)
+                doc.SetProp("print.tofile", value)
+            End Set
+        End Property
+
+        Public Property PrintToFileName As String
+            Get
+                Return Prop(Of String)("tofilename", "")
+            End Get
+            Set(value As String)
+                doc.SetProp("print.tofilename", value)
+            End Set
+        End Property
+
+        Public Property CombinedFile As Boolean
+            Get
+                Return Prop(Of Boolean)("combined", False)
+            End Get
+            Set(value As Boolean)
+                doc.SetProp("print.combined", value)
+            End Set
+        End Property
+
+        Public Property CopyNumber As Integer
+            Get
+                Return Prop(Of Integer)("copies", 1)
+            End Get
+            Set(value As Integer)
+                doc.SetProp("print.copies", value)
+            End Set
+        End Property
+
+        Public ReadOnly Property PaperSizes As PaperSizeSet
+            Get
+                Return New PaperSizeSet()
+            End Get
+        End Property
+
+        Public ReadOnly Property PrintSetup As PrintSetup
+            Get
+                Return New PrintSetup(doc)
+            End Get
+        End Property
+
+        Public ReadOnly Property ViewSheetSetting As ViewSheetSetting
+            Get
+                Return New ViewSheetSetting(doc)
+            End Get
+        End Property
+    End Class
+
+    Partial Public Class PaperSize
+        Public ReadOnly Property Name As String
+
+        Friend Sub New(name As String)
+            Me.Name = name
+        End Sub
+    End Class
+
+    Public Class PaperSizeSet : Inherits ItemSet(Of PaperSize)
+    End Class
+
+    Public Class PrintParameters
+        Private ReadOnly paperName As String
+
+        Friend Sub New(paperName As String)
+            Me.paperName = paperName
+        End Sub
+
+        Public ReadOnly Property PaperSize As PaperSize
+            Get
+                Return If(paperName = "", Nothing, New PaperSize(paperName))
+            End Get
+        End Property
+    End Class
+
+    Public Interface IPrintSetting
+        ReadOnly Property PrintParameters As PrintParameters
+    End Interface
+
+    Public Class PrintSetting : Inherits Element
+        Implements IPrintSetting
+
+        Friend Sub New()
+        End Sub
+
+        Public ReadOnly Property PrintParameters As PrintParameters Implements IPrintSetting.PrintParameters
+            Get
+                Return New PrintParameters(GetProp(Of String)("papersize", ""))
+            End Get
+        End Property
+    End Class
+
+    Public Class InSessionPrintSetting
+        Implements IPrintSetting
+        Private ReadOnly doc As Document
+
+        Friend Sub New(doc As Document)
+            Me.doc = doc
+        End Sub
+
+        Public ReadOnly Property PrintParameters As PrintParameters Implements IPrintSetting.PrintParameters
+            Get
+                Return New PrintParameters(If(TryCast(doc.GetProp("print.papersize"), String), ""))
+            End Get
+        End Property
+    End Class
+
+    Public Class PrintSetup
+        Private ReadOnly doc As Document
+
+        Friend Sub New(doc As Document)
+            Me.doc = doc
+        End Sub
+
+        Public ReadOnly Property InSession As InSessionPrintSetting
+            Get
+                Return New InSessionPrintSetting(doc)
+            End Get
+        End Property
+
+        ' A named print setting, or the in-session one.
+        Public Property CurrentPrintSetting As IPrintSetting
+            Get
+                Return If(TryCast(doc.GetElement(TryCast(doc.GetProp("print.setting"), ElementId)), PrintSetting), CType(InSession, IPrintSetting))
+            End Get
+            Set(value As IPrintSetting)
+                doc.SetProp("print.setting", If(TypeOf value Is PrintSetting, DirectCast(value, PrintSetting).Id, Nothing))
+            End Set
+        End Property
+
+        ' The current settings become a new named print setting, which is then the current one.
+        Public Function SaveAs(newName As String) As Boolean
+            Dim paper = CurrentPrintSetting.PrintParameters.PaperSize
+            Dim s = doc.AddElement(New PrintSetting() With {.ElementName = newName})
+            If paper IsNot Nothing Then s.SetProp("papersize", paper.Name)
+            CurrentPrintSetting = s
+            Return True
+        End Function
+
+        ' A named setting keeps its values as they are set; the in-session one has no name to save under.
+        Public Function Save() As Boolean
+            Return TypeOf CurrentPrintSetting Is PrintSetting
+        End Function
+    End Class
+
+    Partial Public Class ViewSheetSetting
+        Private ReadOnly doc As Document
+
+        Friend Sub New(doc As Document)
+            Me.doc = doc
+        End Sub
+
+        Public ReadOnly Property InSession As InSessionViewSheetSet
+            Get
+                Return New InSessionViewSheetSet(doc)
+            End Get
+        End Property
+
+        ' A view/sheet set element, or the in-session set.
+        Public Property CurrentViewSheetSet As IViewSheetSet
+            Get
+                Return If(TryCast(doc.GetElement(TryCast(doc.GetProp("print.viewsheetset"), ElementId)), ViewSheetSet), CType(InSession, IViewSheetSet))
+            End Get
+            Set(value As IViewSheetSet)
+                doc.SetProp("print.viewsheetset", If(TypeOf value Is ViewSheetSet, DirectCast(value, ViewSheetSet).Id, Nothing))
+            End Set
+        End Property
+
+        Public ReadOnly Property AvailableViews As ViewSet
+            Get
+                Return ToViewSet(doc, doc.Elements.OfType(Of View)().Select(Function(v) v.Id))
+            End Get
+        End Property
+    End Class
+
+    Public Class InSessionViewSheetSet
+        Implements IViewSheetSet
+        Private ReadOnly doc As Document
+
+        Friend Sub New(doc As Document)
+            Me.doc = doc
+        End Sub
+
+        Public Property Views As ViewSet Implements IViewSheetSet.Views
+            Get
+                Return ToViewSet(doc, TryCast(doc.GetProp("print.insession"), IEnumerable(Of ElementId)))
+            End Get
+            Set(value As ViewSet)
+                doc.SetProp("print.insession", IdsOf(value))
+            End Set
+        End Property
+    End Class
+
+    Partial Public Class ViewSheetSet
+        Implements IViewSheetSet
+
+        Public Property Views As ViewSet Implements IViewSheetSet.Views
+            Get
+                Return ToViewSet(Doc, TryCast(GetProp("views"), IEnumerable(Of ElementId)))
+            End Get
+            Set(value As ViewSet)
+                SetProp("views", IdsOf(value))
+            End Set
+        End Property
+    End Class
+
+    ' ---- export options ----
+
+    Partial Public Class ImageExportOptions
+        Public Property ExportRange As ExportRange
+        Public Property FilePath As String = ""
+        Public Property FitDirection As FitDirectionType
+        Public Property HLRandWFViewsFileType As ImageFileType
+        Public Property ShadowViewsFileType As ImageFileType
+        Public Property ImageResolution As ImageResolution
+        Public Property PixelSize As Integer
+        Public Property ViewName As String = ""
+        Public Property Zoom As Integer
+        Public Property ZoomType As ZoomFitType
+        Friend ViewIds As New List(Of ElementId)
+
+        Public Sub SetViewsAndSheets(viewIds As IList(Of ElementId))
+            Me.ViewIds = viewIds.ToList()
+        End Sub
+    End Class
+
+    Partial Public Class DWGExportOptions
+        Public Property ACAPreference As ACAObjectPreference
+        Public Property LayerMapping As String = ""
+        Public Property LineScaling As LineScaling
+        Public Property MergedViews As Boolean
+        Public Property PropOverrides As PropOverrideMode
+        Public Property SharedCoords As Boolean
+        Public Property TargetUnit As ExportUnit
+
+        Public Shared Function GetPredefinedSetupNames(document As Document) As IList(Of String)
+            Return document.SetupNames("dwgsetups")
+        End Function
+
+        ' The options of a predefined setup (as they start), or Nothing when the document has none of that name.
+        Public Shared Function GetPredefinedOptions(document As Document, setupName As String) As DWGExportOptions
+            Return If(document.SetupNames("dwgsetups").Contains(setupName), New DWGExportOptions(), Nothing)
+        End Function
+    End Class
+
+    Partial Public Class DXFExportOptions
+        Public Shared Function GetPredefinedSetupNames(document As Document) As IList(Of String)
+            Return document.SetupNames("dxfsetups")
+        End Function
+
+        Public Shared Function GetPredefinedOptions(document As Document, setupName As String) As DXFExportOptions
+            Return If(document.SetupNames("dxfsetups").Contains(setupName), New DXFExportOptions(), Nothing)
+        End Function
+    End Class
+
+    Public Class DGNExportOptions
+    End Class
+
+    Partial Public Class PDFExportOptions
+        Friend NamingRule As New List(Of TableCellCombinedParameterData)
+
+        Public Function GetNamingRule() As IList(Of TableCellCombinedParameterData)
+            Return NamingRule
+        End Function
+    End Class
+
+    ' One part of a file name made from a parameter's value.
+    Partial Public Class TableCellCombinedParameterData
+        Public Property ParamId As ElementId = ElementId.InvalidElementId
+        Public Property Prefix As String = ""
+        Public Property Suffix As String = ""
+        Public Property Separator As String = ""
+        Public Property SampleValue As String = ""
+    End Class
+
+    Partial Public Class ExportPDFSettings
+        Public Shared Function FindByName(document As Document, name As String) As ExportPDFSettings
+            Return document.Elements.OfType(Of ExportPDFSettings)().FirstOrDefault(Function(s) s.Name = name)
+        End Function
+
+        Public Shared Function ListNames(document As Document) As IList(Of String)
+            Return document.Elements.OfType(Of ExportPDFSettings)().Select(Function(s) s.Name).ToList()
+        End Function
+
+        Public Function GetOptions() As PDFExportOptions
+            Dim o As New PDFExportOptions()
+            For n = 0 To GetProp(Of Integer)("rules", 0) - 1
+                Dim k = "rule." & n & "."
+                o.NamingRule.Add(New TableCellCombinedParameterData() With {
+                    .ParamId = ScheduleDefinition.IdOfText(GetProp(Of String)(k & "param", ""), False), .Prefix = GetProp(Of String)(k & "prefix", ""),
+                    .Suffix = GetProp(Of String)(k & "suffix", ""), .Separator = GetProp(Of String)(k & "separator", ""), .SampleValue = GetProp(Of String)(k & "sample", "")})
+            Next
+            Return o
+        End Function
+    End Class
+
+    Public Enum IFCVersion
+        IFC2x2
+        IFC2x3
+        IFC2x3CV2
+        IFC4
+        IFCBCA
+        IFCCOBIE
+    End Enum
+
+End Namespace
+
+Namespace Autodesk.Revit.DB.IFC
+
+    Public Enum IFCFileFormat
+        Ifc
+    End Enum
+
+    Partial Public NotInheritable Class ExporterIFCUtils
+        ' The outer loop's area less the inner loops' (curves are followed through points along them).
+        Public Shared Function ComputeAreaOfCurveLoops(curveLoops As IList(Of CurveLoop)) As Double
+            Dim areas = curveLoops.Select(Function(l) LoopArea(l)).ToList()
+            Return If(areas.Count = 0, 0.0, areas(0) - areas.Skip(1).Sum())
+        End Function
+
+        Private Shared Function LoopArea(curveLoop As CurveLoop) As Double
+            Dim pts As New List(Of XYZ)
+            For Each c As Curve In CType(curveLoop, IEnumerable)
+                Dim steps = If(TypeOf c Is Line, 1, 32)
+                For i = 0 To steps - 1
+                    pts.Add(c.PointAt(i / steps))
+                Next
+            Next
+            Dim n = XYZ.Zero
+            For i = 0 To pts.Count - 1
+                n = n + pts(i).CrossProduct(pts((i + 1) Mod pts.Count))
+            Next
+            Return n.GetLength() / 2
+        End Function
+    End Class
+
+End Namespace
