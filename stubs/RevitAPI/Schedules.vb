@@ -245,11 +245,11 @@ Namespace Autodesk.Revit.DB
                 Dim k = "sort." & n & ".", s = list(n)
                 Schedule.SetProp(k & "field", s.FieldId.Value)
                 Schedule.SetProp(k & "order", CInt(s.SortOrder))
-                Schedule.SetProp(k & "blank", If(s.ShowBlankLine, True, Nothing))
-                Schedule.SetProp(k & "footer", If(s.ShowFooter, True, Nothing))
-                Schedule.SetProp(k & "count", If(s.ShowFooterCount, True, Nothing))
-                Schedule.SetProp(k & "title", If(s.ShowFooterTitle, True, Nothing))
-                Schedule.SetProp(k & "header", If(s.ShowHeader, True, Nothing))
+                Schedule.SetProp(k & "blank", If(s.ShowBlankLine, CObj(True), Nothing))
+                Schedule.SetProp(k & "footer", If(s.ShowFooter, CObj(True), Nothing))
+                Schedule.SetProp(k & "count", If(s.ShowFooterCount, CObj(True), Nothing))
+                Schedule.SetProp(k & "title", If(s.ShowFooterTitle, CObj(True), Nothing))
+                Schedule.SetProp(k & "header", If(s.ShowHeader, CObj(True), Nothing))
             Next
             Schedule.SetProp("sorts", list.Count)
         End Sub
