@@ -1,7 +1,9 @@
 ' Plain stand-in for the host API's built-in category and parameter enumerations, written from the
-' plug-in's calls: the names are the ones that the plug-in uses; the values are this stand-in's own
-' scheme (negative, as the plug-in expects of built-in ids; INVALID = -1). Model files store the names,
-' never the numbers, so a name added later simply takes the next free value at the end of its list.
+' plug-in's calls: the names are the ones that the plug-in uses. Where its code tests or casts a raw
+' number and the same code names what that number stands for (a selection filter's class name, the
+' named twin of a rule list, a label), that member takes the number; the others keep this stand-in's
+' own scheme (negative, as the plug-in expects of built-in ids; INVALID = -1). Model files store the
+' names, never the numbers, so a name added later simply takes the next free value at the end of its list.
 Namespace Autodesk.Revit.DB
 
     Public Enum BuiltInCategory
@@ -17,16 +19,17 @@ Namespace Autodesk.Revit.DB
         OST_CropBoundary = -2100009
         OST_CurtainWallMullions = -2100010
         OST_CurtainWallPanels = -2100011
+        OST_CurtainWallPanelTags = -2005012
         OST_DetailComponents = -2100012
-        OST_Dimensions = -2100013
-        OST_Doors = -2100014
+        OST_Dimensions = -2000260
+        OST_Doors = -2000023
         OST_ElectricalEquipment = -2100015
         OST_ElectricalFixtures = -2100016
         OST_Elev = -2100017
         OST_ElevationMarks = -2100018
         OST_FillPatterns = -2100019
         OST_FilledRegion = -2100020
-        OST_Floors = -2100021
+        OST_Floors = -2000032
         OST_Furniture = -2100022
         OST_FurnitureSystems = -2100023
         OST_GenericAnnotation = -2100024
@@ -37,7 +40,7 @@ Namespace Autodesk.Revit.DB
         OST_Keynote = -2100029
         OST_Levels = -2100030
         OST_LightingFixtures = -2100031
-        OST_Lines = -2100032
+        OST_Lines = -2000051
         OST_LoadCases = -2100033
         OST_MEPSpaces = -2100034
         OST_Mass = -2100035
@@ -56,8 +59,8 @@ Namespace Autodesk.Revit.DB
         OST_RevisionCloudTags = -2100048
         OST_Roads = -2100049
         OST_Roofs = -2100050
-        OST_Rooms = -2100051
-        OST_RvtLinks = -2100052
+        OST_Rooms = -2000160
+        OST_RvtLinks = -2001352
         OST_SectionBox = -2100053
         OST_Sections = -2100054
         OST_ShaftOpening = -2100055
@@ -74,10 +77,11 @@ Namespace Autodesk.Revit.DB
         OST_TextNotes = -2100066
         OST_TitleBlocks = -2100067
         OST_Topography = -2100068
-        OST_Viewers = -2100069
+        OST_Viewers = -2000278
         OST_Views = -2100070
         OST_VolumeOfInterest = -2100071
         OST_Walls = -2100072
+        OST_WallTags = -2005011
         OST_Windows = -2100073
     End Enum
 
@@ -91,6 +95,7 @@ Namespace Autodesk.Revit.DB
         AREA_SCHEME_ID = -1100006
         AREA_TYPE_TEXT = -1100007
         CEILING_HEIGHTABOVELEVEL_PARAM = -1100008
+        COARSE_SCALE_FILL_PATTERN = -1002106
         CURTAIN_WALL_SYSPANEL_BASICWALL = -1100009
         DEFAULT_VIEW_TEMPLATE = -1100010
         DIM_LEADER = -1100011

@@ -2,7 +2,8 @@
 ' UI.Selection), written from its calls: the member names are the ones that the plug-in names. The values are this
 ' stand-in's own: in the order that the plug-in implies where it casts an index or a number (ImageResolution and
 ' ImageFileType follow its combo box lists; FillPatternTarget leaves 2 as the plug-in's "any target"), otherwise
-' counted from 0; BuiltInParameterGroup follows BuiltInCategory's scheme (INVALID = -1, then negative) and ViewType
+' counted from 0; BuiltInParameterGroup follows BuiltInCategory's scheme (INVALID = -1, then negative; the groups
+' that the plug-in casts from numbers in one rule list and names in its twin take those numbers) and ViewType
 ' keeps 0 for Undefined and counts the others from 101, so that the numbers which the plug-in casts (-1, 9) name none.
 
 Namespace Autodesk.Revit.DB
@@ -11,38 +12,38 @@ Namespace Autodesk.Revit.DB
         INVALID = -1
         PG_ADSK_MODEL_PROPERTIES = -5100001
         PG_AELECTRICAL = -5100002
-        PG_ANALYSIS_RESULTS = -5100003
+        PG_ANALYSIS_RESULTS = -5000161
         PG_ANALYTICAL_ALIGNMENT = -5100004
         PG_ANALYTICAL_MODEL = -5100005
         PG_ANALYTICAL_PROPERTIES = -5100006
         PG_AREA = -5100007
         PG_CONCEPTUAL_ENERGY_DATA = -5100008
         PG_CONCEPTUAL_ENERGY_DATA_BUILDING_SERVICES = -5100009
-        PG_CONSTRAINTS = -5100010
+        PG_CONSTRAINTS = -5000119
         PG_CONSTRUCTION = -5100011
         PG_DATA = -5100012
         PG_DISPLAY = -5100013
         PG_ELECTRICAL = -5100014
         PG_ELECTRICAL_CIRCUITING = -5100015
-        PG_ELECTRICAL_LIGHTING = -5100016
+        PG_ELECTRICAL_LIGHTING = -5000124
         PG_ELECTRICAL_LOADS = -5100017
         PG_ENERGY_ANALYSIS = -5100018
         PG_ENERGY_ANALYSIS_CONCEPTUAL_MODEL = -5100019
         PG_ENERGY_ANALYSIS_DETAILED_AND_CONCEPTUAL_MODELS = -5100020
         PG_ENERGY_ANALYSIS_DETAILED_MODEL = -5100021
-        PG_FIRE_PROTECTION = -5100022
+        PG_FIRE_PROTECTION = -5000148
         PG_FITTING = -5100023
         PG_FLEXIBLE = -5100024
-        PG_GENERAL = -5100025
-        PG_GEOMETRY = -5100026
+        PG_GENERAL = -5000173
+        PG_GEOMETRY = -5000101
         PG_GRAPHICS = -5100027
-        PG_GREEN_BUILDING = -5100028
-        PG_IDENTITY_DATA = -5100029
+        PG_GREEN_BUILDING = -5000157
+        PG_IDENTITY_DATA = -5000100
         PG_IFC = -5100030
         PG_INSULATION = -5100031
         PG_LIGHT_PHOTOMETRICS = -5100032
         PG_LINING = -5100033
-        PG_MATERIALS = -5100034
+        PG_MATERIALS = -5000105
         PG_MECHANICAL = -5100035
         PG_MECHANICAL_AIRFLOW = -5100036
         PG_MECHANICAL_LOADS = -5100037
@@ -50,7 +51,7 @@ Namespace Autodesk.Revit.DB
         PG_PATTERN = -5100039
         PG_PATTERN_APPLICATION = -5100040
         PG_PHASING = -5100041
-        PG_PLUMBING = -5100042
+        PG_PLUMBING = -5000111
         PG_PROFILE = -5100043
         PG_PROFILE_1 = -5100044
         PG_PROFILE_2 = -5100045
@@ -73,7 +74,7 @@ Namespace Autodesk.Revit.DB
         PG_STRUCTURAL_ANALYSIS = -5100062
         PG_SUPPORT = -5100063
         PG_SYSTEMTYPE_RISEDROP = -5100064
-        PG_TEXT = -5100065
+        PG_TEXT = -5000123
         PG_TITLE = -5100066
         PG_TRANSLATION_IN = -5100067
         PG_TRUSS_FAMILY_BOTTOM_CHORD = -5100068
