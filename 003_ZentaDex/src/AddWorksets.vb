@@ -3,7 +3,7 @@ Imports Autodesk.Revit.ApplicationServices
 Imports Autodesk.Revit.DB
 Imports Autodesk.Revit.UI
 Imports Autodesk.Revit.Attributes
-<Transaction(TransactionMode.Manual), Journaling(Attributes.JournalingMode.UsingCommandData)>
+<Transaction(TransactionMode.Manual), Journaling(JournalingMode.UsingCommandData)>
 Public Class AddWorksets : Implements Autodesk.Revit.UI.IExternalCommand
     Public Shared mdoc As UIDocument
     Public Shared app As Autodesk.Revit.ApplicationServices.Application

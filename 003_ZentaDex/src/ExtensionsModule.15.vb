@@ -275,6 +275,7 @@ Partial Module ExtensionsModule
         Return New BoundingBoxXYZ With {.Min = vmin, .Max = vmax}
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     public Function getElevSectViewAsBoundingBox(v as viewsection) as BoundingBoxXYZ
         if v is nothing then return nothing
         if v.CropBoxActive  = true Then

@@ -36,7 +36,7 @@ Partial Module ExtensionsModule
         If arr Is Nothing OrElse arr.Count = 0 Then Return False
 
         For i As Integer = 0 To arr.Count - 1
-            If myNearlyEquals(arr.ElementAt(i).Key, val, tol) Then
+            If myNearlyEquals(CDbl(arr.ElementAt(i).Key), val, tol) Then
                 retIdx = i
                 Return True
             End If

@@ -64,7 +64,7 @@ Public Function myCategoriesControlledByTemplate(v As View) As Boolean
         ' VIS_GRAPHICS_MODEL is not among them, so the template controls it.
         Dim idlst As List(Of ElementId) = DirectCast(myGetElement(v.ViewTemplateId, v.Document), View).GetNonControlledTemplateParameterIds
         Dim strout As String = ""
-        For Each id In idlst
+        For Each id As ElementId In idlst
             Dim pnm = getBuiltInParameterName(id.IntegerValue)
             strout &= pnm & ", "
             If pnm = "VIS_GRAPHICS_MODEL" Then

@@ -596,7 +596,7 @@ Partial Module ExtensionsModule
     ''' <param name="top"></param>
     ''' <returns></returns>
     <Extension()>
-    Public Function myAsMeshPoints(top As Architecture.TopographySurface) As List(Of XYZ)
+    Public Function myAsMeshPoints(top As Autodesk.Revit.DB.Architecture.TopographySurface) As List(Of XYZ)
         'https://forums.autodesk.com/t5/revit-api-forum/farthest-point-away-from-topography/td-p/4196960
         Dim obs As GeometryElement = top.get_Geometry(New Options())
 

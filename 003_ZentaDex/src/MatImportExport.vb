@@ -662,12 +662,12 @@ getout3:
                             If Not parUltraLower.Contains("zentadex") Then
                                 If cbupd Then
                                     Dim itemchged2 As Boolean = False
-                                    GetSetParVal(matel, parname, matvals(r, c), mycheckparam:=False, paramchanged:=itemchged2)
+                                    GetSetParVal(matel, parname, matvals(r, c), retUpdated:=itemchged2)
                                     If itemchged2 Then
                                         tmpstr &= prefix & "Updated " & parname & "{" & matvals(r, c) & "}"
                                     End If
                                 Else
-                                    Dim temppar = GetSetParVal(matel, parname, "NotSet", mycheckparam:=False)
+                                    Dim temppar = GetSetParVal(matel, parname, "NotSet")
                                     Select Case temppar
                                         Case matvals(r, c) ' do nothing if the same
                                         Case Else

@@ -189,7 +189,7 @@ Partial Public Class ProcessFiles
                                                 End Try
                                                 Dim typ = fdoc_shared.GetElement(elementId)
 
-                                                Dim ntid As ElementId = getsetElementIdbyTypeandName(typ.GetType.Name(), newParval)
+                                                Dim ntid As ElementId = getsetElementIdbyTypeandName(typ.GetType.Name(), newParval, fdoc_shared)
 
                                                 Try
                                                     famMgr.Set(fampar, ntid)

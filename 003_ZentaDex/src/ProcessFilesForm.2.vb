@@ -400,7 +400,7 @@ Partial Public Class ProcessFilesForm
         Dim o As Date = olderFile.LastWriteTime
         Dim n As Date = newerFile.LastWriteTime
         If o > n Then
-            button.BackColor = Color.Red
+            button.BackColor = System.Drawing.Color.Red
         Else
             button.BackColor = SystemColors.Control
         End If

@@ -66,7 +66,7 @@ Partial Public Class RoomDataForm
 
         'set checked..
         If cb.Checked = True Then
-            cb.BackColor = Color.Green 'indicates is selected
+            cb.BackColor = System.Drawing.Color.Green 'indicates is selected
             ' The tag form is used only to edit options, so its OK and delete buttons are hidden.
             ' Values pass in and out through its Shared fields, not the instance.
             Dim tRoomDataForm As New tagViewForm(True, True)
@@ -121,7 +121,7 @@ Partial Public Class RoomDataForm
 
 
         Else
-            cb.BackColor = Color.Red 'indicates is not selected - turn off those options if checked..
+            cb.BackColor = System.Drawing.Color.Red 'indicates is not selected - turn off those options if checked..
         End If
     End Sub
 
@@ -134,7 +134,7 @@ Partial Public Class RoomDataForm
 
         'set checked..
         If cb.Checked = True Then
-            cb.BackColor = Color.Green 'indicates is selected
+            cb.BackColor = System.Drawing.Color.Green 'indicates is selected
             ' The second argument differs from the plan handler's.
             Dim tRoomDataForm As New tagViewForm(True, False)
             tRoomDataForm.cmdOK.Visible = False
@@ -180,7 +180,7 @@ Partial Public Class RoomDataForm
             tbTagMultiCatFamElev.Text = tagViewForm.multiCatFamilyName
             tbTagSubFamsElev.Text = tagViewForm.subFams
         Else
-            cb.BackColor = Color.Red 'indicates is not selected - turn off those options if checked..
+            cb.BackColor = System.Drawing.Color.Red 'indicates is not selected - turn off those options if checked..
         End If
     End Sub
 

@@ -164,10 +164,10 @@ Partial Public Class Utils
                 If vals(i).LastIndexOf(">") <> vals(i).Length - 1 Then 'accounts for arrays, in many cases being slopes end in > for description, we need the two of these to be counted as 1.
                     ' A non-blank entry not ending in ">" is joined to the entry two places on.
                     ' The entry between them is dropped unchecked. vals(i + 2) must exist.
-                    remBlanks(valCount) = vals(i).Trim() & ControlChars.Cr & vals(i + 2).Trim()
+                    remBlanks.SetValue(vals(i).Trim() & ControlChars.Cr & vals(i + 2).Trim(), valCount)
                     i += 2
                 Else
-                    remBlanks(valCount) = vals(i).Trim()
+                    remBlanks.SetValue(vals(i).Trim(), valCount)
                 End If
 
                 valCount += 1

@@ -412,7 +412,7 @@ Partial Public Class Utils
                 Case GetType(TextNote), GetType(AnnotationSymbol), GetType(AnnotationSymbolType), GetType(RoomTag), GetType(RoomTagType)
                     thumb = Command.GetEmbeddedBitmap("arText.ico")
 
-                Case GetType(Architecture.Room)
+                Case GetType(Autodesk.Revit.DB.Architecture.Room)
 
                     thumb = Command.GetEmbeddedBitmap("arRoom.ico")
 

@@ -13,10 +13,10 @@ Friend Class XyzEqualityComparer : Implements IEqualityComparer(Of XYZ)
     End Function
 
     ''' <summary>
-    ''' The hash comes from the point's text form produced by PointString.
+    ''' The hash comes from the point's text form produced by strXYZ.
     ''' </summary>
     Public Function GetHashCode(ByVal p As XYZ) As Integer Implements IEqualityComparer(Of XYZ).GetHashCode
-        Return PointString(p).GetHashCode()
+        Return strXYZ(p, True, ",", True).GetHashCode()
     End Function
 
 End Class
@@ -36,7 +36,7 @@ Friend Class XyzXYOnlyEqualityComparer : Implements IEqualityComparer(Of XYZ)
     End Function
 
     Public Function GetHashCode(ByVal p As XYZ) As Integer Implements IEqualityComparer(Of XYZ).GetHashCode
-        Return PointString(p).GetHashCode()
+        Return strXYZ(p, True, ",", True).GetHashCode()
     End Function
 
 End Class

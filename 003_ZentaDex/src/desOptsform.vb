@@ -73,7 +73,7 @@ Public Class desOptsForm
         ' Called once directly to select the active view's row and to disable the form on a
         ' perspective view. Both arguments are unused.
         setCurrentRowtoActiveView(Nothing, Nothing)
-        Dim afr As New dgAddFiltersNew(dgViews)
+        Dim afr As New dgAddFiltersNew(dgViews, Nothing, False)
 
     End Sub
 

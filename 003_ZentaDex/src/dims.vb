@@ -633,7 +633,7 @@ Public Class dims
                 Debug.Print(l.ProjectElevation.ToString)
                 For Each f As myMultiFace In facemultilist
                     Dim hFace As Line = faceUtils.getHorizontalFaceEdge(f)
-                    If nearlyequals(hFace.GetEndPoint(0).Z, l.ProjectElevation, tolerance:=0.00000001) Then GoTo skipLevel
+                    If nearlyequals(hFace.GetEndPoint(0).Z, l.ProjectElevation, accuracy:=0.00000001) Then GoTo skipLevel
                 Next
 
                 refArray.Append(l.GetPlaneReference())
@@ -1007,7 +1007,7 @@ skipLevel:
                 Dim int As XYZ = XYZMath.int3dLines(l1.GetEndPoint(0), v, l2.GetEndPoint(0), l1.Direction, True)
                 If int IsNot Nothing Then
                     Dim dist As Double = XYZMath.FindDistance(l1.GetEndPoint(0), int, True)
-                    If Not nearlyequals(dist, 0, tolerance:=0.00000001) Then
+                    If Not nearlyequals(dist, 0, accuracy:=0.00000001) Then
                         If dist < mindist Then
                             mindist = dist
                             rtnFace = f
@@ -1239,7 +1239,7 @@ skipLevel:
                         w.Document.Delete(nDim.Id)
 
                         If t.HasStarted = True Then t.Commit()
-                        If nearlyequals(dimval, wCoreThickness, tolerance:=0.0001) Then
+                        If nearlyequals(dimval, wCoreThickness, accuracy:=0.0001) Then
                             Exit For
                         Else
                             structrefslist.Clear()
@@ -1538,7 +1538,7 @@ skipLevel:
         Dim cutPlaneHeight As Double = myGetPlanCutPlane(vp, planviewplane:=PlanViewPlane.CutPlane)
 
         Dim skp As Plane = Nothing
-        Dim SketchPlane As SketchPlane = mySketchPlane(v, skp)
+        Dim SketchPlane As Double = mySketchPlane(v, skp)
         Dim mydist As Double = unitsProjtoNative(dimSettings.Seperation) * v.Scale
 
         Do

@@ -244,7 +244,7 @@ Public Class drawExcel
                 If xlSheet Is Nothing Then
                     xlSheet = createDratingView(XLSheetName, 1)
                 Else
-                    Dim elements As List(Of Element) = Utils.getAllElementsInView(xlSheet, Nothing)
+                    Dim elements As List(Of ElementId) = Utils.getAllElementsInView(xlSheet, Nothing)
                     Dim count As Integer = elements.Count
                     If count > 0 Then
                         ' Answering No stops all remaining pages; the transaction group is

@@ -667,7 +667,7 @@ finishScan:
             If MsgBoxResult.Yes = MsgBox("Import file And values?", MsgBoxStyle.YesNo) Then
                 ' The import runs inside a single transaction.
                 transStart("Update Type Marks")
-                ImportExportAnything.importMulti(, , , spstr, ImportExportAnything.typeMark)
+                ImportExportAnything.importMulti(False, , , spstr)
                 transStop(True, False, False)
             End If
         Else

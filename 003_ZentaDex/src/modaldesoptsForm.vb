@@ -78,11 +78,11 @@ Public Class desoptsRequestHandler
             ' view ids. Otherwise record 1 is the view table and record 2 holds the override
             ' settings.
             Dim tday As String() = desoptsRequest.Take().Split(Chr(13))
-            If tday.Item(0).Contains("Delete") Then
+            If tday(0).Contains("Delete") Then
                 Dim errs As String = ""
                 Dim failwaring As Boolean = False
                 ' Blank entries, such as one after a trailing "{", are skipped below.
-                Dim parts As String() = Utils.stringToSingleArray(tday.Item(1), "{")
+                Dim parts As String() = Utils.stringToSingleArray(tday(1), "{")
                 Utils.transStart("Delete Views", False)
                 For i = 0 To parts.GetUpperBound(0)
                     If Not String.IsNullOrWhiteSpace(parts(i)) Then
@@ -116,7 +116,7 @@ Public Class desoptsRequestHandler
             End If
 
             ' Header fields after "{": 1 currentView, 2 ignorePrimary, 3 hideMain, 4 removeOvers.
-            Dim parts0 As String() = tday.Item(0).Split("{"c)
+            Dim parts0 As String() = tday(0).Split("{"c)
             Dim overlist As List(Of OverrideGraphicSettings) = desOptsForm.simpleStringToOgs(Utils.stringToArray(tday(2), False, "}", "{", -1, -1))
             Dim views As String(,)
             ' In current-view mode, a one-row table is built in the same column layout as the

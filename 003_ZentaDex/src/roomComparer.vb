@@ -48,7 +48,7 @@ Public Class familySymbolComparer
         Dim str As String = ""
         ' Only the first two names in pl are used, and pl needs at least two entries.
         For ind As Integer = 0 To 1
-            str &= myPadAllNums(fs.getSetParValMulti(pl(ind)), 16) & "}"
+            str &= myPadAllNums(getSetParValMulti(fs, pl(ind)), 16) & "}"
         Next
         Return str & fs.Id.IntegerValue.ToString
     End Function

@@ -340,4 +340,26 @@ Public Class myRoomWallTagPoint
     Public Property Curve As Curve
     Public Property Segment As BoundarySegment
 
+    ''' <summary>
+    ''' A tag point on one room boundary segment: the point of the segment's curve nearest the room's
+    ''' middle, at the room's mid height. isElev is kept for the caller's later choice of view.
+    ''' </summary>
+    Public Sub New(ble As Element, bs As BoundarySegment, link As RevitLinkInstance, isElev As Boolean, rpz As Double, rmMid As XYZ, rm As Architecture.Room, tr As Transform)
+        Element = ble
+        Segment = bs
+        Room = rm
+        RevitLinkInstance = link
+        Wall = TryCast(ble, Wall)
+        FaceWall = TryCast(ble, FaceWall)
+        Transform = If(tr, If(link Is Nothing, Transform.Identity, link.GetTotalTransform))
+        isValid = ble IsNot Nothing AndAlso bs IsNot Nothing
+        If Not isValid Then Exit Sub
+        Reference = New Reference(ble)
+        ElementBoundingBox = ble.BoundingBox(Nothing)
+        Curve = bs.GetCurve
+        Dim pr As IntersectionResult = Curve.Project(rmMid)
+        OutOfRange = pr Is Nothing
+        If Not OutOfRange Then Location = New XYZ(pr.XYZPoint.X, pr.XYZPoint.Y, rpz)
+    End Sub
+
 End Class

@@ -163,6 +163,15 @@ Namespace Autodesk.Revit.DB
             End Set
         End Property
 
+        Public Property HasLeader As Boolean
+            Get
+                Return GetProp(Of Boolean)("leader", False)
+            End Get
+            Set(value As Boolean)
+                SetProp("leader", value)
+            End Set
+        End Property
+
         Public Property LeaderEndCondition As LeaderEndCondition
             Get
                 Return CType(GetProp(Of Integer)("leaderendcondition", 0), LeaderEndCondition)

@@ -182,6 +182,17 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' The element's parameters of one built-in id, or Nothing when it has none.
+        Public ReadOnly Property Parameters(builtInParameterValue As Integer) As ParameterSet
+            Get
+                Dim p = Parameter(builtInParameterValue)
+                If p Is Nothing Then Return Nothing
+                Dim s As New ParameterSet()
+                s.Insert(p)
+                Return s
+            End Get
+        End Property
+
         Public ReadOnly Property ParametersMap As ParameterMap
             Get
                 Dim m As New ParameterMap()

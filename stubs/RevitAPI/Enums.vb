@@ -411,6 +411,7 @@ Namespace Autodesk.Revit.DB
 
     Public Enum FailureSeverity
         Warning
+        [Error]
     End Enum
 
     Public Enum FailureProcessingResult

@@ -955,6 +955,10 @@ Namespace Autodesk.Revit.DB
         Public Function Divide(value As Double) As UV
             Return New UV(U / value, V / value)
         End Function
+
+        Public Function Subtract(uv As UV) As UV
+            Return New UV(U - uv.U, V - uv.V)
+        End Function
     End Class
 
     Partial Public Class BoundingBoxUV

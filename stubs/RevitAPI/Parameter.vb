@@ -202,6 +202,10 @@ Namespace Autodesk.Revit.DB
             Return True
         End Function
 
+        Public Function ForwardIterator() As ParameterSetIterator
+            Return New ParameterSetIterator(items)
+        End Function
+
         Public Function Contains(p As Parameter) As Boolean
             Return items.Contains(p)
         End Function

@@ -1,7 +1,6 @@
 ' Plain stand-in for the host API's Autodesk.Revit.UI, UI.Events and Exceptions namespaces, written from the plug-in's
 ' calls: the declarations of the ribbon, view, external event and event-argument classes, the interfaces that the
-' plug-in implements, the exceptions that it catches, and the add-in manifest classes (Autodesk.RevitAddIns) that it
-' reads. Members go into the area files.
+' plug-in implements and the exceptions that it catches. Members go into the area files.
 
 Namespace Autodesk.Revit.UI
 
@@ -119,27 +118,6 @@ Namespace Autodesk.Revit.Exceptions
         Public Sub New(message As String)
             MyBase.New(message)
         End Sub
-    End Class
-
-End Namespace
-
-Namespace Autodesk.RevitAddIns
-
-    Partial Public NotInheritable Class AddInManifestUtility
-        Private Sub New()
-        End Sub
-    End Class
-
-    Partial Public Class RevitAddInManifest
-    End Class
-
-    Partial Public Class RevitAddInApplication
-    End Class
-
-    Partial Public Class RevitAddInDBApplication
-    End Class
-
-    Partial Public Class RevitAddInCommand
     End Class
 
 End Namespace

@@ -481,6 +481,10 @@ Namespace Autodesk.Revit.DB
             End Select
         End Sub
 
+        ' Showing the work plane only draws it: nothing to do here.
+        Public Sub ShowActiveWorkPlane()
+        End Sub
+
         Public Sub EnableRevealHiddenMode()
             SetProp("temp.reveal", True)
         End Sub
