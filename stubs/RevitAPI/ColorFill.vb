@@ -15,7 +15,7 @@ Namespace Autodesk.Revit.DB
             End Set
         End Property
 
-        Public ReadOnly Property CategoryId As ElementId
+        Public Shadows ReadOnly Property CategoryId As ElementId
             Get
                 Return GetProp(Of ElementId)("category", ElementId.InvalidElementId)
             End Get

@@ -302,11 +302,6 @@ Namespace Autodesk.Revit.DB
             SetProp("active", True)
         End Sub
 
-        ' Previews are rendered images: none here.
-        Public Function GetPreviewImage(size As Drawing.Size) As Drawing.Bitmap
-            Return Nothing
-        End Function
-
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
                 Case BuiltInParameter.ELEM_FAMILY_PARAM

@@ -20,18 +20,6 @@ Namespace Autodesk.Revit.DB
             Return linked
         End Function
 
-        ' Rotation about Z by the location's rotation, then the move to its point.
-        Public Function GetTransform() As Transform
-            Dim lp = TryCast(LocationValue, LocationPoint)
-            If lp Is Nothing Then Return Transform.Identity
-            Dim t = Transform.CreateRotation(XYZ.BasisZ, lp.Rotation)
-            t.Origin = lp.Point
-            Return t
-        End Function
-
-        Public Function GetTotalTransform() As Transform
-            Return GetTransform()
-        End Function
     End Class
 
     Partial Public Class DisplacementElement
@@ -57,25 +45,14 @@ End Namespace
 Namespace Autodesk.Revit.DB.Architecture
 
     Partial Public Class TopographySurface
-        Private Property PointList As List(Of XYZ)
-            Get
-                Return GetProp(Of String)("points", "").Split({";"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s)
-                                                                                                                        Dim n = ModelFile.Nums(s)
-                                                                                                                        Return New XYZ(n(0), n(1), n(2))
-                                                                                                                    End Function).ToList()
-            End Get
-            Set(value As List(Of XYZ))
-                SetProp("points", String.Join(";", value.Select(Function(p) ModelFile.Num(p.X) & " " & ModelFile.Num(p.Y) & " " & ModelFile.Num(p.Z))))
-            End Set
-        End Property
 
         Public Function GetPoints() As IList(Of XYZ)
-            Return PointList
+            Return If(PointList, New List(Of XYZ))
         End Function
 
         ' The points on the outline of the surface in plan (their convex hull), counter-clockwise.
         Public Function GetBoundaryPoints() As IList(Of XYZ)
-            Dim pts = PointList.OrderBy(Function(p) p.X).ThenBy(Function(p) p.Y).ToList()
+            Dim pts = If(PointList, New List(Of XYZ)).OrderBy(Function(p) p.X).ThenBy(Function(p) p.Y).ToList()
             If pts.Count < 3 Then Return pts
             Dim cross = Function(o As XYZ, a As XYZ, b As XYZ) (a.X - o.X) * (b.Y - o.Y) - (a.Y - o.Y) * (b.X - o.X)
             Dim hull As New List(Of XYZ)
@@ -100,7 +77,7 @@ Namespace Autodesk.Revit.DB.Architecture
 
         ' Points at the plan position of an existing point are left out.
         Public Sub AddPoints(points As IList(Of XYZ))
-            Dim list = PointList
+            Dim list = If(PointList, New List(Of XYZ))
             For Each p In points
                 If Not list.Any(Function(q) Math.Abs(q.X - p.X) < XYZ.Tolerance AndAlso Math.Abs(q.Y - p.Y) < XYZ.Tolerance) Then list.Add(p)
             Next
@@ -108,7 +85,7 @@ Namespace Autodesk.Revit.DB.Architecture
         End Sub
 
         Public Sub ChangePointElevation(point As XYZ, elevation As Double)
-            Dim list = PointList
+            Dim list = If(PointList, New List(Of XYZ))
             Dim i = list.FindIndex(Function(q) q.IsAlmostEqualTo(point, 0.000001))
             If i < 0 Then Throw New ArgumentException("The point is not a point of the surface.")
             list(i) = New XYZ(point.X, point.Y, elevation)
