@@ -49,8 +49,16 @@ Namespace Autodesk.Revit.UI
             End Get
         End Property
 
+        ' The opened document becomes the active one and its active view is activated, between ViewActivating and
+        ' ViewActivated.
         Public Function OpenAndActivateDocument(fileName As String) As UIDocument
-            Return New UIDocument(Me, Application.OpenDocumentFile(fileName))
+            Dim d As New UIDocument(Me, Application.OpenDocumentFile(fileName))
+            Dim v = d.Document.ActiveView
+            If v IsNot Nothing Then
+                Application.Raise("ViewActivating", Me, New Events.ViewActivatingEventArgs(v))
+                Application.Raise("ViewActivated", Me, New Events.ViewActivatedEventArgs())
+            End If
+            Return d
         End Function
     End Class
 

@@ -1,30 +1,29 @@
 ' Plain stand-in for the CAD host program itself: the short example that does the host's part and no more, over the
 ' stand-in host API (stubs/RevitAPI).
-'   mono RevitHost.exe <model file> [command class ...]
-' It opens the model file, reads the .addin manifests in its own folder (as the host reads its add-ins folder), loads
-' each Application entry's assembly (its path relative to the manifest), calls OnStartup, lists the ribbon that the
-' add-ins made and, where an OnStartup stops, what stopped it. Then it creates each named command class (its full
-' name, as a ribbon button names it) as the host does when the button is pressed, calls Execute over the opened
-' model, prints the Result and message, and saves the model file. OnShutdown is called at the end.
+'   mono RevitHost.exe [-answer] <model file> [command class ...]
+' It reads the .addin manifests in its own folder (as the host reads its add-ins folder), loads each Application
+' entry's assembly (its path relative to the manifest), calls OnStartup, lists the ribbon that the add-ins made and,
+' where an OnStartup stops, what stopped it. Then it opens the model file and activates its view, as the host does
+' when the user opens it, creates each named command class (its full name, as a ribbon button names it) as the host
+' does when the button is pressed, calls Execute over the opened model, prints the Result and message, and saves the
+' model file. OnShutdown is called at the end.
+' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
+' each message box is printed and answered with its default button, as Enter would; forms stay for the user.
 Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
 
     <STAThread>
     Function Main(args As String()) As Integer
+        If args.FirstOrDefault() = "-answer" Then
+            AnswerMessageBoxes()
+            args = args.Skip(1).ToArray()
+        End If
         If args.Length = 0 Then
-            Console.Error.WriteLine("usage: mono RevitHost.exe <model file> [command class ...]")
+            Console.Error.WriteLine("usage: mono RevitHost.exe [-answer] <model file> [command class ...]")
             Return 2
         End If
         Dim app As New Application()
-        Dim doc As Document
-        Try
-            doc = app.OpenDocumentFile(args(0))
-        Catch ex As Exception
-            Console.Error.WriteLine("Cannot open " & args(0) & ": " & ex.Message)
-            Return 1
-        End Try
-        Console.WriteLine("Opened " & doc.PathName)
         Dim uiapp As New UIApplication(app)
         Dim uicapp As New UIControlledApplication(app)
 
@@ -44,8 +43,7 @@ Module RevitHost
                 Try
                     Console.WriteLine(className & ".OnStartup: " & xapp.OnStartup(uicapp).ToString())
                 Catch ex As Exception
-                    Console.WriteLine(className & ".OnStartup stopped: " & ex.GetType().FullName & ": " & ex.Message)
-                    Console.WriteLine("  " & ex.StackTrace.Split(ControlChars.Lf)(0).Trim())
+                    Stopped(className & ".OnStartup", ex)
                 End Try
             Next
         Next
@@ -61,6 +59,16 @@ Module RevitHost
             Next
         Next
 
+        ' Then the model is opened as the user opens it: the add-ins' DocumentOpening and ViewActivating handlers run.
+        Dim doc As Document
+        Try
+            doc = uiapp.OpenAndActivateDocument(args(0)).Document
+        Catch ex As Exception
+            Stopped("Opening " & args(0), ex)
+            Return 1
+        End Try
+        Console.WriteLine("Opened " & doc.PathName)
+
         For Each className In args.Skip(1)
             Run(className, uiapp)
         Next
@@ -73,11 +81,35 @@ Module RevitHost
             Try
                 Console.WriteLine(xapp.GetType().FullName & ".OnShutdown: " & xapp.OnShutdown(uicapp).ToString())
             Catch ex As Exception
-                Console.WriteLine(xapp.GetType().FullName & ".OnShutdown stopped: " & ex.GetType().FullName & ": " & ex.Message)
+                Stopped(xapp.GetType().FullName & ".OnShutdown", ex)
             End Try
         Next
         Return 0
     End Function
+
+    ' A timer of this thread, which ticks while a modal message box waits: Mono's message box is the form that holds
+    ' its text in msgbox_text.
+    Private Sub AnswerMessageBoxes()
+        Dim timer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick,
+            Sub()
+                For Each box In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
+                    Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                    If text Is Nothing OrElse Not box.Visible OrElse box.AcceptButton Is Nothing Then Continue For
+                    Console.WriteLine("[" & box.Text & "] " & CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " -> " &
+                                      DirectCast(box.AcceptButton, Windows.Forms.Control).Text)
+                    box.AcceptButton.PerformClick()
+                Next
+            End Sub
+        timer.Start()
+    End Sub
+
+    ' What stopped and where: the innermost frame outside the framework.
+    Private Sub Stopped(what As String, ex As Exception)
+        Console.WriteLine(what & " stopped: " & ex.GetType().FullName & ": " & ex.Message)
+        Console.WriteLine("  " & If(ex.StackTrace, "").Split(ControlChars.Lf).Select(Function(l) l.Trim()).
+                          FirstOrDefault(Function(l) Not l.StartsWith("at System.") AndAlso Not l.StartsWith("at (wrapper")))
+    End Sub
 
     Private Sub ListItem(item As RibbonItem, indent As String)
         Dim button = TryCast(item, PushButton)
@@ -111,8 +143,7 @@ Module RevitHost
             Dim result = command.Execute(New ExternalCommandData(uiapp), message, New ElementSet())
             Console.WriteLine(t.FullName & ": " & result.ToString() & If(message = "", "", " - " & message))
         Catch ex As Exception
-            Console.WriteLine(t.FullName & " stopped: " & ex.GetType().FullName & ": " & ex.Message)
-            Console.WriteLine("  " & ex.StackTrace.Split(ControlChars.Lf)(0).Trim())
+            Stopped(t.FullName, ex)
         End Try
     End Sub
 

@@ -8,16 +8,21 @@ Public Class RevitHostTests
     Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "revithost-" & Guid.NewGuid.ToString("N"))).FullName
 
     ''' <summary>
-    ''' A fresh install: RevitHost.exe, the plug-in, its manifest and dependencies in a folder of their own, with the
-    ''' request file that the registration dialog leaves in its data folder and no licence, so that the plug-in starts
-    ''' unlicensed (authlevel -2) instead of showing the dialog. Returns what RevitHost printed.
+    ''' A fresh install: RevitHost.exe, the plug-in, its manifest, data folder and dependencies in a folder of their own,
+    ''' with the request file that the registration dialog leaves in the data folder and no licence, so that the plug-in
+    ''' starts unlicensed (authlevel -2) instead of showing the dialog. Its message boxes are answered as Enter would
+    ''' (-answer). Returns what RevitHost printed.
     ''' </summary>
     Private Function runHost(model As String, ParamArray commands() As String) As String
         For Each f In Directory.GetFiles(bin).Where(Function(x) {".dll", ".exe", ".config", ".addin"}.Contains(Path.GetExtension(x)))
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
         Next
-        File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "data")).FullName, "request.xml"), "<license />")
-        Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "RevitHost.exe"), model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
+        Dim data = Directory.CreateDirectory(Path.Combine(dir, "data")).FullName
+        For Each f In Directory.GetFiles(Path.Combine(bin, "data"))
+            File.Copy(f, Path.Combine(data, Path.GetFileName(f)))
+        Next
+        File.WriteAllText(Path.Combine(data, "request.xml"), "<license />")
+        Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "RevitHost.exe"), "-answer", model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(start)
