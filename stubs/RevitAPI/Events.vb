@@ -3,8 +3,8 @@
 ' UIControlledApplication can be removed through UIApplication. The stand-in raises the events that have a
 ' plain moment: DocumentOpening (Application.OpenDocumentFile; a cancelled opening throws
 ' OperationCanceledException), DocumentClosing (Document.Close), ViewActivating/ViewActivated (setting
-' UIDocument.ActiveView to another view) and FailuresProcessing (a committed transaction with posted
-' failures). The synchronizing events are raised by the stand-in's synchronize with central
+' UIDocument.ActiveView to another view, and UIApplication.OpenAndActivateDocument) and FailuresProcessing (a
+' committed transaction with posted failures). The synchronizing events are raised by the stand-in's synchronize with central
 ' (Application.Raise); Idling and DialogBoxShowing have no moment here and are never raised.
 ' Document events are sent by the Application, view events by a UIApplication, as the handlers cast them.
 Namespace Autodesk.Revit.ApplicationServices
