@@ -9,7 +9,7 @@
 ' model file. OnShutdown is called at the end.
 ' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
 ' each message box is printed and answered with its default button, as Enter would; forms stay for the user.
-Module RevitHost
+Public Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
 
@@ -26,7 +26,39 @@ Module RevitHost
         Dim app As New Application()
         Dim uiapp As New UIApplication(app)
         Dim uicapp As New UIControlledApplication(app)
+        Dim started = StartAddIns(app, uicapp)
 
+        ' Then the model is opened as the user opens it: the add-ins' DocumentOpening and ViewActivating handlers run.
+        Dim doc As Document
+        Try
+            doc = uiapp.OpenAndActivateDocument(args(0)).Document
+        Catch ex As Exception
+            Stopped("Opening " & args(0), ex)
+            Return 1
+        End Try
+        Console.WriteLine("Opened " & doc.PathName)
+
+        For Each className In args.Skip(1)
+            Run(className, uiapp)
+        Next
+        If args.Length > 1 Then
+            doc.Save()
+            Console.WriteLine("Saved " & doc.PathName)
+        End If
+
+        For Each xapp In started
+            Try
+                Console.WriteLine(xapp.GetType().FullName & ".OnShutdown: " & xapp.OnShutdown(uicapp).ToString())
+            Catch ex As Exception
+                Stopped(xapp.GetType().FullName & ".OnShutdown", ex)
+            End Try
+        Next
+        Return 0
+    End Function
+
+    ' The add-ins of the .addin manifests beside RevitHost.exe: each Application entry's assembly is loaded, its
+    ' OnStartup called, and the ribbon that they made listed.
+    Public Function StartAddIns(app As Application, uicapp As UIControlledApplication) As List(Of IExternalApplication)
         Dim started As New List(Of IExternalApplication)
         For Each manifest In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.addin")
             For Each entry In XDocument.Load(manifest).Root.Elements("AddIn").Where(Function(a) CStr(a.Attribute("Type")) = "Application")
@@ -58,38 +90,12 @@ Module RevitHost
                 Next
             Next
         Next
-
-        ' Then the model is opened as the user opens it: the add-ins' DocumentOpening and ViewActivating handlers run.
-        Dim doc As Document
-        Try
-            doc = uiapp.OpenAndActivateDocument(args(0)).Document
-        Catch ex As Exception
-            Stopped("Opening " & args(0), ex)
-            Return 1
-        End Try
-        Console.WriteLine("Opened " & doc.PathName)
-
-        For Each className In args.Skip(1)
-            Run(className, uiapp)
-        Next
-        If args.Length > 1 Then
-            doc.Save()
-            Console.WriteLine("Saved " & doc.PathName)
-        End If
-
-        For Each xapp In started
-            Try
-                Console.WriteLine(xapp.GetType().FullName & ".OnShutdown: " & xapp.OnShutdown(uicapp).ToString())
-            Catch ex As Exception
-                Stopped(xapp.GetType().FullName & ".OnShutdown", ex)
-            End Try
-        Next
-        Return 0
+        Return started
     End Function
 
     ' A timer of this thread, which ticks while a modal message box waits: Mono's message box is the form that holds
     ' its text in msgbox_text.
-    Private Sub AnswerMessageBoxes()
+    Public Sub AnswerMessageBoxes()
         Dim timer As New Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick,
             Sub()
@@ -124,7 +130,7 @@ Module RevitHost
     End Sub
 
     ' What pressing a button does: the command class of that name in the add-ins' assemblies, made new and executed.
-    Private Sub Run(className As String, uiapp As UIApplication)
+    Public Sub Run(className As String, uiapp As UIApplication)
         Dim t As Type = Nothing
         For Each a In AddIns
             t = a.Key.GetType(className, False, True)

@@ -1,0 +1,108 @@
+Imports System.Collections.Concurrent
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Autodesk.Revit.ApplicationServices
+Imports Autodesk.Revit.UI
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' One host session for the tests of the plug-in's commands, made as RevitHost makes it: the plug-in started once
+''' through its manifest (unlicensed, with the request file that its registration dialog leaves), its message boxes
+''' answered as Enter would. Everything runs on one thread of its own, as the host's user interface does: a test opens a
+''' model, says how a user fills the forms that a command shows, and runs the command as its button would.
+''' </summary>
+Public Class PluginSession
+    Private Shared ReadOnly work As New BlockingCollection(Of Action)
+    Private Shared app As Application
+    Private Shared uiapp As UIApplication
+    Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of Type, Action(Of Form)))
+    Private Shared ReadOnly driven As New HashSet(Of Form)
+
+    Shared Sub New()
+        Dim bin = Path.GetDirectoryName(GetType(PluginSession).Assembly.Location)
+        File.WriteAllText(Path.Combine(bin, "data", "request.xml"), "<license />")
+        Dim ui As New Thread(Sub()
+                                 For Each a In work.GetConsumingEnumerable()
+                                     a()
+                                 Next
+                             End Sub) With {.IsBackground = True}
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        OnUi(Sub()
+                 app = New Application()
+                 uiapp = New UIApplication(app)
+                 RevitHost.RevitHost.StartAddIns(app, New UIControlledApplication(app))
+                 RevitHost.RevitHost.AnswerMessageBoxes()
+                 Dim timer As New Timer With {.Interval = 200}
+                 AddHandler timer.Tick, AddressOf driveForms
+                 timer.Start()
+             End Sub)
+    End Sub
+
+    Private Shared Sub OnUi(a As Action)
+        Dim failure As Exception = Nothing
+        Using done As New ManualResetEventSlim()
+            work.Add(Sub()
+                         Try
+                             a()
+                         Catch ex As Exception
+                             failure = ex
+                         End Try
+                         done.Set()
+                     End Sub)
+            If Not done.Wait(300000) Then Throw New TimeoutException("the host's thread did not finish (a form left open?)")
+        End Using
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ' Each showing of a form that a driver waits for is handed to the first such driver, as a user fills it and presses
+    ' its button.
+    Private Shared Sub driveForms(sender As Object, e As EventArgs)
+        driven.RemoveWhere(Function(f) Not f.Visible)
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse driven.Contains(f) Then Continue For
+            Dim d = drivers.FirstOrDefault(Function(x) x.Key.IsInstanceOfType(f))
+            If d.Value Is Nothing Then Continue For
+            drivers.Remove(d)
+            driven.Add(f)
+            d.Value(f)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Opens a copy of a model file (the sample model when no text is given) as the user opens it.
+    ''' </summary>
+    Public Shared Function Open(Optional modelText As String = Nothing) As Document
+        Dim file = Path.Combine(Path.GetTempPath(), "zentadex-" & Guid.NewGuid().ToString("N") & ".model")
+        IO.File.WriteAllText(file, If(modelText, IO.File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(PluginSession).Assembly.Location), "sample.model"))))
+        Dim doc As Document = Nothing
+        OnUi(Sub() doc = uiapp.OpenAndActivateDocument(file).Document)
+        Return doc
+    End Function
+
+    ''' <summary>
+    ''' The next form of type T that shows is handed to fill (once), on the host's thread.
+    ''' </summary>
+    Public Shared Sub WhenShown(Of T As Form)(fill As Action(Of T))
+        OnUi(Sub() drivers.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) fill(DirectCast(f, T)))))
+    End Sub
+
+    ''' <summary>
+    ''' Runs a command class as its ribbon button does and returns the line that RevitHost prints for it.
+    ''' </summary>
+    Public Shared Function Run(className As String) As String
+        Dim output As New StringWriter()
+        OnUi(Sub()
+                 Dim console = System.Console.Out
+                 System.Console.SetOut(output)
+                 Try
+                     RevitHost.RevitHost.Run(className, uiapp)
+                 Finally
+                     System.Console.SetOut(console)
+                     drivers.Clear()
+                 End Try
+             End Sub)
+        Return output.ToString()
+    End Function
+End Class
