@@ -1,9 +1,3 @@
-Imports System.Collections.Concurrent
-Imports System.Threading
-Imports System.Windows.Forms
-Imports Autodesk.Revit.ApplicationServices
-Imports Autodesk.Revit.UI
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -14,7 +8,7 @@ Imports Autodesk.Revit.UI
 ''' </summary>
 Public Class PluginSession
     Private Shared ReadOnly work As New BlockingCollection(Of Action)
-    Private Shared app As Application
+    Private Shared app As Autodesk.Revit.ApplicationServices.Application
     Private Shared uiapp As UIApplication
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of Type, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
@@ -30,11 +24,11 @@ Public Class PluginSession
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
         OnUi(Sub()
-                 app = New Application()
+                 app = New Autodesk.Revit.ApplicationServices.Application()
                  uiapp = New UIApplication(app)
                  RevitHost.RevitHost.StartAddIns(app, New UIControlledApplication(app))
                  RevitHost.RevitHost.AnswerMessageBoxes()
-                 Dim timer As New Timer With {.Interval = 200}
+                 Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
                  AddHandler timer.Tick, AddressOf driveForms
                  timer.Start()
              End Sub)
@@ -66,7 +60,7 @@ Public Class PluginSession
             If d.Value Is Nothing Then Continue For
             drivers.Remove(d)
             driven.Add(f)
-            d.Value(f)
+            d.Value.Invoke(f)
         Next
     End Sub
 
