@@ -354,7 +354,7 @@ Namespace Autodesk.Revit.DB
         ' A new array (of the host's Reference array class) with a reference to each measured element.
         Public ReadOnly Property References As ReferenceArray
             Get
-                Dim a As Object = New ReferenceArray()
+                Dim a As New ReferenceArray()
                 For Each rid In GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId))
                     a.Append(New Reference(rid))
                 Next
@@ -426,7 +426,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class FilledRegion
         Public Shared Function Create(document As Document, typeId As ElementId, viewId As ElementId, boundaries As IList(Of CurveLoop)) As FilledRegion
             Dim fr = document.AddElement(New FilledRegion() With {.CategoryId = New ElementId(BuiltInCategory.OST_FilledRegion), .TypeId = typeId, .OwnerViewIdValue = viewId})
-            fr.SetProp("boundary", Loops.Format(boundaries.Select(Function(l) CType(Loops.ItemsOf(Of Curve)(l), IEnumerable(Of Curve)))))
+            fr.SetProp("boundary", Loops.Format(boundaries))
             Return fr
         End Function
     End Class
@@ -464,7 +464,7 @@ Namespace Autodesk.Revit.Creation
         Public Function NewDimension(view As DB.View, line As DB.Line, references As DB.ReferenceArray, dimensionType As DB.DimensionType) As DB.Dimension
             Dim d = Doc.AddElement(New DB.Dimension() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Dimensions), .OwnerViewIdValue = view.Id,
                                    .LocationValue = New DB.LocationCurve(line), .TypeId = If(dimensionType Is Nothing, DB.ElementId.InvalidElementId, dimensionType.Id)})
-            d.SetProp("refs", DB.Loops.ItemsOf(Of DB.Reference)(references).Select(Function(r) r.ElementId).ToList())
+            d.SetProp("refs", references.Select(Function(r) r.ElementId).ToList())
             Return d
         End Function
     End Class

@@ -180,4 +180,24 @@ Namespace Autodesk.Revit.DB
         WALL_TOP_IS_ATTACHED = -1100090
     End Enum
 
+    ' The names of the built-in parameters that the plug-in also looks up by name (the names its code uses for them);
+    ' the others are named as their member above.
+    Friend Module BuiltInNames
+        Private ReadOnly Names As New Dictionary(Of BuiltInParameter, String) From {
+            {BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, "Comments"}, {BuiltInParameter.ALL_MODEL_MARK, "Mark"},
+            {BuiltInParameter.ALL_MODEL_TYPE_MARK, "Type Mark"}, {BuiltInParameter.ROOM_NUMBER, "Number"},
+            {BuiltInParameter.ROOM_NAME, "Name"}, {BuiltInParameter.SHEET_NUMBER, "Sheet Number"},
+            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEW_NAME, "View Name"},
+            {BuiltInParameter.VIEW_PHASE, "Phase"}, {BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, "Far Clip Offset"},
+            {BuiltInParameter.VIEWPORT_DETAIL_NUMBER, "Detail Number"}, {BuiltInParameter.PLAN_VIEW_LEVEL, "Associated Level"},
+            {BuiltInParameter.TEXT_SIZE, "Text Size"}, {BuiltInParameter.TEXT_FONT, "Text Font"},
+            {BuiltInParameter.TEXT_STYLE_BOLD, "Bold"}, {BuiltInParameter.TEXT_STYLE_ITALIC, "Italic"},
+            {BuiltInParameter.TEXT_STYLE_UNDERLINE, "Underline"}, {BuiltInParameter.TEXT_WIDTH_SCALE, "Width Factor"}}
+
+        Friend Function DisplayName(bip As BuiltInParameter) As String
+            Dim n As String = Nothing
+            Return If(Names.TryGetValue(bip, n), n, bip.ToString())
+        End Function
+    End Module
+
 End Namespace

@@ -2,22 +2,21 @@
 ' written from the plug-in's calls. A category keeps its material, line color, line weights and line patterns in its
 ' bag (saved on the model file's Category lines): "material" (id), "color" (0xRRGGBB), "weight.Projection"/"weight.Cut",
 ' "pattern.Projection"/"pattern.Cut" (ids); "type" (CategoryType), "cuttable" (Boolean) override what the category's
-' name implies. Whether a category is shown in a view is kept in the view's bag: "hiddencats" lists the hidden ones.
+' name implies. Whether a category is shown in a view is the view's (View.SetCategoryHidden).
 ' A category's graphics styles are GraphicsStyle elements (bag "cat" and "styletype"), made with its subcategories or
 ' when first asked for.
 Namespace Autodesk.Revit.DB
 
-    ' Colors are kept as 0xRRGGBB numbers; a Color is made and read through its constructor and Red/Green/Blue.
+    ' Colors are kept as 0xRRGGBB numbers.
     Friend Module ColorValues
         Friend Function ColorOfBag(v As Object) As Color
             Dim n = If(TypeOf v Is Integer, CInt(v), 0)
-            Return DirectCast(Activator.CreateInstance(GetType(Color), CByte((n >> 16) And 255), CByte((n >> 8) And 255), CByte(n And 255)), Color)
+            Return New Color(CByte((n >> 16) And 255), CByte((n >> 8) And 255), CByte(n And 255))
         End Function
 
         Friend Function BagOfColor(c As Color) As Object
             If c Is Nothing Then Return Nothing
-            Dim o As Object = c
-            Return (CInt(o.Red) << 16) Or (CInt(o.Green) << 8) Or CInt(o.Blue)
+            Return (CInt(c.Red) << 16) Or (CInt(c.Green) << 8) Or CInt(c.Blue)
         End Function
     End Module
 
@@ -89,14 +88,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property Visible(view As View) As Boolean
             Get
-                Dim hidden = TryCast(view.GetProp("hiddencats"), IEnumerable(Of ElementId))
-                Return hidden Is Nothing OrElse Not hidden.Contains(Id)
+                Return Not view.CategoryHidden(Id)
             End Get
             Set(value As Boolean)
-                Dim l As New List(Of ElementId)(If(TryCast(view.GetProp("hiddencats"), IEnumerable(Of ElementId)), New ElementId() {}))
-                l.Remove(Id)
-                If Not value Then l.Add(Id)
-                view.SetProp("hiddencats", If(l.Count = 0, Nothing, l))
+                view.SetCategoryHidden(Id, Not value)
             End Set
         End Property
 

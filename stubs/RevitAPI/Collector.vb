@@ -1,6 +1,6 @@
 ' Plain stand-in for the host API's FilteredElementCollector and the core element filters, written from
 ' the plug-in's calls. A collector filters the document's elements for real, each time it is enumerated.
-' A collector over a view holds the elements that the view shows (View.Shows); over ids, those elements.
+' A collector over a view holds the elements that the view displays (View.Displays); over ids, those elements.
 ' A new filter class inherits ElementFilter and overrides Passes.
 Namespace Autodesk.Revit.DB
 
@@ -20,7 +20,7 @@ Namespace Autodesk.Revit.DB
             source = Function()
                          Dim v = TryCast(doc.GetElement(viewId), View)
                          If v Is Nothing Then Throw New ArgumentException("The id is not a view of this document.")
-                         Return doc.Elements.Where(AddressOf v.Shows)
+                         Return doc.Elements.Where(AddressOf v.Displays)
                      End Function
         End Sub
 

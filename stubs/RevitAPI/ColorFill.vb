@@ -89,7 +89,7 @@ Namespace Autodesk.Revit.DB
 
         Public Function Duplicate(name As String) As ElementId
             If Not IsValidSchemeName(name) Then Throw New ArgumentException("The scheme name is not valid: " & name)
-            Dim c = ViewUtil.Clone(Me)
+            Dim c = CopyOf(Me, Doc)
             c.ElementName = name
             Return c.Id
         End Function
@@ -117,13 +117,10 @@ Namespace Autodesk.Revit.DB
         End Function
 
         ' The number format of the scheme's values: the one set on it (bag "format": its unit, or none while it
-        ' follows the project), made with the format options' own members.
+        ' follows the project).
         Public Function GetFormatOptions() As FormatOptions
-            Dim f As Object = Activator.CreateInstance(GetType(FormatOptions), True)
             Dim unit = GetProp(Of String)("format", Nothing)
-            f.UseDefault = unit Is Nothing
-            If unit IsNot Nothing Then f.SetUnitTypeId(New ForgeTypeId(unit))
-            Return DirectCast(f, FormatOptions)
+            Return If(unit Is Nothing, New FormatOptions(), New FormatOptions(New ForgeTypeId(unit)))
         End Function
 
         Public Function GetParameterFormatOptions(parameterId As ElementId) As FormatOptions
@@ -131,8 +128,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Sub SetFormatOptions(formatOptions As FormatOptions)
-            Dim f As Object = formatOptions
-            SetProp("format", If(CBool(f.UseDefault), Nothing, DirectCast(f.GetUnitTypeId(), ForgeTypeId).TypeId))
+            SetProp("format", If(formatOptions.UseDefault, Nothing, formatOptions.GetUnitTypeId().TypeId))
         End Sub
     End Class
 

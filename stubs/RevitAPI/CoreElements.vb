@@ -6,13 +6,13 @@ Namespace Autodesk.Revit.DB
         Friend Sub New()
         End Sub
 
-        ' What a collector over this view holds: the elements it owns, and the model elements (not types,
-        ' not views, with a category) that are not hidden in it (bag "hidden": list of ids).
-        Friend Overridable Function Shows(e As Element) As Boolean
+        ' The elements that belong in this view: those it owns, and the model elements (not types, not views, with a
+        ' category) that are not hidden in it (bag "hidden": list of ids). What it displays (View.Displays, what a
+        ' collector over it holds) leaves out more.
+        Friend Function Shows(e As Element) As Boolean
             If e.OwnerViewIdValue <> ElementId.InvalidElementId Then Return e.OwnerViewIdValue = Id
             If TypeOf e Is ElementType OrElse TypeOf e Is View OrElse e.CategoryId = ElementId.InvalidElementId Then Return False
-            Dim hidden = TryCast(GetProp("hidden"), IEnumerable(Of ElementId))
-            Return hidden Is Nothing OrElse Not hidden.Contains(e.Id)
+            Return Not e.IsHidden(Me)
         End Function
     End Class
 

@@ -8,8 +8,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class CurveElement
         Public Property GeometryCurve As Curve
             Get
-                Dim lc = TryCast(LocationValue, LocationCurve)
-                Return If(lc Is Nothing, Nothing, lc.Curve)
+                Return ReferencedCurve()
             End Get
             Set(value As Curve)
                 LocationValue = New LocationCurve(value)

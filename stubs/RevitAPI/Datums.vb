@@ -15,14 +15,14 @@ Namespace Autodesk.Revit.DB
         ' The view's own curve where the datum has one there and it is asked for, else the model curve.
         Public Function GetCurvesInView(extentType As DatumExtentType, view As View) As IList(Of Curve)
             Dim own = GetProp(Of String)(Key("viewcurve", view), Nothing)
-            If extentType = DatumExtentType.ViewSpecific AndAlso own IsNot Nothing Then Return New List(Of Curve) From {Loops.CurveOf(own)}
+            If extentType = DatumExtentType.ViewSpecific AndAlso own IsNot Nothing Then Return New List(Of Curve) From {ModelFile.ParseCurve(own)}
             Dim lc = TryCast(LocationValue, LocationCurve)
             Return If(lc Is Nothing, New List(Of Curve), New List(Of Curve) From {lc.Curve})
         End Function
 
         Public Sub SetCurveInView(extentType As DatumExtentType, view As View, curve As Curve)
             If extentType = DatumExtentType.ViewSpecific Then
-                SetProp(Key("viewcurve", view), Loops.TextOf(curve))
+                SetProp(Key("viewcurve", view), ModelFile.CurveText(curve))
             Else
                 LocationValue = New LocationCurve(curve)
             End If

@@ -1,7 +1,7 @@
 ' Plain stand-in for the host API's Document, written from the plug-in's calls: an in-memory store of
 ' elements, opened from and saved to the plain text model file (ModelFile.vb).
 ' Element ids are given out by NewId (positive, rising). Delete also removes the elements that depend on
-' the deleted ones (hosted by, owned by, on the level of, or of the type of a deleted element).
+' the deleted ones (hosted by, owned by, on the level of, of the type of, or members of a deleted element).
 ' Transactions snapshot the document (each element's model-file line) and RollBack restores it in place.
 Namespace Autodesk.Revit.DB
 
@@ -17,6 +17,7 @@ Namespace Autodesk.Revit.DB
         Friend IsFamily As Boolean
         Friend Modified As Boolean
         Friend Closed As Boolean
+        Friend Linked As Boolean
         Private ReadOnly definitions As New Dictionary(Of String, InternalDefinition)(StringComparer.Ordinal)
         Private ReadOnly app As ApplicationServices.Application
         Private settingsValue As Settings
@@ -68,9 +69,10 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' Opened as a link (RevitLinkInstance.GetLinkDocument).
         Public ReadOnly Property IsLinked As Boolean
             Get
-                Return False
+                Return Linked
             End Get
         End Property
 
@@ -105,12 +107,13 @@ Namespace Autodesk.Revit.DB
             Return NextIdValue - 1
         End Function
 
-        ' Adds an element (giving it the next id unless it has one) and returns it.
+        ' Adds an element (giving it the next id unless it has one, and the parameters bound to its category) and returns it.
         Friend Function AddElement(Of T As Element)(e As T) As T
             If e.IdValue.IntegerValue <= 0 Then e.IdValue = New ElementId(NewId())
             NextIdValue = Math.Max(NextIdValue, e.IdValue.IntegerValue + 1)
             e.Doc = Me
             Store(e.IdValue.IntegerValue) = e
+            ApplyBindings(e)
             Return e
         End Function
 
@@ -152,7 +155,7 @@ Namespace Autodesk.Revit.DB
                 gone.Add(id)
                 SelectedIds.Remove(id)
                 For Each e In Store.Values
-                    If id = e.HostId OrElse id = e.OwnerViewIdValue OrElse id = e.LevelIdValue OrElse id = e.TypeId Then queue.Enqueue(e.IdValue)
+                    If id = e.HostId OrElse id = e.OwnerViewIdValue OrElse id = e.LevelIdValue OrElse id = e.TypeId OrElse id = e.GroupId Then queue.Enqueue(e.IdValue)
                 Next
             End While
             Return gone
@@ -166,7 +169,7 @@ Namespace Autodesk.Revit.DB
         Friend Function GetDefinition(bip As BuiltInParameter, Optional displayName As String = Nothing) As InternalDefinition
             Dim d As InternalDefinition = Nothing
             If Not definitions.TryGetValue("." & bip.ToString(), d) Then
-                d = New InternalDefinition(Me, If(displayName, bip.ToString()), bip, Guid.Empty)
+                d = New InternalDefinition(Me, If(displayName, BuiltInNames.DisplayName(bip)), bip, Guid.Empty)
                 definitions("." & bip.ToString()) = d
             ElseIf displayName IsNot Nothing Then
                 d.Name = displayName

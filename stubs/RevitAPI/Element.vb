@@ -153,8 +153,7 @@ Namespace Autodesk.Revit.DB
 
         ' Hidden in a view: listed in the view's bag ("hidden"), as View.Shows reads it.
         Public Function IsHidden(view As View) As Boolean
-            Dim hidden = TryCast(view.GetProp("hidden"), IEnumerable(Of ElementId))
-            Return hidden IsNot Nothing AndAlso hidden.Contains(IdValue)
+            Return view.IdList("hidden").Contains(IdValue)
         End Function
 
         ' Elements with a category that are not types and belong to no other view.
@@ -221,7 +220,7 @@ Namespace Autodesk.Revit.DB
             If p IsNot Nothing Then Return p
             If Not bound.TryGetValue(bip, p) Then
                 p = BoundParameter(bip)
-                If p IsNot Nothing Then bound(bip) = p
+                If p IsNot Nothing AndAlso Not Params.Contains(p) Then bound(bip) = p
             End If
             Return p
         End Function
@@ -270,6 +269,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() CategoryId, Nothing)
                 Case BuiltInParameter.ALL_MODEL_TYPE_NAME, BuiltInParameter.SYMBOL_NAME_PARAM
                     If TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.String, Function() Name, Nothing)
+                Case BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, BuiltInParameter.ALL_MODEL_MARK
+                    ' Every element but a type has them: stored empty when first asked for.
+                    If Not TypeOf Me Is ElementType Then Return SetParameter(bip, StorageType.String, "")
             End Select
             Return Nothing
         End Function

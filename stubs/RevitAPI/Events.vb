@@ -4,8 +4,8 @@
 ' plain moment: DocumentOpening (Application.OpenDocumentFile; a cancelled opening throws
 ' OperationCanceledException), DocumentClosing (Document.Close), ViewActivating/ViewActivated (setting
 ' UIDocument.ActiveView to another view) and FailuresProcessing (a committed transaction with posted
-' failures). The synchronizing events are raised by the stand-in's synchronize with central
-' (Application.Raise); Idling and DialogBoxShowing have no moment here and are never raised.
+' failures) and DocumentSynchronizingWithCentral/DocumentSynchronizedWithCentral (Document.SynchronizeWithCentral);
+' Idling and DialogBoxShowing have no moment here and are never raised.
 ' Document events are sent by the Application, view events by a UIApplication, as the handlers cast them.
 Namespace Autodesk.Revit.ApplicationServices
     Partial Public Class Application

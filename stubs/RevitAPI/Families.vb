@@ -7,7 +7,8 @@
 '                  parameters, "<name> TAB <storage number> TAB <shared guid or -> TAB <value>" a line)
 '   FamilySymbol   cat (the family's category), host (its family, so that deleting a family deletes its types), x.active
 '   FamilyInstance type (its symbol), host, level, ownerview (view-based), loc (point and rotation, or a line),
-'                  x.room / x.fromroom / x.toroom / x.space (as the model holds them), x.super (the instance it is
+'                  x.room / x.fromroom / x.toroom / x.space (as the model holds them; without x.fromroom / x.toroom
+'                  the rooms on either side of it), x.super (the instance it is
 '                  nested in), x.handflipped, x.facingflipped, x.mirrored (X reversed)
 '   GenericForm    x.subcategory, x.solid (0: a void), x.coarse / x.medium / x.fine (0: hidden at that detail level)
 '   DesignOption x.primary; ImportInstance x.linked
@@ -84,6 +85,16 @@ Namespace Autodesk.Revit.DB
             Return TryCast(Doc?.GetElement(GetProp(Of ElementId)(key, ElementId.InvalidElementId)), T)
         End Function
 
+        ' Where the model holds no from or to room: the room a foot beyond the host wall's face, behind the instance's
+        ' facing direction (from) or ahead of it (to).
+        Private Function RoomOnSide(key As String, side As Integer) As Architecture.Room
+            If Bag.ContainsKey(key) Then Return Held(Of Architecture.Room)(key)
+            Dim lp = TryCast(LocationValue, LocationPoint)
+            If lp Is Nothing OrElse Doc Is Nothing Then Return Nothing
+            Dim w = TryCast(Host, Wall)
+            Return Doc.GetRoomAtPoint(lp.Point + FacingOrientation.Multiply(side * (1 + If(w Is Nothing, 0.0, w.Width / 2))))
+        End Function
+
         ' Rooms and spaces as the model holds them (the same in every phase).
         Public ReadOnly Property Room As Architecture.Room
             Get
@@ -99,7 +110,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property FromRoom As Architecture.Room
             Get
-                Return Held(Of Architecture.Room)("fromroom")
+                Return RoomOnSide("fromroom", -1)
             End Get
         End Property
 
@@ -111,7 +122,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property ToRoom As Architecture.Room
             Get
-                Return Held(Of Architecture.Room)("toroom")
+                Return RoomOnSide("toroom", 1)
             End Get
         End Property
 

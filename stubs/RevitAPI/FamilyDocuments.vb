@@ -243,15 +243,6 @@ Namespace Autodesk.Revit.DB
             Next
         End Sub
 
-        ' A copy of an element in its document, with a new id.
-        Friend Function CopyOf(e As Element) As Element
-            Dim c = DirectCast(Activator.CreateInstance(e.GetType(), True), Element)
-            c.Doc = e.Doc
-            ModelFile.LoadElement(c, ModelFile.ParseFields(ModelFile.ElementLine(e).Split(ControlChars.Tab)))
-            c.IdValue = ElementId.InvalidElementId
-            c.UniqueIdValue = Nothing
-            Return e.Doc.AddElement(c)
-        End Function
     End Module
 
     Partial Public Class FamilyManager
@@ -384,10 +375,10 @@ Namespace Autodesk.Revit.Creation
             Dim from = If(TryCast(source.Location, DB.LocationPoint)?.Point, DB.XYZ.Zero)
             Dim offset = location - from
             Dim members = source.GetMemberIds()
-            Dim g = DB.FamilyFiles.CopyOf(source)
+            Dim g = DB.CopyOf(source, Doc)
             g.Location.Move(offset)
             For Each m In members
-                Dim c = DB.FamilyFiles.CopyOf(Doc.GetElement(m))
+                Dim c = DB.CopyOf(Doc.GetElement(m), Doc)
                 If c.Location IsNot Nothing Then c.Location.Move(offset)
                 c.SetProp("group", g.Id)
             Next

@@ -98,7 +98,7 @@ Namespace Autodesk.Revit.DB
         Public Function Parameter(definition As Definition) As FamilyParameter
             If definition Is Nothing Then Return Nothing
             If TypeOf definition Is ExternalDefinition Then
-                Dim g = GuidOf(DirectCast(definition, ExternalDefinition))
+                Dim g = DirectCast(definition, ExternalDefinition).GUID
                 Return GetParameters().FirstOrDefault(Function(p) p.GUID = g)
             End If
             Return Parameter(definition.Name)
@@ -132,11 +132,11 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function AddParameter(definition As ExternalDefinition, groupTypeId As ForgeTypeId, isInstance As Boolean) As FamilyParameter
-            Return Add(definition.Name, GroupText(groupTypeId), DataTypeOf(definition), isInstance, GuidOf(definition))
+            Return Add(definition.Name, GroupText(groupTypeId), definition.GetDataType(), isInstance, definition.GUID)
         End Function
 
         Public Function AddParameter(definition As ExternalDefinition, parameterGroup As BuiltInParameterGroup, isInstance As Boolean) As FamilyParameter
-            Return Add(definition.Name, GroupText(parameterGroup), DataTypeOf(definition), isInstance, GuidOf(definition))
+            Return Add(definition.Name, GroupText(parameterGroup), definition.GetDataType(), isInstance, definition.GUID)
         End Function
 
         Friend Function Add(name As String, group As String, spec As ForgeTypeId, isInstance As Boolean, sharedGuid As Guid, Optional replacing As FamilyParameter = Nothing) As FamilyParameter
@@ -160,17 +160,6 @@ Namespace Autodesk.Revit.DB
             Return p
         End Function
 
-        ' A shared definition's GUID and data type (ExternalDefinition's members, read late-bound).
-        Private Shared Function GuidOf(definition As ExternalDefinition) As Guid
-            Dim o As Object = definition
-            Return CType(o.GUID, Guid)
-        End Function
-
-        Private Shared Function DataTypeOf(definition As Definition) As ForgeTypeId
-            Dim o As Object = definition
-            Return TryCast(o.GetDataType(), ForgeTypeId)
-        End Function
-
         Private Shared Function GroupText(group As ForgeTypeId) As String
             Return If(group Is Nothing, Nothing, group.TypeId)
         End Function
@@ -191,11 +180,11 @@ Namespace Autodesk.Revit.DB
 
         ' Replacing keeps the parameter's place and values under a new parameter; the old one leaves the family.
         Public Function ReplaceParameter(currentParameter As FamilyParameter, definition As ExternalDefinition, parameterGroup As BuiltInParameterGroup, isInstance As Boolean) As FamilyParameter
-            Return Replace(currentParameter, definition.Name, GroupText(parameterGroup), If(DataTypeOf(definition), currentParameter.Spec), isInstance, GuidOf(definition))
+            Return Replace(currentParameter, definition.Name, GroupText(parameterGroup), If(definition.GetDataType(), currentParameter.Spec), isInstance, definition.GUID)
         End Function
 
         Public Function ReplaceParameter(currentParameter As FamilyParameter, definition As ExternalDefinition, groupTypeId As ForgeTypeId, isInstance As Boolean) As FamilyParameter
-            Return Replace(currentParameter, definition.Name, GroupText(groupTypeId), If(DataTypeOf(definition), currentParameter.Spec), isInstance, GuidOf(definition))
+            Return Replace(currentParameter, definition.Name, GroupText(groupTypeId), If(definition.GetDataType(), currentParameter.Spec), isInstance, definition.GUID)
         End Function
 
         Public Function ReplaceParameter(currentParameter As FamilyParameter, parameterName As String, parameterGroup As BuiltInParameterGroup, isInstance As Boolean) As FamilyParameter

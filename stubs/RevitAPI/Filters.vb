@@ -576,7 +576,7 @@ Namespace Autodesk.Revit.DB
 
         Friend Overrides Function Passes(e As Element) As Boolean
             If Not TypeOf e Is FamilySymbol Then Return False
-            Dim f As Element = CObj(e).Family
+            Dim f = DirectCast(e, FamilySymbol).Family
             Return f IsNot Nothing AndAlso f.Id = familyId
         End Function
     End Class
@@ -612,7 +612,7 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         Friend Overrides Function Passes(e As Element) As Boolean
-            Dim o As Element = CObj(e).DesignOption
+            Dim o = e.DesignOption
             Return If(o Is Nothing, ElementId.InvalidElementId, o.Id) = optionId
         End Function
     End Class
@@ -649,12 +649,8 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         Friend Overrides Function Passes(e As Element) As Boolean
-            Dim s As BoundingBoxXYZ = CObj(solid).GetBoundingBox()
-            Dim b = e.BoundingBox(Nothing)
-            If s Is Nothing OrElse b Is Nothing Then Return False
-            Dim p = s.Transform.OfPoint(s.Min), q = s.Transform.OfPoint(s.Max)
-            Dim o As New Outline(New XYZ(Math.Min(p.X, q.X), Math.Min(p.Y, q.Y), Math.Min(p.Z, q.Z)), New XYZ(Math.Max(p.X, q.X), Math.Max(p.Y, q.Y), Math.Max(p.Z, q.Z)))
-            Return o.Intersects(New Outline(b.Min, b.Max), 0)
+            Dim s = Element.BoxAround({solid}), b = e.BoundingBox(Nothing)
+            Return s IsNot Nothing AndAlso b IsNot Nothing AndAlso New Outline(s.Min, s.Max).Intersects(New Outline(b.Min, b.Max), 0)
         End Function
     End Class
 

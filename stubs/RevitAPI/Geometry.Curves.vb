@@ -821,6 +821,11 @@ Namespace Autodesk.Revit.DB
             Return cl
         End Function
 
+        ' A closed loop of lines through the points.
+        Friend Shared Function Polygon(pts As IList(Of XYZ)) As CurveLoop
+            Return Create(pts.Select(Function(p, i) DirectCast(Line.CreateBound(p, pts((i + 1) Mod pts.Count)), Curve)))
+        End Function
+
         Friend ReadOnly Property IsClosed As Boolean
             Get
                 Return Curves.Count > 0 AndAlso Curves.Last().GetEndPoint(1).DistanceTo(Curves(0).GetEndPoint(0)) <= 0.0001

@@ -4,10 +4,11 @@
 '
 ' An element's geometry comes from what the model file saves of it:
 ' - a wall: its location curve (line or arc) widened by WALL_ATTR_WIDTH_PARAM (the wall's or its type's), from the
-'   saved box's bottom to its top, else from the curve's height up by the bag value "height";
-' - an element with plan loops (Element.ProfileLoops, bag "profile": floors, ceilings, roofs, rooms, regions): those
+'   saved box's bottom to its top, else from the curve's height raised by the bag value "offset" up by "height";
+' - an element with plan loops (Element.ProfileLoops, bag "boundary": floors, ceilings, roofs, rooms, regions): those
 '   loops from the saved box's bottom to its top, else down by FLOOR_ATTR_THICKNESS_PARAM (floors and the like),
-'   between ROOM_LOWER_OFFSET and ROOM_UPPER_OFFSET (rooms and spaces) or up by the bag value "height";
+'   between ROOM_LOWER_OFFSET and ROOM_UPPER_OFFSET above their level (rooms and spaces) or as walls by "offset"
+'   and "height";
 ' - an element with points (Element.PointList, bag "points": a topography): the mesh of those points;
 ' - an element with a location curve: that curve;
 ' - any other element with a saved box: that box (for a family instance, as its symbol's geometry placed by its
@@ -114,16 +115,17 @@ Namespace Autodesk.Revit.DB
         End Function
 
         ' The face, curve or edge that a reference names; Nothing for a reference to the element itself.
-        ' "-9999:<n>" names a wall's layer faces as the plug-in builds them: 2 and 6 its left (interior) side, 3 and 5 its
-        ' right (exterior) side (see HostObjectUtils.GetSideFaces).
+        ' "-9999:<n>" names a wall's layer faces as the plug-in builds them: 2 and 6 its interior side, 3 and 5 its
+        ' exterior side (see HostObjectUtils.GetSideFaces).
         Public Function GetGeometryObjectFromReference(reference As Reference) As GeometryObject
             Dim tokens = reference.Geo.Split(":"c)
             If tokens.Length < 2 Then Return Nothing
             Dim key = tokens(tokens.Length - 2) & ":" & tokens.Last().Split("/"c)(0)
             If tokens(tokens.Length - 2) = "-9999" Then
+                Dim w = TryCast(Me, Wall)
                 Select Case tokens.Last()
-                    Case "2", "6" : key = "4:SURFACE"
-                    Case "3", "5" : key = "2:SURFACE"
+                    Case "2", "6" : key = SideFace(w, ShellLayerType.Interior)
+                    Case "3", "5" : key = SideFace(w, ShellLayerType.Exterior)
                     Case Else : Return Nothing
                 End Select
             End If
@@ -136,6 +138,10 @@ Namespace Autodesk.Revit.DB
                 End If
             Next
             Return Nothing
+        End Function
+
+        Friend Shared Function SideFace(w As Wall, side As ShellLayerType) As String
+            Return If((side = ShellLayerType.Exterior) <> (w IsNot Nothing AndAlso w.Flipped), "2", "4") & ":SURFACE"
         End Function
 
         ' The element's geometry with its instances opened up (each instance's geometry where it is placed).
@@ -168,9 +174,7 @@ Namespace Autodesk.Revit.DB
             ElseIf points IsNot Nothing Then
                 out.Add(Mesh.FromPoints(points))
             ElseIf lc IsNot Nothing Then
-                Dim c = lc.Curve.CreateTransformed(Transform.Identity)
-                If refs Then c.Ref = New Reference(Id, "0:LINEAR", Nothing)
-                out.Add(c)
+                out.Add(If(refs, ReferencedCurve(), lc.Curve.CreateTransformed(Transform.Identity)))
             Else
                 Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
                 If mn IsNot Nothing AndAlso mx IsNot Nothing AndAlso mx.X - mn.X > Tol AndAlso mx.Y - mn.Y > Tol Then
@@ -207,9 +211,10 @@ Namespace Autodesk.Revit.DB
                 If t = 0 Then t = NumberOf(BuiltInParameter.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM)
                 z0 = base - t : z1 = base
             ElseIf TypeOf Me Is SpatialElement Then
-                z0 = base + NumberOf(BuiltInParameter.ROOM_LOWER_OFFSET) : z1 = base + NumberOf(BuiltInParameter.ROOM_UPPER_OFFSET)
+                Dim se = DirectCast(Me, SpatialElement)
+                z0 = se.Bottom : z1 = z0 + se.Height
             Else
-                z0 = base : z1 = base + GetProp(Of Double)("height", 0.0)
+                z0 = base + GetProp(Of Double)("offset", 0.0) : z1 = z0 + GetProp(Of Double)("height", 0.0)
             End If
             Return z1 - z0 > Tol
         End Function
@@ -224,7 +229,7 @@ Namespace Autodesk.Revit.DB
             Return If(TypeOf v Is Double OrElse TypeOf v Is Integer, CDbl(v), 0.0)
         End Function
 
-        ' The location curve with a reference to this element's curve (what a curve element hands out as its geometry curve).
+        ' The location curve with a reference to this element's curve (a curve element's GeometryCurve).
         Friend Function ReferencedCurve() As Curve
             Dim lc = TryCast(LocationValue, LocationCurve)
             If lc Is Nothing Then Return Nothing
@@ -235,8 +240,12 @@ Namespace Autodesk.Revit.DB
 
         ' The box around the element's geometry, or Nothing when it has none.
         Friend Function GeometryBox() As BoundingBoxXYZ
+            Return BoxAround(FlatGeometry(False))
+        End Function
+
+        Friend Shared Function BoxAround(objects As IEnumerable(Of GeometryObject)) As BoundingBoxXYZ
             Dim pts As New List(Of XYZ)
-            For Each o In FlatGeometry(False)
+            For Each o In objects
                 If TypeOf o Is Solid Then pts.AddRange(DirectCast(o, Solid).FaceList.SelectMany(Function(f) f.LoopCurves.SelectMany(Function(l) l.SelectMany(Function(c) c.Tessellate()))))
                 If TypeOf o Is Curve Then pts.AddRange(DirectCast(o, Curve).Tessellate())
                 If TypeOf o Is Mesh Then pts.AddRange(DirectCast(o, Mesh).Verts)
@@ -246,40 +255,24 @@ Namespace Autodesk.Revit.DB
                                               .Max = New XYZ(pts.Max(Function(p) p.X), pts.Max(Function(p) p.Y), pts.Max(Function(p) p.Z))}
         End Function
 
-        ' Plan loops (bag "profile"): loops split by ";", curves by "|", each curve its class name and its numbers.
-        Friend Property ProfileLoops As List(Of CurveLoop)
+        ' Plan loops: the outline kept in the bag ("boundary", see Loops in Rooms.vb); Nothing without one.
+        Friend ReadOnly Property ProfileLoops As List(Of CurveLoop)
             Get
-                Dim text = GetProp(Of String)("profile", "")
-                If text = "" Then Return Nothing
-                Return text.Split(";"c).Select(Function(l) CurveLoop.Create(l.Split("|"c).Select(AddressOf ParseCurve))).ToList()
+                Dim b = Loops.Parse(GetProp(Of String)("boundary", ""))
+                Return If(b.Count = 0, Nothing, b.Select(Function(l) CurveLoop.Create(l.Select(Function(s) s.GetCurve()))).ToList())
             End Get
-            Set(value As List(Of CurveLoop))
-                SetProp("profile", If(value Is Nothing, Nothing, String.Join(";", value.Select(Function(l) String.Join("|", l.Curves.Select(AddressOf CurveText))))))
-            End Set
         End Property
 
         ' Points (bag "points"): "x y z", split by ";".
         Friend Property PointList As List(Of XYZ)
             Get
                 Dim text = GetProp(Of String)("points", "")
-                If text = "" Then Return Nothing
-                Return text.Split(";"c).Select(Function(p) ModelFile.Nums(p)).Select(Function(n) New XYZ(n(0), n(1), n(2))).ToList()
+                Return If(text = "", Nothing, ModelFile.Points(text))
             End Get
             Set(value As List(Of XYZ))
-                SetProp("points", If(value Is Nothing, Nothing, String.Join(";", value.Select(Function(p) ModelFile.Num(p.X) & " " & ModelFile.Num(p.Y) & " " & ModelFile.Num(p.Z)))))
+                SetProp("points", If(value Is Nothing, Nothing, ModelFile.PointsText(value)))
             End Set
         End Property
-
-        Private Shared Function CurveText(c As Curve) As String
-            Return c.GetType().Name & " " & String.Join(" ", c.Numbers().Select(AddressOf ModelFile.Num))
-        End Function
-
-        Private Shared Function ParseCurve(text As String) As Curve
-            Dim cut = text.IndexOf(" "c)
-            Dim c = DirectCast(Activator.CreateInstance(Type.GetType("Autodesk.Revit.DB." & text.Substring(0, cut), True), True), Curve)
-            c.SetNumbers(ModelFile.Nums(text.Substring(cut + 1)))
-            Return c
-        End Function
 
         ' Moves what the element saves of its place: location, box, plan loops, points. Subclasses that keep more
         ' (a view's crop, a sketch plane's plane) add theirs and call MyBase.
@@ -291,25 +284,22 @@ Namespace Autodesk.Revit.DB
                 SetProp("bbmin", New XYZ(c.Min(Function(p) p.X), c.Min(Function(p) p.Y), c.Min(Function(p) p.Z)))
                 SetProp("bbmax", New XYZ(c.Max(Function(p) p.X), c.Max(Function(p) p.Y), c.Max(Function(p) p.Z)))
             End If
-            Dim profile = ProfileLoops
-            If profile IsNot Nothing Then
-                profile.ForEach(Sub(l) l.Transform(t))
-                ProfileLoops = profile
-            End If
+            Dim b = Loops.Parse(GetProp(Of String)("boundary", ""))
+            If b.Count > 0 Then SetProp("boundary", Loops.Format(b.Select(Function(l) l.Select(Function(s) New BoundarySegment(s.GetCurve().CreateTransformed(t), s.ElementId)))))
             Dim points = PointList
             If points IsNot Nothing Then PointList = points.Select(AddressOf t.OfPoint).ToList()
             Dim shape = TryCast(GetProp("shape"), String)
-            If shape IsNot Nothing Then SetProp("shape", SlabShapeEditor.Text(SlabShapeEditor.Points(shape).Select(AddressOf t.OfPoint)))
+            If shape IsNot Nothing Then SetProp("shape", ModelFile.PointsText(ModelFile.Points(shape).Select(AddressOf t.OfPoint)))
         End Sub
     End Class
 
-    ' A wall's side faces: the exterior is the right side of its location curve (face 2 of its geometry), the
-    ' interior its left side (face 4); other hosts have none here.
+    ' A wall's side faces: the exterior is the side that Wall.Orientation points to, the right side of its location curve
+    ' (face 2 of its geometry) unless flipped; the interior the other (face 4). Other hosts have none here.
     Partial Public NotInheritable Class HostObjectUtils
         Public Shared Function GetSideFaces(hostObject As HostObject, side As ShellLayerType) As IList(Of Reference)
             Dim out As New List(Of Reference)
             If TypeOf hostObject Is Wall AndAlso hostObject.GeometryObjects(False).OfType(Of Solid).Any() Then
-                out.Add(New Reference(hostObject.Id, If(side = ShellLayerType.Exterior, "2", "4") & ":SURFACE", Nothing))
+                out.Add(New Reference(hostObject.Id, Element.SideFace(DirectCast(hostObject, Wall), side), Nothing))
             End If
             Return out
         End Function
@@ -364,13 +354,8 @@ Namespace Autodesk.Revit.DB
                                      targetView As View, t As Transform) As ICollection(Of ElementId)
             Dim copies As New Dictionary(Of ElementId, Element)
             For Each e In WithHosted(source, ids)
-                Dim c = DirectCast(Activator.CreateInstance(e.GetType(), True), Element)
-                c.Doc = target
-                ModelFile.LoadElement(c, ModelFile.ParseFields(ModelFile.ElementLine(e).Split(ControlChars.Tab)))
-                c.IdValue = ElementId.InvalidElementId
-                c.UniqueIdValue = Nothing
+                Dim c = CopyOf(e, target)
                 If sourceView IsNot Nothing AndAlso c.OwnerViewIdValue = sourceView.Id Then c.OwnerViewIdValue = targetView.Id
-                target.AddElement(c)
                 copies(e.Id) = c
             Next
             For Each c In copies.Values
@@ -413,7 +398,7 @@ Namespace Autodesk.Revit.DB
         ' Every hit ahead of the origin, nearest first; Proximity is the distance from the origin.
         Public Function Find(origin As XYZ, direction As XYZ) As IList(Of ReferenceWithContext)
             Dim dir = direction.Normalize(), hits As New List(Of ReferenceWithContext)
-            For Each e In view.Document.Elements.Where(AddressOf view.Shows).ToList()
+            For Each e In view.Document.Elements.Where(AddressOf view.Displays).ToList()
                 If filter IsNot Nothing AndAlso Not filter.PassesFilter(e) Then Continue For
                 For Each o In e.FlatGeometry(True)
                     If TypeOf o Is Solid Then
@@ -484,17 +469,9 @@ Namespace Autodesk.Revit.DB
             Me.Owner = owner
         End Sub
 
-        Friend Shared Function Points(text As String) As List(Of XYZ)
-            Return text.Split({";"c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(p) ModelFile.Nums(p)).Select(Function(n) New XYZ(n(0), n(1), n(2))).ToList()
-        End Function
-
-        Friend Shared Function Text(points As IEnumerable(Of XYZ)) As String
-            Return String.Join(";", points.Select(Function(p) ModelFile.Num(p.X) & " " & ModelFile.Num(p.Y) & " " & ModelFile.Num(p.Z)))
-        End Function
-
         Friend Function Shape() As List(Of XYZ)
             Dim saved = TryCast(Owner.GetProp("shape"), String)
-            If saved IsNot Nothing Then Return Points(saved)
+            If saved IsNot Nothing Then Return ModelFile.Points(saved)
             Dim corners = If(Owner.ProfileLoops, New List(Of CurveLoop)).SelectMany(Function(l) l.Curves.Select(Function(c) c.GetEndPoint(0))).ToList()
             Owner.SetProp("shapecorners", corners.Count)
             Return corners
@@ -511,7 +488,7 @@ Namespace Autodesk.Revit.DB
         Public Function DrawPoint(location As XYZ) As SlabShapeVertex
             Dim pts = Shape()
             pts.Add(location)
-            Owner.SetProp("shape", Text(pts))
+            Owner.SetProp("shape", ModelFile.PointsText(pts))
             Return New SlabShapeVertex(Me, pts.Count - 1)
         End Function
 
@@ -519,7 +496,7 @@ Namespace Autodesk.Revit.DB
         Public Sub ModifySubElement(subElement As SlabShapeVertex, offset As Double)
             Dim pts = Shape(), p = pts(subElement.Index)
             pts(subElement.Index) = New XYZ(p.X, p.Y, p.Z + offset)
-            Owner.SetProp("shape", Text(pts))
+            Owner.SetProp("shape", ModelFile.PointsText(pts))
         End Sub
     End Class
 

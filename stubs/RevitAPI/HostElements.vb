@@ -1,8 +1,8 @@
 ' Plain stand-in for the host API's host elements (Wall, Floor, RoofBase, FootPrintRoof) and curtain grids
 ' (CurtainGrid, CurtainGridLine, CurtainCell), written from the plug-in's calls.
 ' A wall's location curve is its location line; its width is its type's WALL_ATTR_WIDTH_PARAM (or its own); the
-' bag holds "flipped", "curtain" (a curtain wall without grid elements yet), "sketch" (profile sketch id) and
-' "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
+' bag holds "height" and "offset" (above its curve, see Geometry.Elements.vb), "flipped", "curtain" (a curtain wall
+' without grid elements yet), "sketch" (profile sketch id) and "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
 ' line running level (its ends at one height) is a U line. Floors and roofs keep their outline in the bag
 ' ("boundary", loops as in Rooms.vb).
 Namespace Autodesk.Revit.DB
@@ -17,8 +17,8 @@ Namespace Autodesk.Revit.DB
         Public Shared Function Create(document As Document, curve As Curve, wallTypeId As ElementId, levelId As ElementId, height As Double,
                                       offset As Double, flip As Boolean, structural As Boolean) As Wall
             Dim w = Place(document, curve, wallTypeId, levelId, structural)
-            w.SetParameter("Unconnected Height", StorageType.Double, height)
-            w.SetParameter("Base Offset", StorageType.Double, offset)
+            w.SetProp("height", height)
+            w.SetProp("offset", offset)
             If flip Then w.SetProp("flipped", True)
             Return w
         End Function
@@ -165,7 +165,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class Floor
         Public Shared Function Create(document As Document, profile As IList(Of CurveLoop), floorTypeId As ElementId, levelId As ElementId) As Floor
             Dim f = document.AddElement(New Floor() With {.CategoryId = New ElementId(BuiltInCategory.OST_Floors), .TypeId = floorTypeId, .LevelIdValue = levelId})
-            f.SetProp("boundary", Loops.Format(profile.Select(Function(l) CType(Loops.ItemsOf(Of Curve)(l), IEnumerable(Of Curve)))))
+            f.SetProp("boundary", Loops.Format(profile))
             Return f
         End Function
 
@@ -175,10 +175,9 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Shape editing needs the floor's faces, which are not modelled here.
         Public ReadOnly Property SlabShapeEditor As SlabShapeEditor
             Get
-                Return Nothing
+                Return New SlabShapeEditor(Me)
             End Get
         End Property
     End Class
@@ -198,11 +197,10 @@ Namespace Autodesk.Revit.Creation
         ' A roof over the footprint on the level; the mapping receives the roof's sketch lines (model lines it hosts).
         Public Function NewFootPrintRoof(footPrint As DB.CurveArray, level As DB.Level, roofType As DB.RoofType,
                                          ByRef footPrintToModelCurvesMapping As DB.ModelCurveArray) As DB.FootPrintRoof
-            Dim curves = DB.Loops.ItemsOf(Of DB.Curve)(footPrint)
             Dim roof = Doc.AddElement(New DB.FootPrintRoof() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Roofs), .TypeId = roofType.Id, .LevelIdValue = level.Id})
-            roof.SetProp("boundary", DB.Loops.Format({CType(curves, IEnumerable(Of DB.Curve))}))
+            roof.SetProp("boundary", DB.Loops.Format({footPrint}))
             footPrintToModelCurvesMapping = New DB.ModelCurveArray()
-            For Each c In curves
+            For Each c In footPrint
                 Dim line = NewModelCurve(c, Nothing)
                 line.HostId = roof.Id
                 footPrintToModelCurvesMapping.Insert(line)

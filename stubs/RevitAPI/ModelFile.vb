@@ -12,6 +12,7 @@
 '   <class>   id=<n>  name=<text>  cat=<BuiltInCategory name or id>  type=<id>  level=<id>  host=<id>
 '             ownerview=<id>  loc=<location>  uid=<text>  sel=1  x.<key>:<t>=<value> ...
 '             p.<BuiltInParameter>[@<display name>]:<t>[!]=<value>  p:<name>[#<shared guid>]:<t>[!]=<value>
+'       (a built-in parameter without a display name takes the one of BuiltInNames in BuiltIn.vb, else its member name)
 '   <class> is the element's class in this assembly, relative to Autodesk.Revit.DB (Wall,
 '       Architecture.Room, ...), created through its parameterless constructor.
 '   <t> value types: s String, i Integer, d Double, e ElementId (number); bag values also b Boolean (1/0),
@@ -138,7 +139,7 @@ Namespace Autodesk.Revit.DB
             For Each p In e.Params
                 Dim d = p.Def
                 Dim key = If(d.BuiltInParameter <> BuiltInParameter.INVALID,
-                             "p." & d.BuiltInParameter.ToString() & If(d.Name <> d.BuiltInParameter.ToString(), "@" & d.Name, ""),
+                             "p." & d.BuiltInParameter.ToString() & If(d.Name <> BuiltInNames.DisplayName(d.BuiltInParameter), "@" & d.Name, ""),
                              "p:" & d.Name & If(d.SharedGuid <> Guid.Empty, "#" & d.SharedGuid.ToString(), ""))
                 Dim t As String = Nothing, text As String = Nothing
                 EncodeValue(p.Value, t, text)
@@ -353,6 +354,27 @@ Namespace Autodesk.Revit.DB
             Return text.Split({" "c}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) Double.Parse(s, Inv)).ToArray()
         End Function
 
+        ' Points as text: "x y z" each, separated by ";".
+        Friend Function PointsText(pts As IEnumerable(Of XYZ)) As String
+            Return String.Join(";", pts.Select(Function(p) Num(p.X) & " " & Num(p.Y) & " " & Num(p.Z)))
+        End Function
+
+        Friend Function Points(text As String) As List(Of XYZ)
+            Return text.Split({";"c}, StringSplitOptions.RemoveEmptyEntries).Select(AddressOf Nums).Select(Function(n) New XYZ(n(0), n(1), n(2))).ToList()
+        End Function
+
+        ' A curve as text: its class and its numbers ("Line x1 y1 z1 x2 y2 z2").
+        Friend Function CurveText(c As Curve) As String
+            Return ClassName(c.GetType()) & " " & String.Join(" ", c.Numbers().Select(AddressOf Num))
+        End Function
+
+        Friend Function ParseCurve(text As String) As Curve
+            Dim parts = text.Trim().Split({" "c}, 2, StringSplitOptions.RemoveEmptyEntries)
+            Dim c = DirectCast(Activator.CreateInstance(Type.GetType(DbNs & parts(0), True), True), Curve)
+            c.SetNumbers(Nums(parts(1)))
+            Return c
+        End Function
+
         ' ---- locations ----
 
         Private Function LocationText(l As Location) As String
@@ -360,20 +382,25 @@ Namespace Autodesk.Revit.DB
                 Dim lp = DirectCast(l, LocationPoint)
                 Return "P " & Num(lp.Point.X) & " " & Num(lp.Point.Y) & " " & Num(lp.Point.Z) & " " & Num(lp.Rotation)
             End If
-            Dim c = DirectCast(l, LocationCurve).Curve
-            Return "C " & ClassName(c.GetType()) & " " & String.Join(" ", c.Numbers().Select(AddressOf Num))
+            Return "C " & CurveText(DirectCast(l, LocationCurve).Curve)
         End Function
 
         Private Function ParseLocation(text As String) As Location
-            Dim parts = text.Split({" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
-            If parts(0) = "P" Then
-                Dim n = Nums(text.Substring(1))
-                Return New LocationPoint(New XYZ(n(0), n(1), n(2)), If(n.Length > 3, n(3), 0.0))
-            End If
-            Dim t = Type.GetType(DbNs & parts(1), True)
-            Dim c = DirectCast(Activator.CreateInstance(t, True), Curve)
-            c.SetNumbers(Nums(parts(2)))
-            Return New LocationCurve(c)
+            If text.StartsWith("C") Then Return New LocationCurve(ParseCurve(text.Substring(1)))
+            Dim n = Nums(text.Substring(1))
+            Return New LocationPoint(New XYZ(n(0), n(1), n(2)), If(n.Length > 3, n(3), 0.0))
+        End Function
+    End Module
+
+    Friend Module ElementCopies
+        ' A copy of an element (through its model-file line) under a new id in the target document.
+        Friend Function CopyOf(e As Element, target As Document) As Element
+            Dim c = DirectCast(Activator.CreateInstance(e.GetType(), True), Element)
+            c.Doc = target
+            ModelFile.LoadElement(c, ModelFile.ParseFields(ModelFile.ElementLine(e).Split(ControlChars.Tab)))
+            c.IdValue = ElementId.InvalidElementId
+            c.UniqueIdValue = Nothing
+            Return target.AddElement(c)
         End Function
     End Module
 

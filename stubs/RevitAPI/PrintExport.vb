@@ -72,24 +72,16 @@ Namespace Autodesk.Revit.DB
         End Function
     End Class
 
-    ' ViewSet belongs to the views area: it is filled through its Insert and read through its enumerator.
+    ' View sets kept as lists of view ids.
     Friend Module ViewSets
         Friend Function ToViewSet(doc As Document, ids As IEnumerable(Of ElementId)) As ViewSet
-            Dim s As Object = New ViewSet()
-            For Each v In If(ids, {}).Select(Function(id) TryCast(doc.GetElement(id), View)).Where(Function(x) x IsNot Nothing)
-                s.Insert(v)
-            Next
-            Return DirectCast(s, ViewSet)
+            Dim s As New ViewSet()
+            s.Items.AddRange(If(ids, {}).Select(Function(id) TryCast(doc.GetElement(id), View)).Where(Function(x) x IsNot Nothing))
+            Return s
         End Function
 
         Friend Function IdsOf(views As ViewSet) As List(Of ElementId)
-            Dim ids As New List(Of ElementId)
-            If views IsNot Nothing Then
-                For Each v As View In CType(views, IEnumerable)
-                    ids.Add(v.Id)
-                Next
-            End If
-            Return ids
+            Return If(views Is Nothing, New List(Of ElementId), views.Select(Function(v) v.Id).ToList())
         End Function
     End Module
 
@@ -459,25 +451,10 @@ Namespace Autodesk.Revit.DB.IFC
     End Enum
 
     Partial Public NotInheritable Class ExporterIFCUtils
-        ' The outer loop's area less the inner loops' (curves are followed through points along them).
+        ' The outer loop's area less the inner loops'.
         Public Shared Function ComputeAreaOfCurveLoops(curveLoops As IList(Of CurveLoop)) As Double
-            Dim areas = curveLoops.Select(Function(l) LoopArea(l)).ToList()
+            Dim areas = curveLoops.Select(Function(l) Math.Abs(Geo.SignedArea(l, l.GetPlane().Normal))).ToList()
             Return If(areas.Count = 0, 0.0, areas(0) - areas.Skip(1).Sum())
-        End Function
-
-        Private Shared Function LoopArea(curveLoop As CurveLoop) As Double
-            Dim pts As New List(Of XYZ)
-            For Each c As Curve In CType(curveLoop, IEnumerable)
-                Dim steps = If(TypeOf c Is Line, 1, 32)
-                For i = 0 To steps - 1
-                    pts.Add(c.PointAt(i / steps))
-                Next
-            Next
-            Dim n = XYZ.Zero
-            For i = 0 To pts.Count - 1
-                n = n + pts(i).CrossProduct(pts((i + 1) Mod pts.Count))
-            Next
-            Return n.GetLength() / 2
         End Function
     End Class
 

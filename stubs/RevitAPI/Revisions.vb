@@ -55,9 +55,7 @@ Namespace Autodesk.Revit.DB
             Dim cloud As New RevisionCloud() With {.OwnerViewIdValue = view.Id, .HostId = revisionId}
             cloud.SetProp("bbmin", New XYZ(pts.Min(Function(p) p.X), pts.Min(Function(p) p.Y), pts.Min(Function(p) p.Z)))
             cloud.SetProp("bbmax", New XYZ(pts.Max(Function(p) p.X), pts.Max(Function(p) p.Y), pts.Max(Function(p) p.Z)))
-            document.AddElement(cloud)
-            cloud.SetParameter(BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, StorageType.String, "")
-            Return cloud
+            Return document.AddElement(cloud)
         End Function
 
         Public ReadOnly Property RevisionId As ElementId

@@ -12,10 +12,8 @@ Namespace Autodesk.Revit.DB
 
     ' Loops of curves as text: loops separated by "|", curves by ";", each curve as its class and numbers
     ' ("Line x1 y1 z1 x2 y2 z2", as in a location), followed by "@<id>" of the element that bounds it.
-    ' Plan geometry (area, point in loops) works on the curves' points projected onto XY.
+    ' Plan geometry (area, point in loops) works on the curves projected onto XY.
     Friend Module Loops
-        Private Const DbNs As String = "Autodesk.Revit.DB."
-
         Friend Function Parse(text As String) As List(Of List(Of BoundarySegment))
             Dim result As New List(Of List(Of BoundarySegment))
             If String.IsNullOrWhiteSpace(text) Then Return result
@@ -25,71 +23,35 @@ Namespace Autodesk.Revit.DB
                     If segText.Trim() = "" Then Continue For
                     Dim at = segText.IndexOf("@"c)
                     Dim id = If(at < 0, ElementId.InvalidElementId, New ElementId(CInt(segText.Substring(at + 1).Trim())))
-                    segs.Add(New BoundarySegment(CurveOf(If(at < 0, segText, segText.Substring(0, at))), id))
+                    segs.Add(New BoundarySegment(ModelFile.ParseCurve(If(at < 0, segText, segText.Substring(0, at))), id))
                 Next
                 If segs.Count > 0 Then result.Add(segs)
             Next
             Return result
         End Function
 
-        Friend Function CurveOf(text As String) As Curve
-            Dim parts = text.Trim().Split({" "c}, 2, StringSplitOptions.RemoveEmptyEntries)
-            Dim c = DirectCast(Activator.CreateInstance(Type.GetType(DbNs & parts(0), True), True), Curve)
-            c.SetNumbers(ModelFile.Nums(parts(1)))
-            Return c
-        End Function
-
-        Friend Function TextOf(c As Curve) As String
-            Return c.GetType().FullName.Substring(DbNs.Length) & " " & String.Join(" ", c.Numbers().Select(AddressOf ModelFile.Num))
-        End Function
-
         Friend Function Format(loopList As IEnumerable(Of IEnumerable(Of Curve))) As String
-            Return String.Join("|", loopList.Select(Function(l) String.Join(";", l.Select(AddressOf TextOf))))
+            Return String.Join("|", loopList.Select(Function(l) String.Join(";", l.Select(AddressOf ModelFile.CurveText))))
         End Function
 
-        Friend Function Format(segs As List(Of List(Of BoundarySegment))) As String
-            Return String.Join("|", segs.Select(Function(l) String.Join(";", l.Select(Function(s) TextOf(s.GetCurve()) &
+        Friend Function Format(segs As IEnumerable(Of IEnumerable(Of BoundarySegment))) As String
+            Return String.Join("|", segs.Select(Function(l) String.Join(";", l.Select(Function(s) ModelFile.CurveText(s.GetCurve()) &
                 If(s.ElementId = ElementId.InvalidElementId, "", "@" & s.ElementId.ToString())))))
         End Function
 
-        ' The items of a curve array, curve loop, reference array or list, read through their enumeration.
-        Friend Function ItemsOf(Of T)(items As Object) As List(Of T)
-            Dim e = TryCast(items, IEnumerable)
-            Return If(e Is Nothing, New List(Of T), e.OfType(Of T)().ToList())
-        End Function
-
-        ' Points along a curve: a line's ends, 16 steps along other curves.
-        Friend Function Points(c As Curve) As List(Of XYZ)
-            If TypeOf c Is Line Then Return New List(Of XYZ) From {c.GetEndPoint(0), c.GetEndPoint(1)}
-            Return Enumerable.Range(0, 17).Select(Function(i) c.Evaluate(i / 16.0, True)).ToList()
-        End Function
-
-        Private Function Polygon(segs As IEnumerable(Of BoundarySegment)) As List(Of XYZ)
-            Dim pts As New List(Of XYZ)
+        ' A loop's corners in plan: the points of its curves' tessellation.
+        Private Function Polygon(segs As IEnumerable(Of BoundarySegment)) As List(Of UV)
+            Dim pts As New List(Of UV)
             For Each s In segs
-                Dim p = Points(s.GetCurve())
-                pts.AddRange(p.Take(p.Count - 1))
+                Dim p = s.GetCurve().Tessellate()
+                pts.AddRange(p.Take(p.Count - 1).Select(Function(q) New UV(q.X, q.Y)))
             Next
             Return pts
         End Function
 
-        Private Function SignedArea(pts As List(Of XYZ)) As Double
-            Dim a = 0.0
-            For i = 0 To pts.Count - 1
-                Dim p = pts(i), q = pts((i + 1) Mod pts.Count)
-                a += p.X * q.Y - q.X * p.Y
-            Next
-            Return a / 2
-        End Function
-
         ' The first loop is the outer one, the others are holes in it.
         Friend Function Area(segs As List(Of List(Of BoundarySegment))) As Double
-            Dim a = 0.0
-            For i = 0 To segs.Count - 1
-                Dim s = Math.Abs(SignedArea(Polygon(segs(i))))
-                a += If(i = 0, s, -s)
-            Next
-            Return a
+            Return segs.Select(Function(l, i) Math.Abs(Geo.SignedArea(l.Select(Function(s) s.GetCurve()), XYZ.BasisZ)) * If(i = 0, 1, -1)).Sum()
         End Function
 
         Friend Function Perimeter(segs As List(Of List(Of BoundarySegment))) As Double
@@ -97,20 +59,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Friend Function Contains(segs As List(Of List(Of BoundarySegment)), p As XYZ) As Boolean
-            If segs.Count = 0 OrElse Not InPolygon(Polygon(segs(0)), p) Then Return False
-            Return Not segs.Skip(1).Any(Function(l) InPolygon(Polygon(l), p))
-        End Function
-
-        ' Even-odd rule on the crossings of a ray towards +X.
-        Private Function InPolygon(pts As List(Of XYZ), p As XYZ) As Boolean
-            Dim inside = False
-            Dim j = pts.Count - 1
-            For i = 0 To pts.Count - 1
-                Dim a = pts(i), b = pts(j)
-                If (a.Y > p.Y) <> (b.Y > p.Y) AndAlso p.X < (b.X - a.X) * (p.Y - a.Y) / (b.Y - a.Y) + a.X Then inside = Not inside
-                j = i
-            Next
-            Return inside
+            Return Geo.InsidePolygons(p.X, p.Y, segs.Select(AddressOf Polygon))
         End Function
 
         ' A point inside the loops: the mean of the outer loop's corners when it is inside, else the middle of the
@@ -118,14 +67,13 @@ Namespace Autodesk.Revit.DB
         Friend Function InsidePoint(segs As List(Of List(Of BoundarySegment))) As XYZ
             If segs.Count = 0 Then Return Nothing
             Dim outer = Polygon(segs(0))
-            Dim c = New XYZ(outer.Average(Function(p) p.X), outer.Average(Function(p) p.Y), outer(0).Z)
+            Dim c = New XYZ(outer.Average(Function(p) p.U), outer.Average(Function(p) p.V), segs(0)(0).GetCurve().GetEndPoint(0).Z)
             If Contains(segs, c) Then Return c
             Dim xs As New List(Of Double)
-            For Each l In segs
-                Dim pts = Polygon(l)
+            For Each pts In segs.Select(AddressOf Polygon)
                 For i = 0 To pts.Count - 1
                     Dim a = pts(i), b = pts((i + 1) Mod pts.Count)
-                    If (a.Y > c.Y) <> (b.Y > c.Y) Then xs.Add((b.X - a.X) * (c.Y - a.Y) / (b.Y - a.Y) + a.X)
+                    If (a.V > c.Y) <> (b.V > c.Y) Then xs.Add((b.U - a.U) * (c.Y - a.V) / (b.V - a.V) + a.U)
                 Next
             Next
             xs.Sort()
@@ -173,7 +121,7 @@ Namespace Autodesk.Revit.DB
                 Return If(p Is Nothing, "", If(p.AsString(), ""))
             End Get
             Set(value As String)
-                PutParameter(Doc.GetDefinition(BuiltInParameter.ROOM_NUMBER, "Number"), StorageType.String, value, False)
+                SetParameter(BuiltInParameter.ROOM_NUMBER, StorageType.String, value)
             End Set
         End Property
 
@@ -185,7 +133,7 @@ Namespace Autodesk.Revit.DB
             End Get
             Set(value As String)
                 ElementName = value
-                PutParameter(Doc.GetDefinition(BuiltInParameter.ROOM_NAME, "Name"), StorageType.String, value, False)
+                SetParameter(BuiltInParameter.ROOM_NAME, StorageType.String, value)
             End Set
         End Property
 
@@ -238,6 +186,20 @@ Namespace Autodesk.Revit.DB
             Return p Is Nothing OrElse p = ElementId.InvalidElementId OrElse p = phase.Id
         End Function
 
+        ' The band the element fills: from its level's elevation plus ROOM_LOWER_OFFSET up to ROOM_UPPER_OFFSET above
+        ' the level (the room's box, solid and IsPointInRoom).
+        Friend ReadOnly Property Bottom As Double
+            Get
+                Return If(Level Is Nothing, 0.0, Level.Elevation) + NumberOf(BuiltInParameter.ROOM_LOWER_OFFSET)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Height As Double
+            Get
+                Return NumberOf(BuiltInParameter.ROOM_UPPER_OFFSET) - NumberOf(BuiltInParameter.ROOM_LOWER_OFFSET)
+            End Get
+        End Property
+
         ' Inside the boundary in plan, and within the height above the base where the element has a height.
         Friend Overridable Function Holds(point As XYZ) As Boolean
             Return Loops.Contains(Boundary, point)
@@ -267,19 +229,11 @@ End Namespace
 Namespace Autodesk.Revit.DB.Architecture
 
     Partial Public Class Room
-        ' The stored "Unbounded Height" parameter, else the upper offset above the lower one.
         Public ReadOnly Property UnboundedHeight As Double
             Get
-                Dim p = LookupParameter("Unbounded Height")
-                If p IsNot Nothing Then Return p.AsDouble()
-                Return OffsetValue(BuiltInParameter.ROOM_UPPER_OFFSET) - OffsetValue(BuiltInParameter.ROOM_LOWER_OFFSET)
+                Return Height
             End Get
         End Property
-
-        Private Function OffsetValue(bip As BuiltInParameter) As Double
-            Dim v = ParamValue(bip)
-            Return If(TypeOf v Is Double, CDbl(v), 0.0)
-        End Function
 
         Public Function IsPointInRoom(point As XYZ) As Boolean
             Return Holds(point)
@@ -287,10 +241,9 @@ Namespace Autodesk.Revit.DB.Architecture
 
         Friend Overrides Function Holds(point As XYZ) As Boolean
             If Not MyBase.Holds(point) Then Return False
-            Dim h = UnboundedHeight
+            Dim h = Height
             If h <= 0 Then Return True
-            Dim bottom = If(Level Is Nothing, 0.0, Level.Elevation) + OffsetValue(BuiltInParameter.ROOM_LOWER_OFFSET)
-            Return point.Z >= bottom - XYZ.Tolerance AndAlso point.Z <= bottom + h + XYZ.Tolerance
+            Return point.Z >= Bottom - XYZ.Tolerance AndAlso point.Z <= Bottom + h + XYZ.Tolerance
         End Function
 
         ' The room's solid is not built here.
@@ -505,7 +458,7 @@ Namespace Autodesk.Revit.Creation
         ' Room separation lines: model lines on the sketch plane, one a curve.
         Public Function NewRoomBoundaryLines(sketchPlane As DB.SketchPlane, curves As DB.CurveArray, view As DB.View) As DB.ModelCurveArray
             Dim result As New DB.ModelCurveArray()
-            For Each c In DB.Loops.ItemsOf(Of DB.Curve)(curves)
+            For Each c In curves
                 result.Insert(NewModelCurve(c, sketchPlane))
             Next
             Return result

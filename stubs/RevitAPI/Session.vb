@@ -111,9 +111,8 @@ Namespace Autodesk.Revit.UI
     End Class
 
     Partial Public Class UIDocument
-        ' The active view is the one open view; a UIView for it is not made here yet, so the list is empty.
         Public Function GetOpenUIViews() As IList(Of UIView)
-            Return New List(Of UIView)
+            Return UIView.OpenViewIds(Document).Select(Function(id) New UIView(Document, id)).ToList()
         End Function
 
         ' Placing an element type needs the user, so it cannot be done.

@@ -33,7 +33,7 @@ Namespace Autodesk.Revit.DB
                 If String.IsNullOrEmpty(value) OrElse Doc.Elements.OfType(Of ViewSheet)().Any(Function(s) s IsNot Me AndAlso s.SheetNumber = value) Then
                     Throw New ArgumentException("The sheet number is empty or in use: " & value)
                 End If
-                PutParam(BuiltInParameter.SHEET_NUMBER, StorageType.String, value)
+                SetParameter(BuiltInParameter.SHEET_NUMBER, StorageType.String, value)
             End Set
         End Property
 
@@ -53,10 +53,10 @@ Namespace Autodesk.Revit.DB
         Public Function GetAllRevisionIds() As IList(Of ElementId)
             Dim ids = IdList("revisions")
             For Each c In Doc.Elements.OfType(Of RevisionCloud)().Where(Function(x) x.OwnerViewIdValue = Id)
-                Dim r As ElementId = CObj(c).RevisionId
+                Dim r = c.RevisionId
                 If Not ids.Contains(r) Then ids.Add(r)
             Next
-            Return ids.Select(Function(i) Doc.GetElement(i)).OfType(Of Revision)().OrderBy(Function(r) CInt(CObj(r).SequenceNumber)).Select(Function(r) r.Id).ToList()
+            Return ids.Select(Function(i) Doc.GetElement(i)).OfType(Of Revision)().OrderBy(Function(r) r.SequenceNumber).Select(Function(r) r.Id).ToList()
         End Function
 
         Public Function GetCurrentRevision() As ElementId

@@ -15,6 +15,7 @@ Namespace Autodesk.Revit.DB
             Dim linked = app.DocumentList.FirstOrDefault(Function(d) String.Equals(d.PathName, path, StringComparison.OrdinalIgnoreCase))
             If linked Is Nothing AndAlso IO.File.Exists(path) Then
                 linked = ModelFile.Read(path, app)
+                linked.Linked = True
                 app.DocumentList.Add(linked)
             End If
             Return linked

@@ -13,13 +13,9 @@ Namespace Autodesk.Revit.DB
             If Doc.Elements.OfType(Of ElementType)().Any(Function(t) t.GetType() Is [GetType]() AndAlso t.FamilyName = FamilyName AndAlso t.Name = name) Then
                 Throw New ArgumentException("A type of this name exists: " & name)
             End If
-            Dim copy = DirectCast(Activator.CreateInstance([GetType](), True), ElementType)
-            copy.Doc = Doc
-            ModelFile.LoadElement(copy, ModelFile.ParseFields(ModelFile.ElementLine(Me).Split(ControlChars.Tab)))
-            copy.IdValue = ElementId.InvalidElementId
-            copy.UniqueIdValue = Nothing
+            Dim copy = CopyOf(Me, Doc)
             copy.ElementName = name
-            Return Doc.AddElement(copy)
+            Return DirectCast(copy, ElementType)
         End Function
 
         ' Previews are images the stand-in does not draw.

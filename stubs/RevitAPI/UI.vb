@@ -83,7 +83,7 @@ Namespace Autodesk.Revit.UI
             End Get
         End Property
 
-        ' Setting another view makes it the document's active view, between ViewActivating and ViewActivated.
+        ' Setting another view opens it and makes it the document's active view, between ViewActivating and ViewActivated.
         Public Property ActiveView As DB.View
             Get
                 Return Document.ActiveView
@@ -91,6 +91,7 @@ Namespace Autodesk.Revit.UI
             Set(value As DB.View)
                 If value.Id = Document.ActiveViewId Then Return
                 Document.Application.Raise("ViewActivating", Application, New Events.ViewActivatingEventArgs(value))
+                UIView.Open(Document, value.Id)
                 Document.ActiveViewId = value.Id
                 Document.Application.Raise("ViewActivated", Application, New Events.ViewActivatedEventArgs())
             End Set

@@ -8,7 +8,6 @@
 '               (overrides), hidden, hiddencats, temp.hidden, primary (of a dependent view), viewrange ...
 ' A view's frame: origin, right = X, up = Y, view direction = Z (towards the viewer); a plan looks down Z.
 ' What only draws (zoom, rendering) is kept where the callers read it back, or does nothing.
-Imports System.Reflection
 
 Namespace Autodesk.Revit.DB
 
@@ -51,7 +50,7 @@ Namespace Autodesk.Revit.DB
                 If value <> ElementId.InvalidElementId AndAlso Not (TypeOf Doc.GetElement(value) Is View AndAlso DirectCast(Doc.GetElement(value), View).IsTemplate) Then
                     Throw New ArgumentException("The id is not a view template.")
                 End If
-                PutParam(BuiltInParameter.VIEW_TEMPLATE, StorageType.ElementId, value)
+                SetParameter(BuiltInParameter.VIEW_TEMPLATE, StorageType.ElementId, value)
             End Set
         End Property
 
@@ -77,7 +76,7 @@ Namespace Autodesk.Revit.DB
                 Return CType(ParamOr(BuiltInParameter.VIEW_DETAIL_LEVEL, 0), ViewDetailLevel)
             End Get
             Set(value As ViewDetailLevel)
-                PutParam(BuiltInParameter.VIEW_DETAIL_LEVEL, StorageType.Integer, CInt(value))
+                SetParameter(BuiltInParameter.VIEW_DETAIL_LEVEL, StorageType.Integer, CInt(value))
             End Set
         End Property
 
@@ -194,7 +193,7 @@ Namespace Autodesk.Revit.DB
                 Return ParamOr(BuiltInParameter.VIEWER_CROP_REGION, 0) <> 0
             End Get
             Set(value As Boolean)
-                PutParam(BuiltInParameter.VIEWER_CROP_REGION, StorageType.Integer, If(value, 1, 0))
+                SetParameter(BuiltInParameter.VIEWER_CROP_REGION, StorageType.Integer, If(value, 1, 0))
             End Set
         End Property
 
@@ -203,7 +202,7 @@ Namespace Autodesk.Revit.DB
                 Return ParamOr(BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, 0) <> 0
             End Get
             Set(value As Boolean)
-                PutParam(BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, StorageType.Integer, If(value, 1, 0))
+                SetParameter(BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, StorageType.Integer, If(value, 1, 0))
             End Set
         End Property
 
@@ -250,16 +249,13 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property Outline As BoundingBoxUV
             Get
                 Dim b = PaperBox()
-                Return GeometryBridge.NewBoundingBoxUV(b(0), b(1), b(2), b(3))
+                Return New BoundingBoxUV(b(0), b(1), b(2), b(3))
             End Get
         End Property
 
         ' Model to view coordinates, one transform for the whole view.
         Public Function GetModelToProjectionTransforms() As IList(Of TransformWithBoundary)
-            Dim l As New List(Of TransformWithBoundary)
-            Dim t = GeometryBridge.NewTransformWithBoundary(Frame.Inverse)
-            If t IsNot Nothing Then l.Add(t)
-            Return l
+            Return New List(Of TransformWithBoundary) From {New TransformWithBoundary(Frame.Inverse)}
         End Function
 
         ' ---- dependent views, callouts, duplicates ----
@@ -287,13 +283,13 @@ Namespace Autodesk.Revit.DB
         ' dependent copy names this view as its primary.
         Public Function Duplicate(duplicateOption As ViewDuplicateOption) As ElementId
             If Not CanViewBeDuplicated(duplicateOption) Then Throw New InvalidOperationException("The view cannot be duplicated this way.")
-            Dim c = DirectCast(ViewUtil.Clone(Me), View)
+            Dim c = DirectCast(CopyOf(Me, Doc), View)
             c.HostId = ElementId.InvalidElementId
             c.SetProp("primary", If(duplicateOption = ViewDuplicateOption.AsDependent, Id, Nothing))
             c.ElementName = ViewUtil.FreeName(Doc, Name & If(duplicateOption = ViewDuplicateOption.AsDependent, " - Dependent", " Copy"), True)
             If duplicateOption = ViewDuplicateOption.WithDetailing Then
                 For Each e In Doc.Elements.Where(Function(x) x.OwnerViewIdValue = Id).ToList()
-                    ViewUtil.Clone(e).OwnerViewIdValue = c.Id
+                    CopyOf(e, Doc).OwnerViewIdValue = c.Id
                 Next
             End If
             Return c.Id
@@ -554,18 +550,6 @@ Namespace Autodesk.Revit.DB
             Return fallback
         End Function
 
-        ' Stored parameter of the view; a new one takes the name that the plug-in looks it up by, where it has one.
-        Friend Sub PutParam(bip As BuiltInParameter, storage As StorageType, value As Object)
-            Dim p = Params.FirstOrDefault(Function(x) x.Def.BuiltInParameter = bip)
-            If p IsNot Nothing AndAlso p.StorageType = storage Then
-                p.Value = value
-            Else
-                Dim name As String = Nothing
-                ViewUtil.ParamNames.TryGetValue(bip, name)
-                PutParameter(Doc.GetDefinition(bip, name), storage, value, False)
-            End If
-        End Sub
-
         ' The view's properties as built-in parameters, and what the plug-in reads about where it is placed.
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
@@ -577,15 +561,15 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.Integer, Function() CInt(DetailLevel), Function(v) SetTo(Sub() DetailLevel = CType(v, ViewDetailLevel)))
                 Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE
                     If Not CanCrop Then Exit Select
-                    Return MakeBound(bip, StorageType.Integer, Function() ParamOr(bip, 0), Function(v) SetTo(Sub() PutParam(bip, StorageType.Integer, v)))
+                    Return MakeBound(bip, StorageType.Integer, Function() ParamOr(bip, 0), Function(v) SetTo(Sub() SetParameter(bip, StorageType.Integer, v)))
                 Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER
                     If Not CanCrop Then Exit Select
-                    Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v) SetTo(Sub() PutParam(bip, StorageType.ElementId, v)))
+                    Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v) SetTo(Sub() SetParameter(bip, StorageType.ElementId, v)))
                 Case BuiltInParameter.VIEW_DESCRIPTION
-                    Return MakeBound(bip, StorageType.String, Function() ParamOr(bip, ""), Function(v) SetTo(Sub() PutParam(bip, StorageType.String, v)))
+                    Return MakeBound(bip, StorageType.String, Function() ParamOr(bip, ""), Function(v) SetTo(Sub() SetParameter(bip, StorageType.String, v)))
                 Case BuiltInParameter.VIEWER_BOUND_OFFSET_FAR
                     If ViewType <> ViewType.Section AndAlso ViewType <> ViewType.Elevation AndAlso ViewType <> ViewType.Detail Then Exit Select
-                    Return MakeBound(bip, StorageType.Double, Function() ParamOr(bip, 0.0), Function(v) SetTo(Sub() PutParam(bip, StorageType.Double, v)))
+                    Return MakeBound(bip, StorageType.Double, Function() ParamOr(bip, 0.0), Function(v) SetTo(Sub() SetParameter(bip, StorageType.Double, v)))
                 Case BuiltInParameter.PLAN_VIEW_LEVEL
                     If Not TypeOf Me Is ViewPlan Then Exit Select
                     Return MakeBound(bip, StorageType.String, Function() If(GenLevel Is Nothing, "", GenLevel.Name), Nothing)
@@ -603,10 +587,6 @@ Namespace Autodesk.Revit.DB
 
     ' Creation, copying and naming of views.
     Friend Module ViewUtil
-        Friend ReadOnly ParamNames As New Dictionary(Of BuiltInParameter, String) From {
-            {BuiltInParameter.VIEW_PHASE, "Phase"}, {BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, "Far Clip Offset"},
-            {BuiltInParameter.SHEET_NUMBER, "Sheet Number"}}
-
         ' A free view name: the base itself, or (when taken, or always) the base and the first free number.
         Friend Function FreeName(doc As Document, base As String, always As Boolean) As String
             Dim taken = New HashSet(Of String)(doc.Elements.OfType(Of View)().Select(Function(v) v.Name))
@@ -623,13 +603,13 @@ Namespace Autodesk.Revit.DB
             v.CategoryId = New ElementId(If(type = ViewType.DrawingSheet, BuiltInCategory.OST_Sheets, BuiltInCategory.OST_Views))
             doc.AddElement(v)
             v.SetProp("viewtype", type.ToString())
-            v.PutParam(BuiltInParameter.VIEW_TEMPLATE, StorageType.ElementId, ElementId.InvalidElementId)
+            v.SetParameter(BuiltInParameter.VIEW_TEMPLATE, StorageType.ElementId, ElementId.InvalidElementId)
             If type <> ViewType.DrawingSheet Then v.Scale = If(type = ViewType.Schedule, 1, 100)
             If v.CanCrop Then
                 v.CropBoxActive = False
                 v.CropBoxVisible = False
                 Dim phases = doc.Phases
-                v.PutParam(BuiltInParameter.VIEW_PHASE, StorageType.ElementId, If(phases.Count = 0, ElementId.InvalidElementId, phases.Last().Id))
+                v.SetParameter(BuiltInParameter.VIEW_PHASE, StorageType.ElementId, If(phases.Count = 0, ElementId.InvalidElementId, phases.Last().Id))
             End If
             Return v
         End Function
@@ -638,16 +618,6 @@ Namespace Autodesk.Revit.DB
             Dim t = TryCast(doc.GetElement(id), ViewFamilyType)
             If t Is Nothing OrElse Not families.Contains(t.ViewFamily) Then Throw New ArgumentException("The id is not a view family type of the right kind.")
             Return t
-        End Function
-
-        ' A copy of an element (through its model-file line) under a new id.
-        Friend Function Clone(src As Element) As Element
-            Dim c = DirectCast(Activator.CreateInstance(src.GetType(), True), Element)
-            c.Doc = src.Doc
-            ModelFile.LoadElement(c, ModelFile.ParseFields(ModelFile.ElementLine(src).Split(ControlChars.Tab)))
-            c.IdValue = ElementId.InvalidElementId
-            c.UniqueIdValue = Nothing
-            Return src.Doc.AddElement(c)
         End Function
 
         ' Number of the sheet that the view is placed on, "---" when it is on none.
@@ -661,52 +631,6 @@ Namespace Autodesk.Revit.DB
             Return "---"
         End Function
 
-        Friend Function Points(text As String) As List(Of XYZ)
-            Dim n = ModelFile.Nums(text)
-            Dim l As New List(Of XYZ)
-            For i = 0 To n.Length - 3 Step 3
-                l.Add(New XYZ(n(i), n(i + 1), n(i + 2)))
-            Next
-            Return l
-        End Function
-
-        Friend Function PointsText(pts As IEnumerable(Of XYZ)) As String
-            Return String.Join(" ", pts.Select(Function(p) ModelFile.Num(p.X) & " " & ModelFile.Num(p.Y) & " " & ModelFile.Num(p.Z)))
-        End Function
-    End Module
-
-    ' Geometry types that the geometry area owns, made and read through the forms they offer.
-    Friend Module GeometryBridge
-        Private Const Any As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance
-
-        Friend Function NewBoundingBoxUV(minU As Double, minV As Double, maxU As Double, maxV As Double) As BoundingBoxUV
-            Dim t = GetType(BoundingBoxUV)
-            Dim c = t.GetConstructor(Any, Nothing, {GetType(Double), GetType(Double), GetType(Double), GetType(Double)}, Nothing)
-            If c IsNot Nothing Then Return DirectCast(c.Invoke({minU, minV, maxU, maxV}), BoundingBoxUV)
-            Dim b As Object = Activator.CreateInstance(t, True)
-            b.Min = New UV(minU, minV)
-            b.Max = New UV(maxU, maxV)
-            Return DirectCast(b, BoundingBoxUV)
-        End Function
-
-        Friend Function NewTransformWithBoundary(tr As Transform) As TransformWithBoundary
-            Dim c = GetType(TransformWithBoundary).GetConstructor(Any, Nothing, {GetType(Transform)}, Nothing)
-            Return If(c Is Nothing, Nothing, DirectCast(c.Invoke({tr}), TransformWithBoundary))
-        End Function
-
-        ' A closed loop of lines through the points.
-        Friend Function NewLoop(pts As IList(Of XYZ)) As CurveLoop
-            Dim curves As IList(Of Curve) = New List(Of Curve)
-            For i = 0 To pts.Count - 1
-                curves.Add(Line.CreateBound(pts(i), pts((i + 1) Mod pts.Count)))
-            Next
-            Dim m = GetType(CurveLoop).GetMethod("Create", {GetType(IList(Of Curve))})
-            Return DirectCast(m.Invoke(Nothing, {curves}), CurveLoop)
-        End Function
-
-        Friend Function Curves(boundary As CurveLoop) As List(Of Curve)
-            Return DirectCast(CObj(boundary), IEnumerable).Cast(Of Curve)().ToList()
-        End Function
     End Module
 
     ' ---- the kinds of views ----
@@ -804,7 +728,7 @@ Namespace Autodesk.Revit.DB
             Dim v = ViewUtil.AddView(document, New ViewSection(), type, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
             v.CropBox = box
             v.CropBoxActive = True
-            v.PutParam(BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, StorageType.Double, box.Max.Z - box.Min.Z)
+            v.SetParameter(BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, StorageType.Double, box.Max.Z - box.Min.Z)
             Return v
         End Function
 
@@ -985,25 +909,25 @@ Namespace Autodesk.Revit.DB
             Dim l As New List(Of CurveLoop)
             If View IsNot Nothing AndAlso Not View.CanCrop Then Return l
             Dim shape = owner.GetProp(Of String)("cropshape", Nothing)
-            l.Add(GeometryBridge.NewLoop(If(shape Is Nothing, Corners(False), ViewUtil.Points(shape))))
+            l.Add(CurveLoop.Polygon(If(shape Is Nothing, Corners(False), ModelFile.Points(shape))))
             Return l
         End Function
 
         Public Function GetAnnotationCropShape() As CurveLoop
             If Not CanHaveAnnotationCrop Then Return Nothing
-            Return GeometryBridge.NewLoop(Corners(True))
+            Return CurveLoop.Polygon(Corners(True))
         End Function
 
         ' The shape's corners are kept, and the crop box takes its extents.
         Public Sub SetCropShape(boundary As CurveLoop)
             If Not IsCropRegionShapeValid(boundary) Then Throw New ArgumentException("The crop shape is not valid.")
-            Dim pts = GeometryBridge.Curves(boundary).Select(Function(c) c.GetEndPoint(0)).ToList()
+            Dim pts = boundary.Curves.Select(Function(c) c.GetEndPoint(0)).ToList()
             Dim inv = Frame.Inverse
             Dim loc = pts.Select(AddressOf inv.OfPoint).ToList()
             Dim mn = owner.GetProp(Of XYZ)("crop.min", XYZ.Zero), mx = owner.GetProp(Of XYZ)("crop.max", XYZ.Zero)
             owner.SetProp("crop.min", New XYZ(loc.Min(Function(p) p.X), loc.Min(Function(p) p.Y), mn.Z))
             owner.SetProp("crop.max", New XYZ(loc.Max(Function(p) p.X), loc.Max(Function(p) p.Y), mx.Z))
-            owner.SetProp("cropshape", If(pts.Count = 4 AndAlso IsRectangle(loc), Nothing, ViewUtil.PointsText(pts)))
+            owner.SetProp("cropshape", If(pts.Count = 4 AndAlso IsRectangle(loc), Nothing, ModelFile.PointsText(pts)))
         End Sub
 
         Private Shared Function IsRectangle(loc As List(Of XYZ)) As Boolean
@@ -1020,7 +944,7 @@ Namespace Autodesk.Revit.DB
 
         ' At least three lines, end to end and closed, in one plane across the view direction.
         Public Function IsCropRegionShapeValid(boundary As CurveLoop) As Boolean
-            Dim cs = GeometryBridge.Curves(boundary)
+            Dim cs = boundary.Curves
             If cs.Count < 3 OrElse Not cs.All(Function(c) TypeOf c Is Line) Then Return False
             Dim inv = Frame.Inverse
             Dim z = inv.OfPoint(cs(0).GetEndPoint(0)).Z
@@ -1137,7 +1061,7 @@ Namespace Autodesk.Revit.UI
         End Function
 
         Public Sub ZoomAndCenterRectangle(viewCorner1 As DB.XYZ, viewCorner2 As DB.XYZ)
-            doc.SetProp("zoom." & ViewId.ToString(), DB.ViewUtil.PointsText({viewCorner1, viewCorner2}))
+            doc.SetProp("zoom." & ViewId.ToString(), DB.ModelFile.PointsText({viewCorner1, viewCorner2}))
         End Sub
 
         ' Fits the elements that the view shows.
@@ -1152,7 +1076,7 @@ Namespace Autodesk.Revit.UI
         Public Function GetZoomCorners() As IList(Of DB.XYZ)
             Dim t = TryCast(doc.GetProp("zoom." & ViewId.ToString()), String)
             If t Is Nothing Then ZoomToFit() : t = TryCast(doc.GetProp("zoom." & ViewId.ToString()), String)
-            Return If(t Is Nothing, New List(Of DB.XYZ) From {DB.XYZ.Zero, DB.XYZ.Zero}, DB.ViewUtil.Points(t))
+            Return If(t Is Nothing, New List(Of DB.XYZ) From {DB.XYZ.Zero, DB.XYZ.Zero}, DB.ModelFile.Points(t))
         End Function
     End Class
 

@@ -126,6 +126,7 @@ Namespace Autodesk.Revit.DB
 
         Public Sub SynchronizeWithCentral(transactOptions As TransactWithCentralOptions, syncOptions As SynchronizeWithCentralOptions)
             If Not IsWorkshared Then Throw New InvalidOperationException("The document is not workshared.")
+            Application.Raise("DocumentSynchronizingWithCentral", Application, New Events.DocumentSynchronizingWithCentralEventArgs())
             If syncOptions.SaveLocalBefore AndAlso PathNameValue <> "" Then Save()
             If syncOptions.Relinquish IsNot Nothing Then WorksharingUtils.RelinquishOwnership(Me, syncOptions.Relinquish, transactOptions)
             Dim central = CentralFile, wasCentral = GetProp("central"), localOf = GetProp("centralpath")
@@ -138,6 +139,7 @@ Namespace Autodesk.Revit.DB
                 SetProp("centralpath", localOf)
             End Try
             If syncOptions.SaveLocalAfter AndAlso PathNameValue <> "" AndAlso PathNameValue <> central Then Save()
+            Application.Raise("DocumentSynchronizedWithCentral", Application, New Events.DocumentSynchronizedWithCentralEventArgs(Me))
         End Sub
     End Class
 
