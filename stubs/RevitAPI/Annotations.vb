@@ -411,16 +411,7 @@ Namespace Autodesk.Revit.DB
         End Sub
     End Class
 
-    Partial Public Class DimensionSegmentArray : Inherits ItemSet(Of DimensionSegment)
-        Public Sub Append(segment As DimensionSegment)
-            Items.Add(segment)
-        End Sub
-
-        Public ReadOnly Property Item(index As Integer) As DimensionSegment
-            Get
-                Return Items(index)
-            End Get
-        End Property
+    Partial Public Class DimensionSegmentArray : Inherits ItemArray(Of DimensionSegment)
     End Class
 
     Partial Public Class FilledRegion

@@ -47,47 +47,7 @@ Namespace Autodesk.Revit.DB
     End Class
 
     ' Categories by name.
-    Partial Public Class CategoryNameMap
-        Implements IEnumerable(Of Category)
-        Friend ReadOnly Map As New Dictionary(Of String, Category)(StringComparer.Ordinal)
-
-        Public ReadOnly Property Size As Integer
-            Get
-                Return Map.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return Map.Count = 0
-            End Get
-        End Property
-
-        Default Public Overridable ReadOnly Property Item(name As String) As Category
-            Get
-                Dim c As Category = Nothing
-                Map.TryGetValue(name, c)
-                Return c
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return Map.ContainsKey(name)
-        End Function
-
-        Public Function Insert(name As String, c As Category) As Boolean
-            If Map.ContainsKey(name) Then Return False
-            Map(name) = c
-            Return True
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator(Of Category) Implements IEnumerable(Of Category).GetEnumerator
-            Return Map.Values.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
+    Partial Public Class CategoryNameMap : Inherits ItemMap(Of Category)
     End Class
 
     ' The document's top-level categories, by name or by BuiltInCategory.

@@ -342,8 +342,8 @@ Namespace Autodesk.Revit.DB
         End Property
     End Class
 
-    ' Sets of items with Insert/Erase/Contains/Size and an iterator (ElementSet, and the other sets).
-    Public Class ItemSet(Of T)
+    ' Items in order with Size/IsEmpty/Clear and For Each: the base of ItemSet and ItemArray.
+    Public Class ItemList(Of T)
         Implements IEnumerable(Of T)
         Friend ReadOnly Items As New List(Of T)
 
@@ -359,6 +359,21 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    ' Sets of items with Insert/Erase/Contains/Size and an iterator (ElementSet, and the other sets).
+    Public Class ItemSet(Of T) : Inherits ItemList(Of T)
         Public Function Insert(item As T) As Boolean
             If Items.Contains(item) Then Return False
             Items.Add(item)
@@ -372,17 +387,49 @@ Namespace Autodesk.Revit.DB
         Public Function Contains(item As T) As Boolean
             Return Items.Contains(item)
         End Function
+    End Class
 
-        Public Sub Clear()
-            Items.Clear()
-        End Sub
+    ' Items by name, the first of each name (CategoryNameMap, ParameterMap).
+    Public Class ItemMap(Of T)
+        Implements IEnumerable(Of T)
+        Friend ReadOnly Map As New Dictionary(Of String, T)(StringComparer.Ordinal)
+
+        Public ReadOnly Property Size As Integer
+            Get
+                Return Map.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Map.Count = 0
+            End Get
+        End Property
+
+        Default Public Overridable ReadOnly Property Item(name As String) As T
+            Get
+                Dim c As T = Nothing
+                Map.TryGetValue(name, c)
+                Return c
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return Map.ContainsKey(name)
+        End Function
+
+        Public Function Insert(name As String, item As T) As Boolean
+            If Map.ContainsKey(name) Then Return False
+            Map(name) = item
+            Return True
+        End Function
 
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return Items.GetEnumerator()
+            Return Map.Values.GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
+            Return GetEnumerator()
         End Function
     End Class
 

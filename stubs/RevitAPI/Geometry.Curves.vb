@@ -748,24 +748,9 @@ Namespace Autodesk.Revit.DB
     End Class
 
     ' Arrays with Append/Insert/Size/IsEmpty/Clear, an index and For Each (ReferenceArray, CurveArray, EdgeArray ...).
-    Public Class ItemArray(Of T)
-        Implements IEnumerable(Of T)
-        Friend ReadOnly Items As New List(Of T)
-
+    Public Class ItemArray(Of T) : Inherits ItemList(Of T)
         Public Sub New()
         End Sub
-
-        Public ReadOnly Property Size As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return Items.Count = 0
-            End Get
-        End Property
 
         Default Public Property Item(index As Integer) As T
             Get
@@ -783,18 +768,6 @@ Namespace Autodesk.Revit.DB
         Public Sub Insert(item As T, index As Integer)
             Items.Insert(index, item)
         End Sub
-
-        Public Sub Clear()
-            Items.Clear()
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
-        End Function
     End Class
 
     Partial Public Class IntersectionResultArray : Inherits ItemArray(Of IntersectionResult)

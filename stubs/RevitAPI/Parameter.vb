@@ -180,81 +180,14 @@ Namespace Autodesk.Revit.DB
         End Sub
     End Class
 
-    Public Class ParameterSet
-        Implements IEnumerable(Of Parameter)
-        Private ReadOnly items As New List(Of Parameter)
-
-        Public ReadOnly Property Size As Integer
-            Get
-                Return items.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return items.Count = 0
-            End Get
-        End Property
-
-        Public Function Insert(p As Parameter) As Boolean
-            If items.Contains(p) Then Return False
-            items.Add(p)
-            Return True
-        End Function
-
+    Public Class ParameterSet : Inherits ItemSet(Of Parameter)
         Public Function ForwardIterator() As ParameterSetIterator
-            Return New ParameterSetIterator(items)
-        End Function
-
-        Public Function Contains(p As Parameter) As Boolean
-            Return items.Contains(p)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator(Of Parameter) Implements IEnumerable(Of Parameter).GetEnumerator
-            Return items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return items.GetEnumerator()
+            Return New ParameterSetIterator(Items)
         End Function
     End Class
 
     ' Parameters by name (the first of each name).
-    Public Class ParameterMap
-        Implements IEnumerable(Of Parameter)
-        Private ReadOnly map As New Dictionary(Of String, Parameter)(StringComparer.Ordinal)
-
-        Public ReadOnly Property Size As Integer
-            Get
-                Return map.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(name As String) As Parameter
-            Get
-                Dim p As Parameter = Nothing
-                map.TryGetValue(name, p)
-                Return p
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return map.ContainsKey(name)
-        End Function
-
-        Public Function Insert(name As String, p As Parameter) As Boolean
-            If map.ContainsKey(name) Then Return False
-            map(name) = p
-            Return True
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator(Of Parameter) Implements IEnumerable(Of Parameter).GetEnumerator
-            Return map.Values.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
+    Public Class ParameterMap : Inherits ItemMap(Of Parameter)
     End Class
 
 End Namespace

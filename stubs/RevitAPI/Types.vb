@@ -271,7 +271,7 @@ Namespace Autodesk.Revit.DB.Mechanical
         End Function
 
         Public Function GetDuctSizeSettingIterator() As DuctSizeSettingIterator
-            Return New DuctSizeSettingIterator()
+            Return New DuctSizeSettingIterator({})
         End Function
     End Class
 
@@ -281,24 +281,10 @@ Namespace Autodesk.Revit.DB.Mechanical
         End Function
     End Class
 
-    Public Class DuctSizeSettingIterator
-        Private ReadOnly items As New List(Of KeyValuePair(Of DuctShape, DuctSizes))
-        Private index As Integer = -1
-
-        Public Sub Reset()
-            index = -1
+    Public Class DuctSizeSettingIterator : Inherits ItemSetIterator(Of KeyValuePair(Of DuctShape, DuctSizes))
+        Friend Sub New(items As IEnumerable(Of KeyValuePair(Of DuctShape, DuctSizes)))
+            MyBase.New(items)
         End Sub
-
-        Public Function MoveNext() As Boolean
-            index += 1
-            Return index < items.Count
-        End Function
-
-        Public ReadOnly Property Current As KeyValuePair(Of DuctShape, DuctSizes)
-            Get
-                Return items(index)
-            End Get
-        End Property
     End Class
 End Namespace
 
