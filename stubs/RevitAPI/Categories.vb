@@ -1,24 +1,11 @@
 ' Plain stand-in for the host API's category settings (Category members, CategorySet iterators, GraphicsStyle),
 ' written from the plug-in's calls. A category keeps its material, line color, line weights and line patterns in its
-' bag (saved on the model file's Category lines): "material" (id), "color" (0xRRGGBB), "weight.Projection"/"weight.Cut",
+' bag (saved on the model file's Category lines): "material" (id), "color" (a Color), "weight.Projection"/"weight.Cut",
 ' "pattern.Projection"/"pattern.Cut" (ids); "type" (CategoryType), "cuttable" (Boolean) override what the category's
 ' name implies. Whether a category is shown in a view is the view's (View.SetCategoryHidden).
 ' A category's graphics styles are GraphicsStyle elements (bag "cat" and "styletype"), made with its subcategories or
 ' when first asked for.
 Namespace Autodesk.Revit.DB
-
-    ' Colors are kept as 0xRRGGBB numbers.
-    Friend Module ColorValues
-        Friend Function ColorOfBag(v As Object) As Color
-            Dim n = If(TypeOf v Is Integer, CInt(v), 0)
-            Return New Color(CByte((n >> 16) And 255), CByte((n >> 8) And 255), CByte(n And 255))
-        End Function
-
-        Friend Function BagOfColor(c As Color) As Object
-            If c Is Nothing Then Return Nothing
-            Return (CInt(c.Red) << 16) Or (CInt(c.Green) << 8) Or CInt(c.Blue)
-        End Function
-    End Module
 
     Partial Public Class Category
         Private Shared ReadOnly AnnotationNames As String() = {"Callouts", "CropBoundary", "Dimensions", "Elev", "ElevationMarks",
@@ -106,10 +93,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property LineColor As Color
             Get
-                Return ColorOfBag(Bag.GetValueOrNothing("color"))
+                Return Bag.ColorIn("color")
             End Get
             Set(value As Color)
-                SetBag("color", BagOfColor(value))
+                SetBag("color", value)
             End Set
         End Property
 
@@ -175,6 +162,13 @@ Namespace Autodesk.Revit.DB
             Dim v As Object = Nothing
             bag.TryGetValue(key, v)
             Return v
+        End Function
+
+        ' A colour kept in a bag, as a copy; black where none is kept.
+        <Runtime.CompilerServices.Extension>
+        Friend Function ColorIn(bag As Dictionary(Of String, Object), key As String) As Color
+            Dim c = TryCast(bag.GetValueOrNothing(key), Color)
+            Return If(c Is Nothing, New Color(0, 0, 0), New Color(c.Red, c.Green, c.Blue))
         End Function
     End Module
 

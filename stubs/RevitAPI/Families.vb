@@ -183,10 +183,13 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Materials that the instance's and its type's parameters name; painted ones are not kept here.
+        ' Materials that the instance's and its type's parameters name; or the one painted on it (Document.Paint).
         Public Function GetMaterialIds(returnPaintMaterials As Boolean) As ICollection(Of ElementId)
             Dim ids As New List(Of ElementId)
-            If returnPaintMaterials Then Return ids
+            If returnPaintMaterials Then
+                If Doc.IsPainted(Id, Nothing) Then ids.Add(Doc.GetPaintedMaterial(Id, Nothing))
+                Return ids
+            End If
             For Each e In {DirectCast(Me, Element), Symbol}
                 If e Is Nothing Then Continue For
                 For Each p In e.Params

@@ -32,30 +32,15 @@ Namespace Autodesk.Revit.DB
         End Property
     End Class
 
-    ' Named values of the settings objects, coded as one string for a bag: key=<type><value>;... with escaped texts.
+    ' Named values of the settings objects, coded as one string for a bag: key=<type code><text>;... (the model file's
+    ' codes and texts, escaped).
     Friend Module SettingsText
         Friend Function Encode(values As Dictionary(Of String, Object)) As String
             Dim parts As New List(Of String)
             For Each kv In values
-                Dim v = kv.Value, t As String
-                If TypeOf v Is Boolean Then
-                    t = If(CBool(v), "b1", "b0")
-                ElseIf TypeOf v Is Integer Then
-                    t = "i" & CInt(v).ToString(CultureInfo.InvariantCulture)
-                ElseIf TypeOf v Is Double Then
-                    t = "d" & ModelFile.Num(CDbl(v))
-                ElseIf TypeOf v Is ElementId Then
-                    t = "e" & v.ToString()
-                ElseIf TypeOf v Is XYZ Then
-                    Dim p = DirectCast(v, XYZ)
-                    t = "x" & ModelFile.Num(p.X) & " " & ModelFile.Num(p.Y) & " " & ModelFile.Num(p.Z)
-                ElseIf TypeOf v Is Color Then
-                    Dim c = DirectCast(v, Color)
-                    t = If(c.IsValid, "c" & c.Red & " " & c.Green & " " & c.Blue, "c")
-                Else
-                    t = "s" & CStr(v)
-                End If
-                parts.Add(Uri.EscapeDataString(kv.Key) & "=" & Uri.EscapeDataString(t))
+                Dim t As String = Nothing, text As String = Nothing
+                ModelFile.EncodeValue(kv.Value, t, text)
+                parts.Add(Uri.EscapeDataString(kv.Key) & "=" & Uri.EscapeDataString(If(t, "s") & text))
             Next
             Return String.Join(";", parts)
         End Function
@@ -66,26 +51,7 @@ Namespace Autodesk.Revit.DB
             For Each part In text.Split(";"c)
                 Dim eq = part.IndexOf("="c)
                 Dim t = Uri.UnescapeDataString(part.Substring(eq + 1))
-                Dim v = t.Substring(1)
-                Dim value As Object
-                Select Case t(0)
-                    Case "b"c : value = v = "1"
-                    Case "i"c : value = Integer.Parse(v, CultureInfo.InvariantCulture)
-                    Case "d"c : value = Double.Parse(v, CultureInfo.InvariantCulture)
-                    Case "e"c : value = New ElementId(Integer.Parse(v, CultureInfo.InvariantCulture))
-                    Case "x"c
-                        Dim n = ModelFile.Nums(v)
-                        value = New XYZ(n(0), n(1), n(2))
-                    Case "c"c
-                        If v = "" Then
-                            value = Color.Invalid
-                        Else
-                            Dim n = v.Split(" "c)
-                            value = New Color(CByte(n(0)), CByte(n(1)), CByte(n(2)))
-                        End If
-                    Case Else : value = v
-                End Select
-                d(Uri.UnescapeDataString(part.Substring(0, eq))) = value
+                d(Uri.UnescapeDataString(part.Substring(0, eq))) = ModelFile.DecodeValue(t.Substring(0, 1), t.Substring(1))
             Next
             Return d
         End Function

@@ -24,10 +24,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property Color As Color
             Get
-                Return ColorOfBag(GetProp("color"))
+                Return Bag.ColorIn("color")
             End Get
             Set(value As Color)
-                SetProp("color", BagOfColor(value))
+                SetProp("color", value)
             End Set
         End Property
 
@@ -114,37 +114,37 @@ Namespace Autodesk.Revit.DB
 
         Public Property CutForegroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("cutfgcolor"))
+                Return Bag.ColorIn("cutfgcolor")
             End Get
             Set(value As Color)
-                SetProp("cutfgcolor", BagOfColor(value))
+                SetProp("cutfgcolor", value)
             End Set
         End Property
 
         Public Property CutBackgroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("cutbgcolor"))
+                Return Bag.ColorIn("cutbgcolor")
             End Get
             Set(value As Color)
-                SetProp("cutbgcolor", BagOfColor(value))
+                SetProp("cutbgcolor", value)
             End Set
         End Property
 
         Public Property SurfaceForegroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("surffgcolor"))
+                Return Bag.ColorIn("surffgcolor")
             End Get
             Set(value As Color)
-                SetProp("surffgcolor", BagOfColor(value))
+                SetProp("surffgcolor", value)
             End Set
         End Property
 
         Public Property SurfaceBackgroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("surfbgcolor"))
+                Return Bag.ColorIn("surfbgcolor")
             End Get
             Set(value As Color)
-                SetProp("surfbgcolor", BagOfColor(value))
+                SetProp("surfbgcolor", value)
             End Set
         End Property
 

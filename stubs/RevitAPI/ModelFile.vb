@@ -16,7 +16,8 @@
 '   <class> is the element's class in this assembly, relative to Autodesk.Revit.DB (Wall,
 '       Architecture.Room, ...), created through its parameterless constructor.
 '   <t> value types: s String, i Integer, d Double, e ElementId (number); bag values also b Boolean (1/0),
-'       x XYZ ("x y z"), E list of ElementIds (space separated). '!' marks a read-only parameter.
+'       x XYZ ("x y z"), c Color ("red green blue", each 0 to 255), E list of ElementIds (space separated).
+'       '!' marks a read-only parameter.
 '   <location>: P x y z [rotation] for a point; C <curve class> <numbers> for a curve (C Line x1 y1 z1 x2 y2 z2).
 '   sel=1 puts the element into the selection that UIDocument.Selection answers with.
 '   Numbers are written with the invariant culture. Missing fields keep their defaults (ids: -1).
@@ -288,7 +289,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         ' Value -> type code and text; a Nothing value gives no type code (the caller picks it) and an empty text.
-        Private Sub EncodeValue(v As Object, ByRef t As String, ByRef text As String)
+        Friend Sub EncodeValue(v As Object, ByRef t As String, ByRef text As String)
             text = ""
             If v Is Nothing Then Return
             If TypeOf v Is String Then
@@ -304,6 +305,9 @@ Namespace Autodesk.Revit.DB
             ElseIf TypeOf v Is XYZ Then
                 Dim p = DirectCast(v, XYZ)
                 t = "x" : text = Num(p.X) & " " & Num(p.Y) & " " & Num(p.Z)
+            ElseIf TypeOf v Is Color Then
+                Dim c = DirectCast(v, Color)
+                t = "c" : text = If(c.IsValid, c.Red & " " & c.Green & " " & c.Blue, "")
             ElseIf TypeOf v Is IEnumerable(Of ElementId) Then
                 t = "E" : text = String.Join(" ", DirectCast(v, IEnumerable(Of ElementId)))
             Else
@@ -312,7 +316,7 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         ' An empty text reads back as no value, except for strings.
-        Private Function DecodeValue(t As String, text As String) As Object
+        Friend Function DecodeValue(t As String, text As String) As Object
             If text = "" AndAlso t <> "s" Then Return Nothing
             Select Case t
                 Case "s" : Return text
@@ -323,6 +327,9 @@ Namespace Autodesk.Revit.DB
                 Case "x"
                     Dim n = Nums(text)
                     Return New XYZ(n(0), n(1), n(2))
+                Case "c"
+                    Dim n = Nums(text)
+                    Return New Color(CByte(n(0)), CByte(n(1)), CByte(n(2)))
                 Case "E" : Return text.Split(" "c).Select(Function(s) New ElementId(Integer.Parse(s, Inv))).ToList()
                 Case Else : Throw New FormatException("unknown value type " & t)
             End Select

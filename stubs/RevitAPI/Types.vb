@@ -3,7 +3,7 @@
 ' structural and energy settings elements, written from the plug-in's calls. Type data lives in the bag: "layers"
 ' ("function width materialid capflag;..." exterior first), "shell.Exterior"/"shell.Interior" (shell layer counts),
 ' "kind" (WallKind), "function" (WallFunction), "width", "foundation", "styletype", "units" (unit type id),
-' "fgcolor"/"bgcolor" (0xRRGGBB), "fgpattern"/"bgpattern" (ids). A compound structure is a value: the type hands out a
+' "fgcolor"/"bgcolor" (Colors), "fgpattern"/"bgpattern" (ids). A compound structure is a value: the type hands out a
 ' copy and takes it back with SetCompoundStructure.
 Namespace Autodesk.Revit.DB
 
@@ -182,19 +182,19 @@ Namespace Autodesk.Revit.DB
     Partial Public Class FilledRegionType
         Public Property ForegroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("fgcolor"))
+                Return Bag.ColorIn("fgcolor")
             End Get
             Set(value As Color)
-                SetProp("fgcolor", BagOfColor(value))
+                SetProp("fgcolor", value)
             End Set
         End Property
 
         Public Property BackgroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("bgcolor"))
+                Return Bag.ColorIn("bgcolor")
             End Get
             Set(value As Color)
-                SetProp("bgcolor", BagOfColor(value))
+                SetProp("bgcolor", value)
             End Set
         End Property
 
