@@ -303,6 +303,13 @@ Namespace Autodesk.Revit.DB
             Return p
         End Function
 
+        ' The value of a stored built-in parameter of the type asked for, else the fallback (no bound parameters).
+        Friend Function ParamOr(Of T)(bip As BuiltInParameter, fallback As T) As T
+            Dim p = Params.FirstOrDefault(Function(x) x.Def.BuiltInParameter = bip)
+            If p IsNot Nothing AndAlso TypeOf p.Value Is T Then Return DirectCast(p.Value, T)
+            Return fallback
+        End Function
+
         Friend Function ParamValue(bip As BuiltInParameter) As Object
             Dim p = Parameter(bip)
             Return If(p Is Nothing, Nothing, p.CurrentValue)

@@ -383,7 +383,7 @@ Namespace Autodesk.Revit.DB
     End Enum
 
     Public Enum WallFunction
-        Exterior
+        Exterior = 1
     End Enum
 
     Public Enum SlabShapeVertexType

@@ -3,7 +3,7 @@
 ' written from the plug-in's calls.
 '
 ' An element's geometry comes from what the model file saves of it:
-' - a wall: its location curve (line or arc) widened by WALL_ATTR_WIDTH_PARAM (the wall's or its type's), from the
+' - a wall: its location curve (line or arc) widened by its width (Wall.Width), from the
 '   saved box's bottom to its top, else from the curve's height raised by the bag value "offset" up by "height";
 ' - an element with plan loops (Element.ProfileLoops, bag "boundary": floors, ceilings, roofs, rooms, regions): those
 '   loops from the saved box's bottom to its top, else down by FLOOR_ATTR_THICKNESS_PARAM (floors and the like),
@@ -160,7 +160,7 @@ Namespace Autodesk.Revit.DB
             Dim solid As Solid = Nothing, z0, z1 As Double
             Dim lc = TryCast(LocationValue, LocationCurve), profile = ProfileLoops, points = PointList
             If TypeOf Me Is Wall AndAlso lc IsNot Nothing Then
-                Dim w = NumberOf(BuiltInParameter.WALL_ATTR_WIDTH_PARAM), c = lc.Curve
+                Dim w = DirectCast(Me, Wall).Width, c = lc.Curve
                 If w > 0 AndAlso Heights(c.GetEndPoint(0).Z, z0, z1) Then
                     c = c.CreateTransformed(Transform.CreateTranslation(New XYZ(0, 0, z0 - c.GetEndPoint(0).Z)))
                     Dim right = OffsetCurve(c, w / 2, XYZ.BasisZ), left = OffsetCurve(c, -w / 2, XYZ.BasisZ)

@@ -1,6 +1,7 @@
 ' Plain stand-in for the host API's host elements (Wall, Floor, RoofBase, FootPrintRoof) and curtain grids
 ' (CurtainGrid, CurtainGridLine, CurtainCell), written from the plug-in's calls.
-' A wall's location curve is its location line; its width is its type's WALL_ATTR_WIDTH_PARAM (or its own); the
+' A wall's location curve is its location line; its width is its type's (WallType.Width, else its own
+' WALL_ATTR_WIDTH_PARAM); the
 ' bag holds "height" and "offset" (above its curve, see Geometry.Elements.vb), "flipped", "curtain" (a curtain wall
 ' without grid elements yet), "sketch" (profile sketch id) and "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
 ' line running level (its ends at one height) is a U line. Floors and roofs keep their outline in the bag
@@ -38,12 +39,15 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property Width As Double
             Get
-                Dim t = Doc.GetElement(TypeId)
-                Dim p = If(t Is Nothing, Nothing, t.Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM))
-                If p Is Nothing Then p = Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)
-                Return If(p Is Nothing, 0.0, p.AsDouble())
+                Dim t = WallType
+                Return If(t IsNot Nothing AndAlso t.Width > 0, t.Width, ParamOr(BuiltInParameter.WALL_ATTR_WIDTH_PARAM, 0.0))
             End Get
         End Property
+
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.WALL_ATTR_WIDTH_PARAM Then Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+            Return MyBase.BoundParameter(bip)
+        End Function
 
         Public ReadOnly Property Flipped As Boolean
             Get

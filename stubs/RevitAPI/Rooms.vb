@@ -117,8 +117,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class SpatialElement
         Public Property Number As String
             Get
-                Dim p = Stored(BuiltInParameter.ROOM_NUMBER)
-                Return If(p Is Nothing, "", If(p.AsString(), ""))
+                Return ParamOr(BuiltInParameter.ROOM_NUMBER, "")
             End Get
             Set(value As String)
                 SetParameter(BuiltInParameter.ROOM_NUMBER, StorageType.String, value)
@@ -128,8 +127,7 @@ Namespace Autodesk.Revit.DB
         ' The ROOM_NAME parameter; the element's own name where it has none.
         Public Overrides Property Name As String
             Get
-                Dim p = Stored(BuiltInParameter.ROOM_NAME)
-                Return If(p Is Nothing, ElementName, If(p.AsString(), ""))
+                Return ParamOr(BuiltInParameter.ROOM_NAME, ElementName)
             End Get
             Set(value As String)
                 ElementName = value
@@ -168,10 +166,6 @@ Namespace Autodesk.Revit.DB
 
         Public Function GetBoundarySegments(options As SpatialElementBoundaryOptions) As IList(Of IList(Of BoundarySegment))
             Return Boundary.Select(Function(l) CType(l, IList(Of BoundarySegment))).ToList()
-        End Function
-
-        Friend Function Stored(bip As BuiltInParameter) As Parameter
-            Return Params.FirstOrDefault(Function(p) p.Def.BuiltInParameter = bip)
         End Function
 
         Friend Function StoredDouble(name As String) As Double

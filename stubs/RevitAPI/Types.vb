@@ -2,8 +2,9 @@
 ' FloorType, CompoundStructure, CompoundStructureLayer, DimensionType, FilledRegionType) and the document's MEP,
 ' structural and energy settings elements, written from the plug-in's calls. Type data lives in the bag: "layers"
 ' ("function width materialid capflag;..." exterior first), "shell.Exterior"/"shell.Interior" (shell layer counts),
-' "kind" (WallKind), "function" (WallFunction), "width", "foundation", "styletype", "units" (unit type id),
-' "fgcolor"/"bgcolor" (Colors), "fgpattern"/"bgpattern" (ids). A compound structure is a value: the type hands out a
+' "kind" (WallKind), "foundation", "styletype", "units" (unit type id),
+' "fgcolor"/"bgcolor" (Colors), "fgpattern"/"bgpattern" (ids); a wall type's function is its FUNCTION_PARAM, its width
+' its layers' (else its WALL_ATTR_WIDTH_PARAM). A compound structure is a value: the type hands out a
 ' copy and takes it back with SetCompoundStructure.
 Namespace Autodesk.Revit.DB
 
@@ -141,20 +142,31 @@ Namespace Autodesk.Revit.DB
 
         Public Property [Function] As WallFunction
             Get
-                Return CType(GetProp(Of Integer)("function", WallFunction.Exterior), WallFunction)
+                Return CType(ParamOr(BuiltInParameter.FUNCTION_PARAM, CInt(WallFunction.Exterior)), WallFunction)
             End Get
             Set(value As WallFunction)
-                SetProp("function", CInt(value))
+                SetParameter(BuiltInParameter.FUNCTION_PARAM, StorageType.Integer, CInt(value))
             End Set
         End Property
 
-        ' The thickness of its layers, else the width the model file gives.
+        ' The thickness of its layers, else its stored WALL_ATTR_WIDTH_PARAM.
         Public ReadOnly Property Width As Double
             Get
                 Dim cs = GetCompoundStructure()
-                Return If(cs IsNot Nothing, cs.GetWidth(), GetProp(Of Double)("width", 0.0))
+                Return If(cs IsNot Nothing, cs.GetWidth(), ParamOr(BuiltInParameter.WALL_ATTR_WIDTH_PARAM, 0.0))
             End Get
         End Property
+
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.WALL_ATTR_WIDTH_PARAM : Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+                Case BuiltInParameter.FUNCTION_PARAM : Return MakeBound(bip, StorageType.Integer, Function() CInt([Function]), Function(v)
+                                                                                                                                       [Function] = CType(v, WallFunction)
+                                                                                                                                       Return True
+                                                                                                                                   End Function)
+            End Select
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     Partial Public Class FloorType

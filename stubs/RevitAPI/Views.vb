@@ -544,12 +544,6 @@ Namespace Autodesk.Revit.DB
             Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))(key, New List(Of ElementId)))
         End Function
 
-        Friend Function ParamOr(Of T)(bip As BuiltInParameter, fallback As T) As T
-            Dim p = Params.FirstOrDefault(Function(x) x.Def.BuiltInParameter = bip)
-            If p IsNot Nothing AndAlso TypeOf p.Value Is T Then Return DirectCast(p.Value, T)
-            Return fallback
-        End Function
-
         ' The view's properties as built-in parameters, and what the plug-in reads about where it is placed.
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
