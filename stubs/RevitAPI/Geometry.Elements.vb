@@ -6,7 +6,8 @@
 ' - a wall: its location curve (line or arc) widened by its width (Wall.Width), from the
 '   saved box's bottom to its top, else from the curve's height raised by the bag value "offset" up by "height";
 ' - an element with plan loops (Element.ProfileLoops, bag "boundary": floors, ceilings, roofs, rooms, regions): those
-'   loops from the saved box's bottom to its top, else down by FLOOR_ATTR_THICKNESS_PARAM (floors and the like),
+'   loops from the saved box's bottom to its top, else down by their thickness from their top (floors and the like,
+'   HostObject.Thickness and Floor.Top),
 '   between ROOM_LOWER_OFFSET and ROOM_UPPER_OFFSET above their level (rooms and spaces) or as walls by "offset"
 '   and "height";
 ' - an element with points (Element.PointList, bag "points": a topography): the mesh of those points;
@@ -207,9 +208,7 @@ Namespace Autodesk.Revit.DB
             If mn IsNot Nothing AndAlso mx IsNot Nothing Then
                 z0 = mn.Z : z1 = mx.Z
             ElseIf TypeOf Me Is HostObject AndAlso Not TypeOf Me Is Wall Then
-                Dim t = NumberOf(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM)
-                If t = 0 Then t = NumberOf(BuiltInParameter.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM)
-                z0 = base - t : z1 = base
+                z1 = If(TypeOf Me Is Floor, DirectCast(Me, Floor).Top(base), base) : z0 = z1 - DirectCast(Me, HostObject).Thickness
             ElseIf TypeOf Me Is SpatialElement Then
                 Dim se = DirectCast(Me, SpatialElement)
                 z0 = se.Bottom : z1 = z0 + se.Height

@@ -184,6 +184,33 @@ Namespace Autodesk.Revit.DB
                 Return New SlabShapeEditor(Me)
             End Get
         End Property
+
+        ' Its top: its level's elevation raised by FLOOR_HEIGHTABOVELEVEL_PARAM (without a level, its outline's height).
+        Friend Function Top(outlineZ As Double) As Double
+            Dim l = TryCast(Doc.GetElement(LevelIdValue), Level)
+            Return If(l Is Nothing, outlineZ, l.Elevation + ParamOr(BuiltInParameter.FLOOR_HEIGHTABOVELEVEL_PARAM, 0.0))
+        End Function
+
+        ' Every floor has a height above its level (stored as 0 when first asked for) and a thickness.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.FLOOR_HEIGHTABOVELEVEL_PARAM : Return SetParameter(bip, StorageType.Double, 0.0)
+                Case BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM : Return MakeBound(bip, StorageType.Double, Function() Thickness, Nothing)
+            End Select
+            Return MyBase.BoundParameter(bip)
+        End Function
+    End Class
+
+    Partial Public Class HostObject
+        ' A slab's (floor's, ceiling's, roof's) thickness: its FLOOR_ATTR_THICKNESS_PARAM, else its type's, else its type's
+        ' FLOOR_ATTR_DEFAULT_THICKNESS_PARAM.
+        Friend ReadOnly Property Thickness As Double
+            Get
+                Dim t = Doc.GetElement(TypeId)
+                Return ParamOr(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM, If(t Is Nothing, 0.0, t.ParamOr(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM,
+                               t.ParamOr(BuiltInParameter.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM, 0.0))))
+            End Get
+        End Property
     End Class
 
     Partial Public Class RoofBase
