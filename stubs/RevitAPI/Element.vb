@@ -123,22 +123,28 @@ Namespace Autodesk.Revit.DB
         ' the location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
-            Dim box = If(mn Is Nothing, GeometryBox(), Nothing)
+            If mn IsNot Nothing AndAlso mx IsNot Nothing Then Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+            Dim box = GeometryBox()
             If box IsNot Nothing Then Return box
-            If mn Is Nothing Then
-                Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
-                If lp IsNot Nothing Then
-                    mn = lp.Point : mx = lp.Point
-                ElseIf lc IsNot Nothing Then
-                    Dim a = lc.Curve.GetEndPoint(0), b = lc.Curve.GetEndPoint(1)
-                    mn = New XYZ(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Min(a.Z, b.Z))
-                    mx = New XYZ(Math.Max(a.X, b.X), Math.Max(a.Y, b.Y), Math.Max(a.Z, b.Z))
-                Else
-                    Return Nothing
-                End If
-            End If
-            Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+            Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
+            If lp IsNot Nothing Then Return BoxOf({lp.Point})
+            Return If(lc Is Nothing, Nothing, BoxOf({lc.Curve.GetEndPoint(0), lc.Curve.GetEndPoint(1)}))
         End Function
+
+        ' The box around points (Nothing without any).
+        Friend Shared Function BoxOf(pts As IEnumerable(Of XYZ)) As BoundingBoxXYZ
+            Dim l = pts.ToList()
+            If l.Count = 0 Then Return Nothing
+            Return New BoundingBoxXYZ() With {.Min = New XYZ(l.Min(Function(p) p.X), l.Min(Function(p) p.Y), l.Min(Function(p) p.Z)),
+                                              .Max = New XYZ(l.Max(Function(p) p.X), l.Max(Function(p) p.Y), l.Max(Function(p) p.Z))}
+        End Function
+
+        ' Keeps the box around the points as the element's own ("bbmin"/"bbmax").
+        Friend Sub SaveBox(pts As IEnumerable(Of XYZ))
+            Dim b = BoxOf(pts)
+            SetProp("bbmin", b.Min)
+            SetProp("bbmax", b.Max)
+        End Sub
 
         Public Function get_BoundingBox(view As View) As BoundingBoxXYZ
             Return BoundingBox(view)

@@ -2,7 +2,7 @@
 ' AnnotationSymbol, Mullion, Group, GroupType, GenericForm, FreeFormElement, DesignOption, ImportInstance,
 ' FamilyElementVisibility), written from the plug-in's calls. What each keeps, in its model-file line:
 '   Family         x.familycategory (category id), x.placement (FamilyPlacementType number), x.inplace, x.editable,
-'                  x.owner (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
+'                  x.ownerfamily (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
 '                  family document's model-file text, from which EditFamily opens it), x.instparams (its instance
 '                  parameters, "<name> TAB <storage number> TAB <shared guid or -> TAB <value>" a line)
 '   FamilySymbol   cat (the family's category), host (its family, so that deleting a family deletes its types), x.active
@@ -272,7 +272,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property IsOwnerFamily As Boolean
             Get
-                Return GetProp(Of Boolean)("owner", False)
+                Return GetProp(Of Boolean)("ownerfamily", False)
             End Get
         End Property
 

@@ -9,14 +9,14 @@
 Namespace Autodesk.Revit.DB
 
     Partial Public Class Document
-        ' The family that a family document defines (its Family element marked x.owner); made when missing.
+        ' The family that a family document defines (its Family element marked x.ownerfamily); made when missing.
         Public ReadOnly Property OwnerFamily As Family
             Get
                 If Not IsFamily Then Return Nothing
                 Dim f = Store.Values.OfType(Of Family)().FirstOrDefault(Function(x) x.IsOwnerFamily)
                 If f Is Nothing Then
                     f = New Family() With {.ElementName = TitleValue}
-                    f.SetProp("owner", True)
+                    f.SetProp("ownerfamily", True)
                     AddElement(f)
                 End If
                 Return f

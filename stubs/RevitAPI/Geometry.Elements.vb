@@ -249,9 +249,7 @@ Namespace Autodesk.Revit.DB
                 If TypeOf o Is Curve Then pts.AddRange(DirectCast(o, Curve).Tessellate())
                 If TypeOf o Is Mesh Then pts.AddRange(DirectCast(o, Mesh).Verts)
             Next
-            If pts.Count = 0 Then Return Nothing
-            Return New BoundingBoxXYZ() With {.Min = New XYZ(pts.Min(Function(p) p.X), pts.Min(Function(p) p.Y), pts.Min(Function(p) p.Z)),
-                                              .Max = New XYZ(pts.Max(Function(p) p.X), pts.Max(Function(p) p.Y), pts.Max(Function(p) p.Z))}
+            Return BoxOf(pts)
         End Function
 
         ' Plan loops: the outline kept in the bag ("boundary", see Loops in Rooms.vb); Nothing without one.
@@ -279,9 +277,7 @@ Namespace Autodesk.Revit.DB
             If LocationValue IsNot Nothing Then LocationValue.Apply(t)
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
             If mn IsNot Nothing AndAlso mx IsNot Nothing Then
-                Dim c = (From x In {mn.X, mx.X} From y In {mn.Y, mx.Y} From z In {mn.Z, mx.Z} Select t.OfPoint(New XYZ(x, y, z))).ToList()
-                SetProp("bbmin", New XYZ(c.Min(Function(p) p.X), c.Min(Function(p) p.Y), c.Min(Function(p) p.Z)))
-                SetProp("bbmax", New XYZ(c.Max(Function(p) p.X), c.Max(Function(p) p.Y), c.Max(Function(p) p.Z)))
+                SaveBox(From x In {mn.X, mx.X} From y In {mn.Y, mx.Y} From z In {mn.Z, mx.Z} Select t.OfPoint(New XYZ(x, y, z)))
             End If
             Dim b = Loops.Parse(GetProp(Of String)("boundary", ""))
             If b.Count > 0 Then SetProp("boundary", Loops.Format(b.Select(Function(l) l.Select(Function(s) New BoundarySegment(s.GetCurve().CreateTransformed(t), s.ElementId)))))

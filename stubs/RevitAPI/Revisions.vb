@@ -51,10 +51,8 @@ Namespace Autodesk.Revit.DB
         Public Shared Function Create(document As Document, view As View, revisionId As ElementId, curves As IList(Of Curve)) As RevisionCloud
             If Not TypeOf document.GetElement(revisionId) Is Revision Then Throw New ArgumentException("No revision of this id.")
             If curves Is Nothing OrElse curves.Count = 0 Then Throw New ArgumentException("A revision cloud needs curves.")
-            Dim pts = curves.SelectMany(Function(c) {c.GetEndPoint(0), c.GetEndPoint(1)}).ToList()
             Dim cloud As New RevisionCloud() With {.OwnerViewIdValue = view.Id, .HostId = revisionId}
-            cloud.SetProp("bbmin", New XYZ(pts.Min(Function(p) p.X), pts.Min(Function(p) p.Y), pts.Min(Function(p) p.Z)))
-            cloud.SetProp("bbmax", New XYZ(pts.Max(Function(p) p.X), pts.Max(Function(p) p.Y), pts.Max(Function(p) p.Z)))
+            cloud.SaveBox(curves.SelectMany(Function(c) {c.GetEndPoint(0), c.GetEndPoint(1)}))
             Return document.AddElement(cloud)
         End Function
 

@@ -765,8 +765,7 @@ Namespace Autodesk.Revit.DB
                 DirectCast(e, View).Orient(parent.Origin, parent.RightDirection, parent.UpDirection, parent.ViewDirection)
             Else
                 e.SetProp("parentview", parent.Id)
-                e.SetProp("bbmin", New XYZ(Math.Min(p1.X, p2.X), Math.Min(p1.Y, p2.Y), Math.Min(p1.Z, p2.Z)))
-                e.SetProp("bbmax", New XYZ(Math.Max(p1.X, p2.X), Math.Max(p1.Y, p2.Y), Math.Max(p1.Z, p2.Z)))
+                e.SaveBox({p1, p2})
             End If
         End Sub
     End Class
