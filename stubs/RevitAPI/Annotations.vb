@@ -266,7 +266,7 @@ Namespace Autodesk.Revit.DB
             Dim dir = ln.Direction
             Dim o = ln.Origin
             Dim result As New List(Of Double)
-            For Each rid In GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId))
+            For Each rid In IdList("refs")
                 Dim e = Doc.GetElement(rid)
                 If e Is Nothing Then Continue For
                 Dim p As XYZ
@@ -310,7 +310,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property NumberOfSegments As Integer
             Get
-                Dim n = GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId)).Count()
+                Dim n = IdList("refs").Count()
                 Return If(n > 2, n - 1, 0)
             End Get
         End Property
@@ -355,7 +355,7 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property References As ReferenceArray
             Get
                 Dim a As New ReferenceArray()
-                For Each rid In GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId))
+                For Each rid In IdList("refs")
                     a.Append(New Reference(rid))
                 Next
                 Return a

@@ -67,7 +67,7 @@ Namespace Autodesk.Revit.DB
             Dim kind = TryCast(doc.GetProp("bind|" & d.Key), String)
             If kind Is Nothing Then Return Nothing
             Dim cats As New CategorySet()
-            For Each id In If(TryCast(doc.GetProp("bindcats|" & d.Key), IEnumerable(Of ElementId)), New ElementId() {})
+            For Each id In doc.IdList("bindcats|" & d.Key)
                 Dim c = doc.Settings.Categories.ById(id)
                 If c IsNot Nothing Then cats.Insert(c)
             Next

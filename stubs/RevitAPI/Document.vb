@@ -196,6 +196,10 @@ Namespace Autodesk.Revit.DB
             Return v
         End Function
 
+        Friend Function IdList(key As String) As List(Of ElementId)
+            Return New List(Of ElementId)(If(TryCast(GetProp(key), IEnumerable(Of ElementId)), New List(Of ElementId)))
+        End Function
+
         Friend Sub SetProp(key As String, value As Object)
             If value Is Nothing Then Bag.Remove(key) Else Bag(key) = value
         End Sub

@@ -335,6 +335,11 @@ Namespace Autodesk.Revit.DB
             Return fallback
         End Function
 
+        ' A copy of a list of ids in the bag (empty without one).
+        Friend Function IdList(key As String) As List(Of ElementId)
+            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))(key, New List(Of ElementId)))
+        End Function
+
         Friend Sub SetProp(key As String, value As Object)
             If value Is Nothing Then Bag.Remove(key) Else Bag(key) = value
         End Sub

@@ -41,8 +41,7 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         Friend Function IdList(key As String) As List(Of ElementId)
-            Dim v = TryCast(Doc.GetProp(key), IEnumerable(Of ElementId))
-            Return If(v Is Nothing, New List(Of ElementId), v.ToList())
+            Return Doc.IdList(key)
         End Function
 
         ' Keeps the document's next id above the ids of the parameters and types (a model file gives only the

@@ -39,7 +39,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function GetCategories() As ICollection(Of ElementId)
-            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))("categories", New List(Of ElementId)))
+            Return IdList("categories")
         End Function
 
         ' A new filter object each time, read from the saved text; Nothing when the filter has none.
@@ -77,7 +77,7 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         Public Function GetElementIds() As ICollection(Of ElementId)
-            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))("ids", New List(Of ElementId)))
+            Return IdList("ids")
         End Function
 
         Friend Overrides Function Catches(e As Element) As Boolean

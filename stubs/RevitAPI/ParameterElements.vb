@@ -78,11 +78,11 @@ Namespace Autodesk.Revit.DB
         End Property
 
         Public Function GetLabeledDimensions() As ISet(Of ElementId)
-            Return New HashSet(Of ElementId)(If(TryCast(GetProp("dimensions"), IEnumerable(Of ElementId)), New ElementId() {}))
+            Return New HashSet(Of ElementId)(IdList("dimensions"))
         End Function
 
         Public Function GetAffectedElements() As ISet(Of ElementId)
-            Return New HashSet(Of ElementId)(If(TryCast(GetProp("affected"), IEnumerable(Of ElementId)), New ElementId() {}))
+            Return New HashSet(Of ElementId)(IdList("affected"))
         End Function
 
         ' The stored value, else the empty value of the definition's kind.

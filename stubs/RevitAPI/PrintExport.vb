@@ -76,7 +76,7 @@ Namespace Autodesk.Revit.DB
     Friend Module ViewSets
         Friend Function ToViewSet(doc As Document, ids As IEnumerable(Of ElementId)) As ViewSet
             Dim s As New ViewSet()
-            s.Items.AddRange(If(ids, {}).Select(Function(id) TryCast(doc.GetElement(id), View)).Where(Function(x) x IsNot Nothing))
+            s.Items.AddRange(ids.Select(Function(id) TryCast(doc.GetElement(id), View)).Where(Function(x) x IsNot Nothing))
             Return s
         End Function
 
@@ -322,7 +322,7 @@ Namespace Autodesk.Revit.DB
 
         Public Property Views As ViewSet Implements IViewSheetSet.Views
             Get
-                Return ToViewSet(doc, TryCast(doc.GetProp("print.insession"), IEnumerable(Of ElementId)))
+                Return ToViewSet(doc, doc.IdList("print.insession"))
             End Get
             Set(value As ViewSet)
                 doc.SetProp("print.insession", IdsOf(value))
@@ -335,7 +335,7 @@ Namespace Autodesk.Revit.DB
 
         Public Property Views As ViewSet Implements IViewSheetSet.Views
             Get
-                Return ToViewSet(Doc, TryCast(GetProp("views"), IEnumerable(Of ElementId)))
+                Return ToViewSet(Doc, IdList("views"))
             End Get
             Set(value As ViewSet)
                 SetProp("views", IdsOf(value))

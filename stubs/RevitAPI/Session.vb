@@ -48,8 +48,7 @@ Namespace Autodesk.Revit.DB
         ' Copy/monitor links are saved in the bag: "monitors" lists the monitored elements of this document,
         ' "monitorslink" (Boolean) marks an element that monitors one in a linked model.
         Public Function IsMonitoringLocalElement() As Boolean
-            Dim ids = TryCast(GetProp("monitors"), IEnumerable(Of ElementId))
-            Return ids IsNot Nothing AndAlso ids.Any()
+            Return IdList("monitors").Any()
         End Function
 
         Public Function IsMonitoringLinkElement() As Boolean

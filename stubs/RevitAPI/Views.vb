@@ -302,7 +302,7 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function GetNonControlledTemplateParameterIds() As IList(Of ElementId)
-            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))("noncontrolled", New List(Of ElementId)))
+            Return IdList("noncontrolled")
         End Function
 
         Public Sub SetNonControlledTemplateParameterIds(newSet As ICollection(Of ElementId))
@@ -539,10 +539,6 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         ' ---- helpers ----
-
-        Friend Function IdList(key As String) As List(Of ElementId)
-            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))(key, New List(Of ElementId)))
-        End Function
 
         ' The view's properties as built-in parameters, and what the plug-in reads about where it is placed.
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
