@@ -120,12 +120,14 @@ Namespace Autodesk.Revit.DB
         End Property
 
         ' Box from the saved bag values "bbmin"/"bbmax", else around the geometry (Geometry.Elements.vb), else around
-        ' the location; Nothing without any.
+        ' the outline (a flat one: regions, rooms without height), else around the location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
             If mn IsNot Nothing AndAlso mx IsNot Nothing Then Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
             Dim box = GeometryBox()
             If box IsNot Nothing Then Return box
+            Dim outline = ProfileLoops
+            If outline IsNot Nothing Then Return BoxOf(outline.SelectMany(Function(l) l.Curves.SelectMany(Function(c) c.Tessellate())))
             Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
             If lp IsNot Nothing Then Return BoxOf({lp.Point})
             Return If(lc Is Nothing, Nothing, BoxOf({lc.Curve.GetEndPoint(0), lc.Curve.GetEndPoint(1)}))
