@@ -266,7 +266,7 @@ Namespace Autodesk.Revit.DB
             Dim dir = ln.Direction
             Dim o = ln.Origin
             Dim result As New List(Of Double)
-            For Each rid In GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId))
+            For Each rid In IdList("refs")
                 Dim e = Doc.GetElement(rid)
                 If e Is Nothing Then Continue For
                 Dim p As XYZ
@@ -310,7 +310,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property NumberOfSegments As Integer
             Get
-                Dim n = GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId)).Count()
+                Dim n = IdList("refs").Count()
                 Return If(n > 2, n - 1, 0)
             End Get
         End Property
@@ -354,8 +354,8 @@ Namespace Autodesk.Revit.DB
         ' A new array (of the host's Reference array class) with a reference to each measured element.
         Public ReadOnly Property References As ReferenceArray
             Get
-                Dim a As Object = New ReferenceArray()
-                For Each rid In GetProp(Of IEnumerable(Of ElementId))("refs", New List(Of ElementId))
+                Dim a As New ReferenceArray()
+                For Each rid In IdList("refs")
                     a.Append(New Reference(rid))
                 Next
                 Return a
@@ -411,22 +411,13 @@ Namespace Autodesk.Revit.DB
         End Sub
     End Class
 
-    Partial Public Class DimensionSegmentArray : Inherits ItemSet(Of DimensionSegment)
-        Public Sub Append(segment As DimensionSegment)
-            Items.Add(segment)
-        End Sub
-
-        Public ReadOnly Property Item(index As Integer) As DimensionSegment
-            Get
-                Return Items(index)
-            End Get
-        End Property
+    Partial Public Class DimensionSegmentArray : Inherits ItemArray(Of DimensionSegment)
     End Class
 
     Partial Public Class FilledRegion
         Public Shared Function Create(document As Document, typeId As ElementId, viewId As ElementId, boundaries As IList(Of CurveLoop)) As FilledRegion
             Dim fr = document.AddElement(New FilledRegion() With {.CategoryId = New ElementId(BuiltInCategory.OST_FilledRegion), .TypeId = typeId, .OwnerViewIdValue = viewId})
-            fr.SetProp("boundary", Loops.Format(boundaries.Select(Function(l) CType(Loops.ItemsOf(Of Curve)(l), IEnumerable(Of Curve)))))
+            fr.SetProp("boundary", Loops.Format(boundaries))
             Return fr
         End Function
     End Class
@@ -464,7 +455,7 @@ Namespace Autodesk.Revit.Creation
         Public Function NewDimension(view As DB.View, line As DB.Line, references As DB.ReferenceArray, dimensionType As DB.DimensionType) As DB.Dimension
             Dim d = Doc.AddElement(New DB.Dimension() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Dimensions), .OwnerViewIdValue = view.Id,
                                    .LocationValue = New DB.LocationCurve(line), .TypeId = If(dimensionType Is Nothing, DB.ElementId.InvalidElementId, dimensionType.Id)})
-            d.SetProp("refs", DB.Loops.ItemsOf(Of DB.Reference)(references).Select(Function(r) r.ElementId).ToList())
+            d.SetProp("refs", references.Select(Function(r) r.ElementId).ToList())
             Return d
         End Function
     End Class

@@ -1,25 +1,11 @@
 ' Plain stand-in for the host API's category settings (Category members, CategorySet iterators, GraphicsStyle),
 ' written from the plug-in's calls. A category keeps its material, line color, line weights and line patterns in its
-' bag (saved on the model file's Category lines): "material" (id), "color" (0xRRGGBB), "weight.Projection"/"weight.Cut",
+' bag (saved on the model file's Category lines): "material" (id), "color" (a Color), "weight.Projection"/"weight.Cut",
 ' "pattern.Projection"/"pattern.Cut" (ids); "type" (CategoryType), "cuttable" (Boolean) override what the category's
-' name implies. Whether a category is shown in a view is kept in the view's bag: "hiddencats" lists the hidden ones.
+' name implies. Whether a category is shown in a view is the view's (View.SetCategoryHidden).
 ' A category's graphics styles are GraphicsStyle elements (bag "cat" and "styletype"), made with its subcategories or
 ' when first asked for.
 Namespace Autodesk.Revit.DB
-
-    ' Colors are kept as 0xRRGGBB numbers; a Color is made and read through its constructor and Red/Green/Blue.
-    Friend Module ColorValues
-        Friend Function ColorOfBag(v As Object) As Color
-            Dim n = If(TypeOf v Is Integer, CInt(v), 0)
-            Return DirectCast(Activator.CreateInstance(GetType(Color), CByte((n >> 16) And 255), CByte((n >> 8) And 255), CByte(n And 255)), Color)
-        End Function
-
-        Friend Function BagOfColor(c As Color) As Object
-            If c Is Nothing Then Return Nothing
-            Dim o As Object = c
-            Return (CInt(o.Red) << 16) Or (CInt(o.Green) << 8) Or CInt(o.Blue)
-        End Function
-    End Module
 
     Partial Public Class Category
         Private Shared ReadOnly AnnotationNames As String() = {"Callouts", "CropBoundary", "Dimensions", "Elev", "ElevationMarks",
@@ -89,14 +75,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property Visible(view As View) As Boolean
             Get
-                Dim hidden = TryCast(view.GetProp("hiddencats"), IEnumerable(Of ElementId))
-                Return hidden Is Nothing OrElse Not hidden.Contains(Id)
+                Return Not view.CategoryHidden(Id)
             End Get
             Set(value As Boolean)
-                Dim l As New List(Of ElementId)(If(TryCast(view.GetProp("hiddencats"), IEnumerable(Of ElementId)), New ElementId() {}))
-                l.Remove(Id)
-                If Not value Then l.Add(Id)
-                view.SetProp("hiddencats", If(l.Count = 0, Nothing, l))
+                view.SetCategoryHidden(Id, Not value)
             End Set
         End Property
 
@@ -111,10 +93,10 @@ Namespace Autodesk.Revit.DB
 
         Public Property LineColor As Color
             Get
-                Return ColorOfBag(Bag.GetValueOrNothing("color"))
+                Return Bag.ColorIn("color")
             End Get
             Set(value As Color)
-                SetBag("color", BagOfColor(value))
+                SetBag("color", value)
             End Set
         End Property
 
@@ -180,6 +162,13 @@ Namespace Autodesk.Revit.DB
             Dim v As Object = Nothing
             bag.TryGetValue(key, v)
             Return v
+        End Function
+
+        ' A colour kept in a bag, as a copy; black where none is kept.
+        <Runtime.CompilerServices.Extension>
+        Friend Function ColorIn(bag As Dictionary(Of String, Object), key As String) As Color
+            Dim c = TryCast(bag.GetValueOrNothing(key), Color)
+            Return If(c Is Nothing, New Color(0, 0, 0), New Color(c.Red, c.Green, c.Blue))
         End Function
     End Module
 

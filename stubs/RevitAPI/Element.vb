@@ -120,25 +120,33 @@ Namespace Autodesk.Revit.DB
         End Property
 
         ' Box from the saved bag values "bbmin"/"bbmax", else around the geometry (Geometry.Elements.vb), else around
-        ' the location; Nothing without any.
+        ' the outline (a flat one: regions, rooms without height), else around the location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
-            Dim box = If(mn Is Nothing, GeometryBox(), Nothing)
+            If mn IsNot Nothing AndAlso mx IsNot Nothing Then Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+            Dim box = GeometryBox()
             If box IsNot Nothing Then Return box
-            If mn Is Nothing Then
-                Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
-                If lp IsNot Nothing Then
-                    mn = lp.Point : mx = lp.Point
-                ElseIf lc IsNot Nothing Then
-                    Dim a = lc.Curve.GetEndPoint(0), b = lc.Curve.GetEndPoint(1)
-                    mn = New XYZ(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Min(a.Z, b.Z))
-                    mx = New XYZ(Math.Max(a.X, b.X), Math.Max(a.Y, b.Y), Math.Max(a.Z, b.Z))
-                Else
-                    Return Nothing
-                End If
-            End If
-            Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+            Dim outline = ProfileLoops
+            If outline IsNot Nothing Then Return BoxOf(outline.SelectMany(Function(l) l.Curves.SelectMany(Function(c) c.Tessellate())))
+            Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
+            If lp IsNot Nothing Then Return BoxOf({lp.Point})
+            Return If(lc Is Nothing, Nothing, BoxOf({lc.Curve.GetEndPoint(0), lc.Curve.GetEndPoint(1)}))
         End Function
+
+        ' The box around points (Nothing without any).
+        Friend Shared Function BoxOf(pts As IEnumerable(Of XYZ)) As BoundingBoxXYZ
+            Dim l = pts.ToList()
+            If l.Count = 0 Then Return Nothing
+            Return New BoundingBoxXYZ() With {.Min = New XYZ(l.Min(Function(p) p.X), l.Min(Function(p) p.Y), l.Min(Function(p) p.Z)),
+                                              .Max = New XYZ(l.Max(Function(p) p.X), l.Max(Function(p) p.Y), l.Max(Function(p) p.Z))}
+        End Function
+
+        ' Keeps the box around the points as the element's own ("bbmin"/"bbmax").
+        Friend Sub SaveBox(pts As IEnumerable(Of XYZ))
+            Dim b = BoxOf(pts)
+            SetProp("bbmin", b.Min)
+            SetProp("bbmax", b.Max)
+        End Sub
 
         Public Function get_BoundingBox(view As View) As BoundingBoxXYZ
             Return BoundingBox(view)
@@ -153,8 +161,7 @@ Namespace Autodesk.Revit.DB
 
         ' Hidden in a view: listed in the view's bag ("hidden"), as View.Shows reads it.
         Public Function IsHidden(view As View) As Boolean
-            Dim hidden = TryCast(view.GetProp("hidden"), IEnumerable(Of ElementId))
-            Return hidden IsNot Nothing AndAlso hidden.Contains(IdValue)
+            Return view.IdList("hidden").Contains(IdValue)
         End Function
 
         ' Elements with a category that are not types and belong to no other view.
@@ -221,7 +228,7 @@ Namespace Autodesk.Revit.DB
             If p IsNot Nothing Then Return p
             If Not bound.TryGetValue(bip, p) Then
                 p = BoundParameter(bip)
-                If p IsNot Nothing Then bound(bip) = p
+                If p IsNot Nothing AndAlso Not Params.Contains(p) Then bound(bip) = p
             End If
             Return p
         End Function
@@ -270,6 +277,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() CategoryId, Nothing)
                 Case BuiltInParameter.ALL_MODEL_TYPE_NAME, BuiltInParameter.SYMBOL_NAME_PARAM
                     If TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.String, Function() Name, Nothing)
+                Case BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, BuiltInParameter.ALL_MODEL_MARK
+                    ' Every element but a type has them: stored empty when first asked for.
+                    If Not TypeOf Me Is ElementType Then Return SetParameter(bip, StorageType.String, "")
             End Select
             Return Nothing
         End Function
@@ -301,6 +311,13 @@ Namespace Autodesk.Revit.DB
             Return p
         End Function
 
+        ' The value of a stored built-in parameter of the type asked for, else the fallback (no bound parameters).
+        Friend Function ParamOr(Of T)(bip As BuiltInParameter, fallback As T) As T
+            Dim p = Params.FirstOrDefault(Function(x) x.Def.BuiltInParameter = bip)
+            If p IsNot Nothing AndAlso TypeOf p.Value Is T Then Return DirectCast(p.Value, T)
+            Return fallback
+        End Function
+
         Friend Function ParamValue(bip As BuiltInParameter) As Object
             Dim p = Parameter(bip)
             Return If(p Is Nothing, Nothing, p.CurrentValue)
@@ -318,6 +335,11 @@ Namespace Autodesk.Revit.DB
             Dim v As Object = Nothing
             If Bag.TryGetValue(key, v) AndAlso TypeOf v Is T Then Return DirectCast(v, T)
             Return fallback
+        End Function
+
+        ' A copy of a list of ids in the bag (empty without one).
+        Friend Function IdList(key As String) As List(Of ElementId)
+            Return New List(Of ElementId)(GetProp(Of IEnumerable(Of ElementId))(key, New List(Of ElementId)))
         End Function
 
         Friend Sub SetProp(key As String, value As Object)
@@ -340,8 +362,8 @@ Namespace Autodesk.Revit.DB
         End Property
     End Class
 
-    ' Sets of items with Insert/Erase/Contains/Size and an iterator (ElementSet, and the other sets).
-    Public Class ItemSet(Of T)
+    ' Items in order with Size/IsEmpty/Clear and For Each: the base of ItemSet and ItemArray.
+    Public Class ItemList(Of T)
         Implements IEnumerable(Of T)
         Friend ReadOnly Items As New List(Of T)
 
@@ -357,6 +379,21 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    ' Sets of items with Insert/Erase/Contains/Size and an iterator (ElementSet, and the other sets).
+    Public Class ItemSet(Of T) : Inherits ItemList(Of T)
         Public Function Insert(item As T) As Boolean
             If Items.Contains(item) Then Return False
             Items.Add(item)
@@ -370,17 +407,49 @@ Namespace Autodesk.Revit.DB
         Public Function Contains(item As T) As Boolean
             Return Items.Contains(item)
         End Function
+    End Class
 
-        Public Sub Clear()
-            Items.Clear()
-        End Sub
+    ' Items by name, the first of each name (CategoryNameMap, ParameterMap).
+    Public Class ItemMap(Of T)
+        Implements IEnumerable(Of T)
+        Friend ReadOnly Map As New Dictionary(Of String, T)(StringComparer.Ordinal)
+
+        Public ReadOnly Property Size As Integer
+            Get
+                Return Map.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property IsEmpty As Boolean
+            Get
+                Return Map.Count = 0
+            End Get
+        End Property
+
+        Default Public Overridable ReadOnly Property Item(name As String) As T
+            Get
+                Dim c As T = Nothing
+                Map.TryGetValue(name, c)
+                Return c
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return Map.ContainsKey(name)
+        End Function
+
+        Public Function Insert(name As String, item As T) As Boolean
+            If Map.ContainsKey(name) Then Return False
+            Map(name) = item
+            Return True
+        End Function
 
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return Items.GetEnumerator()
+            Return Map.Values.GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
+            Return GetEnumerator()
         End Function
     End Class
 

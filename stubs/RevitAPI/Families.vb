@@ -2,12 +2,13 @@
 ' AnnotationSymbol, Mullion, Group, GroupType, GenericForm, FreeFormElement, DesignOption, ImportInstance,
 ' FamilyElementVisibility), written from the plug-in's calls. What each keeps, in its model-file line:
 '   Family         x.familycategory (category id), x.placement (FamilyPlacementType number), x.inplace, x.editable,
-'                  x.owner (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
+'                  x.ownerfamily (the family of a family document), x.path (the file it was loaded from), x.famdoc (the
 '                  family document's model-file text, from which EditFamily opens it), x.instparams (its instance
 '                  parameters, "<name> TAB <storage number> TAB <shared guid or -> TAB <value>" a line)
 '   FamilySymbol   cat (the family's category), host (its family, so that deleting a family deletes its types), x.active
 '   FamilyInstance type (its symbol), host, level, ownerview (view-based), loc (point and rotation, or a line),
-'                  x.room / x.fromroom / x.toroom / x.space (as the model holds them), x.super (the instance it is
+'                  x.room / x.fromroom / x.toroom / x.space (as the model holds them; without x.fromroom / x.toroom
+'                  the rooms on either side of it), x.super (the instance it is
 '                  nested in), x.handflipped, x.facingflipped, x.mirrored (X reversed)
 '   GenericForm    x.subcategory, x.solid (0: a void), x.coarse / x.medium / x.fine (0: hidden at that detail level)
 '   DesignOption x.primary; ImportInstance x.linked
@@ -84,6 +85,16 @@ Namespace Autodesk.Revit.DB
             Return TryCast(Doc?.GetElement(GetProp(Of ElementId)(key, ElementId.InvalidElementId)), T)
         End Function
 
+        ' Where the model holds no from or to room: the room a foot beyond the host wall's face, behind the instance's
+        ' facing direction (from) or ahead of it (to).
+        Private Function RoomOnSide(key As String, side As Integer) As Architecture.Room
+            If Bag.ContainsKey(key) Then Return Held(Of Architecture.Room)(key)
+            Dim lp = TryCast(LocationValue, LocationPoint)
+            If lp Is Nothing OrElse Doc Is Nothing Then Return Nothing
+            Dim w = TryCast(Host, Wall)
+            Return Doc.GetRoomAtPoint(lp.Point + FacingOrientation.Multiply(side * (1 + If(w Is Nothing, 0.0, w.Width / 2))))
+        End Function
+
         ' Rooms and spaces as the model holds them (the same in every phase).
         Public ReadOnly Property Room As Architecture.Room
             Get
@@ -99,7 +110,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property FromRoom As Architecture.Room
             Get
-                Return Held(Of Architecture.Room)("fromroom")
+                Return RoomOnSide("fromroom", -1)
             End Get
         End Property
 
@@ -111,7 +122,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property ToRoom As Architecture.Room
             Get
-                Return Held(Of Architecture.Room)("toroom")
+                Return RoomOnSide("toroom", 1)
             End Get
         End Property
 
@@ -172,10 +183,13 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Materials that the instance's and its type's parameters name; painted ones are not kept here.
+        ' Materials that the instance's and its type's parameters name; or the one painted on it (Document.Paint).
         Public Function GetMaterialIds(returnPaintMaterials As Boolean) As ICollection(Of ElementId)
             Dim ids As New List(Of ElementId)
-            If returnPaintMaterials Then Return ids
+            If returnPaintMaterials Then
+                If Doc.IsPainted(Id, Nothing) Then ids.Add(Doc.GetPaintedMaterial(Id, Nothing))
+                Return ids
+            End If
             For Each e In {DirectCast(Me, Element), Symbol}
                 If e Is Nothing Then Continue For
                 For Each p In e.Params
@@ -258,7 +272,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property IsOwnerFamily As Boolean
             Get
-                Return GetProp(Of Boolean)("owner", False)
+                Return GetProp(Of Boolean)("ownerfamily", False)
             End Get
         End Property
 

@@ -9,14 +9,14 @@
 Namespace Autodesk.Revit.DB
 
     Partial Public Class Document
-        ' The family that a family document defines (its Family element marked x.owner); made when missing.
+        ' The family that a family document defines (its Family element marked x.ownerfamily); made when missing.
         Public ReadOnly Property OwnerFamily As Family
             Get
                 If Not IsFamily Then Return Nothing
                 Dim f = Store.Values.OfType(Of Family)().FirstOrDefault(Function(x) x.IsOwnerFamily)
                 If f Is Nothing Then
                     f = New Family() With {.ElementName = TitleValue}
-                    f.SetProp("owner", True)
+                    f.SetProp("ownerfamily", True)
                     AddElement(f)
                 End If
                 Return f
@@ -243,15 +243,6 @@ Namespace Autodesk.Revit.DB
             Next
         End Sub
 
-        ' A copy of an element in its document, with a new id.
-        Friend Function CopyOf(e As Element) As Element
-            Dim c = DirectCast(Activator.CreateInstance(e.GetType(), True), Element)
-            c.Doc = e.Doc
-            ModelFile.LoadElement(c, ModelFile.ParseFields(ModelFile.ElementLine(e).Split(ControlChars.Tab)))
-            c.IdValue = ElementId.InvalidElementId
-            c.UniqueIdValue = Nothing
-            Return e.Doc.AddElement(c)
-        End Function
     End Module
 
     Partial Public Class FamilyManager
@@ -384,10 +375,10 @@ Namespace Autodesk.Revit.Creation
             Dim from = If(TryCast(source.Location, DB.LocationPoint)?.Point, DB.XYZ.Zero)
             Dim offset = location - from
             Dim members = source.GetMemberIds()
-            Dim g = DB.FamilyFiles.CopyOf(source)
+            Dim g = DB.CopyOf(source, Doc)
             g.Location.Move(offset)
             For Each m In members
-                Dim c = DB.FamilyFiles.CopyOf(Doc.GetElement(m))
+                Dim c = DB.CopyOf(Doc.GetElement(m), Doc)
                 If c.Location IsNot Nothing Then c.Location.Move(offset)
                 c.SetProp("group", g.Id)
             Next

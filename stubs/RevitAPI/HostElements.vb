@@ -1,8 +1,9 @@
 ' Plain stand-in for the host API's host elements (Wall, Floor, RoofBase, FootPrintRoof) and curtain grids
 ' (CurtainGrid, CurtainGridLine, CurtainCell), written from the plug-in's calls.
-' A wall's location curve is its location line; its width is its type's WALL_ATTR_WIDTH_PARAM (or its own); the
-' bag holds "flipped", "curtain" (a curtain wall without grid elements yet), "sketch" (profile sketch id) and
-' "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
+' A wall's location curve is its location line; its width is its type's (WallType.Width, else its own
+' WALL_ATTR_WIDTH_PARAM); the
+' bag holds "height" and "offset" (above its curve, see Geometry.Elements.vb), "flipped", "curtain" (a curtain wall
+' without grid elements yet), "sketch" (profile sketch id) and "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
 ' line running level (its ends at one height) is a U line. Floors and roofs keep their outline in the bag
 ' ("boundary", loops as in Rooms.vb).
 Namespace Autodesk.Revit.DB
@@ -17,8 +18,8 @@ Namespace Autodesk.Revit.DB
         Public Shared Function Create(document As Document, curve As Curve, wallTypeId As ElementId, levelId As ElementId, height As Double,
                                       offset As Double, flip As Boolean, structural As Boolean) As Wall
             Dim w = Place(document, curve, wallTypeId, levelId, structural)
-            w.SetParameter("Unconnected Height", StorageType.Double, height)
-            w.SetParameter("Base Offset", StorageType.Double, offset)
+            w.SetProp("height", height)
+            w.SetProp("offset", offset)
             If flip Then w.SetProp("flipped", True)
             Return w
         End Function
@@ -38,12 +39,15 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property Width As Double
             Get
-                Dim t = Doc.GetElement(TypeId)
-                Dim p = If(t Is Nothing, Nothing, t.Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM))
-                If p Is Nothing Then p = Parameter(BuiltInParameter.WALL_ATTR_WIDTH_PARAM)
-                Return If(p Is Nothing, 0.0, p.AsDouble())
+                Dim t = WallType
+                Return If(t IsNot Nothing AndAlso t.Width > 0, t.Width, ParamOr(BuiltInParameter.WALL_ATTR_WIDTH_PARAM, 0.0))
             End Get
         End Property
+
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.WALL_ATTR_WIDTH_PARAM Then Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+            Return MyBase.BoundParameter(bip)
+        End Function
 
         Public ReadOnly Property Flipped As Boolean
             Get
@@ -165,7 +169,7 @@ Namespace Autodesk.Revit.DB
     Partial Public Class Floor
         Public Shared Function Create(document As Document, profile As IList(Of CurveLoop), floorTypeId As ElementId, levelId As ElementId) As Floor
             Dim f = document.AddElement(New Floor() With {.CategoryId = New ElementId(BuiltInCategory.OST_Floors), .TypeId = floorTypeId, .LevelIdValue = levelId})
-            f.SetProp("boundary", Loops.Format(profile.Select(Function(l) CType(Loops.ItemsOf(Of Curve)(l), IEnumerable(Of Curve)))))
+            f.SetProp("boundary", Loops.Format(profile))
             Return f
         End Function
 
@@ -175,10 +179,36 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Shape editing needs the floor's faces, which are not modelled here.
         Public ReadOnly Property SlabShapeEditor As SlabShapeEditor
             Get
-                Return Nothing
+                Return New SlabShapeEditor(Me)
+            End Get
+        End Property
+
+        ' Its top: its level's elevation raised by FLOOR_HEIGHTABOVELEVEL_PARAM (without a level, its outline's height).
+        Friend Function Top(outlineZ As Double) As Double
+            Dim l = TryCast(Doc.GetElement(LevelIdValue), Level)
+            Return If(l Is Nothing, outlineZ, l.Elevation + ParamOr(BuiltInParameter.FLOOR_HEIGHTABOVELEVEL_PARAM, 0.0))
+        End Function
+
+        ' Every floor has a height above its level (stored as 0 when first asked for) and a thickness.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.FLOOR_HEIGHTABOVELEVEL_PARAM : Return SetParameter(bip, StorageType.Double, 0.0)
+                Case BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM : Return MakeBound(bip, StorageType.Double, Function() Thickness, Nothing)
+            End Select
+            Return MyBase.BoundParameter(bip)
+        End Function
+    End Class
+
+    Partial Public Class HostObject
+        ' A slab's (floor's, ceiling's, roof's) thickness: its FLOOR_ATTR_THICKNESS_PARAM, else its type's, else its type's
+        ' FLOOR_ATTR_DEFAULT_THICKNESS_PARAM.
+        Friend ReadOnly Property Thickness As Double
+            Get
+                Dim t = Doc.GetElement(TypeId)
+                Return ParamOr(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM, If(t Is Nothing, 0.0, t.ParamOr(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM,
+                               t.ParamOr(BuiltInParameter.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM, 0.0))))
             End Get
         End Property
     End Class
@@ -198,11 +228,10 @@ Namespace Autodesk.Revit.Creation
         ' A roof over the footprint on the level; the mapping receives the roof's sketch lines (model lines it hosts).
         Public Function NewFootPrintRoof(footPrint As DB.CurveArray, level As DB.Level, roofType As DB.RoofType,
                                          ByRef footPrintToModelCurvesMapping As DB.ModelCurveArray) As DB.FootPrintRoof
-            Dim curves = DB.Loops.ItemsOf(Of DB.Curve)(footPrint)
             Dim roof = Doc.AddElement(New DB.FootPrintRoof() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Roofs), .TypeId = roofType.Id, .LevelIdValue = level.Id})
-            roof.SetProp("boundary", DB.Loops.Format({CType(curves, IEnumerable(Of DB.Curve))}))
+            roof.SetProp("boundary", DB.Loops.Format({footPrint}))
             footPrintToModelCurvesMapping = New DB.ModelCurveArray()
-            For Each c In curves
+            For Each c In footPrint
                 Dim line = NewModelCurve(c, Nothing)
                 line.HostId = roof.Id
                 footPrintToModelCurvesMapping.Insert(line)

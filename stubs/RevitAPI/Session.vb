@@ -48,8 +48,7 @@ Namespace Autodesk.Revit.DB
         ' Copy/monitor links are saved in the bag: "monitors" lists the monitored elements of this document,
         ' "monitorslink" (Boolean) marks an element that monitors one in a linked model.
         Public Function IsMonitoringLocalElement() As Boolean
-            Dim ids = TryCast(GetProp("monitors"), IEnumerable(Of ElementId))
-            Return ids IsNot Nothing AndAlso ids.Any()
+            Return IdList("monitors").Any()
         End Function
 
         Public Function IsMonitoringLinkElement() As Boolean
@@ -111,9 +110,8 @@ Namespace Autodesk.Revit.UI
     End Class
 
     Partial Public Class UIDocument
-        ' The active view is the one open view; a UIView for it is not made here yet, so the list is empty.
         Public Function GetOpenUIViews() As IList(Of UIView)
-            Return New List(Of UIView)
+            Return UIView.OpenViewIds(Document).Select(Function(id) New UIView(Document, id)).ToList()
         End Function
 
         ' Placing an element type needs the user, so it cannot be done.

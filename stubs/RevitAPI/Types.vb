@@ -2,8 +2,9 @@
 ' FloorType, CompoundStructure, CompoundStructureLayer, DimensionType, FilledRegionType) and the document's MEP,
 ' structural and energy settings elements, written from the plug-in's calls. Type data lives in the bag: "layers"
 ' ("function width materialid capflag;..." exterior first), "shell.Exterior"/"shell.Interior" (shell layer counts),
-' "kind" (WallKind), "function" (WallFunction), "width", "foundation", "styletype", "units" (unit type id),
-' "fgcolor"/"bgcolor" (0xRRGGBB), "fgpattern"/"bgpattern" (ids). A compound structure is a value: the type hands out a
+' "kind" (WallKind), "foundation", "styletype", "units" (unit type id),
+' "fgcolor"/"bgcolor" (Colors), "fgpattern"/"bgpattern" (ids); a wall type's function is its FUNCTION_PARAM, its width
+' its layers' (else its WALL_ATTR_WIDTH_PARAM). A compound structure is a value: the type hands out a
 ' copy and takes it back with SetCompoundStructure.
 Namespace Autodesk.Revit.DB
 
@@ -13,13 +14,9 @@ Namespace Autodesk.Revit.DB
             If Doc.Elements.OfType(Of ElementType)().Any(Function(t) t.GetType() Is [GetType]() AndAlso t.FamilyName = FamilyName AndAlso t.Name = name) Then
                 Throw New ArgumentException("A type of this name exists: " & name)
             End If
-            Dim copy = DirectCast(Activator.CreateInstance([GetType](), True), ElementType)
-            copy.Doc = Doc
-            ModelFile.LoadElement(copy, ModelFile.ParseFields(ModelFile.ElementLine(Me).Split(ControlChars.Tab)))
-            copy.IdValue = ElementId.InvalidElementId
-            copy.UniqueIdValue = Nothing
+            Dim copy = CopyOf(Me, Doc)
             copy.ElementName = name
-            Return Doc.AddElement(copy)
+            Return DirectCast(copy, ElementType)
         End Function
 
         ' Previews are images the stand-in does not draw.
@@ -145,20 +142,31 @@ Namespace Autodesk.Revit.DB
 
         Public Property [Function] As WallFunction
             Get
-                Return CType(GetProp(Of Integer)("function", WallFunction.Exterior), WallFunction)
+                Return CType(ParamOr(BuiltInParameter.FUNCTION_PARAM, CInt(WallFunction.Exterior)), WallFunction)
             End Get
             Set(value As WallFunction)
-                SetProp("function", CInt(value))
+                SetParameter(BuiltInParameter.FUNCTION_PARAM, StorageType.Integer, CInt(value))
             End Set
         End Property
 
-        ' The thickness of its layers, else the width the model file gives.
+        ' The thickness of its layers, else its stored WALL_ATTR_WIDTH_PARAM.
         Public ReadOnly Property Width As Double
             Get
                 Dim cs = GetCompoundStructure()
-                Return If(cs IsNot Nothing, cs.GetWidth(), GetProp(Of Double)("width", 0.0))
+                Return If(cs IsNot Nothing, cs.GetWidth(), ParamOr(BuiltInParameter.WALL_ATTR_WIDTH_PARAM, 0.0))
             End Get
         End Property
+
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.WALL_ATTR_WIDTH_PARAM : Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+                Case BuiltInParameter.FUNCTION_PARAM : Return MakeBound(bip, StorageType.Integer, Function() CInt([Function]), Function(v)
+                                                                                                                                       [Function] = CType(v, WallFunction)
+                                                                                                                                       Return True
+                                                                                                                                   End Function)
+            End Select
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     Partial Public Class FloorType
@@ -186,19 +194,19 @@ Namespace Autodesk.Revit.DB
     Partial Public Class FilledRegionType
         Public Property ForegroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("fgcolor"))
+                Return Bag.ColorIn("fgcolor")
             End Get
             Set(value As Color)
-                SetProp("fgcolor", BagOfColor(value))
+                SetProp("fgcolor", value)
             End Set
         End Property
 
         Public Property BackgroundPatternColor As Color
             Get
-                Return ColorOfBag(GetProp("bgcolor"))
+                Return Bag.ColorIn("bgcolor")
             End Get
             Set(value As Color)
-                SetProp("bgcolor", BagOfColor(value))
+                SetProp("bgcolor", value)
             End Set
         End Property
 
@@ -275,7 +283,7 @@ Namespace Autodesk.Revit.DB.Mechanical
         End Function
 
         Public Function GetDuctSizeSettingIterator() As DuctSizeSettingIterator
-            Return New DuctSizeSettingIterator()
+            Return New DuctSizeSettingIterator({})
         End Function
     End Class
 
@@ -285,24 +293,10 @@ Namespace Autodesk.Revit.DB.Mechanical
         End Function
     End Class
 
-    Public Class DuctSizeSettingIterator
-        Private ReadOnly items As New List(Of KeyValuePair(Of DuctShape, DuctSizes))
-        Private index As Integer = -1
-
-        Public Sub Reset()
-            index = -1
+    Public Class DuctSizeSettingIterator : Inherits ItemSetIterator(Of KeyValuePair(Of DuctShape, DuctSizes))
+        Friend Sub New(items As IEnumerable(Of KeyValuePair(Of DuctShape, DuctSizes)))
+            MyBase.New(items)
         End Sub
-
-        Public Function MoveNext() As Boolean
-            index += 1
-            Return index < items.Count
-        End Function
-
-        Public ReadOnly Property Current As KeyValuePair(Of DuctShape, DuctSizes)
-            Get
-                Return items(index)
-            End Get
-        End Property
     End Class
 End Namespace
 
