@@ -10,6 +10,9 @@ Namespace Autodesk.Revit.DB
         Friend NextIdValue As Integer = 1
         Friend ActiveViewId As ElementId = ElementId.InvalidElementId
         Friend SelectedIds As New List(Of ElementId)
+        ' What the user has picked of the selection since a command began (or the selection was set): each selected
+        ' element is picked once, then a pick is cancelled, as Esc does.
+        Friend PickedIds As New HashSet(Of ElementId)
         Friend Bag As New Dictionary(Of String, Object)(StringComparer.Ordinal)
         Friend OpenTransactions As Integer
         Friend TitleValue As String = ""

@@ -139,28 +139,32 @@ Namespace Autodesk.Revit.UI.Selection
             Public Const LinkedElement As UI.Selection.ObjectType = UI.Selection.ObjectType.LinkedElement
         End Class
 
-        ' The selected (and preselected) elements that the filter allows, as references; only whole elements of
-        ' this document can be picked.
-        Private Function Picks(objectType As UI.Selection.ObjectType, filter As ISelectionFilter, Optional preSelected As IList(Of DB.Reference) = Nothing) As List(Of DB.Reference)
+        ' The selected (and preselected) elements that the filter allows and that have not been picked yet, as
+        ' references; only whole elements of this document can be picked.
+        Private Function Picks(objectType As UI.Selection.ObjectType, filter As ISelectionFilter, Optional preSelected As IList(Of DB.Reference) = Nothing, Optional onlyOne As Boolean = False) As List(Of DB.Reference)
             Dim found As New List(Of DB.Reference)
             If objectType = UI.Selection.ObjectType.Element Then
                 Dim ids = Doc.SelectedIds.AsEnumerable()
                 If preSelected IsNot Nothing Then ids = ids.Concat(preSelected.Select(Function(r) r.ElementId))
-                For Each id In ids.Distinct()
+                For Each id In ids.Distinct().Where(Function(i) Not Doc.PickedIds.Contains(i))
                     Dim e = Doc.GetElement(id)
                     If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e))
                 Next
             End If
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
+            If onlyOne Then found.RemoveRange(1, found.Count - 1)
+            For Each r In found
+                Doc.PickedIds.Add(r.ElementId)
+            Next
             Return found
         End Function
 
         Public Function PickObject(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As DB.Reference
-            Return Picks(objectType, Nothing)(0)
+            Return Picks(objectType, Nothing, onlyOne:=True)(0)
         End Function
 
         Public Function PickObject(objectType As UI.Selection.ObjectType, selectionFilter As ISelectionFilter, Optional statusPrompt As String = "") As DB.Reference
-            Return Picks(objectType, selectionFilter)(0)
+            Return Picks(objectType, selectionFilter, onlyOne:=True)(0)
         End Function
 
         Public Function PickObjects(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As IList(Of DB.Reference)

@@ -25,6 +25,7 @@ Namespace Autodesk.Revit.UI
 
         Public Sub New(application As UIApplication)
             Me.Application = application
+            If application.ActiveUIDocument IsNot Nothing Then application.ActiveUIDocument.Document.PickedIds.Clear()
         End Sub
 
         Public ReadOnly Property View As DB.View
@@ -157,6 +158,7 @@ Namespace Autodesk.Revit.UI.Selection
 
         Public Sub SetElementIds(elementIds As ICollection(Of DB.ElementId))
             Doc.SelectedIds = elementIds.Where(Function(id) Doc.GetElement(id) IsNot Nothing).Distinct().ToList()
+            Doc.PickedIds.Clear()
         End Sub
     End Class
 

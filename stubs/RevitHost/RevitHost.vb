@@ -26,7 +26,7 @@ Public Module RevitHost
         Dim app As New Application()
         Dim uiapp As New UIApplication(app)
         Dim uicapp As New UIControlledApplication(app)
-        Dim started = StartAddIns(app, uicapp)
+        Dim started = StartAddIns(app, uicapp, AppDomain.CurrentDomain.BaseDirectory)
 
         ' Then the model is opened as the user opens it: the add-ins' DocumentOpening and ViewActivating handlers run.
         Dim doc As Document
@@ -56,11 +56,11 @@ Public Module RevitHost
         Return 0
     End Function
 
-    ' The add-ins of the .addin manifests beside RevitHost.exe: each Application entry's assembly is loaded, its
+    ' The add-ins of the .addin manifests in the add-ins folder (beside RevitHost.exe): each Application entry's assembly is loaded, its
     ' OnStartup called, and the ribbon that they made listed.
-    Public Function StartAddIns(app As Application, uicapp As UIControlledApplication) As List(Of IExternalApplication)
+    Public Function StartAddIns(app As Application, uicapp As UIControlledApplication, addinsFolder As String) As List(Of IExternalApplication)
         Dim started As New List(Of IExternalApplication)
-        For Each manifest In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.addin")
+        For Each manifest In Directory.GetFiles(addinsFolder, "*.addin")
             For Each entry In XDocument.Load(manifest).Root.Elements("AddIn").Where(Function(a) CStr(a.Attribute("Type")) = "Application")
                 Dim className = entry.Element("FullClassName").Value.Trim()
                 ' Joined with "\" as the host's own (Windows) paths are, so that the add-in finds its folder in its

@@ -10,10 +10,13 @@ Public Class PluginSession
     Private Shared ReadOnly work As New BlockingCollection(Of Action)
     Private Shared app As Autodesk.Revit.ApplicationServices.Application
     Private Shared uiapp As UIApplication
-    Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of Type, Action(Of Form)))
+    Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
+    Private Shared started As Boolean
 
-    Shared Sub New()
+    Private Shared Sub Start()
+        If started Then Return
+        started = True
         Dim bin = Path.GetDirectoryName(GetType(PluginSession).Assembly.Location)
         File.WriteAllText(Path.Combine(bin, "data", "request.xml"), "<license />")
         Dim ui As New Thread(Sub()
@@ -26,8 +29,8 @@ Public Class PluginSession
         OnUi(Sub()
                  app = New Autodesk.Revit.ApplicationServices.Application()
                  uiapp = New UIApplication(app)
-                 RevitHost.RevitHost.StartAddIns(app, New UIControlledApplication(app))
                  RevitHost.RevitHost.AnswerMessageBoxes()
+                 RevitHost.RevitHost.StartAddIns(app, New UIControlledApplication(app), Path.GetDirectoryName(GetType(PluginSession).Assembly.Location))
                  Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
                  AddHandler timer.Tick, AddressOf driveForms
                  timer.Start()
@@ -45,7 +48,7 @@ Public Class PluginSession
                          End Try
                          done.Set()
                      End Sub)
-            If Not done.Wait(300000) Then Throw New TimeoutException("the host's thread did not finish (a form left open?)")
+            If Not done.Wait(120000) Then Throw New TimeoutException("the host's thread did not finish (a form left open?)")
         End Using
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
@@ -53,21 +56,29 @@ Public Class PluginSession
     ' Each showing of a form that a driver waits for is handed to the first such driver, as a user fills it and presses
     ' its button.
     Private Shared Sub driveForms(sender As Object, e As EventArgs)
-        driven.RemoveWhere(Function(f) Not f.Visible)
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse driven.Contains(f) Then Continue For
-            Dim d = drivers.FirstOrDefault(Function(x) x.Key.IsInstanceOfType(f))
+            Dim d = drivers.FirstOrDefault(Function(x) x.Key = f.GetType().Name)
             If d.Value Is Nothing Then Continue For
             drivers.Remove(d)
             driven.Add(f)
+            AddHandler f.VisibleChanged, AddressOf hidden
             d.Value.Invoke(f)
         Next
+    End Sub
+
+    Private Shared Sub hidden(sender As Object, e As EventArgs)
+        Dim f = DirectCast(sender, Form)
+        If f.Visible Then Return
+        RemoveHandler f.VisibleChanged, AddressOf hidden
+        driven.Remove(f)
     End Sub
 
     ''' <summary>
     ''' Opens a copy of a model file (the sample model when no text is given) as the user opens it.
     ''' </summary>
     Public Shared Function Open(Optional modelText As String = Nothing) As Document
+        Start()
         Dim file = Path.Combine(Path.GetTempPath(), "zentadex-" & Guid.NewGuid().ToString("N") & ".model")
         IO.File.WriteAllText(file, If(modelText, IO.File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(PluginSession).Assembly.Location), "sample.model"))))
         Dim doc As Document = Nothing
@@ -76,16 +87,26 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
-    ''' The next form of type T that shows is handed to fill (once), on the host's thread.
+    ''' The next showing of a form of the class named is handed to fill, on the host's thread. The plug-in's classes
+    ''' are named, not referenced: the tests reach the plug-in only as the host loads it.
     ''' </summary>
-    Public Shared Sub WhenShown(Of T As Form)(fill As Action(Of T))
-        OnUi(Sub() drivers.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) fill(DirectCast(f, T)))))
+    Public Shared Sub WhenShown(formClass As String, fill As Action(Of Form))
+        Start()
+        OnUi(Sub() drivers.Add(New KeyValuePair(Of String, Action(Of Form))(formClass, fill)))
     End Sub
+
+    ''' <summary>
+    ''' A control of a form by its name, as a user finds it by its place.
+    ''' </summary>
+    Public Shared Function Ctl(Of T As Control)(f As Form, name As String) As T
+        Return DirectCast(f.Controls.Find(name, True).Single(), T)
+    End Function
 
     ''' <summary>
     ''' Runs a command class as its ribbon button does and returns the line that RevitHost prints for it.
     ''' </summary>
     Public Shared Function Run(className As String) As String
+        Start()
         Dim output As New StringWriter()
         OnUi(Sub()
                  Dim console = System.Console.Out
