@@ -399,7 +399,7 @@ finish:
             For i1 = 1 To 2
                 If i1 = 1 Then newParamDef = Utils.ParameterGetSharedDefinition(parRevised)
                 If i1 = 2 Then newParamDef = Utils.ParameterGetSharedDefinition(parRevisedBy)
-                Utils.ParameterAssociateToCategories(newParamDef, myCats)
+                Utils.ParameterAssociateToCategories(newParamDef, myCats, True)
             Next i1
 
             myCats = Utils.allCatsBindable(, 3)
@@ -422,7 +422,7 @@ finish:
             ' ProjectInfo element.
             lCatSet.Insert(myCatsPI.Item(BuiltInCategory.OST_ProjectInformation))
             newParamDef = Utils.ParameterGetSharedDefinition(parRevisionMonitor)
-            Utils.ParameterAssociateToCategories(newParamDef, lCatSet)
+            Utils.ParameterAssociateToCategories(newParamDef, lCatSet, True)
             Utils.transStop(True, False)
         Else
             MsgBox("Revision monitor parameters are already present")

@@ -1,8 +1,8 @@
 ' Plain stand-in for the host's failures (Autodesk.Revit.DB), written from the plug-in's calls. Failure
 ' definitions are kept for the session. Document.PostFailure holds a message until the transaction ends: a
 ' commit raises FailuresProcessing over the messages (its FailuresAccessor deletes or resolves them) and
-' what is left becomes the document's warnings (GetWarnings, kept in memory, not in the model file); a
-' rollback drops them. Outside a transaction a posted message becomes a warning at once.
+' what is left becomes the document's warnings (GetWarnings, kept in memory, not in the model file), unless an
+' error is left, which undoes the transaction as the host does; a rollback drops them. Outside a transaction a posted message becomes a warning at once.
 ' The performance adviser holds no rules (the plug-in adds none), so it runs none.
 Namespace Autodesk.Revit.ApplicationServices
     Partial Public Class ControlledApplication
@@ -92,6 +92,11 @@ Namespace Autodesk.Revit.DB
             Return New List(Of ElementId)(failing)
         End Function
 
+        Friend Function IsError() As Boolean
+            Dim d = FailureDefinitionRegistry.Session.FindFailureDefinition(id)
+            Return d IsNot Nothing AndAlso d.Severity = FailureSeverity.Error
+        End Function
+
         ' The text of its definition.
         Public Function GetDescriptionText() As String
             Dim d = FailureDefinitionRegistry.Session.FindFailureDefinition(id)
@@ -123,9 +128,9 @@ Namespace Autodesk.Revit.DB
             Return pending.Select(Function(m) New FailureMessageAccessor(m)).ToList()
         End Function
 
-        ' Every failure here is a warning (the only severity the plug-in uses).
+        ' Errors stay: they undo the transaction unless resolved.
         Public Sub DeleteAllWarnings()
-            pending.Clear()
+            pending.RemoveAll(Function(m) Not m.IsError)
         End Sub
 
         Public Sub DeleteWarning(failure As FailureMessageAccessor)
@@ -151,17 +156,19 @@ Namespace Autodesk.Revit.DB
             Return New List(Of FailureMessage)(Warnings)
         End Function
 
-        ' Called by a Transaction as it commits (updaters, then failures) or rolls back.
-        Friend Sub EndTransaction(start As Snapshot, committed As Boolean)
+        ' Called by a Transaction as it commits (updaters, then failures) or rolls back. False when an error is
+        ' left, so that the transaction is undone.
+        Friend Function EndTransaction(start As Snapshot, committed As Boolean) As Boolean
             If committed Then
                 UpdaterRegistry.Run(Me, start)
                 If PendingFailures.Count > 0 Then
                     Application.Raise("FailuresProcessing", Application, New Events.FailuresProcessingEventArgs(New FailuresAccessor(PendingFailures)))
-                    Warnings.AddRange(PendingFailures)
+                    If PendingFailures.Any(Function(f) f.IsError()) Then committed = False Else Warnings.AddRange(PendingFailures)
                 End If
             End If
             PendingFailures.Clear()
-        End Sub
+            Return committed
+        End Function
     End Class
 
     Partial Public Class PerformanceAdviserRuleId

@@ -20,7 +20,8 @@
 ' A reference names an element and, for geometry, its stable part: "<index>:SURFACE" (the index-th face of the
 ' element's geometry), "<index>:LINEAR" (its index-th curve), "<index>:LINEAR/<end>" (an end point of it).
 ' ConvertToStableRepresentation writes "<unique id>[:0:RVTLINK:<linked element id>][:<part>]";
-' ParseFromStableRepresentation reads that back and any other part that the plug-in builds, keeping it as it is.
+' ParseFromStableRepresentation reads that back and any other part that the plug-in builds, keeping it as it is; it also
+' takes an element's id in place of its unique id (the plug-in keeps protected elements' ids so).
 Namespace Autodesk.Revit.DB
 
     Partial Public Class Reference
@@ -72,10 +73,10 @@ Namespace Autodesk.Revit.DB
 
         Public Shared Function ParseFromStableRepresentation(document As Document, representation As String) As Reference
             Dim tokens = If(representation, "").Split(":"c)
-            Dim e = document.GetElement(tokens(0))
+            Dim e = document.GetElement(tokens(0)), n As Integer
+            If e Is Nothing AndAlso Integer.TryParse(tokens(0), n) Then e = document.GetElement(New ElementId(n))
             If e Is Nothing Then Throw New ArgumentException("No element has the unique id " & tokens(0) & ".")
             Dim r As New Reference(e.Id, String.Join(":", tokens.Skip(1)), Nothing)
-            Dim n As Integer
             If tokens.Length >= 4 AndAlso tokens(2) = "RVTLINK" Then
                 r.LinkedId = If(Integer.TryParse(tokens(3), n), New ElementId(n), ElementId.InvalidElementId)
                 r.Geo = String.Join(":", tokens.Skip(4))

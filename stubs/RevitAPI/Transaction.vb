@@ -1,6 +1,6 @@
 ' Plain stand-in for the host API's Transaction, SubTransaction and TransactionGroup, written from the
 ' plug-in's calls. Each takes a snapshot of its document when it starts (Document.TakeSnapshot); RollBack
-' restores it, Commit/Assimilate keep the changes. HasStarted answers whether it is running now.
+' restores it, Commit/Assimilate keep the changes (a commit that leaves an error restores it too). HasStarted answers whether it is running now.
 Namespace Autodesk.Revit.DB
 
     Public Enum TransactionStatus
@@ -59,7 +59,10 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Private Sub Finish(s As TransactionStatus)
-            If TypeOf Me Is Transaction Then Doc.EndTransaction(snapshot, s = TransactionStatus.Committed)
+            If TypeOf Me Is Transaction AndAlso Not Doc.EndTransaction(snapshot, s = TransactionStatus.Committed) AndAlso s = TransactionStatus.Committed Then
+                Doc.Restore(snapshot)
+                s = TransactionStatus.RolledBack
+            End If
             Status = s
             snapshot = Nothing
             If Opens Then Doc.OpenTransactions -= 1
