@@ -2690,6 +2690,7 @@ proceed:
         ' it matches items by name.
         getsetCurrentZentaDexMenus(False)
         networkLicensing.enableZentaDexMenus()
+        menuControl.setMenuVisibilitybyTextFile()
 
         Return Result.Succeeded
 

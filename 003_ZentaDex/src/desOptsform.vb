@@ -387,7 +387,7 @@ Public Class desOptsForm
         ' The override list becomes a string array only to serve as a row template. Column 0, the
         ' counter, is overwritten below with the option names, and the other columns supply
         ' colour, pattern id and weight.
-        Dim arr(,) As String = stringToArray(ogsToString2019on(ogs))
+        Dim arr(,) As String = stringToArray(ogsToString2019on(ogs), False, "}", "{")
 
         Dim r As Integer = 1, c As Integer = 1
         tempID = lists.ElementAt(0).Value.get_Parameter(BuiltInParameter.OPTION_SET_ID_PARAM).AsElementId

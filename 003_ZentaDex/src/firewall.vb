@@ -315,11 +315,11 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                                             fsym.Activate()
                                             If i = 0 Then 'Linebased and has a start/end
                                                 fgr1.Symbol = fsym
-                                                GetSetParVal(fgr1, wallFinishesTape.wallTapePar, parType & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                                                GetSetParVal(fgr1, wallFinishesTape.wallTapePar, ExtensionsModule.trimEnd(parType, "-") & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                                 report = report & "Updated Wall Tape Line{" & valOld & "{" & val & "}"
                                             Else
                                                 fgr1.Symbol = ptfamsym
-                                                GetSetParVal(fgr1, wallFinishesTape.wallTapePar, parType & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                                                GetSetParVal(fgr1, wallFinishesTape.wallTapePar, ExtensionsModule.trimEnd(parType, "-") & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                                 report = report & "Updated Wall Tape Point{" & valOld & "{" & val & "}"
                                                 Dim pt = TryCast(fgr1.Location, LocationPoint).Point
                                                 Dim filGrLines As List(Of Element) = collectorsAR.collectorElemInView(doc.ActiveView.Id, Nothing).OfCategory(BuiltInCategory.OST_Lines).ToElements

@@ -22,7 +22,7 @@ Public Class openlogfile
         ' Kept in a shared field so it outlives this call, and overwritten on every run.
         mdoc = commandData.Application.ActiveUIDocument
         Utils.myDocInit(commandData)
-        Utils.writelog("tmp", vbTab, False, False, False, False, False, True)
+        Utils.writelog("", "", False, False, False, False, False, True)
 
         Return Result.Succeeded
     End Function

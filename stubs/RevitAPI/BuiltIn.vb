@@ -198,6 +198,10 @@ Namespace Autodesk.Revit.DB
             Dim n As String = Nothing
             Return If(Names.TryGetValue(bip, n), n, bip.ToString())
         End Function
+
+        Friend Function Named(name As String) As IEnumerable(Of BuiltInParameter)
+            Return Names.Where(Function(kv) kv.Value = name).Select(Function(kv) kv.Key)
+        End Function
     End Module
 
 End Namespace

@@ -215,11 +215,14 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function LookupParameter(name As String) As Parameter
-            Return Params.FirstOrDefault(Function(p) p.Definition.Name = name)
+            Return GetParameters(name).FirstOrDefault()
         End Function
 
+        ' The stored parameters of that name, else a built-in one that the element has under that display name.
         Public Function GetParameters(name As String) As IList(Of Parameter)
-            Return Params.Where(Function(p) p.Definition.Name = name).ToList()
+            Dim ps = Params.Where(Function(p) p.Definition.Name = name).ToList()
+            If ps.Count = 0 Then ps.AddRange(BuiltInNames.Named(name).Select(Function(bip) Parameter(bip)).Where(Function(p) p IsNot Nothing).Take(1))
+            Return ps
         End Function
 
         ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.

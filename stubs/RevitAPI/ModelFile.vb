@@ -8,7 +8,7 @@
 '   Document  title=Model  family=1  activeview=<id>  x.<key>:<t>=<value> ...
 '   Category  id=<BuiltInCategory name or id>  name=<name>  parent=<BuiltInCategory name or id>  x.<key>:<t>=...
 '       (built-in categories always exist: a line only renames one or adds bag values; a line with a
-'        parent and a numeric id adds a subcategory)
+'        parent and a numeric id adds a subcategory, one with a numeric id alone a category of its own, as an import's)
 '   <class>   id=<n>  name=<text>  cat=<BuiltInCategory name or id>  type=<id>  level=<id>  host=<id>
 '             ownerview=<id>  loc=<location>  uid=<text>  sel=1  x.<key>:<t>=<value> ...
 '             p.<BuiltInParameter>[@<display name>]:<t>[!]=<value>  p:<name>[#<shared guid>]:<t>[!]=<value>
@@ -115,7 +115,7 @@ Namespace Autodesk.Revit.DB
             Dim id = CategoryId(Field(f, "id"))
             Dim c = cats.ById(id)
             If c Is Nothing Then
-                Dim parent = cats.ById(CategoryId(Field(f, "parent")))
+                Dim parent = If(f.ContainsKey("parent"), cats.ById(CategoryId(f("parent"))), Nothing)
                 c = New Category(doc, id, Field(f, "name"), parent)
                 cats.Add(c)
                 doc.NextIdValue = Math.Max(doc.NextIdValue, id.IntegerValue + 1)

@@ -37,7 +37,10 @@ Public Class PluginSession
              End Sub)
     End Sub
 
-    Private Shared Sub OnUi(a As Action)
+    ''' <summary>
+    ''' Runs work on the host's thread, as a user works a modeless form between commands.
+    ''' </summary>
+    Public Shared Sub OnUi(a As Action)
         Dim failure As Exception = Nothing
         Using done As New ManualResetEventSlim()
             work.Add(Sub()
