@@ -1,0 +1,143 @@
+''' <summary>
+''' The annotation, dimension, text and datum commands, run as their ribbon buttons run them.
+''' </summary>
+Public Class AnnotationTests
+
+    ' The sample model's first lines (levels, a wall type, walls) with what a test adds.
+    Private Shared Function model(ParamArray lines() As String) As String
+        Dim head = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(AnnotationTests).Assembly.Location), "sample.model")).Take(10)
+        Return String.Join(vbLf, head.Concat({"ViewFamilyType	id=17	name=Floor Plan	x.viewfamily:s=FloorPlan",
+                                              "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100",
+                                              "Element	id=24	name=Project Information	cat=OST_ProjectInformation"}).Concat(lines))
+    End Function
+
+    ' Presses a form's OK button, as a user who has read it does.
+    Private Shared Sub ok(f As Form)
+        PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
+    End Sub
+
+    ' Clicks a button of a form: the button takes the focus, as under the mouse, which is how the commands tell
+    ' which of several OK buttons closed their dialog.
+    Private Shared Sub press(f As Form, button As String)
+        Dim b = PluginSession.Ctl(Of Button)(f, button)
+        f.ActiveControl = b
+        b.PerformClick()
+    End Sub
+
+    ' Selects every row of a list form and presses its OK button.
+    Private Shared Sub all(f As Form)
+        PluginSession.Ctl(Of DataGridView)(f, "DataGridView").SelectAll()
+        ok(f)
+    End Sub
+
+    ' Ticks the check boxes and radio buttons named, and clears those named with a leading "-".
+    Private Shared Sub check(f As Form, ParamArray boxes() As String)
+        For Each b In boxes
+            Dim tick = Not b.StartsWith("-")
+            Dim c = PluginSession.Ctl(Of Control)(f, b.TrimStart("-"c))
+            If TypeOf c Is CheckBox Then DirectCast(c, CheckBox).Checked = tick Else DirectCast(c, RadioButton).Checked = tick
+        Next
+    End Sub
+
+    Private Shared Function num(e As Element, name As String) As Double
+        Return e.LookupParameter(name).AsDouble()
+    End Function
+
+    <Fact>
+    Public Sub DdaWritesTheApproachSpacesOfEachDoorWithAClearWidth()
+        Dim doc = PluginSession.Open(model(
+            "Family	id=30	name=Door-Hinged	x.familycategory:e=-2000023",
+            "FamilySymbol	id=31	name=900	cat=OST_Doors	host=30",
+            "FamilyInstance	id=32	name=900	cat=OST_Doors	type=31	level=2	host=5	loc=P 10 0 0 0	p.ALL_MODEL_MARK@Mark:s=D1	p:ClearWidth:d=900	p:WallThickness:d=200	p:DDA_ExtHinge:i=1	p:DDA_ExtLatch:i=0	p:DDA_ExtFront:i=0	p:DDA_IntHinge:i=0	p:DDA_IntLatch:i=1	p:DDA_IntFront:i=0	p:DDA_WL:d=0	p:DDA_WH:d=0	p:DDA_LExt:d=0	p:DDA_WLint:d=0	p:DDA_WHint:d=0	p:DDA_Lint:d=0	p.DOOR_WIDTH@Width:d=3"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dda"))
+        Dim door = doc.GetElement(New ElementId(32))
+        Assert.Equal({340.0, 510, 1185, 900, 110, 1670}, {"DDA_WL", "DDA_WH", "DDA_LExt", "DDA_WLint", "DDA_WHint", "DDA_Lint"}.Select(Function(p) num(door, p)))
+    End Sub
+
+    <Fact>
+    Public Sub RefPlaneCleanupDeletesUnnamedPlanesThatHostNothing()
+        Dim doc = PluginSession.Open(model(
+            "ReferencePlane	id=30	name=Reference Plane	cat=OST_CLines	loc=C Line 5 -5 0 5 25 0",
+            "ReferencePlane	id=31	name=Centre	cat=OST_CLines	loc=C Line 15 -5 0 15 25 0",
+            "ReferencePlane	id=32	name=	cat=OST_CLines	loc=C Line 25 -5 0 25 25 0",
+            "FamilyInstance	id=33	name=Marker	cat=OST_GenericModel	host=32	loc=P 25 5 0 0"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.refPlaneCleanup"))
+        Assert.Null(doc.GetElement(New ElementId(30)))
+        Assert.NotNull(doc.GetElement(New ElementId(31)))
+        Assert.NotNull(doc.GetElement(New ElementId(32)))
+    End Sub
+
+    <Fact>
+    Public Sub BatchTextReplacesTextInTypeNames()
+        Dim doc = PluginSession.Open(model())
+        PluginSession.WhenShown("batchTextForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFrom").Text = "Generic"
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbTo").Text = "Basic"
+                                                    check(f, "cbTypes", "-cbElem", "-cbPars", "-cbIgnoreCase")
+                                                    ok(f)
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.batchText"))
+        Assert.Equal("Basic - 200mm", doc.GetElement(New ElementId(4)).Name)
+        Assert.Equal("Generic - 200mm", doc.GetElement(New ElementId(5)).Name)
+    End Sub
+
+    <Fact>
+    Public Sub TextCaseChangesTheCaseOfRoomNamesPickedFromThePreview()
+        Dim doc = PluginSession.Open(model(
+            "Architecture.Room	id=14	name=	cat=OST_Rooms	level=2	loc=P 10 10 0 0	p.ROOM_NUMBER@Number:s=101	p.ROOM_NAME@Name:s=Office",
+            "Architecture.Room	id=15	name=	cat=OST_Rooms	level=2	loc=P 30 10 0 0	p.ROOM_NUMBER@Number:s=102	p.ROOM_NAME@Name:s=meeting room"))
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseUpper", "cbRooms", "-cbNotes", "-cbViews", "-cbMaterials", "-cbFamilyNames", "-cbPars", "-cbPrefix",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName", "-cbScale", "-cbViewType")
+                                               press(f, "OK")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf all)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Text"))
+        Assert.Equal({"OFFICE", "MEETING ROOM"}, {14, 15}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
+    End Sub
+
+    Private Const dimType As String = "DimensionType	id=40	name=Linear - 2.5mm Arial	x.styletype:i=1"
+
+    <Fact>
+    Public Sub DimsCombineMergesThePickedSegments()
+        Dim doc = PluginSession.Open(model(dimType,
+            "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 0 -5 0 40 -5 0	x.refs:E=8 9 6	sel=1"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf all)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dimsCombine"))
+        Dim d = New FilteredElementCollector(doc).OfClass(GetType(Dimension)).Cast(Of Dimension)().Single()
+        Assert.Equal({8, 6}, d.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
+        Assert.Equal(40.0, d.Value.Value, 6)
+    End Sub
+
+    <Fact>
+    Public Sub DimsJoinMakesOneDimensionOfTwoWithoutTheSharedPoint()
+        Dim doc = PluginSession.Open(model(dimType,
+            "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 0 -5 0 20 -5 0	x.refs:E=8 9	sel=1",
+            "Dimension	id=42	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 20 -8 0 40 -8 0	x.refs:E=9 6	sel=1"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dimsJoin"))
+        Dim d = New FilteredElementCollector(doc).OfClass(GetType(Dimension)).Cast(Of Dimension)().Single()
+        Assert.Equal({8, 9, 6}, d.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
+        Assert.Equal(-5.0, d.Curve.GetEndPoint(0).Y)
+    End Sub
+
+    <Fact>
+    Public Sub GridsAndLevelsSetsTheGridsExtentsInTheView()
+        Dim doc = PluginSession.Open(model(
+            "Grid	id=30	name=A	cat=OST_Grids	loc=C Line -5 -5 0 -5 25 0",
+            "Grid	id=31	name=B	cat=OST_Grids	loc=C Line 45 -5 0 45 25 0"))
+        PluginSession.WhenShown("gridsForm", Sub(f)
+                                                check(f, "rb2DExtent", "cbGrids", "-cbLevels", "rbBoth", "-cbProp", "-cbMax")
+                                                press(f, "cmdOK")
+                                            End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.gridsAndLevels"))
+        Dim v = doc.ActiveView
+        For Each g In {30, 31}.Select(Function(i) DirectCast(doc.GetElement(New ElementId(i)), DatumPlane))
+            Assert.Equal(DatumExtentType.ViewSpecific, g.GetDatumExtentTypeInView(DatumEnds.End0, v))
+            Assert.Equal(DatumExtentType.ViewSpecific, g.GetDatumExtentTypeInView(DatumEnds.End1, v))
+        Next
+        Assert.Equal(DatumExtentType.Model, DirectCast(doc.GetElement(New ElementId(2)), DatumPlane).GetDatumExtentTypeInView(DatumEnds.End0, v))
+    End Sub
+End Class
