@@ -3,10 +3,11 @@
 ' and Document.Create.NewDimension, written from the plug-in's calls. They are view-specific elements: their owner view,
 ' a location (a point for text and tags, the dimension line for dimensions) and the rest in the bag:
 '   text "text", note width "width"; tags "tagged" (element id), "taggedlink" (link instance), "leader", "leaderend",
-'   "leaderelbow"; dimensions "refs" (ids of the measured elements), "textpos<n>" (moved segment texts); filled regions
+'   "leaderelbow"; dimensions "refs" (ids of the measured elements), "refgeo" (the parts of them that each reference names,
+'   as in Geometry.Elements.vb, separated by ";"), "textpos<n>" (moved segment texts); filled regions
 '   "boundary" (loops as in Rooms.vb).
-' A dimension measures between its elements' positions along its line: a level's elevation, a curve's start point,
-' a location point or the middle of the element's box.
+' A dimension measures between what its references name, along its line: a face's plane, a curve's start or end, or
+' else the element's position: a level's elevation, a curve's start point, a location point or the middle of its box.
 Namespace Autodesk.Revit.DB
 
     Partial Public Class TextElement
@@ -260,17 +261,32 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public Class Dimension
-        ' The positions of the measured elements along the dimension line, in the order of its references.
+        ' The geometry part that each reference names ("" for the whole element), in the order of "refs".
+        Private Function Geos() As List(Of String)
+            Dim g = GetProp(Of String)("refgeo", "").Split(";"c).ToList()
+            Return IdList("refs").Select(Function(r, i) If(i < g.Count, g(i), "")).ToList()
+        End Function
+
+        ' The positions of what is measured along the dimension line, in the order of its references: the referenced
+        ' face's plane or curve's start (or end), else the element's position.
         Private Function Positions() As List(Of Double)
             Dim ln = DirectCast(Curve, Line)
             Dim dir = ln.Direction
             Dim o = ln.Origin
             Dim result As New List(Of Double)
-            For Each rid In IdList("refs")
-                Dim e = Doc.GetElement(rid)
+            Dim ids = IdList("refs"), geo = Geos()
+            For i = 0 To ids.Count - 1
+                Dim rid = ids(i), e = Doc.GetElement(rid), g = geo(i)
                 If e Is Nothing Then Continue For
-                Dim p As XYZ
-                If TypeOf e Is Level Then
+                Dim p As XYZ = Nothing
+                Dim part = If(g = "", Nothing, e.GetGeometryObjectFromReference(New Reference(rid, g, Nothing)))
+                If TypeOf part Is PlanarFace Then
+                    p = DirectCast(part, PlanarFace).Origin
+                ElseIf TypeOf part Is Curve Then
+                    p = DirectCast(part, Curve).GetEndPoint(If(g.EndsWith("/1"), 1, 0))
+                End If
+                If p IsNot Nothing Then
+                ElseIf TypeOf e Is Level Then
                     p = New XYZ(o.X, o.Y, DirectCast(e, Level).Elevation)
                 ElseIf TypeOf e.Location Is LocationCurve Then
                     p = DirectCast(e.Location, LocationCurve).Curve.GetEndPoint(0)
@@ -301,10 +317,11 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' As the project shows lengths.
         Public ReadOnly Property ValueString As String
             Get
                 Dim v = Value
-                Return If(v.HasValue, v.Value.ToString(CultureInfo.InvariantCulture), "")
+                Return If(v.HasValue, UnitFormatUtils.Format(Doc.GetUnits(), SpecTypeId.Length, v.Value, False), "")
             End Get
         End Property
 
@@ -355,8 +372,9 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property References As ReferenceArray
             Get
                 Dim a As New ReferenceArray()
+                Dim geo = Geos()
                 For Each rid In IdList("refs")
-                    a.Append(New Reference(rid))
+                    a.Append(New Reference(rid, geo(a.Size), Nothing))
                 Next
                 Return a
             End Get
@@ -383,7 +401,7 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property ValueString As String
             Get
-                Return Value.Value.ToString(CultureInfo.InvariantCulture)
+                Return UnitFormatUtils.Format(owner.Document.GetUnits(), SpecTypeId.Length, Value.Value, False)
             End Get
         End Property
 
@@ -456,6 +474,7 @@ Namespace Autodesk.Revit.Creation
             Dim d = Doc.AddElement(New DB.Dimension() With {.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_Dimensions), .OwnerViewIdValue = view.Id,
                                    .LocationValue = New DB.LocationCurve(line), .TypeId = If(dimensionType Is Nothing, DB.ElementId.InvalidElementId, dimensionType.Id)})
             d.SetProp("refs", references.Select(Function(r) r.ElementId).ToList())
+            If references.Any(Function(r) r.Geo <> "") Then d.SetProp("refgeo", String.Join(";", references.Select(Function(r) r.Geo)))
             Return d
         End Function
     End Class

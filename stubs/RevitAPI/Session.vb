@@ -179,8 +179,13 @@ Namespace Autodesk.Revit.UI.Selection
             Return Picks(objectType, selectionFilter, pPreSelected)
         End Function
 
+        ' The points that the model file lists for the user to click (the Document line's "picks": "x y z;x y z"), each
+        ' handed out once in turn since the command began; then a pick is cancelled, as Esc does.
         Public Function PickPoint(Optional statusPrompt As String = "") As DB.XYZ
-            Throw New Exceptions.OperationCanceledException("The point pick was cancelled.")
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            If Doc.PickedPoints >= pts.Count Then Throw New Exceptions.OperationCanceledException("The point pick was cancelled.")
+            Doc.PickedPoints += 1
+            Return pts(Doc.PickedPoints - 1)
         End Function
 
         Public Function PickPoint(snapSettings As ObjectSnapTypes, statusPrompt As String) As DB.XYZ

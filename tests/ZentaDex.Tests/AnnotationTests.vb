@@ -3,12 +3,19 @@
 ''' </summary>
 Public Class AnnotationTests
 
-    ' The sample model's first lines (levels, a wall type, walls) with what a test adds.
+    ' A floor plan (view 20, 1:100) of level 2 with five walls 10 high of a 200 mm type: 5 (0,0)-(40,0), 6 (40,0)-(40,20),
+    ' 7 (40,20)-(0,20), 8 (0,20)-(0,0) and 9 (20,0)-(20,20); and what a test adds.
     Private Shared Function model(ParamArray lines() As String) As String
-        Dim head = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(AnnotationTests).Assembly.Location), "sample.model")).Take(10)
-        Return String.Join(vbLf, head.Concat({"ViewFamilyType	id=17	name=Floor Plan	x.viewfamily:s=FloorPlan",
-                                              "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100",
-                                              "Element	id=24	name=Project Information	cat=OST_ProjectInformation"}).Concat(lines))
+        Dim walls = {"0 0 0 40 0 0", "40 0 0 40 20 0", "40 20 0 0 20 0", "0 20 0 0 0 0", "20 0 0 20 20 0"}.Select(
+            Function(c, i) "Wall	id=" & (i + 5) & "	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line " & c & "	x.height:d=10")
+        Return String.Join(vbLf, {"Document	title=annotation	activeview=20",
+                                  "Level	id=2	name=Level 1	cat=OST_Levels	x.elevation:d=0",
+                                  "Level	id=3	name=Level 2	cat=OST_Levels	x.elevation:d=10",
+                                  "WallType	id=4	name=Generic - 200mm	cat=OST_Walls	p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469",
+                                  "ViewFamilyType	id=17	name=Floor Plan	x.viewfamily:s=FloorPlan",
+                                  "ViewFamilyType	id=18	name=3D View	x.viewfamily:s=ThreeDimensional",
+                                  "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100",
+                                  "Element	id=24	name=Project Information	cat=OST_ProjectInformation"}.Concat(walls).Concat(lines))
     End Function
 
     ' Presses a form's OK button, as a user who has read it does.
@@ -39,6 +46,14 @@ Public Class AnnotationTests
         Next
     End Sub
 
+    ' Runs a command as its button does; it must end as Succeeded. Returns what the host printed (message boxes too).
+    Private Shared Function run(command As String) As String
+        Dim output = PluginSession.Run("ZentaDex." & command)
+        Console.Error.WriteLine(output) 'DBG
+        Assert.True(output.Contains("ZentaDex." & command & ": Succeeded"), output)
+        Return output
+    End Function
+
     Private Shared Function num(e As Element, name As String) As Double
         Return e.LookupParameter(name).AsDouble()
     End Function
@@ -50,7 +65,7 @@ Public Class AnnotationTests
             "FamilySymbol	id=31	name=900	cat=OST_Doors	host=30",
             "FamilyInstance	id=32	name=900	cat=OST_Doors	type=31	level=2	host=5	loc=P 10 0 0 0	p.ALL_MODEL_MARK@Mark:s=D1	p:ClearWidth:d=900	p:WallThickness:d=200	p:DDA_ExtHinge:i=1	p:DDA_ExtLatch:i=0	p:DDA_ExtFront:i=0	p:DDA_IntHinge:i=0	p:DDA_IntLatch:i=1	p:DDA_IntFront:i=0	p:DDA_WL:d=0	p:DDA_WH:d=0	p:DDA_LExt:d=0	p:DDA_WLint:d=0	p:DDA_WHint:d=0	p:DDA_Lint:d=0	p.DOOR_WIDTH@Width:d=3"))
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dda"))
+        run("dda")
         Dim door = doc.GetElement(New ElementId(32))
         Assert.Equal({340.0, 510, 1185, 900, 110, 1670}, {"DDA_WL", "DDA_WH", "DDA_LExt", "DDA_WLint", "DDA_WHint", "DDA_Lint"}.Select(Function(p) num(door, p)))
     End Sub
@@ -62,7 +77,7 @@ Public Class AnnotationTests
             "ReferencePlane	id=31	name=Centre	cat=OST_CLines	loc=C Line 15 -5 0 15 25 0",
             "ReferencePlane	id=32	name=	cat=OST_CLines	loc=C Line 25 -5 0 25 25 0",
             "FamilyInstance	id=33	name=Marker	cat=OST_GenericModel	host=32	loc=P 25 5 0 0"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.refPlaneCleanup"))
+        run("refPlaneCleanup")
         Assert.Null(doc.GetElement(New ElementId(30)))
         Assert.NotNull(doc.GetElement(New ElementId(31)))
         Assert.NotNull(doc.GetElement(New ElementId(32)))
@@ -78,7 +93,7 @@ Public Class AnnotationTests
                                                     ok(f)
                                                 End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.batchText"))
+        run("batchText")
         Assert.Equal("Basic - 200mm", doc.GetElement(New ElementId(4)).Name)
         Assert.Equal("Generic - 200mm", doc.GetElement(New ElementId(5)).Name)
     End Sub
@@ -95,18 +110,18 @@ Public Class AnnotationTests
                                            End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf all)
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Text"))
+        run("Text")
         Assert.Equal({"OFFICE", "MEETING ROOM"}, {14, 15}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
     End Sub
 
-    Private Const dimType As String = "DimensionType	id=40	name=Linear - 2.5mm Arial	x.styletype:i=1"
+    Private Const dimType As String = "DimensionType	id=40	name=Linear - 2.5mm Arial	p.DIM_TEXT_HORIZONTAL_MODE:d=0	p.TEXT_FONT:s=Arial	p.TEXT_SIZE:d=0.0082020997375328	p.TEXT_STYLE_BOLD:i=0	p.TEXT_STYLE_ITALIC:i=0	p.TEXT_STYLE_UNDERLINE:i=0	p.TEXT_WIDTH_SCALE:d=1"
 
     <Fact>
     Public Sub DimsCombineMergesThePickedSegments()
         Dim doc = PluginSession.Open(model(dimType,
             "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 0 -5 0 40 -5 0	x.refs:E=8 9 6	sel=1"))
         PluginSession.WhenShown("dataViewGridForm", AddressOf all)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dimsCombine"))
+        run("dimsCombine")
         Dim d = New FilteredElementCollector(doc).OfClass(GetType(Dimension)).Cast(Of Dimension)().Single()
         Assert.Equal({8, 6}, d.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
         Assert.Equal(40.0, d.Value.Value, 6)
@@ -117,7 +132,7 @@ Public Class AnnotationTests
         Dim doc = PluginSession.Open(model(dimType,
             "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 0 -5 0 20 -5 0	x.refs:E=8 9	sel=1",
             "Dimension	id=42	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 20 -8 0 40 -8 0	x.refs:E=9 6	sel=1"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dimsJoin"))
+        run("dimsJoin")
         Dim d = New FilteredElementCollector(doc).OfClass(GetType(Dimension)).Cast(Of Dimension)().Single()
         Assert.Equal({8, 9, 6}, d.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
         Assert.Equal(-5.0, d.Curve.GetEndPoint(0).Y)
@@ -132,12 +147,77 @@ Public Class AnnotationTests
                                                 check(f, "rb2DExtent", "cbGrids", "-cbLevels", "rbBoth", "-cbProp", "-cbMax")
                                                 press(f, "cmdOK")
                                             End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.gridsAndLevels"))
+        run("gridsAndLevels")
         Dim v = doc.ActiveView
         For Each g In {30, 31}.Select(Function(i) DirectCast(doc.GetElement(New ElementId(i)), DatumPlane))
             Assert.Equal(DatumExtentType.ViewSpecific, g.GetDatumExtentTypeInView(DatumEnds.End0, v))
             Assert.Equal(DatumExtentType.ViewSpecific, g.GetDatumExtentTypeInView(DatumEnds.End1, v))
         Next
         Assert.Equal(DatumExtentType.Model, DirectCast(doc.GetElement(New ElementId(2)), DatumPlane).GetDatumExtentTypeInView(DatumEnds.End0, v))
+    End Sub
+
+    Private Shared Function dims(doc As Document) As List(Of Dimension)
+        Return New FilteredElementCollector(doc).OfClass(GetType(Dimension)).Cast(Of Dimension)().OrderBy(Function(d) d.Id.IntegerValue).ToList()
+    End Function
+
+    ' Wall 5 picked, then the point (20,-5) where its dimensions go.
+    Private Shared Function pickedWall() As String
+        Return model(dimType).Replace("activeview=20", "activeview=20	x.picks:s=20 -5 0").Replace("0 0 0 40 0 0", "0 0 0 40 0 0	sel=1")
+    End Function
+
+    ' The dimension settings as a user sets them (dimSettings): the spacing in millimetres on paper, an overall dimension,
+    ' no openings, grids, offset texts or core faces.
+    Private Shared Sub dimSettings(spacing As String)
+        PluginSession.WhenShown("dimSettingsForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbSpacing").Text = spacing
+                                                      check(f, "cbOverall", "-cbOpenings", "-cbGrids", "-cbOffsetDims", "-cbCore")
+                                                      ok(f)
+                                                  End Sub)
+        run("dimSettings")
+    End Sub
+
+    <Fact>
+    Public Sub DimsAlongWallChainsTheFacesOfTheWallsCrossingThePickedWallAndAddsTheOverallDimension()
+        Dim doc = PluginSession.Open(pickedWall())
+        dimSettings("5")
+        run("dimsAlongWall")
+        Dim chain = dims(doc)(0), overall = dims(doc)(1)
+        Assert.Equal(New Integer() {5, 8, 9, 6}, chain.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue).Distinct())
+        Assert.Contains(chain.Segments.Cast(Of DimensionSegment)(), Function(g) Math.Abs(g.Value.Value - 0.656167979) < 0.000001)
+        Assert.Equal({chain.References.Item(0).ElementId, chain.References.Item(chain.References.Size - 1).ElementId}, overall.References.Cast(Of Reference)().Select(Function(r) r.ElementId))
+        Assert.Equal(2, dims(doc).Count)
+    End Sub
+
+    <Fact>
+    Public Sub DimSettingsSpacingSetsTheGapBetweenStackedDimensions()
+        Dim doc = PluginSession.Open(pickedWall())
+        dimSettings("10")
+        run("dimsAlongWall")
+        ' 10 mm on paper at 1:100 is 1 m in the model.
+        Assert.Equal(1000 / 304.8, dims(doc)(0).Curve.GetEndPoint(0).Y - dims(doc)(1).Curve.GetEndPoint(0).Y, 6)
+    End Sub
+
+    <Fact>
+    Public Sub DimsCrossingWallsChainsTheFacesOfTheWallsAlongThePickedLine()
+        Dim doc = PluginSession.Open(model(dimType).Replace("activeview=20", "activeview=20	x.picks:s=-5 10 0;45 10 0"))
+        dimSettings("5")
+        run("dimsCrossingWalls")
+        Dim d = dims(doc).Single()
+        Assert.Equal(New Integer() {8, 8, 9, 9, 6, 6}, d.References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
+        Assert.Equal({0.656, 19.344, 0.656, 19.344, 0.656}, d.Segments.Cast(Of DimensionSegment)().Select(Function(g) Math.Round(g.Value.Value, 3)))
+    End Sub
+
+    <Fact>
+    Public Sub DimTextFitMovesTheTextOfASegmentTooShortForIt()
+        Dim doc = PluginSession.Open(model(dimType,
+            "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line -5 10 0 45 10 0	x.refs:E=8 8 9 9	x.refgeo:s=2:SURFACE;4:SURFACE;4:SURFACE;2:SURFACE	p.DIM_LEADER:i=0	sel=1"))
+        dimSettings("5")
+        run("dimTextFit")
+        ' 200 mm is too short for its text at 1:100: the texts of the walls' widths move beside them, above the line;
+        ' the room's 5896 stays in the middle of its segment.
+        Dim segs = dims(doc).Single().Segments.Cast(Of DimensionSegment)().ToList()
+        Assert.True(segs(1).TextPosition.IsAlmostEqualTo(New XYZ(10, 10, 0)))
+        Assert.True(segs(0).TextPosition.X > 0.33 AndAlso segs(0).TextPosition.Y > 10)
+        Assert.True(segs(2).TextPosition.X > 20.33 AndAlso segs(2).TextPosition.Y > 10)
     End Sub
 End Class
