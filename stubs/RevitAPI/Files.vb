@@ -297,6 +297,12 @@ Namespace Autodesk.Revit.DB
         End Function
     End Class
 
+    ' The project's keynote table, found by its class name: its external file reference is the keynote file.
+    Public Class KeynoteTable : Inherits ElementType
+        Friend Sub New()
+        End Sub
+    End Class
+
     Partial Public NotInheritable Class ExternalFileUtils
         Public Shared Function GetAllExternalFileReferences(document As Document) As IList(Of ElementId)
             Return document.Elements.Where(Function(e) e.GetProp("extpath") IsNot Nothing).Select(Function(e) e.Id).ToList()

@@ -14,7 +14,8 @@ Public Class AnnotationTests
                                   "WallType	id=4	name=Generic - 200mm	cat=OST_Walls	p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469",
                                   "ViewFamilyType	id=17	name=Floor Plan	x.viewfamily:s=FloorPlan",
                                   "ViewFamilyType	id=18	name=3D View	x.viewfamily:s=ThreeDimensional",
-                                  "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100",
+                                  "Phase	id=1	name=New Construction",
+                                  "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.crop.min:x=-10 -10 -10	x.crop.max:x=50 30 10	x.viewrange:s=o.CutPlane=d4	p:View Scale:i=100	p.VIEW_PHASE@Phase:e=1",
                                   "Element	id=24	name=Project Information	cat=OST_ProjectInformation"}.Concat(walls).Concat(lines))
     End Function
 
@@ -36,6 +37,12 @@ Public Class AnnotationTests
         PluginSession.Ctl(Of DataGridView)(f, "DataGridView").SelectAll()
         ok(f)
     End Sub
+
+    ' The rows of a list form, each as its cells joined by "|".
+    Private Shared Function rows(f As Form) As List(Of String)
+        Return PluginSession.Ctl(Of DataGridView)(f, "DataGridView").Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))).ToList()
+    End Function
 
     ' Ticks the check boxes and radio buttons named, and clears those named with a leading "-".
     Private Shared Sub check(f As Form, ParamArray boxes() As String)
@@ -219,5 +226,74 @@ Public Class AnnotationTests
         Assert.True(segs(1).TextPosition.IsAlmostEqualTo(New XYZ(10, 10, 0)))
         Assert.True(segs(0).TextPosition.X > 0.33 AndAlso segs(0).TextPosition.Y > 10)
         Assert.True(segs(2).TextPosition.X > 20.33 AndAlso segs(2).TextPosition.Y > 10)
+    End Sub
+
+    ' Rooms 101 and 102 either side of wall 9, with a door in wall 5 and one in wall 9; 
+    Private Shared ReadOnly roomsAndDoors As String() = {
+        "Architecture.Room	id=14	name=	cat=OST_Rooms	level=2	loc=P 10 10 0 0	x.boundary:s=Line 0 0 0 20 0 0@5;Line 20 0 0 20 20 0@9;Line 20 20 0 0 20 0@7;Line 0 20 0 0 0 0@8	p.ROOM_NUMBER@Number:s=101	p.ROOM_NAME@Name:s=Office	p.ROOM_PHASE@Phase:e=1",
+        "Architecture.Room	id=15	name=	cat=OST_Rooms	level=2	loc=P 30 10 0 0	x.boundary:s=Line 20 0 0 40 0 0@5;Line 40 0 0 40 20 0@6;Line 40 20 0 20 20 0@7;Line 20 20 0 20 0 0@9	p.ROOM_NUMBER@Number:s=102	p.ROOM_NAME@Name:s=Meeting	p.ROOM_PHASE@Phase:e=1",
+        "Family	id=10	name=Single-Flush	x.familycategory:e=-2000023",
+        "FamilySymbol	id=11	name=0915 x 2134mm	cat=OST_Doors	host=10",
+        "FamilyInstance	id=12	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	host=5	loc=P 10 0 0 0	x.bbmin:x=8.5 -0.33 0	x.bbmax:x=11.5 0.33 7	x.toroom:e=14	p.ALL_MODEL_MARK@Mark:s=101-1",
+        "FamilyInstance	id=13	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	host=9	loc=P 20 10 0 4.71238898038469	x.bbmin:x=19.67 8.5 0	x.bbmax:x=20.33 11.5 7	x.fromroom:e=14	x.toroom:e=15	p.ALL_MODEL_MARK@Mark:s=102-1"}
+
+    <Fact>
+    Public Sub TagViewTagsTheDoorsInTheView()
+        Dim doc = PluginSession.Open(model(roomsAndDoors))
+        PluginSession.WhenShown("tagViewForm", Sub(f)
+                                                  Dim cats = PluginSession.Ctl(Of CheckedListBox)(f, "cblCats")
+                                                  For i = 0 To cats.Items.Count - 1
+                                                      cats.SetItemChecked(i, cats.Items(i).ToString() = "Doors")
+                                                  Next
+                                                  check(f, "-cbDelExi", "-cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
+                                                  press(f, "cmdOK")
+                                              End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("tagViewForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        run("tagView")
+        Dim tags = New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().ToList()
+        Assert.Equal(New Integer() {12, 13}, tags.SelectMany(Function(t) t.GetTaggedLocalElementIds()).Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub PickAPointShowsThePickedPointAndWhereItFallsThroughThePickedLink()
+        PluginSession.Open(model("RevitLinkInstance	id=30	name=Structure.rvt	cat=OST_RvtLinks	loc=P 100 0 0 0	sel=1").Replace("activeview=20", "activeview=20	x.picks:s=10 5 0"))
+        Dim output = run("pickapointclass")
+        Assert.Contains("Point: 10.00,5.00,0.00", output)
+        Assert.Contains("Linked Point: 110.00,5.00,0.00", output)
+    End Sub
+
+    <Fact>
+    Public Sub CleanupBadTextListsTheTextNotesInAWorkbook()
+        PluginSession.Open(model(
+            "TextNote	id=30	name=	cat=OST_TextNotes	ownerview=20	loc=P 5 5 0 0	x.text:s=FIRE EXIT",
+            "TextNote	id=31	name=	cat=OST_TextNotes	ownerview=20	loc=P 25 5 0 0	x.text:s=Riser & duct"))
+        ' The plug-in's save folder (its SaveTo setting).
+        Dim book = Path.Combine(Microsoft.VisualBasic.Interaction.GetSetting("ZentaDex", "ZentaDex", "SaveTo", Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\").Replace("\", "/"), "textnotes.txt")
+        File.Delete(book)
+        ' Opening the workbook in its default program (Process.Start on the file) needs a desktop, which this machine
+        ' lacks: the command stops there, after writing it.
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.cleanupBadText"))
+        Using z = IO.Compression.ZipFile.OpenRead(book)
+            Dim text = String.Concat(z.Entries.Where(Function(e) e.FullName.EndsWith(".xml")).Select(Function(e) New StreamReader(e.Open()).ReadToEnd()))
+            Assert.Matches(">FIRE EXIT<.*?>30<", text)
+            Assert.Matches(">Riser &amp; duct<.*?>31<", text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeynoteOpensTheProjectsKeynoteFileInKeynoteExe()
+        Dim keynotes = Path.Combine(Path.GetTempPath(), "keynotes-" & Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllText(keynotes, "A100" & vbTab & "Walls" & vbCrLf)
+        PluginSession.Open(model("KeynoteTable	id=30	name=Standard Keynotes	x.extpath:s=" & keynotes))
+        run("keynote")
+        ' Keynote.exe, started beside the plug-in with the file, runs in a process of its own.
+        Dim started = Directory.GetDirectories("/proc").Select(Function(d) Path.GetFileName(d)).Where(Function(d) d.All(AddressOf Char.IsDigit)).
+            Where(Function(pid) File.Exists("/proc/" & pid & "/cmdline") AndAlso File.ReadAllText("/proc/" & pid & "/cmdline").Contains("Keynote.exe") AndAlso
+                                File.ReadAllText("/proc/" & pid & "/cmdline").Contains(keynotes)).ToList()
+        For Each pid In started
+            Process.GetProcessById(CInt(pid)).Kill()
+        Next
+        Assert.Single(started)
     End Sub
 End Class
