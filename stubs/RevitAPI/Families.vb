@@ -204,6 +204,16 @@ Namespace Autodesk.Revit.DB
             If bip = BuiltInParameter.ELEM_FAMILY_PARAM Then
                 Return MakeBound(bip, StorageType.ElementId, Function() If(Symbol?.Family?.Id, ElementId.InvalidElementId), Nothing)
             End If
+            ' A point-placed instance's height above its level is its point's.
+            Dim lp = TryCast(LocationValue, LocationPoint)
+            If bip = BuiltInParameter.INSTANCE_FREE_HOST_OFFSET_PARAM AndAlso lp IsNot Nothing Then
+                Dim baseZ = If(TryCast(Doc.GetElement(LevelIdValue), Level)?.Elevation, 0.0)
+                Return MakeBound(bip, StorageType.Double, Function() lp.Point.Z - baseZ,
+                                 Function(v)
+                                     lp.Point = New XYZ(lp.Point.X, lp.Point.Y, baseZ + CDbl(v))
+                                     Return True
+                                 End Function)
+            End If
             Return MyBase.BoundParameter(bip)
         End Function
     End Class

@@ -140,7 +140,7 @@ Namespace Autodesk.Revit.UI.Selection
         End Class
 
         ' The selected (and preselected) elements that the filter allows and that have not been picked yet, as
-        ' references; only whole elements of this document can be picked.
+        ' references (with the point clicked on them); only whole elements of this document can be picked.
         Private Function Picks(objectType As UI.Selection.ObjectType, filter As ISelectionFilter, Optional preSelected As IList(Of DB.Reference) = Nothing, Optional onlyOne As Boolean = False) As List(Of DB.Reference)
             Dim found As New List(Of DB.Reference)
             If objectType = UI.Selection.ObjectType.Element Then
@@ -148,7 +148,7 @@ Namespace Autodesk.Revit.UI.Selection
                 If preSelected IsNot Nothing Then ids = ids.Concat(preSelected.Select(Function(r) r.ElementId))
                 For Each id In ids.Distinct().Where(Function(i) Not Doc.PickedIds.Contains(i))
                     Dim e = Doc.GetElement(id)
-                    If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e))
+                    If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e.Id, "", ClickedAt(e)))
                 Next
             End If
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
@@ -157,6 +157,14 @@ Namespace Autodesk.Revit.UI.Selection
                 Doc.PickedIds.Add(r.ElementId)
             Next
             Return found
+        End Function
+
+        ' Where the user clicks a picked element: its location point, the start of its curve, or else the middle of its box.
+        Private Shared Function ClickedAt(e As DB.Element) As DB.XYZ
+            If TypeOf e.Location Is DB.LocationPoint Then Return DirectCast(e.Location, DB.LocationPoint).Point
+            If TypeOf e.Location Is DB.LocationCurve Then Return DirectCast(e.Location, DB.LocationCurve).Curve.GetEndPoint(0)
+            Dim bb = e.BoundingBox(Nothing)
+            Return If(bb Is Nothing, Nothing, (bb.Min + bb.Max) / 2)
         End Function
 
         Public Function PickObject(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As DB.Reference

@@ -56,7 +56,6 @@ Public Class AnnotationTests
     ' Runs a command as its button does; it must end as Succeeded. Returns what the host printed (message boxes too).
     Private Shared Function run(command As String) As String
         Dim output = PluginSession.Run("ZentaDex." & command)
-        Console.Error.WriteLine(output) 'DBG
         Assert.True(output.Contains("ZentaDex." & command & ": Succeeded"), output)
         Return output
     End Function
@@ -295,5 +294,64 @@ Public Class AnnotationTests
             Process.GetProcessById(CInt(pid)).Kill()
         Next
         Assert.Single(started)
+    End Sub
+
+    <Fact>
+    Public Sub TextOnCurveTagsEveryRoomWithItsNameInModelText()
+        Dim doc = PluginSession.Open(model(roomsAndDoors.Concat({
+            "Family	id=32	name=Letter	x.familycategory:e=-2100025	x.instparams:s=Letter\t3\t-\t\nDepth\t2\t-\t0\nSize\t2\t-\t0\nRoomID\t3\t-\t\nComments\t3\t-\t",
+            "FamilySymbol	id=33	name=Letter	cat=OST_GenericModel	host=32"}).ToArray()))
+        PluginSession.WhenShown("textOnCurveForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboLetterType").Text = "Letter"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbElev").Text = "0"
+                                                      check(f, "cbModelText", "-cbIncLinks")
+                                                      press(f, "cmdTagRooms")
+                                                  End Sub)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = rows(f)
+                                                       ok(f)
+                                                   End Sub)
+        PluginSession.WhenShown("textOnCurveForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        run("textOnCurve")
+        ' A letter instance at each room's point, reading its name and keeping its reference.
+        Dim letters = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Id.IntegerValue = 33).
+            OrderBy(Function(n) DirectCast(n.Location, LocationPoint).Point.X).ToList()
+        Assert.Equal({"Office", "Meeting"}, letters.Select(Function(n) n.LookupParameter("Letter").AsString()))
+        Assert.Equal({10.0, 30.0}, letters.Select(Function(n) DirectCast(n.Location, LocationPoint).Point.X))
+        Assert.All(letters, Sub(n) Assert.NotEqual("", n.LookupParameter("RoomID").AsString()))
+        Assert.Equal({"Create Room Tag|Office|New Construction", "Create Room Tag|Meeting|New Construction"}, log)
+    End Sub
+
+    <Fact>
+    Public Sub SetupPointsMarksTheCornersOfTheConcreteItemsNumberedFromTheirMajorPoint()
+        Dim doc = PluginSession.Open(model(
+            "Material	id=35	name=Concrete - Cast-in-Place	cat=OST_Materials",
+            "Family	id=36	name=Column	x.familycategory:e=-2100061",
+            "FamilySymbol	id=37	name=600 x 600	cat=OST_StructuralColumns	host=36",
+            "FamilyInstance	id=38	name=600 x 600	cat=OST_StructuralColumns	type=37	level=2	loc=P 10 10 0 0	x.bbmin:x=9 9 0	x.bbmax:x=11 11 10	x.material:e=35",
+            "FamilyInstance	id=39	name=600 x 600	cat=OST_StructuralColumns	type=37	level=2	loc=P 30 10 0 0	x.bbmin:x=29 9 0	x.bbmax:x=31 11 10",
+            "Family	id=40	name=SetoutPoint	x.familycategory:e=-2100025	x.instparams:s=Mark\t3\t-\t\nSetoutX\t3\t-\t\nSetoutY\t3\t-\t\nSetoutZ\t3\t-\t",
+            "FamilySymbol	id=41	name=SetoutPoint	cat=OST_GenericModel	host=40"))
+        PluginSession.WhenShown("setupPointsForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "SOP"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                      check(f, "cbFirstIsMajor", "-cbSuffix", "-cbCenter", "-cbCurves", "-cbNested", "-cbConcreteWalls")
+                                                      press(f, "cmdMarkAll")
+                                                  End Sub)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = rows(f)
+                                                       ok(f)
+                                                   End Sub)
+        run("setupPoints")
+        ' The corners of the concrete column 38, each at its base; the first is the major point. Column 39 is not concrete.
+        Dim marks = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Id.IntegerValue = 41).
+            OrderBy(Function(m) m.LookupParameter("Mark").AsString()).ToList()
+        Assert.Equal({"SOP1", "SOP1.1", "SOP1.2", "SOP1.3"}, marks.Select(Function(m) m.LookupParameter("Mark").AsString()))
+        Assert.Equal({"9 11 0", "9 9 0", "11 11 0", "11 9 0"}, marks.Select(Function(m) DirectCast(m.Location, LocationPoint).Point).Select(Function(p) p.X & " " & p.Y & " " & p.Z))
+        ' Their project coordinates, in millimetres, in their parameters and the log.
+        Assert.Equal({"2743.2", "3352.8", "0"}, {"SetoutX", "SetoutY", "SetoutZ"}.Select(Function(n) marks(0).LookupParameter(n).AsString()))
+        Assert.Contains(marks(0).Id.ToString() & "|SOP1|2743.2|3352.8|0", log)
     End Sub
 End Class
