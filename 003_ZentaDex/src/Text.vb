@@ -310,7 +310,7 @@ Public Class Text
                                 End If
                                 ' Check for change of view scale
 
-                                If cbScale And v.ViewType.ToString <> "Sheet" Then
+                                If cbScale And v.ViewType.ToString <> "DrawingSheet" Then
                                     ' Sheets get no scale or view type. Other names not starting
                                     ' with the scale get it prepended, e.g. "Level 1" at 1:50
                                     ' becomes "50_Level 1". The scale goes in front of any prefix
@@ -328,7 +328,7 @@ Public Class Text
                                 End If
 
                                 ' Chcek for change of view valuetype
-                                If cbViewType And v.ViewType.ToString <> "Sheet" Then
+                                If cbViewType And v.ViewType.ToString <> "DrawingSheet" Then
                                     ' The view type name is added only when it appears nowhere in
                                     ' the name. With cbScale it goes right after the scale lead;
                                     ' newScaleLength + 1 is the length of that lead, e.g. 4 for

@@ -24,10 +24,12 @@ Public Class AnnotationTests
         PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
     End Sub
 
-    ' Clicks a button of a form: the button takes the focus, as under the mouse, which is how the commands tell
-    ' which of several OK buttons closed their dialog.
+    ' Clicks a button of a form (on its tab, when it is on one): the button takes the focus, as under the mouse, which
+    ' is how the commands tell which of several OK buttons closed their dialog.
     Private Shared Sub press(f As Form, button As String)
         Dim b = PluginSession.Ctl(Of Button)(f, button)
+        Dim page = TryCast(b.Parent, TabPage)
+        If page IsNot Nothing Then DirectCast(page.Parent, TabControl).SelectedTab = page
         f.ActiveControl = b
         b.PerformClick()
     End Sub
@@ -353,5 +355,192 @@ Public Class AnnotationTests
         ' Their project coordinates, in millimetres, in their parameters and the log.
         Assert.Equal({"2743.2", "3352.8", "0"}, {"SetoutX", "SetoutY", "SetoutZ"}.Select(Function(n) marks(0).LookupParameter(n).AsString()))
         Assert.Contains(marks(0).Id.ToString() & "|SOP1|2743.2|3352.8|0", log)
+    End Sub
+
+    ' ---- the rules the jobs rest on ----
+
+    ' A door of a family in wall 5 with a clear width of 900 and the approaches given ("ExtHinge=1 ExtFront=1 ..."),
+    ' its approach spaces still 0.
+    Private Shared Function ddaDoor(id As Integer, family As String, wallThickness As Integer, approaches As String) As String()
+        Dim pars = String.Join("	", "DDA_WL DDA_WH DDA_LExt DDA_WLint DDA_WHint DDA_Lint".Split(" "c).Select(Function(p) "p:" & p & ":d=0"))
+        Dim flags = String.Join("	", "ExtHinge ExtLatch ExtFront IntHinge IntLatch IntFront".Split(" "c).Select(Function(a) "p:DDA_" & a & ":i=" & If(approaches.Contains(a & "=1"), 1, 0)))
+        Return {"Family	id=" & id & "	name=" & family & "	x.familycategory:e=-2000023",
+                "FamilySymbol	id=" & (id + 1) & "	name=900	cat=OST_Doors	host=" & id,
+                "FamilyInstance	id=" & (id + 2) & "	name=900	cat=OST_Doors	type=" & (id + 1) & "	level=2	host=5	loc=P 10 0 0 0	p.ALL_MODEL_MARK@Mark:s=D" & id & "	p:ClearWidth:d=900	p:WallThickness:d=" & wallThickness & "	" & flags & "	" & pars & "	p.DOOR_WIDTH@Width:d=3"}
+    End Function
+
+    Private Shared Function approach(doc As Document, door As Integer, ParamArray pars() As String) As Double()
+        Return pars.Select(Function(p) num(doc.GetElement(New ElementId(door)), p)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DdaSlidingDoorsAddTheWallThicknessUpTo300ButCavitySlidersNone()
+        Dim doc = PluginSession.Open(model(ddaDoor(30, "Door-SLD", 350, "ExtHinge=1").Concat(ddaDoor(40, "Door-SLD-CAV", 350, "ExtHinge=1")).ToArray()))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("dda")
+        ' Hinge (slide) side: L 1280, WL 395, WH 1510 - 900, each with the allowance.
+        Assert.Equal({1580.0, 695, 910}, approach(doc, 32, "DDA_LExt", "DDA_WL", "DDA_WH"))
+        Assert.Equal({1280.0, 395, 610}, approach(doc, 42, "DDA_LExt", "DDA_WL", "DDA_WH"))
+    End Sub
+
+    <Fact>
+    Public Sub DdaHingeAndLatchSideTogetherAreEitherSideAndClearTheFrontApproach()
+        Dim doc = PluginSession.Open(model(ddaDoor(30, "Door-Hinged", 200, "ExtHinge=1 ExtLatch=1 ExtFront=1")))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("dda")
+        Assert.Equal({1210.0, 660, 510}, approach(doc, 32, "DDA_LExt", "DDA_WL", "DDA_WH"))
+        Assert.Equal(0, doc.GetElement(New ElementId(32)).LookupParameter("DDA_ExtFront").AsInteger())
+    End Sub
+
+    <Fact>
+    Public Sub DdaRefusesAProjectNotInMillimetres()
+        Dim doc = PluginSession.Open(model(ddaDoor(30, "Door-Hinged", 200, "ExtHinge=1")).Replace("activeview=20", "activeview=20	x.units.length:s=autodesk.unit:feet"))
+        Assert.Contains("requires project units of Millimeters", run("dda"))
+        Assert.Equal({0.0, 0, 0}, approach(doc, 32, "DDA_LExt", "DDA_WL", "DDA_WH"))
+    End Sub
+
+    <Fact>
+    Public Sub TextCaseAppliesOnlyTheRowsPickedInThePreview()
+        Dim doc = PluginSession.Open(model(roomsAndDoors).Replace("ROOM_NAME@Name:s=Office", "ROOM_NAME@Name:s=office"))
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseUpper", "cbRooms", "-cbNotes", "-cbViews", "-cbMaterials", "-cbFamilyNames", "-cbPars", "-cbPrefix",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName", "-cbScale", "-cbViewType")
+                                               press(f, "OK")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+                                                       grid.ClearSelection()
+                                                       grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(2).Value) = "Meeting").Selected = True
+                                                       ok(f)
+                                                   End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("Text")
+        Assert.Equal({"office", "MEETING"}, {14, 15}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
+    End Sub
+
+    <Fact>
+    Public Sub TextCaseLeadsViewNamesWithTheirScaleButNotSheets()
+        Dim doc = PluginSession.Open(model("ViewSheet	id=21	name=Ground Floor Plan	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A101"))
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseNone", "cbViews", "cbScale", "-cbRooms", "-cbNotes", "-cbMaterials", "-cbFamilyNames", "-cbPars", "-cbPrefix",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName", "-cbViewType")
+                                               press(f, "OK")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf all)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("Text")
+        Assert.Equal({"100_Level 1", "Ground Floor Plan"}, {20, 21}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
+    End Sub
+
+    <Fact>
+    Public Sub BatchTextTiesTheFindTextToTheStartWithACaret()
+        Dim doc = PluginSession.Open(model("Element	id=30	name=Note	cat=OST_GenericModel	p:Comments:s=Non-Generic	p:Description:s=Generic finish"))
+        PluginSession.WhenShown("batchTextForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFrom").Text = "^Generic"
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbTo").Text = "Basic"
+                                                    check(f, "cbTypes", "-cbElem", "cbPars", "-cbIgnoreCase")
+                                                    ok(f)
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("batchText")
+        Dim e = doc.GetElement(New ElementId(30))
+        Assert.Equal({"Non-Generic", "Basic finish"}, {"Comments", "Description"}.Select(Function(n) e.LookupParameter(n).AsString()))
+        Assert.Equal("Basic - 200mm", doc.GetElement(New ElementId(4)).Name)
+    End Sub
+
+    <Fact>
+    Public Sub DimsJoinRefusesDimensionsThatAreNotParallel()
+        Dim doc = PluginSession.Open(model(dimType,
+            "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line 0 -5 0 20 -5 0	x.refs:E=8 9	sel=1",
+            "Dimension	id=42	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line -5 0 0 -5 20 0	x.refs:E=5 7	sel=1"))
+        Assert.Contains("Dimensions are not parallel", run("dimsJoin"))
+        Assert.Equal({41, 42}, dims(doc).Select(Function(d) d.Id.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub GridsAndLevelsPropagatesTheViewsGridExtentsToTheOtherPlans()
+        Dim doc = PluginSession.Open(model(
+            "ViewPlan	id=21	name=Level 2	cat=OST_Views	type=17	level=3	x.viewtype:s=FloorPlan	p:View Scale:i=100",
+            "Grid	id=30	name=A	cat=OST_Grids	loc=C Line -5 -5 0 -5 25 0"))
+        PluginSession.WhenShown("gridsForm", Sub(f)
+                                                check(f, "rb2DExtent", "cbGrids", "-cbLevels", "rbBubNoChange", "cbProp", "-cbMax")
+                                                press(f, "cmdOK")
+                                            End Sub)
+        run("gridsAndLevels")
+        Dim g = DirectCast(doc.GetElement(New ElementId(30)), DatumPlane)
+        Assert.Equal(DatumExtentType.ViewSpecific, g.GetDatumExtentTypeInView(DatumEnds.End1, DirectCast(doc.GetElement(New ElementId(21)), Autodesk.Revit.DB.View)))
+    End Sub
+
+    <Fact>
+    Public Sub TagViewLeavesDoorsAlreadyTaggedInTheView()
+        Dim doc = PluginSession.Open(model(roomsAndDoors))
+        Dim tagDoors = Sub(f As Form)
+                           Dim cats = PluginSession.Ctl(Of CheckedListBox)(f, "cblCats")
+                           For i = 0 To cats.Items.Count - 1
+                               cats.SetItemChecked(i, cats.Items(i).ToString() = "Doors")
+                           Next
+                           check(f, "-cbDelExi", "-cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
+                           press(f, "cmdOK")
+                       End Sub
+        Dim second As List(Of String) = Nothing
+        PluginSession.WhenShown("tagViewForm", tagDoors)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("tagViewForm", tagDoors)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       second = rows(f)
+                                                       ok(f)
+                                                   End Sub)
+        PluginSession.WhenShown("tagViewForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        run("tagView")
+        Assert.Equal(2, New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Count())
+        Assert.Equal(2, second.Where(Function(r) r.StartsWith("Doors|Ignoring tagged item")).Count())
+    End Sub
+
+    ' Two markers of each of two major points, numbered from 7 with their marks out of order.
+    Private Shared ReadOnly setoutMarkers As String() = {
+        "Family	id=40	name=SetoutPoint	x.familycategory:e=-2100025	x.instparams:s=Mark\t3\t-\t\nSetoutX\t3\t-\t\nSetoutY\t3\t-\t\nSetoutZ\t3\t-\t",
+        "FamilySymbol	id=41	name=SetoutPoint	cat=OST_GenericModel	host=40",
+        "FamilyInstance	id=42	name=SetoutPoint	cat=OST_GenericModel	type=41	level=2	loc=P 1 1 0 0	p:Mark:s=A7.4	p:SetoutX:s=	p:SetoutY:s=	p:SetoutZ:s=",
+        "FamilyInstance	id=43	name=SetoutPoint	cat=OST_GenericModel	type=41	level=2	loc=P 2 1 0 0	p:Mark:s=A7	p:SetoutX:s=	p:SetoutY:s=	p:SetoutZ:s=",
+        "FamilyInstance	id=44	name=SetoutPoint	cat=OST_GenericModel	type=41	level=2	loc=P 3 1 0 0	p:Mark:s=A9	p:SetoutX:s=	p:SetoutY:s=	p:SetoutZ:s=",
+        "FamilyInstance	id=45	name=SetoutPoint	cat=OST_GenericModel	type=41	level=2	loc=P 4 1 0 0	p:Mark:s=A9.1	p:SetoutX:s=	p:SetoutY:s=	p:SetoutZ:s="}
+
+    Private Shared Sub setupPointsForm(press As String, ParamArray boxes() As String)
+        PluginSession.WhenShown("setupPointsForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "SOP"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                      check(f, boxes)
+                                                      AnnotationTests.press(f, press)
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+    End Sub
+
+    <Fact>
+    Public Sub SetupPointsRenumbersEachMajorPointInTurnWithItsMinorPoints()
+        Dim doc = PluginSession.Open(model(setoutMarkers))
+        setupPointsForm("cmdRenumber", "-cbSuffix")
+        run("setupPoints")
+        Assert.Equal({"SOP1.1", "SOP1", "SOP2", "SOP2.1"}, {42, 43, 44, 45}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mark").AsString()))
+        Assert.Equal("1219.2", doc.GetElement(New ElementId(45)).LookupParameter("SetoutX").AsString())
+    End Sub
+
+    <Fact>
+    Public Sub SetupPointsImportPlacesMarkersAtTheWorkbooksPointsFromTheFirstAsOrigin()
+        Dim points = Path.Combine(Path.GetTempPath(), "points-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(points, "X,Y,Z" & vbCrLf & "1000,2000,0" & vbCrLf & "4048,2000,304.8" & vbCrLf)
+        Dim doc = PluginSession.Open(model(setoutMarkers.Take(2).ToArray()))
+        PluginSession.WhenShown("setupPointsForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbImportFile").Text = points
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbMapFile").Text = ""
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "P"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                      check(f, "rbProj", "cbFirstAsOrigin", "-cbSuffix")
+                                                      press(f, "cmdImport")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("setupPoints")
+        Dim placed = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().OrderBy(Function(m) m.Id.IntegerValue).ToList()
+        Assert.Equal({"P1", "P2"}, placed.Select(Function(m) m.LookupParameter("Mark").AsString()))
+        Assert.True(DirectCast(placed(1).Location, LocationPoint).Point.IsAlmostEqualTo(New XYZ(10, 0, 1)))
     End Sub
 End Class
