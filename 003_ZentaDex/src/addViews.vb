@@ -250,7 +250,7 @@ Public Class AddViews : Implements IExternalCommand
                     pStr += strXYZfull(v.UpDirection, False, True, ",") & ","
                     pStr += unitsNativetoProj(vFarClipDist, Nothing, True, True, Nothing) & "," & vFarClipActive & "," & v.Scale.ToString & ","
                     pStr += v.ViewType.ToString & ","
-                    printstring += wrap(v.Name, True, False, "}")
+                    printstring += wrap(v.Name, True, False, ",") & pStr & "}"
                     ' Restores the view's own offset and clipping state. main also rolls back the
                     ' whole export transaction.
                     Utils.GetSetParVal(v, "Far Clip Offset", vFarClipDist, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)

@@ -310,7 +310,7 @@ AddEl:
 
             Dim cats As New List(Of Category)
             cats.Add(selViews.First.Category)
-            Dim filterVals As String() = ImportExportAnything.tableParVals(cats, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, dg00, Nothing, False, False, False, False)
+            Dim filterVals As String() = ImportExportAnything.tableParVals(cats, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, dg00.ToList, Nothing, False, False, False, False)
             Dim filterSetup As New dgAddFiltersNew(dialog.dgv, filterVals, strFields, dg00, False, True, 0, False, True, Nothing, True)
 
         End If
