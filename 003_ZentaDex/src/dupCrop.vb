@@ -85,7 +85,7 @@ REDooViews:
 
         Dim SelectedcatArr As New List(Of Category)
         SelectedcatArr.Add(filteredViews.First.Category)
-        param6 = ImportExportAnything.tableParVals(SelectedcatArr, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, elementArray, Nothing, False, False, False, False)
+        param6 = ImportExportAnything.tableParVals(SelectedcatArr, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, elementArray.ToList, Nothing, False, False, False, False)
 
         Dim filterGrid As New dgAddFiltersNew(form1.dgv, param6, param3, elementArray, False, True, 0, False, True, Nothing, True)
 

@@ -61,7 +61,7 @@ Public Class placeElevsNew
             ' Cells(0) as element ids.
             Dim fieldnames As String() = {"ID", "Name", "View Type", "View Scale"}
             Dim viewElements As List(Of Element) = allviews.Cast(Of Element).ToList
-            allpars = ImportExportAnything.tableParVals(catCol, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, viewElements, Nothing, False, False, False, False)
+            allpars = ImportExportAnything.tableParVals(catCol, False, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, viewElements.ToList, Nothing, False, False, False, False)
 
             Dim myform As New placeElevsForm
 

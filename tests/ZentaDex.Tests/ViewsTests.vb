@@ -5,10 +5,15 @@
 Public Class ViewsTests
     Private Shared ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "views-" & Guid.NewGuid.ToString("N"))).FullName
 
-    ' The sample model with more lines.
+    ' The sample model with more lines; a line with the id of a sample line stands in its place.
     Private Shared Function Open(ParamArray lines() As String) As Document
-        Dim sample = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(ViewsTests).Assembly.Location), "sample.model"))
-        Return PluginSession.Open(sample & String.Join(vbLf, lines) & vbLf)
+        Dim model = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(ViewsTests).Assembly.Location), "sample.model")).ToList()
+        For Each l In String.Join(vbLf, lines).Split(ControlChars.Lf)
+            Dim id = l.Split(ControlChars.Tab).FirstOrDefault(Function(f) f.StartsWith("id="))
+            Dim at = model.FindIndex(Function(m) id IsNot Nothing AndAlso m.Split(ControlChars.Tab).Contains(id))
+            If at >= 0 Then model(at) = l Else model.Add(l)
+        Next
+        Return PluginSession.Open(String.Join(vbLf, model) & vbLf)
     End Function
 
     ' A button of a dialog pressed as a user presses it: it takes the focus, then clicks.
@@ -24,6 +29,15 @@ Public Class ViewsTests
         g.ClearSelection()
         For Each r As DataGridViewRow In g.Rows
             If ids.Contains(CInt(r.Cells(0).Value)) Then r.Selected = True
+        Next
+    End Sub
+
+    Public Shared Sub DumpGrid(f As Form)
+        For Each g In f.Controls.Find("dgv", True).Concat(f.Controls.Find("dgrid", True)).Concat(f.Controls.Find("DataGridView", True)).OfType(Of DataGridView)
+            Console.WriteLine(f.GetType().Name & ": " & String.Join("|", g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText)))
+            For Each r As DataGridViewRow In g.Rows
+                Console.WriteLine("  " & String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value & "")))
+            Next
         Next
     End Sub
 
@@ -101,5 +115,71 @@ Public Class ViewsTests
         Assert.Equal("North", copied.OfType(Of TextNote).Single().Text)
         Assert.Single(copied.OfType(Of DetailLine))
         Assert.Equal(2, Owned(doc, 20).Count)
+    End Sub
+
+    Private Const CroppedPlan As String = "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=-2 -3 0	x.crop.max:x=42 23 0"
+
+    <Fact>
+    Public Sub DuplicateCroppingGivesThePickedViewTheActiveViewsCropAndHidesItsRegion()
+        Dim doc = Open(CroppedPlan, SecondPlan & vbTab & "p.VIEWER_CROP_REGION_VISIBLE:i=1")
+        Dim fill = Sub(f As Form)
+                       PickRows(f, "dgv", 50)
+                       Check(f, "-cbAnnCopy", "-cbOpen")
+                       PluginSession.Ctl(Of RadioButton)(f, "rbHidden").Checked = True
+                       ' Ticking "copy crop" shows the list again, of the views that face the same way.
+                       If PluginSession.Ctl(Of CheckBox)(f, "cbCrop").Checked Then Press(f, "cmdOK") Else Check(f, "cbCrop")
+                   End Sub
+        PluginSession.WhenShown("dupCropForm", fill)
+        PluginSession.WhenShown("dupCropForm", fill)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dupCrop"))
+        Dim copy = DirectCast(doc.GetElement(New ElementId(50)), ViewPlan).CropBox
+        Assert.Equal({-2.0, -3, 42, 23}, {copy.Min.X, copy.Min.Y, copy.Max.X, copy.Max.Y})
+        Assert.False(DirectCast(doc.GetElement(New ElementId(50)), ViewPlan).CropBoxVisible)
+        Assert.True(DirectCast(doc.GetElement(New ElementId(50)), ViewPlan).CropBoxActive)
+    End Sub
+
+    ' The 3D view type, and scope boxes under the name that the host gives them.
+    Private Const ThreeDType As String = "ViewFamilyType	id=61	name=3D View	x.viewfamily:s=ThreeDimensional" & vbLf & "Category	id=OST_VolumeOfInterest	name=Scope Boxes"
+    Private Const ThreeD As String = "Document	title=sample	activeview=60" & vbLf & ThreeDType & vbLf &
+        "View3D	id=60	name={3D}	cat=OST_Views	type=61	x.viewtype:s=ThreeD	x.sectionbox:b=1	x.sbox.min:x=0 0 0	x.sbox.max:x=10 20 30"
+
+    Private Shared Function SectionBox(doc As Document) As Double()
+        Dim b = DirectCast(doc.GetElement(New ElementId(60)), View3D).GetSectionBox()
+        Return {b.Min.X, b.Min.Y, b.Min.Z, b.Max.X, b.Max.Y, b.Max.Z}
+    End Function
+
+    <Fact>
+    Public Sub GrowAndShrinkSectionBoxMoveEachSideOfTheActive3dViewsBoxByATenth()
+        Dim doc = Open(ThreeD)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.growSectBox"))
+        Assert.Equal({-1.0, -2, -3, 11, 22, 33}, SectionBox(doc))
+        doc = Open(ThreeD)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.shrinkSectBox"))
+        Assert.Equal({1.0, 2, 3, 9, 18, 27}, SectionBox(doc))
+    End Sub
+
+    ' Isolate 3D's settings, chosen in its settings dialog as a user does.
+    Private Shared Sub Iso3dSettings(percent As String, choice As String)
+        PluginSession.WhenShown("iso3dSettingsForm", Sub(f)
+                                                        PluginSession.Ctl(Of RadioButton)(f, "rbPercent").Checked = True
+                                                        PluginSession.Ctl(Of TextBox)(f, "tbPercent").Text = percent
+                                                        PluginSession.Ctl(Of RadioButton)(f, choice).Checked = True
+                                                        Press(f, "cmdOK")
+                                                    End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.iso3dSettings"))
+    End Sub
+
+    <Fact>
+    Public Sub Isolate3dBoxesThePickedRoomsInANew3dViewWithTheBorderAndIsolationOfItsSettings()
+        Dim doc = Open(ThreeDType)
+        Iso3dSettings("5", "rbIsolate")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Isolate3d"))
+        Dim v = DirectCast(doc.ActiveView, View3D)
+        Assert.StartsWith("tmp3d-", v.Name)
+        ' Rooms 101 and 102 span 40 by 20 feet: 5% of that on each side.
+        Dim b = v.GetSectionBox()
+        Assert.Equal({-2.0, -1, 42, 21}, {b.Min.X, b.Min.Y, b.Max.X, b.Max.Y})
+        Assert.Equal({14, 15}, New FilteredElementCollector(doc, v.Id).WhereElementIsNotElementType().Where(Function(e) e.Category IsNot Nothing AndAlso e.Category.CategoryType = CategoryType.Model).Select(Function(e) e.Id.IntegerValue).OrderBy(Function(i) i))
     End Sub
 End Class
