@@ -34,9 +34,9 @@ Namespace Autodesk.Revit.DB
             Return d
         End Function
 
-        ' Model elements: with a category, not types, not owned by a view.
+        ' Model elements: with a category, not types, not views, not owned by a view.
         Public Shared Function IsAllowedAsDisplacedElement(element As Element) As Boolean
-            Return element IsNot Nothing AndAlso Not TypeOf element Is ElementType AndAlso element.CategoryId <> ElementId.InvalidElementId AndAlso
+            Return element IsNot Nothing AndAlso Not TypeOf element Is ElementType AndAlso Not TypeOf element Is View AndAlso element.CategoryId <> ElementId.InvalidElementId AndAlso
                    element.OwnerViewIdValue = ElementId.InvalidElementId
         End Function
     End Class

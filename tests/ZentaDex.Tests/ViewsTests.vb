@@ -41,6 +41,16 @@ Public Class ViewsTests
         Next
     End Sub
 
+    ' The rows of a pick list (the plug-in's grid dialog) that show one of the texts, picked, then its button pressed.
+    Private Shared Sub PickFromList(f As Form, ParamArray texts() As String)
+        Dim g = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        g.ClearSelection()
+        For Each r As DataGridViewRow In g.Rows
+            If r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & "")) Then r.Selected = True
+        Next
+        Press(f, "cmdOK")
+    End Sub
+
     Private Shared Sub Check(f As Form, ParamArray boxes() As String)
         For Each b In boxes
             PluginSession.Ctl(Of CheckBox)(f, b.TrimStart("-"c)).Checked = Not b.StartsWith("-")
@@ -49,6 +59,12 @@ Public Class ViewsTests
 
     Private Shared Function Owned(doc As Document, view As Integer) As List(Of Element)
         Return New FilteredElementCollector(doc).WhereElementIsNotElementType().Where(Function(e) e.OwnerViewId.IntegerValue = view).ToList()
+    End Function
+
+    ' What the model file keeps of the elements of a class that the host API gives no reader of, as the host saves it.
+    Private Shared Function Saved(doc As Document, cls As String) As List(Of String)
+        doc.Save()
+        Return File.ReadAllLines(doc.PathName).Where(Function(l) l.StartsWith(cls & vbTab)).ToList()
     End Function
 
     Private Shared Function Elements(Of T As Element)(doc As Document) As List(Of T)
@@ -181,5 +197,41 @@ Public Class ViewsTests
         Dim b = v.GetSectionBox()
         Assert.Equal({-2.0, -1, 42, 21}, {b.Min.X, b.Min.Y, b.Max.X, b.Max.Y})
         Assert.Equal({14, 15}, New FilteredElementCollector(doc, v.Id).WhereElementIsNotElementType().Where(Function(e) e.Category IsNot Nothing AndAlso e.Category.CategoryType = CategoryType.Model).Select(Function(e) e.Id.IntegerValue).OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub LevelIsolatorMakesA3dViewShowingOnlyWhatHangsOnThePickedLevel()
+        Dim doc = Open(ThreeDType)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.levelisolator"))
+        Dim v = Elements(Of View3D)(doc).Single(Function(x) x.Name = "Isolated-Level 1")
+        Dim shown = New FilteredElementCollector(doc, v.Id).WhereElementIsNotElementType().Select(Function(e) e.Id.IntegerValue).ToList()
+        ' Level 1, its walls, doors and rooms; not level 2 nor room 201 on it.
+        Assert.Equal({2, 5, 6, 7, 8, 9, 12, 13, 14, 15}, shown.Where(Function(i) i < 17))
+    End Sub
+
+    <Fact>
+    Public Sub ViewTo3dBoxesTheActivePlansCropBetweenItsBottomAndCutPlanes()
+        Dim doc = Open(ThreeDType, CroppedPlan & vbTab & "x.viewrange:s=o.CutPlane=d4;o.BottomClipPlane=d-1")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTo3d"))
+        Dim v = DirectCast(doc.ActiveView, View3D)
+        Assert.StartsWith("tmp3d-", v.Name)
+        Dim b = v.GetSectionBox()
+        Assert.Equal({-2.0, -3, -1, 42, 23, 4}, {b.Min.X, b.Min.Y, b.Min.Z, b.Max.X, b.Max.Y, b.Max.Z})
+    End Sub
+
+    <Fact>
+    Public Sub Explode3dDisplacesEachLevelsElementsByItsElevationTimesTheFactor()
+        Dim doc = Open(ThreeD)
+        PluginSession.WhenShown("explode3DForm", Sub(f)
+                                                    PluginSession.Ctl(Of RadioButton)(f, "rbFactor").Checked = True
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFactor").Text = "2"
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.explode3D"))
+        ' Level 1 at 0 stays; room 201 on level 2 at 10 feet rises by 20, in the 3D view only.
+        Assert.Equal({"ownerview=60	x.displaced:E=5 6 7 8 9 12 13 14 15	x.displacement:x=0 0 0", "ownerview=60	x.displaced:E=16	x.displacement:x=0 0 20"},
+                     Saved(doc, "DisplacementElement").Select(Function(l) l.Substring(l.IndexOf("ownerview"))))
     End Sub
 End Class
