@@ -21,7 +21,7 @@ Public Class refcallouts
     Public Shared app As Autodesk.Revit.ApplicationServices.Application
     Public Shared commandData As ExternalCommandData
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
-        Dim app As Autodesk.Revit.ApplicationServices.Application = commandData.Application.Application
+        app = commandData.Application.Application
         Dim doc As Document = commandData.Application.ActiveUIDocument.Document
         mdoc = commandData.Application.ActiveUIDocument
         myDocInit(commandData)

@@ -234,4 +234,17 @@ Public Class ViewsTests
         Assert.Equal({"ownerview=60	x.displaced:E=5 6 7 8 9 12 13 14 15	x.displacement:x=0 0 0", "ownerview=60	x.displaced:E=16	x.displacement:x=0 0 20"},
                      Saved(doc, "DisplacementElement").Select(Function(l) l.Substring(l.IndexOf("ownerview"))))
     End Sub
+
+    <Fact>
+    Public Sub ReferenceCalloutsMarkTheActivePlansPickedDependentViewsOnIt()
+        Dim doc = Open("ViewPlan	id=70	name=Level 1 - East	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.primary:e=20	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=20 0 0	x.crop.max:x=40 20 0	p:View Scale:i=100")
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1 - East"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.refcallouts"))
+        Dim callout = DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View).GetReferenceCallouts().Single()
+        Assert.Equal(70, ReferenceableViewUtils.GetReferencedViewId(doc, callout).IntegerValue)
+        ' The callout outlines the dependent view's crop.
+        Dim shape = Autodesk.Revit.DB.View.GetCropRegionShapeManagerForReferenceCallout(doc, callout).GetCropShape().Single()
+        Assert.Equal("(20, 0, 0) (40, 0, 0) (40, 20, 0) (20, 20, 0)", String.Join(" ", shape.Select(Function(c) c.GetEndPoint(0).ToString())))
+    End Sub
 End Class
