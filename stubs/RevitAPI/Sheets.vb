@@ -18,8 +18,15 @@ Namespace Autodesk.Revit.DB
             While document.Elements.OfType(Of ViewSheet)().Any(Function(x) x.SheetNumber = n.ToString()) : n += 1 : End While
             s.SheetNumber = n.ToString()
             If symbol IsNot Nothing Then
-                document.AddElement(New FamilyInstance() With {.ElementName = symbol.Name, .TypeId = symbol.Id, .OwnerViewIdValue = s.Id,
+                Dim tb = document.AddElement(New FamilyInstance() With {.ElementName = symbol.Name, .TypeId = symbol.Id, .OwnerViewIdValue = s.Id,
                                     .CategoryId = New ElementId(BuiltInCategory.OST_TitleBlocks), .LocationValue = New LocationPoint(XYZ.Zero, 0)})
+                ' The sheet's size is the one its title block type gives; the title block spans it from its origin.
+                Dim w = symbol.Parameter(BuiltInParameter.SHEET_WIDTH), h = symbol.Parameter(BuiltInParameter.SHEET_HEIGHT)
+                If w IsNot Nothing AndAlso h IsNot Nothing Then
+                    tb.SetParameter(BuiltInParameter.SHEET_WIDTH, StorageType.Double, w.AsDouble())
+                    tb.SetParameter(BuiltInParameter.SHEET_HEIGHT, StorageType.Double, h.AsDouble())
+                    tb.SaveBox({XYZ.Zero, New XYZ(w.AsDouble(), h.AsDouble(), 0)})
+                End If
             End If
             Return s
         End Function

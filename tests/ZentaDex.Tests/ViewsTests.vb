@@ -72,7 +72,7 @@ Public Class ViewsTests
     End Function
 
     Private Const TitleBlock As String = "Family	id=30	name=A1 Sheet	x.familycategory:e=-2100067" & vbLf &
-        "FamilySymbol	id=31	name=A1	cat=OST_TitleBlocks	host=30"
+        "FamilySymbol	id=31	name=A1	cat=OST_TitleBlocks	host=30	p.SHEET_WIDTH:d=2.76	p.SHEET_HEIGHT:d=1.95"
 
     <Fact>
     Public Sub AddSheetsCreatesTheSheetsOfTheListWithTheirTitleBlocksAndNumbers()
@@ -246,5 +246,28 @@ Public Class ViewsTests
         ' The callout outlines the dependent view's crop.
         Dim shape = Autodesk.Revit.DB.View.GetCropRegionShapeManagerForReferenceCallout(doc, callout).GetCropShape().Single()
         Assert.Equal("(20, 0, 0) (40, 0, 0) (40, 20, 0) (20, 20, 0)", String.Join(" ", shape.Select(Function(c) c.GetEndPoint(0).ToString())))
+    End Sub
+
+    <Fact>
+    Public Sub PlaceElevationsPutsThePickedUnplacedViewsOnANewSheet()
+        Dim doc = Open(TitleBlock, Section, "ElementType	id=80	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1")
+        PluginSession.WhenShown("placeElevsForm", Sub(f)
+                                                     PickRows(f, "dgrid", 41)
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbShtNamePrefix").Text = "Sections "
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSheetNameSuffix").Text = ""
+                                                     PluginSession.Ctl(Of RadioButton)(f, "rbAutoInc").Checked = True
+                                                     Press(f, "Button1")
+                                                 End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.placeElevsNew"))
+        Dim sheet = Elements(Of ViewSheet)(doc).Single(Function(s) s.Name = "Sections 1")
+        Dim vp = DirectCast(doc.GetElement(sheet.GetAllViewports().Single()), Viewport)
+        Assert.Equal(41, vp.ViewId.IntegerValue)
+        Assert.Equal(80, vp.GetTypeId().IntegerValue)
+        ' The section (24 by 13 feet at 1:50) sits at the top left of the 2.76 by 1.95 sheet, inside a border of 5% of
+        ' its width, less the layout's margin.
+        Dim box = vp.GetBoxOutline()
+        Assert.Equal({0.138, 1.532, 0.618, 1.792}, {box.MinimumPoint.X, box.MinimumPoint.Y, box.MaximumPoint.X, box.MaximumPoint.Y}.Select(Function(d) Math.Round(d, 3)))
     End Sub
 End Class
