@@ -270,4 +270,25 @@ Public Class ViewsTests
         Dim box = vp.GetBoxOutline()
         Assert.Equal({0.138, 1.532, 0.618, 1.792}, {box.MinimumPoint.X, box.MinimumPoint.Y, box.MaximumPoint.X, box.MaximumPoint.Y}.Select(Function(d) Math.Round(d, 3)))
     End Sub
+
+    <Fact>
+    Public Sub ViewportOutlineGivesTheCropBoundaryOfThePickedViewsTheLineWeightAsked()
+        Dim doc = Open(SecondPlan & vbTab & "p.VIEWER_CROP_REGION_VISIBLE:i=1", "Element	id=91	name=Level 1 - Furniture	cat=OST_Views	ownerview=50")
+        PluginSession.WhenShown("InputLineForm", Sub(f)
+                                                    PluginSession.Ctl(Of NumericUpDown)(f, "NumericUpDown1").Value = 6
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1 - Furniture"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewportOutline"))
+        Assert.Equal(6, DirectCast(doc.GetElement(New ElementId(50)), Autodesk.Revit.DB.View).GetElementOverrides(New ElementId(91)).ProjectionLineWeight)
+    End Sub
+
+    <Fact>
+    Public Sub GoToSheetOpensTheSheetOfTheActiveViewAndSelectsItsViewport()
+        Dim doc = Open()
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.goToSheet"))
+        Assert.Equal(21, doc.ActiveView.Id.IntegerValue)
+        Assert.Equal({23}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
 End Class
