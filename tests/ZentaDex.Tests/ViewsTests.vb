@@ -291,4 +291,36 @@ Public Class ViewsTests
         Assert.Equal(21, doc.ActiveView.Id.IntegerValue)
         Assert.Equal({23}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
     End Sub
+
+    <Fact>
+    Public Sub GetOverriddenElementsSelectsAndIsolatesTheElementsWithOverridesInTheActiveView()
+        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.ovr.e.5:s=projlineweight=i5")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.getOverriddenElements"))
+        Assert.Equal({5}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+        Assert.Equal({5}, New FilteredElementCollector(doc, New ElementId(20)).ToElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
+
+    Private Shared Function ShownIn(doc As Document, view As Integer, cat As BuiltInCategory) As Integer
+        Return New FilteredElementCollector(doc, New ElementId(view)).OfCategory(cat).WhereElementIsNotElementType().ToElementIds().Count
+    End Function
+
+    <Fact>
+    Public Sub VisibilitySetsAreChosenInTheirDialogAndEachButtonTogglesItsSetInTheActiveView()
+        Dim doc = Open()
+        PluginSession.WhenShown("visibilityForm", Sub(f)
+                                                     PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = 4
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = "Walls"
+                                                     PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = False
+                                                     For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
+                                                         n.Checked = False
+                                                     Next
+                                                     PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Walls").Checked = True
+                                                     Press(f, "cmdSetVis")
+                                                 End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Visibility"))
+        Assert.Equal(0, ShownIn(doc, 20, BuiltInCategory.OST_Walls))
+        Assert.Equal(2, ShownIn(doc, 20, BuiltInCategory.OST_Doors))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v4"))
+        Assert.Equal(5, ShownIn(doc, 20, BuiltInCategory.OST_Walls))
+    End Sub
 End Class
