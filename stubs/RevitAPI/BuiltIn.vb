@@ -83,6 +83,7 @@ Namespace Autodesk.Revit.DB
         OST_Walls = -2100072
         OST_WallTags = -2005011
         OST_Windows = -2100073
+        OST_Viewports = -2100074
     End Enum
 
     Public Enum BuiltInParameter

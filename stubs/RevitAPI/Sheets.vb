@@ -80,7 +80,8 @@ Namespace Autodesk.Revit.DB
                (view.ViewType <> ViewType.Legend AndAlso document.Elements.OfType(Of Viewport)().Any(Function(v) v.ViewId = viewId)) Then
                 Throw New ArgumentException("The view cannot be placed on the sheet.")
             End If
-            Dim vp = document.AddElement(New Viewport() With {.OwnerViewIdValue = viewSheetId, .HostId = viewId, .LocationValue = New LocationPoint(point, 0)})
+            Dim vp = document.AddElement(New Viewport() With {.OwnerViewIdValue = viewSheetId, .HostId = viewId, .LocationValue = New LocationPoint(point, 0),
+                                         .CategoryId = New ElementId(BuiltInCategory.OST_Viewports)})
             Dim numbers = document.Elements.OfType(Of Viewport)().Where(Function(v) v.OwnerViewIdValue = viewSheetId).Select(Function(v) v.ParamValue(BuiltInParameter.VIEWPORT_DETAIL_NUMBER)).ToList()
             Dim n = 1
             While numbers.Contains(n.ToString()) : n += 1 : End While

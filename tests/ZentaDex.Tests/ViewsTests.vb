@@ -323,4 +323,31 @@ Public Class ViewsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v4"))
         Assert.Equal(5, ShownIn(doc, 20, BuiltInCategory.OST_Walls))
     End Sub
+
+    ' Sheet A101 active, with its title block and a legend picked on it; sheet A102 with the same title block.
+    Private Const Sheets As String = "Document	title=sample	activeview=21" & vbLf & TitleBlock & vbLf &
+        "FamilyInstance	id=32	name=A1	cat=OST_TitleBlocks	type=31	ownerview=21	loc=P 0 0 0 0" & vbLf &
+        "View	id=95	name=Legend 1	cat=OST_Views	x.viewtype:s=Legend	p:View Scale:i=50" & vbLf &
+        "DetailLine	id=94	cat=OST_Lines	ownerview=95	loc=C Line 0 0 0 10 5 0" & vbLf &
+        "Viewport	id=96	name=	cat=OST_Viewports	host=95	ownerview=21	loc=P 2.5 0.5 0 0	p.VIEWPORT_ATTR_ORIENTATION_ON_SHEET:i=0	sel=1" & vbLf &
+        "ViewSheet	id=97	name=Second Floor Plan	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A102" & vbLf &
+        "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0 0 0 0"
+
+    <Fact>
+    Public Sub SheetManagerCopiesThePickedLegendToTheChosenSheetsInTheSamePlace()
+        Dim doc = Open(Sheets)
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdSelectLeg"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f)
+                                                     Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgSheets")
+                                                     g.ClearSelection()
+                                                     g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(1).Value) = "A102").Selected = True
+                                                     Check(f, "cbPlaceNew")
+                                                     Press(f, "cmdCopyLeg")
+                                                 End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+        Dim copy = DirectCast(doc.GetElement(DirectCast(doc.GetElement(New ElementId(97)), ViewSheet).GetAllViewports().Single()), Viewport)
+        Assert.Equal(95, copy.ViewId.IntegerValue)
+        Assert.True(copy.GetBoxCenter().IsAlmostEqualTo(New XYZ(2.5, 0.5, 0)))
+    End Sub
 End Class
