@@ -51,6 +51,11 @@ Public Class ViewsTests
         Press(f, "cmdOK")
     End Sub
 
+    ' The rows of a grid as its cells' text joined by "|".
+    Private Shared Function Rows(f As Form, grid As String) As List(Of String)
+        Return PluginSession.Ctl(Of DataGridView)(f, grid).Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value & ""))).ToList()
+    End Function
+
     Private Shared Sub Check(f As Form, ParamArray boxes() As String)
         For Each b In boxes
             PluginSession.Ctl(Of CheckBox)(f, b.TrimStart("-"c)).Checked = Not b.StartsWith("-")
@@ -349,5 +354,29 @@ Public Class ViewsTests
         Dim copy = DirectCast(doc.GetElement(DirectCast(doc.GetElement(New ElementId(97)), ViewSheet).GetAllViewports().Single()), Viewport)
         Assert.Equal(95, copy.ViewId.IntegerValue)
         Assert.True(copy.GetBoxCenter().IsAlmostEqualTo(New XYZ(2.5, 0.5, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub ViewFilterManagerCountsEachFiltersViewsAndTemplatesAndDeletesThePickedFilters()
+        Dim doc = Open("ParameterFilterElement	id=110	name=Fire Walls	x.categories:E=-2100072", "ParameterFilterElement	id=111	name=Unused	x.categories:E=-2100072",
+                       "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.filters:E=110",
+                       "ViewPlan	id=120	name=Plan Template	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	x.filters:E=110",
+                       SecondPlan & vbTab & "p.VIEW_TEMPLATE:e=120" & vbTab & "x.filters:E=110")
+        Dim before As List(Of String) = Nothing, after As List(Of String) = Nothing
+        PluginSession.WhenShown("viewFilterManagerForm", Sub(f)
+                                                            before = Rows(f, "dgv")
+                                                            PickRows(f, "dgv", 111)
+                                                            Press(f, "cmdDelete")
+                                                        End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("viewFilterManagerForm", Sub(f)
+                                                            after = Rows(f, "dgv")
+                                                            Press(f, "cmdCancel")
+                                                        End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewFilterManager"))
+        ' Id, name, templates, views under a template, views of their own, views in all.
+        Assert.Equal({"110|Fire Walls|1|1|1|2", "111|Unused|0|0|0|0"}, before)
+        Assert.Equal({"110|Fire Walls|1|1|1|2"}, after)
+        Assert.Null(doc.GetElement(New ElementId(111)))
     End Sub
 End Class
