@@ -379,4 +379,20 @@ Public Class ViewsTests
         Assert.Equal({"110|Fire Walls|1|1|1|2"}, after)
         Assert.Null(doc.GetElement(New ElementId(111)))
     End Sub
+
+    <Fact>
+    Public Sub ViewTemplateComparerListsTheSettingsThatTwoTemplatesControlDifferently()
+        Open("ViewPlan	id=120	name=Plan Coarse	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=1	p.VIEW_DESCRIPTION:s=Plans",
+             "ViewPlan	id=121	name=Plan Fine	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=3	p.VIEW_DESCRIPTION:s=Plans")
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Plan Coarse", "Plan Fine"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTemplateComparer"))
+        Assert.Equal("Comparing|Plan Coarse|Plan Fine|", log(0))
+        ' The detail level differs; the description, the same in both, is not listed.
+        Assert.Equal({"View Detail Level|Differs|1|3"}, log.Where(Function(l) l.Contains("Differs")))
+    End Sub
 End Class
