@@ -395,4 +395,15 @@ Public Class ViewsTests
         ' The detail level differs; the description, the same in both, is not listed.
         Assert.Equal({"View Detail Level|Differs|1|3"}, log.Where(Function(l) l.Contains("Differs")))
     End Sub
+
+    <Fact>
+    Public Sub WorksetViewCreatorMakesA3dViewForEachWorksetWithTheOthersHidden()
+        Dim doc = Open("Document	title=sample	activeview=20	x.workshared:b=1	x.workset.1:s=Shell	x.workset.2:s=Interiors", ThreeDType)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.worksetViewCreator"))
+        Dim views = Elements(Of View3D)(doc).ToDictionary(Function(v) v.Name)
+        Assert.Equal({"Workset-Interiors", "Workset-Shell"}, views.Keys.OrderBy(Function(n) n))
+        Assert.Equal({False, True}, {views("Workset-Shell").IsWorksetVisible(New WorksetId(2)), views("Workset-Shell").IsWorksetVisible(New WorksetId(1))})
+        Assert.Equal({False, True}, {views("Workset-Interiors").IsWorksetVisible(New WorksetId(1)), views("Workset-Interiors").IsWorksetVisible(New WorksetId(2))})
+    End Sub
 End Class
