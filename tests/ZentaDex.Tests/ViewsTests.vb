@@ -406,4 +406,25 @@ Public Class ViewsTests
         Assert.Equal({False, True}, {views("Workset-Shell").IsWorksetVisible(New WorksetId(2)), views("Workset-Shell").IsWorksetVisible(New WorksetId(1))})
         Assert.Equal({False, True}, {views("Workset-Interiors").IsWorksetVisible(New WorksetId(1)), views("Workset-Interiors").IsWorksetVisible(New WorksetId(2))})
     End Sub
+
+    ' Walls 5 and 6 are "Shell", wall 9 "Core"; the 3D view hides walls that are not "Shell" through one filter.
+    Private Const WallComments As String = "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	p.ALL_MODEL_INSTANCE_COMMENTS:s=Shell" & vbLf &
+        "Wall	id=6	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 40 0 0 40 20 0	p:Unconnected Height:d=10	p.ALL_MODEL_INSTANCE_COMMENTS:s=Shell" & vbLf &
+        "Wall	id=9	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 20 0 0 20 20 0	p:Unconnected Height:d=10	p.ALL_MODEL_INSTANCE_COMMENTS:s=Core"
+
+    <Fact>
+    Public Sub ParameterViewCreatorMakesA3dViewForEachValueOfTheFiltersParameter()
+        Dim doc = Open(ThreeD & vbTab & "x.filters:E=110" & vbTab & "x.fvis.110:b=0", WallComments,
+                       "ParameterFilterElement	id=110	name=Not Shell	x.categories:E=-2100072	x.filter:s=and 1 param 0 1 not str FilterStringEquals -1100001 0 Shell")
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.parameterViewCreator"))
+        ' Each view shows only the walls of its value.
+        For Each value In {"Core 9", "Shell 5,6"}.Select(Function(x) x.Split(" "c))
+            Dim v = Elements(Of View3D)(doc).Single(Function(x) x.Name = "All Model Instance Comments-" & value(0) & "-Walls")
+            Dim filter = doc.GetElement(v.GetFilters().Single())
+            Assert.Equal("NOT-All Model Instance Comments-" & value(0) & " Walls", filter.Name)
+            Assert.False(v.GetFilterVisibility(filter.Id))
+            Assert.Equal(value(1), String.Join(",", New FilteredElementCollector(doc, v.Id).OfCategory(BuiltInCategory.OST_Walls).ToElementIds().Select(Function(i) i.IntegerValue)))
+        Next
+    End Sub
 End Class
