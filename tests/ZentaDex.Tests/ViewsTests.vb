@@ -427,4 +427,14 @@ Public Class ViewsTests
             Assert.Equal(value(1), String.Join(",", New FilteredElementCollector(doc, v.Id).OfCategory(BuiltInCategory.OST_Walls).ToElementIds().Select(Function(i) i.IntegerValue)))
         Next
     End Sub
+
+    <Fact>
+    Public Sub InPlaceFamilyViewCreatorShowsOnlyTheInPlaceFamiliesInItsCheckView()
+        Dim doc = Open(ThreeDType, "Family	id=130	name=Reception Desk	x.familycategory:e=-2100025	x.inplace:b=1", "FamilySymbol	id=131	name=Reception Desk	cat=OST_GenericModel	host=130",
+                       "FamilyInstance	id=132	name=Reception Desk	cat=OST_GenericModel	type=131	level=2	loc=P 5 5 0 0")
+        Assert.Contains("Found 1 InPlace Families", PluginSession.Run("ZentaDex.inplacefamViewCreator"))
+        Dim v = Elements(Of View3D)(doc).Single(Function(x) x.Name = "InPlaceFamilies-Check")
+        ' The desk only: walls, rooms and the doors of a loaded family are hidden.
+        Assert.Equal({132}, New FilteredElementCollector(doc, v.Id).WhereElementIsNotElementType().ToElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
 End Class
