@@ -437,4 +437,18 @@ Public Class ViewsTests
         ' The desk only: walls, rooms and the doors of a loaded family are hidden.
         Assert.Equal({132}, New FilteredElementCollector(doc, v.Id).WhereElementIsNotElementType().ToElementIds().Select(Function(i) i.IntegerValue))
     End Sub
+
+    <Fact>
+    Public Sub ForeBackSendsTheViewsImportedDrawingsToTheBackgroundAndLeavesModelImports()
+        Dim doc = Open("ElementType	id=141	name=survey.dwg", "ImportInstance	id=140	name=survey.dwg	type=141	ownerview=20	p.IMPORT_BACKGROUND:i=0",
+                       "ImportInstance	id=142	name=survey.dwg	type=141	p.IMPORT_BACKGROUND:i=0")
+        PluginSession.WhenShown("foreBackForm", Sub(f)
+                                                   PluginSession.Ctl(Of RadioButton)(f, "rbAll").Checked = True
+                                                   Press(f, "cmdBack")
+                                               End Sub)
+        ' The report's Apply keeps the change.
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.foreback"))
+        Assert.Equal({1, 0}, {140, 142}.Select(Function(i) doc.GetElement(New ElementId(i)).Parameter(BuiltInParameter.IMPORT_BACKGROUND).AsInteger()))
+    End Sub
 End Class
