@@ -451,4 +451,21 @@ Public Class ViewsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.foreback"))
         Assert.Equal({1, 0}, {140, 142}.Select(Function(i) doc.GetElement(New ElementId(i)).Parameter(BuiltInParameter.IMPORT_BACKGROUND).AsInteger()))
     End Sub
+
+    <Fact>
+    Public Sub FindItemViewsListsTheViewsHoldingThePickedItemsTypeAndGoesToTheOneChosen()
+        Dim doc = Open(SecondPlan, "TextNoteType	id=150	name=2.5mm Arial	cat=OST_TextNotes",
+                       "TextNote	id=51	cat=OST_TextNotes	type=150	ownerview=20	loc=P 5 5 0 0	x.text:s=North	sel=1",
+                       "TextNote	id=152	cat=OST_TextNotes	type=150	ownerview=50	loc=P 5 5 0 0	x.text:s=Store",
+                       "TextNote	id=153	cat=OST_TextNotes	type=150	ownerview=50	loc=P 9 5 0 0	x.text:s=Desk")
+        Dim found As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       found = Rows(f, "DataGridView")
+                                                       PickFromList(f, "Level 1 - Furniture")
+                                                   End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.findItemViews"))
+        Assert.Equal({"Level 1|20|1|51", "Level 1 - Furniture|50|2|152:153"}, found)
+        Assert.Equal(50, doc.ActiveView.Id.IntegerValue)
+        Assert.Equal({152, 153}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
 End Class
