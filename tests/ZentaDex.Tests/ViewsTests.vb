@@ -468,4 +468,36 @@ Public Class ViewsTests
         Assert.Equal(50, doc.ActiveView.Id.IntegerValue)
         Assert.Equal({152, 153}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
     End Sub
+
+    Private Const Fill As String = "FillPatternElement	id=170	name=Solid fill	cat=OST_FillPatterns	x.target:i=0"
+
+    Private Shared Function Scheme(id As Integer, name As String, Optional entries As String = "") As String
+        Return "ColorFillScheme	id=" & id & "	name=" & name & "	x.category:e=-2000160	x.parameter:e=-1100048	x.title:s=Room Names" & If(entries = "", "", "	x.entries:s=" & entries)
+    End Function
+
+    <Fact>
+    Public Sub ColourFillSchemesAreExportedToAWorkbookAndImportedIntoAnotherProject()
+        Dim book = Path.Combine(dir, "schemes.xlsx")
+        Open(Fill, Scheme(160, "By Name", "storage=i3;value=sOffice;color=c255%200%200;fill=e170|storage=i3;value=sMeeting;color=c0%200%20255;fill=e170"))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            PluginSession.Ctl(Of DataGridView)(f, "dgv").ClearSelection()
+                                                            PluginSession.Ctl(Of DataGridView)(f, "dgv").Rows(0).Selected = True
+                                                            Press(f, "cmdExport")
+                                                        End Sub)
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Exported 1 Color Fill Schemes", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        ' Another project has only a scheme to start from.
+        Dim doc = Open(Fill, Scheme(161, "Base"))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            Press(f, "cmdImport")
+                                                        End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        ' The scheme is made from the one there and takes the exported entries.
+        Dim made = Elements(Of ColorFillScheme)(doc).Single(Function(c) c.Name = "By Name")
+        Assert.Equal("Room Names", made.Title)
+        Assert.Equal({"Office 255 0 170", "Meeting 0 255 170"}, made.GetEntries().Select(Function(e) e.GetStringValue() & " " & e.Color.Red & " " & e.Color.Blue & " " & e.FillPatternId.IntegerValue))
+    End Sub
 End Class
