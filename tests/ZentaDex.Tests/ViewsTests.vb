@@ -454,7 +454,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub FindItemViewsListsTheViewsHoldingThePickedItemsTypeAndGoesToTheOneChosen()
-        Dim doc = Open(SecondPlan, "TextNoteType	id=150	name=2.5mm Arial	cat=OST_TextNotes",
+        Dim doc = Open(SecondPlan, TextType,
                        "TextNote	id=51	cat=OST_TextNotes	type=150	ownerview=20	loc=P 5 5 0 0	x.text:s=North	sel=1",
                        "TextNote	id=152	cat=OST_TextNotes	type=150	ownerview=50	loc=P 5 5 0 0	x.text:s=Store",
                        "TextNote	id=153	cat=OST_TextNotes	type=150	ownerview=50	loc=P 9 5 0 0	x.text:s=Desk")
@@ -470,6 +470,7 @@ Public Class ViewsTests
     End Sub
 
     Private Const Fill As String = "FillPatternElement	id=170	name=Solid fill	cat=OST_FillPatterns	x.target:i=0"
+    Private Const TextType As String = "TextNoteType	id=150	name=2.5mm Arial	cat=OST_TextNotes"
 
     Private Shared Function Scheme(id As Integer, name As String, Optional entries As String = "") As String
         Return "ColorFillScheme	id=" & id & "	name=" & name & "	x.category:e=-2000160	x.parameter:e=-1100048	x.title:s=Room Names" & If(entries = "", "", "	x.entries:s=" & entries)
@@ -499,5 +500,22 @@ Public Class ViewsTests
         Dim made = Elements(Of ColorFillScheme)(doc).Single(Function(c) c.Name = "By Name")
         Assert.Equal("Room Names", made.Title)
         Assert.Equal({"Office 255 0 170", "Meeting 0 255 170"}, made.GetEntries().Select(Function(e) e.GetStringValue() & " " & e.Color.Red & " " & e.Color.Blue & " " & e.FillPatternId.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterValueColoriserMakesAColouredFilterForEachValueOfTheViewFiltersParameter()
+        Dim doc = Open(Fill, TextType, "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.filters:E=110",
+                       "ParameterFilterElement	id=110	name=Offices	x.categories:E=-2000160	x.filter:s=and 1 param 0 1 str FilterStringEquals -1100048 0 Office")
+        PluginSession.WhenShown("parValueColForm", Sub(f)
+                                                      Check(f, "-cbCreateLeg", "-cbLinked")
+                                                      Press(f, "cmdOK")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Offices"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.parameterValueColoriser"))
+        ' The picked filter gives way to one filter a room name, each with a colour of its own.
+        Dim plan = DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View)
+        Assert.Equal({"Room Name = Meeting - Rooms", "Room Name = Office - Rooms", "Room Name = Store - Rooms"}, plan.GetFilters().Select(Function(i) doc.GetElement(i).Name))
+        Assert.Equal(3, plan.GetFilters().Select(Function(i) plan.GetFilterOverrides(i).SurfaceForegroundPatternColor).Select(Function(c) c.Red * 65536 + c.Green * 256 + c.Blue).Distinct().Count())
     End Sub
 End Class
