@@ -611,7 +611,7 @@ Partial Module ExtensionsModule
         If fi Is Nothing Then Return Nothing
         If fi.ViewSpecific Then Return Nothing
 
-        If ignoreDoorsWins = True Then
+        If ignoreDoorsWins = False Then
             Select Case fi.Category.Id.IntegerValue
                 ' Category ids are compared directly with BuiltInCategory values, since a built-in
                 ' category's Id integer equals its enum value.

@@ -28,5 +28,7 @@ Public Class RenumberTests
         Assert.Equal("B07", doc.GetElement(office).LookupParameter("Number").AsString())
         Assert.Equal("B08", doc.GetElement(meeting).LookupParameter("Number").AsString())
         Assert.Equal("201", room(doc, "201").LookupParameter("Number").AsString())
+        ' Each door takes its room's new number.
+        Assert.Equal({"B07-1", "B08-1"}, {12, 13}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mark").AsString()))
     End Sub
 End Class
