@@ -187,7 +187,7 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, "Comments"}, {BuiltInParameter.ALL_MODEL_MARK, "Mark"},
             {BuiltInParameter.ALL_MODEL_TYPE_MARK, "Type Mark"}, {BuiltInParameter.ROOM_NUMBER, "Number"},
             {BuiltInParameter.ROOM_NAME, "Name"}, {BuiltInParameter.SHEET_NUMBER, "Sheet Number"},
-            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEW_NAME, "View Name"},
+            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEWER_SHEET_NUMBER, "Sheet Number"}, {BuiltInParameter.VIEW_NAME, "View Name"},
             {BuiltInParameter.VIEW_PHASE, "Phase"}, {BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, "Far Clip Offset"},
             {BuiltInParameter.VIEWPORT_DETAIL_NUMBER, "Detail Number"}, {BuiltInParameter.PLAN_VIEW_LEVEL, "Associated Level"},
             {BuiltInParameter.TEXT_SIZE, "Text Size"}, {BuiltInParameter.TEXT_FONT, "Text Font"},
@@ -197,6 +197,10 @@ Namespace Autodesk.Revit.DB
         Friend Function DisplayName(bip As BuiltInParameter) As String
             Dim n As String = Nothing
             Return If(Names.TryGetValue(bip, n), n, bip.ToString())
+        End Function
+
+        Friend Function Named(name As String) As IEnumerable(Of BuiltInParameter)
+            Return Names.Where(Function(kv) kv.Value = name).Select(Function(kv) kv.Key)
         End Function
     End Module
 

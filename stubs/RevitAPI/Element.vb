@@ -215,11 +215,14 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function LookupParameter(name As String) As Parameter
-            Return Params.FirstOrDefault(Function(p) p.Definition.Name = name)
+            Return GetParameters(name).FirstOrDefault()
         End Function
 
+        ' The stored parameters of that name, else the element's built-in ones that go by it.
         Public Function GetParameters(name As String) As IList(Of Parameter)
-            Return Params.Where(Function(p) p.Definition.Name = name).ToList()
+            Dim l = Params.Where(Function(p) p.Definition.Name = name).ToList()
+            If l.Count = 0 Then l = BuiltInNames.Named(name).Select(Function(b) Parameter(b)).Where(Function(p) p IsNot Nothing).ToList()
+            Return l
         End Function
 
         ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.

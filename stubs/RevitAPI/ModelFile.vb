@@ -99,7 +99,7 @@ Namespace Autodesk.Revit.DB
         Private Function CategoryLines(doc As Document) As IEnumerable(Of String)
             Dim lines As New List(Of String)
             For Each c In doc.Settings.Categories.All.OrderBy(Function(x) If(x.IsBuiltIn, Integer.MinValue, x.Id.IntegerValue))
-                If c.IsBuiltIn AndAlso c.Bag.Count = 0 AndAlso c.Name = Category.DefaultName(c.BuiltInCategory) Then Continue For
+                If c.IsBuiltIn AndAlso c.Bag.Count = 0 AndAlso (c.Parent IsNot Nothing OrElse c.Name = Category.DefaultName(c.BuiltInCategory)) Then Continue For
                 Dim sb As New StringBuilder("Category")
                 Add(sb, "id", CategoryText(c.Id))
                 Add(sb, "name", c.Name)
