@@ -47,7 +47,7 @@ Public Class windowDirection
             asaCatSet.Insert(cats.Item(BuiltInCategory.OST_Walls))
 
             Dim fd = ParameterGetSharedDefinition(paramName)
-            ParameterAssociateToCategories(fd, asaCatSet)
+            ParameterAssociateToCategories(fd, asaCatSet, True)
             setSharedParameterFileToZentaDex(True)
             transStop(True)
         End If
@@ -69,7 +69,7 @@ Public Class windowDirection
                 inGroup = True
                 inGroupCnt += 1
             Else
-                Dim faceAngle = myAngle(f.FacingOrientation)
+                Dim faceAngle = myAngle(f.FacingOrientation, False)
                 Dim newName = angleAsCompassBearing(faceAngle + partAngle)
                 GetSetParVal(f, paramName, newName)
                 cnt += 1
@@ -89,7 +89,7 @@ Public Class windowDirection
                     ' Only walls whose type function is Exterior get a value. Walls with any other
                     ' function are skipped and not counted.
                     If wallItem.WallType.Function = WallFunction.Exterior Then       'incase circ wall / curtain / foundation
-                        Dim faceAngle = myAngle(wallItem.Orientation)
+                        Dim faceAngle = myAngle(wallItem.Orientation, False)
                         Dim newName = angleAsCompassBearing(faceAngle + partAngle)
                         GetSetParVal(wallItem, paramName, newName)
                         cnt += 1

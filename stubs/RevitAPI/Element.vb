@@ -280,6 +280,12 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() CategoryId, Nothing)
                 Case BuiltInParameter.ALL_MODEL_TYPE_NAME, BuiltInParameter.SYMBOL_NAME_PARAM
                     If TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.String, Function() Name, Nothing)
+                Case BuiltInParameter.PHASE_CREATED
+                    ' Every element but a type has one: none (an invalid id) where the model file gives no phase.
+                    If Not TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v)
+                                                                                                             CreatedPhaseId = DirectCast(v, ElementId)
+                                                                                                             Return True
+                                                                                                         End Function)
                 Case BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, BuiltInParameter.ALL_MODEL_MARK
                     ' Every element but a type has them: stored empty when first asked for.
                     If Not TypeOf Me Is ElementType Then Return SetParameter(bip, StorageType.String, "")

@@ -123,4 +123,47 @@ Public Class RoomsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumberEverything"))
         Assert.Equal({"DR005", "DR006"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
     End Sub
+
+    <Fact>
+    Public Sub AddRoomsCreatesTheListedRoomsInTheNewConstructionPhase()
+        Dim doc = PluginSession.Open()
+        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(list, "Name,Count,Number" & vbCrLf & "Kitchen,2,301" & vbCrLf & "Store,1,201" & vbCrLf)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    press(f, "cmdCreate")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Dim made = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).Skip(3).Cast(Of Architecture.Room)().ToList()
+        Assert.Equal({"Kitchen", "Kitchen", "Store"}, made.Select(Function(r) r.Name))
+        ' A number that another room holds is not given again.
+        Assert.Equal("301", made(0).Number)
+        Assert.DoesNotContain(made.Skip(1), Function(r) r.Number = "301" OrElse r.Number = "201")
+        Assert.All(made, Sub(r) Assert.Equal(1, r.get_Parameter(BuiltInParameter.ROOM_PHASE_ID).AsElementId().IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub DoorMirrorMarksMirroredDoorsAndTheRoomEachOpensInto()
+        Dim doc = PluginSession.Open(model({},
+            "FamilyInstance	id=30	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 60 10 0 0	x.toroom:e=15	x.mirrored:b=1",
+            "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 60 30 0 0"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.doorMirror"))
+        Assert.Equal({0, 1, 0}, {12, 30, 31}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mirrored_ZentaDex").AsInteger()))
+        ' Outside every room a door opens into its To room, else into none.
+        Assert.Equal({"101", "102", "No associated room"}, {12, 30, 31}.Select(Function(i) par(doc, i, "DoorOpensInto_ZentaDex")))
+    End Sub
+
+    <Fact>
+    Public Sub WindowDirectionWritesTheCompassFacingOfWindowsAndExteriorWalls()
+        Dim doc = PluginSession.Open(model({},
+            "FamilySymbol	id=30	name=1200 x 1500mm	cat=OST_Windows",
+            "FamilyInstance	id=31	name=1200 x 1500mm	cat=OST_Windows	type=30	level=2	host=7	loc=P 10 20 0 0",
+            "FamilyInstance	id=32	name=1200 x 1500mm	cat=OST_Windows	type=30	level=2	host=8	loc=P 0 10 0 1.5707963267949",
+            "WallType	id=33	name=Interior - 100mm	cat=OST_Walls	p.FUNCTION_PARAM@Function:i=0	p.WALL_ATTR_WIDTH_PARAM@Width:d=0.3",
+            "Wall	id=34	name=Interior - 100mm	cat=OST_Walls	type=33	level=2	loc=C Line 10 0 0 10 20 0	p:Unconnected Height:d=10"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.windowDirection"))
+        ' The outer walls of the sample (of an exterior type) face south, east, north and west.
+        Assert.Equal({"N", "W", "S", "E", "N", "W", Nothing}, {31, 32, 5, 6, 7, 8, 34}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("WallWindowOrientation_ZentaDex")?.AsString()))
+    End Sub
 End Class
