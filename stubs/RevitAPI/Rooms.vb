@@ -240,10 +240,10 @@ Namespace Autodesk.Revit.DB.Architecture
             Return point.Z >= Bottom - XYZ.Tolerance AndAlso point.Z <= Bottom + h + XYZ.Tolerance
         End Function
 
-        ' The room's solid is not built here.
+        ' The room's solid (its outline raised through its height), as its geometry is built; empty when unplaced.
         Public ReadOnly Property ClosedShell As GeometryElement
             Get
-                Return Nothing
+                Return Geometry(Nothing)
             End Get
         End Property
 

@@ -166,4 +166,76 @@ Public Class RoomsTests
         ' The outer walls of the sample (of an exterior type) face south, east, north and west.
         Assert.Equal({"N", "W", "S", "E", "N", "W", Nothing}, {31, 32, 5, 6, 7, 8, 34}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("WallWindowOrientation_ZentaDex")?.AsString()))
     End Sub
+    ' A Word document of one paragraph (body), as a template of room data sheets.
+    Private Shared Sub docx(file As String, body As String)
+        Dim parts As New Dictionary(Of String, String) From {
+            {"[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>"},
+            {"_rels/.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>"},
+            {"word/document.xml", "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p>" & body & "</w:p><w:sectPr/></w:body></w:document>"}}
+        Using z As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
+            For Each kv In parts
+                Using w As New StreamWriter(z.CreateEntry(kv.Key).Open())
+                    w.Write(kv.Value)
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ' The Room Data dialog with the rooms of these numbers picked in its grid, a button of one of its tabs pressed as a user would (the
+    ' tab shown first), the log closed and the dialog closed when it comes back.
+    Private Shared Sub roomDataRun(numbers As String(), button As String, fill As Action(Of Form))
+        PluginSession.WhenShown("RoomDataForm", Sub(f)
+                                                    Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
+                                                    For Each r As DataGridViewRow In g.Rows
+                                                        r.Selected = numbers.Contains(CStr(r.Cells(1).Value))
+                                                    Next
+                                                    fill(f)
+                                                    Dim b = PluginSession.Ctl(Of Button)(f, button)
+                                                    DirectCast(b.Parent.Parent, TabControl).SelectedTab = DirectCast(b.Parent, TabPage)
+                                                    press(f, button)
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("RoomDataForm", Sub(f) press(f, "cmdCancel"))
+        PluginSession.Run("ZentaDex.roomData")
+    End Sub
+
+    <Fact>
+    Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
+        Dim doc = PluginSession.Open(model({},
+            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"))
+        roomDataRun({"301"}, "cmdViewCreate", Sub(f)
+                                            For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
+                                                PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+                                            Next
+                                            PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = True
+                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanName").Text = "<Number>-<Name>-Plan"
+                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
+                                        End Sub)
+        Dim plans = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.Id.IntegerValue > 24).ToList()
+        Assert.Equal("301-Lab-Plan", plans.Single().Name)
+        ' The room's box and the offset (304.8 mm) around it.
+        Dim box = plans(0).CropBox
+        Assert.True(plans(0).CropBoxActive)
+        Assert.Equal({-1.0, -11, 11, 1}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+    End Sub
+
+    <Fact>
+    Public Sub RoomDataWritesASheetOfEachChosenRoomFromTheTemplatesMergeFields()
+        PluginSession.Open()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "rds-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim template = Path.Combine(dir, "template.docx")
+        docx(template, "<w:fldSimple w:instr="" MERGEFIELD  Number ""><w:r><w:t>N</w:t></w:r></w:fldSimple><w:r><w:t xml:space=""preserve""> is </w:t></w:r><w:fldSimple w:instr="" MERGEFIELD  Name ""><w:r><w:t>X</w:t></w:r></w:fldSimple>")
+        ' It ends opening the folder in the Windows explorer, which is not to be had here.
+        roomDataRun({"101"}, "cmdRDSCreate", Sub(f)
+                                           PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = template
+                                           PluginSession.Ctl(Of TextBox)(f, "tbOutFolder").Text = dir
+                                           PluginSession.Ctl(Of TextBox)(f, "tbRDSName").Text = "<Number>-<Name>"
+                                           PluginSession.Ctl(Of CheckBox)(f, "cbIgnoreDatalessRooms").Checked = False
+                                           PluginSession.Ctl(Of CheckBox)(f, "cbMultiPage").Checked = False
+                                       End Sub)
+        Using z As New IO.Compression.ZipArchive(File.OpenRead(Path.Combine(dir, "101-Office.docx")))
+            Dim text = Xml.Linq.XDocument.Load(z.GetEntry("word/document.xml").Open()).Root.Value
+            Assert.Equal("101 is Office", text)
+        End Using
+    End Sub
 End Class
