@@ -624,8 +624,8 @@ cont1:
                 Dim bics As Categories = mdoc.Document.Settings.Categories
                 Dim catSet As CategorySet = mdoc.Document.Application.Create.NewCategorySet
                 catSet.Insert(bics(BuiltInCategory.OST_Rooms))
-                ParameterAssociateToCategories(ParameterGetSharedDefinition(heightPar), catSet)
-                ParameterAssociateToCategories(ParameterGetSharedDefinition(disablePar), catSet)
+                ParameterAssociateToCategories(ParameterGetSharedDefinition(heightPar), catSet, True)
+                ParameterAssociateToCategories(ParameterGetSharedDefinition(disablePar), catSet, True)
                 transStop(True)
 
             End If

@@ -394,6 +394,12 @@ Namespace Autodesk.Revit.DB
             End Set
         End Property
 
+        ' Every form has its material (none, stored when first asked for).
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.MATERIAL_ID_PARAM Then Return SetParameter(bip, StorageType.ElementId, ElementId.InvalidElementId)
+            Return MyBase.BoundParameter(bip)
+        End Function
+
         ' A form is solid unless the model file marks it a void (x.solid=0).
         Public ReadOnly Property IsSolid As Boolean
             Get

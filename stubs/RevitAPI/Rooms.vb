@@ -213,6 +213,13 @@ Namespace Autodesk.Revit.DB
                                                                              End Function)
                 Case BuiltInParameter.ROOM_LEVEL_ID
                     Return MakeBound(bip, StorageType.ElementId, Function() LevelIdValue, Nothing)
+                Case BuiltInParameter.ROOM_UPPER_OFFSET, BuiltInParameter.ROOM_LOWER_OFFSET
+                    ' Every room has its limit offsets (stored as 0 when first asked for).
+                    Return SetParameter(bip, StorageType.Double, 0.0)
+                Case BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE
+                    ' The room's phase under either name, as the model file stores it.
+                    Dim other = If(bip = BuiltInParameter.ROOM_PHASE, BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE)
+                    Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(other, ElementId.InvalidElementId), Nothing)
             End Select
             Return MyBase.BoundParameter(bip)
         End Function

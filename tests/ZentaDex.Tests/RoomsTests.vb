@@ -166,6 +166,9 @@ Public Class RoomsTests
         ' The outer walls of the sample (of an exterior type) face south, east, north and west.
         Assert.Equal({"N", "W", "S", "E", "N", "W", Nothing}, {31, 32, 5, 6, 7, 8, 34}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("WallWindowOrientation_ZentaDex")?.AsString()))
     End Sub
+    ' A room 10 feet high (the sample's rooms have no height), south of the office.
+    Private Const lab As String = "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_PHASE@Phase:e=1	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"
+
     ' A Word document of one paragraph (body), as a template of room data sheets.
     Private Shared Sub docx(file As String, body As String)
         Dim parts As New Dictionary(Of String, String) From {
@@ -202,7 +205,7 @@ Public Class RoomsTests
     <Fact>
     Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
         Dim doc = PluginSession.Open(model({},
-            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"))
+            lab))
         roomDataRun({"301"}, "cmdViewCreate", Sub(f)
                                             For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
                                                 PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
@@ -237,5 +240,84 @@ Public Class RoomsTests
             Dim text = Xml.Linq.XDocument.Load(z.GetEntry("word/document.xml").Open()).Root.Value
             Assert.Equal("101 is Office", text)
         End Using
+    End Sub
+    Private Shared ReadOnly floorTypes As String() = {
+        "FloorType	id=30	name=Generic 150mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.5",
+        "FloorType	id=31	name=Tiles 20mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1"}
+
+    Private Shared Function floors(doc As Document) As List(Of Floor)
+        Return New FilteredElementCollector(doc).OfClass(GetType(Floor)).Cast(Of Floor)().ToList()
+    End Function
+
+    <Fact>
+    Public Sub RoomFloorsLaysAFloorOfTheChosenTypeInEachPickedRoom()
+        Dim doc = PluginSession.Open(model({14}, floorTypes))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                      For Each c In {"cbDoors", "cbOffsetbyThickness", "cbUseRoomFloor", "cbRoomNum"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbRoomNum"
+                                                      Next
+                                                      press(f, "cmdPick")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        Dim floor = floors(doc).Single()
+        Assert.Equal({30, 2}, {floor.GetTypeId().IntegerValue, floor.LevelId.IntegerValue})
+        Dim box = floor.get_BoundingBox(Nothing)
+        Assert.Equal({0.0, 0, 20, 20}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+        Assert.Equal("101", floor.LookupParameter("RoomNumber_ZentaDex").AsString())
+    End Sub
+    <Fact>
+    Public Sub RoomHeightsRaisesEachRoomToTheCeilingAboveIt()
+        Dim doc = PluginSession.Open(model({},
+            "ViewFamilyType	id=30	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FloorType	id=31	name=Ceiling	cat=OST_Ceilings	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1",
+            "Ceiling	id=32	name=Ceiling	cat=OST_Ceilings	type=31	level=2	x.boundary:s=Line 0 0 9 20 0 9;Line 20 0 9 20 20 9;Line 20 20 9 0 20 9;Line 0 20 9 0 0 9	p.CEILING_HEIGHTABOVELEVEL_PARAM:d=9"))
+        PluginSession.WhenShown("roomHeightsForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomHeights"))
+        Dim office = doc.GetElement(New ElementId(14)), meeting = doc.GetElement(New ElementId(15))
+        Assert.Equal({9.0, 9}, {office.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble(), office.LookupParameter("RoomHeight_ZentaDex").AsDouble()})
+        ' Nothing above the meeting room: its limit stays.
+        Assert.Equal(0.0, meeting.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble())
+    End Sub
+    <Fact>
+    Public Sub RoomMassesPlacesAMassOfEachPickedRoomInAMaterialOfItsValue()
+        Dim doc = PluginSession.Open(model({30}, lab,
+            "ViewFamilyType	id=31	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FillPatternElement	id=32	name=<Solid fill>"))
+        PluginSession.WhenShown("roomMassesForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Name"
+                                                      press(f, "cmdPick")
+                                                  End Sub)
+        PluginSession.WhenShown("roomMassesForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomMasses"))
+        Dim mass = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Single(Function(i) i.Symbol.Family.Name.StartsWith("RoomMass_"))
+        Assert.Equal("RoomMass_Name_Lab_Lab", mass.Symbol.Family.Name)
+        Assert.Equal("RmMassMat_Name_Lab", doc.GetElement(mass.LookupParameter("RoomMassMaterial").AsElementId()).Name)
+        ' In the room's phase.
+        Assert.Equal(1, mass.CreatedPhaseId.IntegerValue)
+    End Sub
+    <Fact>
+    Public Sub AreaMassesMassesEveryAreaOfTheSchemeAndShowsEachValueInAView()
+        Dim doc = PluginSession.Open(model({},
+            "ViewFamilyType	id=30	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FillPatternElement	id=31	name=<Solid fill>",
+            "LinePatternElement	id=32	name=Dash	x.segments:s=Dash 0.01;Space 0.01",
+            "AreaScheme	id=33	name=Gross Building	cat=OST_AreaSchemes",
+            "Area	id=34	cat=OST_Areas	level=2	loc=P 20 10 0 0	x.boundary:s=Line 0 0 0 40 0 0;Line 40 0 0 40 20 0;Line 40 20 0 0 20 0;Line 0 20 0 0 0 0	p.ROOM_NUMBER@Number:s=A1	p.ROOM_NAME@Name:s=Ground	p.AREA_SCHEME_ID:e=33",
+            "Area	id=35	cat=OST_Areas	level=3	loc=P 20 10 10 0	x.boundary:s=Line 0 0 10 40 0 10;Line 40 0 10 40 20 10;Line 40 20 10 0 20 10;Line 0 20 10 0 0 10	p.ROOM_NUMBER@Number:s=A2	p.ROOM_NAME@Name:s=First	p.AREA_SCHEME_ID:e=33"))
+        PluginSession.WhenShown("areaMassesForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboAreaScheme").Text = "Gross Building"
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Name"
+                                                      press(f, "cmdAll")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.areaMasses"))
+        Dim masses = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(i) i.Symbol.Family.Name.StartsWith("AreaMass_")).ToList()
+        Assert.Equal({"AreaMass_Name_Ground_Ground_A1_Gross Building", "AreaMass_Name_First_First_A2_Gross Building"}, masses.Select(Function(m) m.Symbol.Family.Name))
+        Assert.Equal({"AreaMat_Name_Ground_Gross Building", "AreaMat_Name_First_Gross Building"}, masses.Select(Function(m) doc.GetElement(m.LookupParameter("AreaMassMaterial").AsElementId()).Name))
+        Assert.Equal({"Area Masses-Name", "Area Masses-Name-Ground", "Area Masses-Name-First"}, New FilteredElementCollector(doc).OfClass(GetType(View3D)).Select(Function(v) v.Name))
     End Sub
 End Class
