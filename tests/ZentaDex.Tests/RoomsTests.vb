@@ -320,4 +320,35 @@ Public Class RoomsTests
         Assert.Equal({"AreaMat_Name_Ground_Gross Building", "AreaMat_Name_First_Gross Building"}, masses.Select(Function(m) doc.GetElement(m.LookupParameter("AreaMassMaterial").AsElementId()).Name))
         Assert.Equal({"Area Masses-Name", "Area Masses-Name-Ground", "Area Masses-Name-First"}, New FilteredElementCollector(doc).OfClass(GetType(View3D)).Select(Function(v) v.Name))
     End Sub
+    <Fact>
+    Public Sub RoomSizesWritesEachRoomsLengthAndWidthFromItsWalls()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("roomSizesForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomSizes"))
+        Dim store = doc.GetElement(New ElementId(16))
+        Assert.Equal({40.0, 20}, {store.LookupParameter("RoomLength_ZentaDex").AsDouble(), store.LookupParameter("RoomWidth_ZentaDex").AsDouble()})
+    End Sub
+    <Fact>
+    Public Sub AreaCropsMakesADependentViewOfTheActivePlanForEachAreaOfTheTickedTypes()
+        Dim doc = PluginSession.Open(model({},
+            "AreaScheme	id=30	name=Gross Building	cat=OST_AreaSchemes",
+            "ViewPlan	id=31	name=Level 1 Areas	cat=OST_Views	level=2	x.viewtype:s=AreaPlan	x.areascheme:e=30	p:View Scale:i=100",
+            "Area	id=32	cat=OST_Areas	level=2	loc=P 10 10 0 0	x.boundary:s=Line 0 0 0 20 0 0;Line 20 0 0 20 20 0;Line 20 20 0 0 20 0;Line 0 20 0 0 0 0	p.ROOM_NUMBER@Number:s=A1	p.ROOM_NAME@Name:s=West	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Office Area",
+            "Area	id=33	cat=OST_Areas	level=2	loc=P 30 10 0 0	x.boundary:s=Line 20 0 0 40 0 0;Line 40 0 0 40 20 0;Line 40 20 0 20 20 0;Line 20 20 0 20 0 0	p.ROOM_NUMBER@Number:s=A2	p.ROOM_NAME@Name:s=East	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Store Area"))
+        PluginSession.WhenShown("areaCropsForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "lbPlanTemplate").Text = "<Active View>"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "lbAreaTemplate").Text = "<Select>"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbNameTemplate").Text = "<Name>-<Number>"
+                                                     For Each c In {"cbCommon", "cbOffice", "cbExterior", "cbFloor", "cbVertical", "cbStore"}
+                                                         PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbStore"
+                                                     Next
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        ' It stops where it sets a crop parameter that it names by a raw number only (-1005094), which the stand-in
+        ' cannot know: the view is made by then.
+        PluginSession.Run("ZentaDex.areaCrops")
+        Dim made = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.GetPrimaryViewId().IntegerValue = 20).ToList()
+        Assert.Equal("East-A2", made.Single().Name)
+        Assert.True(made(0).CropBoxActive)
+    End Sub
 End Class
