@@ -56,7 +56,7 @@ Public Class deleteLevel
         If StrLevels = "2" Then GoTo ending
         ' Row 0, column 1 is the ID of the first selected row, per the "Level{ID{Elevation"
         ' header.
-        Dim _resultsArray As String(,) = stringToArray(StrLevels)
+        Dim _resultsArray As String(,) = stringToArray(StrLevels, False, "}", "{")
 
         Dim _eLevel As Level = MYactiveDoc.doc.GetElement(New ElementId(_resultsArray(0, 1)))
         Dim _eView = setActiveView()
@@ -123,7 +123,7 @@ Public Class deleteLevel
             GoTo ending2
         End If
 
-        Dim _resultsArray2 As String(,) = stringToArray(StrLevels2)
+        Dim _resultsArray2 As String(,) = stringToArray(StrLevels2, False, "}", "{")
 
         Dim _eLevel2 As Level = MYactiveDoc.doc.GetElement(New ElementId(_resultsArray2(0, 1)))
         Dim _projElevLevel2 As Double = _eLevel2.ProjectElevation
@@ -705,7 +705,7 @@ ending2:
             Dim _uv As UV = roomHeights.getRoomCircuitUV(TryCast(room, Room), _rCircuit)
             Dim _newRoomlist As New List(Of ElementId)
             ' The lookup uses the room's current area and level, so it must run before Unplace.
-            If roomHeights.getCircuitbyAreaAndLevel(room.Area, room.Level, room.Parameter(BuiltInParameter.ROOM_LEVEL_ID).AsElementId) IsNot Nothing Then
+            If roomHeights.getCircuitbyAreaAndLevel(room.Area, room.Level, room.Parameter(BuiltInParameter.ROOM_PHASE_ID).AsElementId, False) IsNot Nothing Then
                 room.Unplace()
                 Dim _rNumber As String = TryCast(room, Room).Number
                 ' The new room is placed at the point taken from the old room's circuit, so it

@@ -30,6 +30,17 @@ Public Class RoomsTests
         press(f, "cmdOK")
     End Sub
 
+    ' A list's row that holds this value, picked as a user clicks it, then its button. Mono closes a dialog before its
+    ' button's click runs (where the list reads the pick): the click runs first, as under Windows.
+    Private Shared Sub choose(f As Form, value As String)
+        Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.Value) = value)).Cells(0)
+        Dim b = PluginSession.Ctl(Of Button)(f, "cmdOK")
+        b.DialogResult = DialogResult.None
+        press(f, "cmdOK")
+        f.DialogResult = DialogResult.OK
+    End Sub
+
     ' The numbering row of the doors, windows and elevations dialog, cell by cell in its column order. Mono's CommitEdit
     ' sets the current cell's value again, which the dialog's value-changed handler answers with another commit, without
     ' end: a validator that refuses stops Mono's commit before it sets the value.
@@ -350,5 +361,34 @@ Public Class RoomsTests
         Dim made = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.GetPrimaryViewId().IntegerValue = 20).ToList()
         Assert.Equal("East-A2", made.Single().Name)
         Assert.True(made(0).CropBoxActive)
+    End Sub
+    <Fact>
+    Public Sub LinesToBoundariesTurnsThePickedLinesIntoRoomSeparationLines()
+        Dim doc = PluginSession.Open(model({30, 31},
+            "ModelLine	id=30	cat=OST_Lines	loc=C Line 10 0 0 10 20 0",
+            "ModelLine	id=31	cat=OST_Lines	loc=C Line 0 10 0 10 10 0"))
+        PluginSession.WhenShown("linesToBoundariesForm", Sub(f)
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbRooms").Checked = True
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                                             press(f, "cmdOK")
+                                                         End Sub)
+        PluginSession.WhenShown("linesToBoundariesForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.linesToBoundaries"))
+        Assert.Null(doc.GetElement(New ElementId(30)))
+        Assert.Null(doc.GetElement(New ElementId(31)))
+        Dim lines = New FilteredElementCollector(doc).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
+        Assert.Equal({"(10, 0, 0)-(10, 20, 0)", "(0, 10, 0)-(10, 10, 0)"}, lines.Select(Function(l) l.GeometryCurve.GetEndPoint(0).ToString() & "-" & l.GeometryCurve.GetEndPoint(1).ToString()))
+        Assert.All(lines, Sub(l) Assert.NotNull(DirectCast(l, ModelCurve).SketchPlane))
+    End Sub
+    <Fact>
+    Public Sub DeleteLevelMovesTheRoomsOfTheLevelToAnotherAndDeletesIt()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) choose(f, "Level 2"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) choose(f, "Level 1"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.deleteLevel"))
+        Assert.Null(doc.GetElement(New ElementId(3)))
+        Dim store = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).Cast(Of Architecture.Room)().Single(Function(r) r.Name = "Store")
+        Assert.Equal({"201", "2"}, {store.Number, store.LevelId.ToString()})
     End Sub
 End Class
