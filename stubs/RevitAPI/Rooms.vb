@@ -214,8 +214,10 @@ Namespace Autodesk.Revit.DB
                 Case BuiltInParameter.ROOM_LEVEL_ID
                     Return MakeBound(bip, StorageType.ElementId, Function() LevelIdValue, Nothing)
                 Case BuiltInParameter.ROOM_UPPER_OFFSET, BuiltInParameter.ROOM_LOWER_OFFSET
-                    ' Every room has its limit offsets (stored as 0 when first asked for).
+                    ' Every room has its limit offsets (stored as 0 when first asked for) and its floor finish (empty).
                     Return SetParameter(bip, StorageType.Double, 0.0)
+                Case BuiltInParameter.ROOM_FINISH_FLOOR
+                    Return SetParameter(bip, StorageType.String, "")
                 Case BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE
                     ' The room's phase under either name, as the model file stores it.
                     Dim other = If(bip = BuiltInParameter.ROOM_PHASE, BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE)

@@ -31,4 +31,31 @@ Public Class RenumberTests
         ' Each door takes its room's new number.
         Assert.Equal({"B07-1", "B08-1"}, {12, 13}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mark").AsString()))
     End Sub
+
+    <Fact>
+    Public Sub RenumberRoomsChangesOnlyTheDoorsOfRoomsOfItsNameAndViewsOfLongNumbers()
+        Dim lines = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(RenumberTests).Assembly.Location), "sample.model")).
+            Select(Function(l) l.Replace(vbTab & "sel=1", "")).Concat({
+            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=A-101	p.ROOM_NAME@Name:s=Lab	sel=1",
+            "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 5 -10 0 0	x.toroom:e=30	p.ALL_MODEL_MARK@Mark:s=A-101-1",
+            "FamilyInstance	id=32	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 30 20 0 0	x.toroom:e=15	p.ALL_MODEL_MARK@Mark:s=A-101-2",
+            "ViewPlan	id=33	name=Lab A-101 Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=50"})
+        Dim doc = PluginSession.Open(String.Join(vbLf, lines))
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "B"
+                                             PluginSession.Ctl(Of TextBox)(f, "tbStart").Text = "1"
+                                             PluginSession.Ctl(Of TextBox)(f, "tbSuf").Text = ""
+                                             PluginSession.Ctl(Of RadioButton)(f, "rbSig2").Checked = True
+                                             PluginSession.Ctl(Of CheckBox)(f, "cbDoors").Checked = True
+                                             PluginSession.Ctl(Of CheckBox)(f, "cbViews").Checked = True
+                                             PluginSession.Ctl(Of CheckBox)(f, "cbNotes").Checked = False
+                                             PluginSession.Ctl(Of Button)(f, "cmdModify").PerformClick()
+                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick())
+        PluginSession.WhenShown("RenumRoomsform", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRooms"))
+        ' The meeting room's door keeps the lab's old number; the office's door (101-1) is not the lab's.
+        Assert.Equal({"B01", "B01-1", "A-101-2", "101-1"}, {"Number", "Mark", "Mark", "Mark"}.Zip({30, 31, 32, 12}, Function(n, i) doc.GetElement(New ElementId(i)).LookupParameter(n).AsString()))
+        Assert.Equal("Lab B01 Plan", doc.GetElement(New ElementId(33)).Name)
+    End Sub
 End Class

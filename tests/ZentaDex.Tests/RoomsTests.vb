@@ -253,8 +253,8 @@ Public Class RoomsTests
         End Using
     End Sub
     Private Shared ReadOnly floorTypes As String() = {
-        "FloorType	id=30	name=Generic 150mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.5",
-        "FloorType	id=31	name=Tiles 20mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1"}
+        "FloorType	id=40	name=Generic 150mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.5",
+        "FloorType	id=41	name=Tiles 20mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1"}
 
     Private Shared Function floors(doc As Document) As List(Of Floor)
         Return New FilteredElementCollector(doc).OfClass(GetType(Floor)).Cast(Of Floor)().ToList()
@@ -274,7 +274,7 @@ Public Class RoomsTests
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
         Dim floor = floors(doc).Single()
-        Assert.Equal({30, 2}, {floor.GetTypeId().IntegerValue, floor.LevelId.IntegerValue})
+        Assert.Equal({40, 2}, {floor.GetTypeId().IntegerValue, floor.LevelId.IntegerValue})
         Dim box = floor.get_BoundingBox(Nothing)
         Assert.Equal({0.0, 0, 20, 20}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
         Assert.Equal("101", floor.LookupParameter("RoomNumber_ZentaDex").AsString())
@@ -390,5 +390,68 @@ Public Class RoomsTests
         Assert.Null(doc.GetElement(New ElementId(3)))
         Dim store = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).Cast(Of Architecture.Room)().Single(Function(r) r.Name = "Store")
         Assert.Equal({"201", "2"}, {store.Number, store.LevelId.ToString()})
+    End Sub
+    <Fact>
+    Public Sub RenumberAllDoorsNumbersTheDoorsOfEachNumberedRoomInTurn()
+        Dim door = Function(id As Integer, x As Integer, y As Integer) "FamilyInstance	id=" & id & "	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P " & x & " " & y & " 0 0	p.ALL_MODEL_MARK@Mark:s=X" & id
+        Dim doc = PluginSession.Open(model({},
+            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 50 10 0 0	x.boundary:s=Line 40 0 0 60 0 0;Line 60 0 0 60 20 0;Line 60 20 0 40 20 0;Line 40 20 0 40 0 0	p.ROOM_NUMBER@Number:s=	p.ROOM_NAME@Name:s=Void",
+            door(31, 35, 5), door(32, 5, 5), door(33, 15, 5), door(34, 50, 5), door(35, 90, 90)))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "D", "", "-", "Numeric", "")
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text = ""
+                                                      press(f, "cmdAllDoors")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaDoor"))
+        ' By room, in the rooms' order, the doors of a room in theirs; a door of an unnumbered room or of none keeps its
+        ' mark.
+        Assert.Equal({"D101-1", "D102-1", "D102-2", "D101-2", "D101-3", "X34", "X35"}, {12, 13, 31, 32, 33, 34, 35}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+    <Fact>
+    Public Sub BatchRenumberMovesOnlyThePartAfterTheDotOfADottedNumber()
+        Dim doc = PluginSession.Open(model({}, lab.Replace("Number:s=301", "Number:s=2.05")))
+        PluginSession.WhenShown("RenumRoomsBatchForm", Sub(f)
+                                                           Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbRms")
+                                                           lb.SetSelected(lb.Items.IndexOf("2.05:Lab"), True)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = "3"
+                                                           press(f, "cmdProcess")
+                                                       End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRoomsBatch"))
+        Assert.Equal("2.08", par(doc, 30, "Number"))
+    End Sub
+
+    <Fact>
+    Public Sub RoomFloorsTakesTheRoomsFloorFinishElseTheDefaultType()
+        Dim doc = PluginSession.Open(model({}, floorTypes.Concat({lab & "	p.ROOM_FINISH_FLOOR@Floor Finish:s=Tiles 20mm"}).ToArray()))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                      For Each c In {"cbDoors", "cbOffsetbyThickness", "cbUseRoomFloor", "cbUseDefaultFloor", "cbRoomNum"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbUseRoomFloor" OrElse c = "cbUseDefaultFloor"
+                                                      Next
+                                                      press(f, "cmdAllRooms")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        ' The floors of the lab (x 0 to 10) and of the office (to 20).
+        Dim typeTo = Function(y As Double, x As Double) floors(doc).Single(Function(fl) fl.get_BoundingBox(Nothing).Min.Y = y AndAlso fl.get_BoundingBox(Nothing).Max.X = x).GetTypeId().IntegerValue
+        Assert.Equal({41, 40}, {typeTo(-10, 10), typeTo(0, 20)})
+    End Sub
+
+    <Fact>
+    Public Sub AddRoomsImportWritesTheListedValuesIntoTheRoomsOfTheirUniqueIds()
+        Dim doc = PluginSession.Open()
+        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(list, "UniqueID,Name" & vbCrLf & doc.GetElement(New ElementId(14)).UniqueId & ",Board Room" & vbCrLf & "nowhere,Lost" & vbCrLf)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Assert.Equal({"Board Room", "Meeting"}, {14, 15}.Select(Function(i) par(doc, i, "Name")))
     End Sub
 End Class
