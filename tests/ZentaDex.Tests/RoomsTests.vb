@@ -195,14 +195,13 @@ Public Class RoomsTests
         End Using
     End Sub
 
-    ' The Room Data dialog with the rooms of these numbers picked in its grid, a button of one of its tabs pressed as a user would (the
+    ' The Room Data dialog with the room of this number picked in its grid, a button of one of its tabs pressed as a user would (the
     ' tab shown first), the log closed and the dialog closed when it comes back.
-    Private Shared Sub roomDataRun(numbers As String(), button As String, fill As Action(Of Form))
+    Private Shared Sub roomDataRun(number As String, button As String, fill As Action(Of Form))
         PluginSession.WhenShown("RoomDataForm", Sub(f)
+                                                    ' Clicked: the row becomes the grid's current one, which Mono keeps selected as it closes.
                                                     Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
-                                                    For Each r As DataGridViewRow In g.Rows
-                                                        r.Selected = numbers.Contains(CStr(r.Cells(1).Value))
-                                                    Next
+                                                    g.CurrentCell = g.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = number).Cells(1)
                                                     fill(f)
                                                     Dim b = PluginSession.Ctl(Of Button)(f, button)
                                                     DirectCast(b.Parent.Parent, TabControl).SelectedTab = DirectCast(b.Parent, TabPage)
@@ -217,7 +216,7 @@ Public Class RoomsTests
     Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
         Dim doc = PluginSession.Open(model({},
             lab))
-        roomDataRun({"301"}, "cmdViewCreate", Sub(f)
+        roomDataRun("301", "cmdViewCreate", Sub(f)
                                             For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
                                                 PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
                                             Next
@@ -240,7 +239,7 @@ Public Class RoomsTests
         Dim template = Path.Combine(dir, "template.docx")
         docx(template, "<w:fldSimple w:instr="" MERGEFIELD  Number ""><w:r><w:t>N</w:t></w:r></w:fldSimple><w:r><w:t xml:space=""preserve""> is </w:t></w:r><w:fldSimple w:instr="" MERGEFIELD  Name ""><w:r><w:t>X</w:t></w:r></w:fldSimple>")
         ' It ends opening the folder in the Windows explorer, which is not to be had here.
-        roomDataRun({"101"}, "cmdRDSCreate", Sub(f)
+        roomDataRun("101", "cmdRDSCreate", Sub(f)
                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = template
                                            PluginSession.Ctl(Of TextBox)(f, "tbOutFolder").Text = dir
                                            PluginSession.Ctl(Of TextBox)(f, "tbRDSName").Text = "<Number>-<Name>"
