@@ -269,9 +269,11 @@ Public Class AnnotationTests
         PluginSession.Open(model(
             "TextNote	id=30	name=	cat=OST_TextNotes	ownerview=20	loc=P 5 5 0 0	x.text:s=FIRE EXIT",
             "TextNote	id=31	name=	cat=OST_TextNotes	ownerview=20	loc=P 25 5 0 0	x.text:s=Riser & duct"))
-        ' The plug-in's save folder (its SaveTo setting).
-        Dim book = Path.Combine(Microsoft.VisualBasic.Interaction.GetSetting("ZentaDex", "ZentaDex", "SaveTo", Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\").Replace("\", "/"), "textnotes.txt")
-        File.Delete(book)
+        ' The plug-in's save folder (its SaveTo setting, read at start and changed by any file dialog since): a folder of
+        ' this test's own.
+        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "zentadex-text-" & Guid.NewGuid().ToString("N"))).FullName & "/"
+        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ZentaDex").GetType("ZentaDex.Command").GetField("arSaveTo").SetValue(Nothing, folder)
+        Dim book = folder & "textnotes.txt"
         ' Opening the workbook in its default program (Process.Start on the file) needs a desktop, which this machine
         ' lacks: the command stops there, after writing it.
         Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.cleanupBadText"))
