@@ -13,6 +13,7 @@ Public Class PluginSession
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
     Private Shared started As Boolean
+    Private Shared stuck As Boolean
 
     Private Shared Sub Start()
         If started Then Return
@@ -48,7 +49,13 @@ Public Class PluginSession
                          End Try
                          done.Set()
                      End Sub)
-            If Not done.Wait(120000) Then Throw New TimeoutException("the host's thread did not finish (a form left open?)")
+            If Not done.Wait(120000) Then
+                ' A form left open blocks every later test: its forms are closed so that the session goes on.
+                stuck = True
+                done.Wait(30000)
+                stuck = False
+                Throw New TimeoutException("the host's thread did not finish (a form left open, now closed)")
+            End If
         End Using
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
@@ -56,6 +63,12 @@ Public Class PluginSession
     ' Each showing of a form that a driver waits for is handed to the first such driver, as a user fills it and presses
     ' its button.
     Private Shared Sub driveForms(sender As Object, e As EventArgs)
+        If stuck Then
+            For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                f.Close()
+            Next
+            Return
+        End If
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse driven.Contains(f) Then Continue For
             Dim d = drivers.FirstOrDefault(Function(x) x.Key = f.GetType().Name)
