@@ -218,11 +218,11 @@ Namespace Autodesk.Revit.DB
             Return GetParameters(name).FirstOrDefault()
         End Function
 
-        ' The stored parameters of that name, else a built-in one that the element has under that display name.
+        ' The stored parameters of that name, else the element's built-in ones that go by it.
         Public Function GetParameters(name As String) As IList(Of Parameter)
-            Dim ps = Params.Where(Function(p) p.Definition.Name = name).ToList()
-            If ps.Count = 0 Then ps.AddRange(BuiltInNames.Named(name).Select(Function(bip) Parameter(bip)).Where(Function(p) p IsNot Nothing).Take(1))
-            Return ps
+            Dim l = Params.Where(Function(p) p.Definition.Name = name).ToList()
+            If l.Count = 0 Then l = BuiltInNames.Named(name).Select(Function(b) Parameter(b)).Where(Function(p) p IsNot Nothing).ToList()
+            Return l
         End Function
 
         ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.
@@ -280,6 +280,12 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() CategoryId, Nothing)
                 Case BuiltInParameter.ALL_MODEL_TYPE_NAME, BuiltInParameter.SYMBOL_NAME_PARAM
                     If TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.String, Function() Name, Nothing)
+                Case BuiltInParameter.PHASE_CREATED
+                    ' Every element but a type has one: none (an invalid id) where the model file gives no phase.
+                    If Not TypeOf Me Is ElementType Then Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v)
+                                                                                                             CreatedPhaseId = DirectCast(v, ElementId)
+                                                                                                             Return True
+                                                                                                         End Function)
                 Case BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, BuiltInParameter.ALL_MODEL_MARK
                     ' Every element but a type has them: stored empty when first asked for.
                     If Not TypeOf Me Is ElementType Then Return SetParameter(bip, StorageType.String, "")

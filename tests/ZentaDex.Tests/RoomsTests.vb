@@ -1,0 +1,456 @@
+''' <summary>
+''' The rooms and numbers commands, run as their ribbon buttons run them on the sample model (rooms 101 Office and 102
+''' Meeting on Level 1, 201 Store on Level 2; door 101-1 (id 12) opens into 101, door 102-1 (id 13) from 101 into 102).
+''' </summary>
+Public Class RoomsTests
+
+    ' The sample model with the elements of these ids selected (none of its own) and the lines given added.
+    Private Shared Function model(selected As Integer(), ParamArray extra() As String) As String
+        Dim lines = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(RoomsTests).Assembly.Location), "sample.model")).
+            Select(Function(l) l.Replace(vbTab & "sel=1", "")).Concat(extra).ToArray()
+        For i = 0 To lines.Length - 1
+            Dim id = lines(i).Split(ControlChars.Tab).FirstOrDefault(Function(f) f.StartsWith("id="))
+            If id IsNot Nothing AndAlso selected.Contains(CInt(id.Substring(3))) Then lines(i) &= vbTab & "sel=1"
+        Next
+        Return String.Join(vbLf, lines)
+    End Function
+
+    Private Shared Function par(doc As Document, id As Integer, name As String) As String
+        Return doc.GetElement(New ElementId(id)).LookupParameter(name).AsString()
+    End Function
+
+    ' A button pressed as a user presses it: it takes the focus, which the commands read to know which was pressed.
+    Private Shared Sub press(f As Form, name As String)
+        Dim b = PluginSession.Ctl(Of Button)(f, name)
+        f.ActiveControl = b
+        b.PerformClick()
+    End Sub
+
+    Private Shared Sub ok(f As Form)
+        press(f, "cmdOK")
+    End Sub
+
+    ' A list's row that holds this value, picked as a user clicks it, then its button. Mono closes a dialog before its
+    ' button's click runs (where the list reads the pick): the click runs first, as under Windows.
+    Private Shared Sub choose(f As Form, value As String)
+        Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.Value) = value)).Cells(0)
+        Dim b = PluginSession.Ctl(Of Button)(f, "cmdOK")
+        b.DialogResult = DialogResult.None
+        press(f, "cmdOK")
+        f.DialogResult = DialogResult.OK
+    End Sub
+
+    ' The numbering row of the doors, windows and elevations dialog, cell by cell in its column order. Mono's CommitEdit
+    ' sets the current cell's value again, which the dialog's value-changed handler answers with another commit, without
+    ' end: a validator that refuses stops Mono's commit before it sets the value.
+    Private Shared Sub numberRow(f As Form, ParamArray cells() As String)
+        Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgDoor")
+        AddHandler grid.CellValidating, Sub(s, e) e.Cancel = True
+        Dim row = grid.Rows(0)
+        For i = 0 To cells.Length - 1
+            row.Cells(i).Value = cells(i)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub BatchRenumberMovesTheChosenRoomsOnAndTheirDoors()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("RenumRoomsBatchForm", Sub(f)
+                                                           Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbRms")
+                                                           lb.SetSelected(0, True)
+                                                           lb.SetSelected(1, True)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = "1"
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbDoors").Checked = True
+                                                           press(f, "cmdProcess")
+                                                       End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRoomsBatch"))
+        Assert.Equal({"102", "103", "201"}, {14, 15, 16}.Select(Function(i) par(doc, i, "Number")))
+        Assert.Equal({"102-1", "103-1"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub BatchRenumberAnythingMovesTheChosenValuesOfThePickedCategory()
+        Dim doc = PluginSession.Open(model({12}))
+        PluginSession.WhenShown("distRenumAllBatchForm", Sub(f)
+                                                             PluginSession.Ctl(Of DataGridView)(f, "dgNos").SelectAll()
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = "2"
+                                                             press(f, "cmdProcess")
+                                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumAllBatch"))
+        Assert.Equal({"103-1", "104-1"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub RenumberDoorsNumbersThePickedDoorsAfterThePickedRoom()
+        Dim doc = PluginSession.Open(model({12, 13, 14}))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "D", "", "-", "Numeric", "")
+                                                      press(f, "cmdRenum")
+                                                  End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaDoor"))
+        Assert.Equal({"D101-1", "D101-2"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub RenumberWindowsNumbersThePickedWindowsAfterThePickedRoom()
+        Dim doc = PluginSession.Open(model({15, 31},
+            "FamilySymbol	id=30	name=1200 x 1500mm	cat=OST_Windows",
+            "FamilyInstance	id=31	name=1200 x 1500mm	cat=OST_Windows	type=30	level=2	host=6	loc=P 40 10 0 0	p.ALL_MODEL_MARK@Mark:s=W1"))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "W", "", ".", "AlphaUpper", "")
+                                                      press(f, "cmdRenum")
+                                                  End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaWindows"))
+        Assert.Equal("W102.A", par(doc, 31, "Mark"))
+    End Sub
+
+    <Fact>
+    Public Sub RenumberElevationsNamesThePickedViewsAfterThePickedRoom()
+        Dim doc = PluginSession.Open(model({14, 30},
+            "ViewSection	id=30	name=Elevation 1	cat=OST_Views	x.viewtype:s=Elevation"))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "", "", " - Elevation ", "Numeric", "")
+                                                      press(f, "cmdRenum")
+                                                  End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaElev"))
+        Assert.Equal("101 - Elevation 1", doc.GetElement(New ElementId(30)).Name)
+    End Sub
+
+    <Fact>
+    Public Sub RenumberAnythingWritesTheNumbersIntoThePickedElementsInTurn()
+        Dim doc = PluginSession.Open(model({13, 12}))
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbParameter").Text = "Mark"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "DR"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbStart").Text = "5"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbSuf").Text = ""
+                                                      PluginSession.Ctl(Of RadioButton)(f, "rbSig3").Checked = True
+                                                      press(f, "cmdModify")
+                                                  End Sub)
+        PluginSession.WhenShown("RenumRoomsform", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumberEverything"))
+        Assert.Equal({"DR005", "DR006"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub AddRoomsCreatesTheListedRoomsInTheNewConstructionPhase()
+        Dim doc = PluginSession.Open()
+        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(list, "Name,Count,Number" & vbCrLf & "Kitchen,2,301" & vbCrLf & "Store,1,201" & vbCrLf)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    press(f, "cmdCreate")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Dim made = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).Skip(3).Cast(Of Architecture.Room)().ToList()
+        Assert.Equal({"Kitchen", "Kitchen", "Store"}, made.Select(Function(r) r.Name))
+        ' A number that another room holds is not given again.
+        Assert.Equal("301", made(0).Number)
+        Assert.DoesNotContain(made.Skip(1), Function(r) r.Number = "301" OrElse r.Number = "201")
+        Assert.All(made, Sub(r) Assert.Equal(1, r.get_Parameter(BuiltInParameter.ROOM_PHASE_ID).AsElementId().IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub DoorMirrorMarksMirroredDoorsAndTheRoomEachOpensInto()
+        Dim doc = PluginSession.Open(model({},
+            "FamilyInstance	id=30	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 60 10 0 0	x.toroom:e=15	x.mirrored:b=1",
+            "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 60 30 0 0"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.doorMirror"))
+        Assert.Equal({0, 1, 0}, {12, 30, 31}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mirrored_ZentaDex").AsInteger()))
+        ' Outside every room a door opens into its To room, else into none.
+        Assert.Equal({"101", "102", "No associated room"}, {12, 30, 31}.Select(Function(i) par(doc, i, "DoorOpensInto_ZentaDex")))
+    End Sub
+
+    <Fact>
+    Public Sub WindowDirectionWritesTheCompassFacingOfWindowsAndExteriorWalls()
+        Dim doc = PluginSession.Open(model({},
+            "FamilySymbol	id=30	name=1200 x 1500mm	cat=OST_Windows",
+            "FamilyInstance	id=31	name=1200 x 1500mm	cat=OST_Windows	type=30	level=2	host=7	loc=P 10 20 0 0",
+            "FamilyInstance	id=32	name=1200 x 1500mm	cat=OST_Windows	type=30	level=2	host=8	loc=P 0 10 0 1.5707963267949",
+            "WallType	id=33	name=Interior - 100mm	cat=OST_Walls	p.FUNCTION_PARAM@Function:i=0	p.WALL_ATTR_WIDTH_PARAM@Width:d=0.3",
+            "Wall	id=34	name=Interior - 100mm	cat=OST_Walls	type=33	level=2	loc=C Line 10 0 0 10 20 0	p:Unconnected Height:d=10"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.windowDirection"))
+        ' The outer walls of the sample (of an exterior type) face south, east, north and west.
+        Assert.Equal({"N", "W", "S", "E", "N", "W", Nothing}, {31, 32, 5, 6, 7, 8, 34}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("WallWindowOrientation_ZentaDex")?.AsString()))
+    End Sub
+    ' A room 10 feet high (the sample's rooms have no height), south of the office.
+    Private Const lab As String = "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_PHASE@Phase:e=1	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"
+
+    ' A Word document of one paragraph (body), as a template of room data sheets.
+    Private Shared Sub docx(file As String, body As String)
+        Dim parts As New Dictionary(Of String, String) From {
+            {"[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>"},
+            {"_rels/.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>"},
+            {"word/document.xml", "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p>" & body & "</w:p><w:sectPr/></w:body></w:document>"}}
+        Using z As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
+            For Each kv In parts
+                Using w As New StreamWriter(z.CreateEntry(kv.Key).Open())
+                    w.Write(kv.Value)
+                End Using
+            Next
+        End Using
+    End Sub
+
+    ' The Room Data dialog with the room of this number picked in its grid, a button of one of its tabs pressed as a user would (the
+    ' tab shown first), the log closed and the dialog closed when it comes back.
+    Private Shared Sub roomDataRun(number As String, button As String, fill As Action(Of Form))
+        PluginSession.WhenShown("RoomDataForm", Sub(f)
+                                                    ' Clicked: the row becomes the grid's current one, which Mono keeps selected as it closes.
+                                                    Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
+                                                    g.CurrentCell = g.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = number).Cells(1)
+                                                    fill(f)
+                                                    Dim b = PluginSession.Ctl(Of Button)(f, button)
+                                                    DirectCast(b.Parent.Parent, TabControl).SelectedTab = DirectCast(b.Parent, TabPage)
+                                                    press(f, button)
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("RoomDataForm", Sub(f) press(f, "cmdCancel"))
+        PluginSession.Run("ZentaDex.roomData")
+    End Sub
+
+    <Fact>
+    Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
+        Dim doc = PluginSession.Open(model({},
+            lab))
+        roomDataRun("301", "cmdViewCreate", Sub(f)
+                                            For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
+                                                PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+                                            Next
+                                            PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = True
+                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanName").Text = "<Number>-<Name>-Plan"
+                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
+                                        End Sub)
+        Dim plans = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.Id.IntegerValue > 24).ToList()
+        Assert.Equal("301-Lab-Plan", plans.Single().Name)
+        ' The room's box and the offset (304.8 mm) around it.
+        Dim box = plans(0).CropBox
+        Assert.True(plans(0).CropBoxActive)
+        Assert.Equal({-1.0, -11, 11, 1}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+    End Sub
+
+    <Fact>
+    Public Sub RoomDataWritesASheetOfEachChosenRoomFromTheTemplatesMergeFields()
+        PluginSession.Open()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "rds-" & Guid.NewGuid().ToString("N"))).FullName
+        Dim template = Path.Combine(dir, "template.docx")
+        docx(template, "<w:fldSimple w:instr="" MERGEFIELD  Number ""><w:r><w:t>N</w:t></w:r></w:fldSimple><w:r><w:t xml:space=""preserve""> is </w:t></w:r><w:fldSimple w:instr="" MERGEFIELD  Name ""><w:r><w:t>X</w:t></w:r></w:fldSimple>")
+        ' It ends opening the folder in the Windows explorer, which is not to be had here.
+        roomDataRun("101", "cmdRDSCreate", Sub(f)
+                                           PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = template
+                                           PluginSession.Ctl(Of TextBox)(f, "tbOutFolder").Text = dir
+                                           PluginSession.Ctl(Of TextBox)(f, "tbRDSName").Text = "<Number>-<Name>"
+                                           PluginSession.Ctl(Of CheckBox)(f, "cbIgnoreDatalessRooms").Checked = False
+                                           PluginSession.Ctl(Of CheckBox)(f, "cbMultiPage").Checked = False
+                                       End Sub)
+        Using z As New IO.Compression.ZipArchive(File.OpenRead(Path.Combine(dir, "101-Office.docx")))
+            Dim text = Xml.Linq.XDocument.Load(z.GetEntry("word/document.xml").Open()).Root.Value
+            Assert.Equal("101 is Office", text)
+        End Using
+    End Sub
+    Private Shared ReadOnly floorTypes As String() = {
+        "FloorType	id=40	name=Generic 150mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.5",
+        "FloorType	id=41	name=Tiles 20mm	cat=OST_Floors	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1"}
+
+    Private Shared Function floors(doc As Document) As List(Of Floor)
+        Return New FilteredElementCollector(doc).OfClass(GetType(Floor)).Cast(Of Floor)().ToList()
+    End Function
+
+    <Fact>
+    Public Sub RoomFloorsLaysAFloorOfTheChosenTypeInEachPickedRoom()
+        Dim doc = PluginSession.Open(model({14}, floorTypes))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                      For Each c In {"cbDoors", "cbOffsetbyThickness", "cbUseRoomFloor", "cbRoomNum"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbRoomNum"
+                                                      Next
+                                                      press(f, "cmdPick")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        Dim floor = floors(doc).Single()
+        Assert.Equal({40, 2}, {floor.GetTypeId().IntegerValue, floor.LevelId.IntegerValue})
+        Dim box = floor.get_BoundingBox(Nothing)
+        Assert.Equal({0.0, 0, 20, 20}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+        Assert.Equal("101", floor.LookupParameter("RoomNumber_ZentaDex").AsString())
+    End Sub
+    <Fact>
+    Public Sub RoomHeightsRaisesEachRoomToTheCeilingAboveIt()
+        Dim doc = PluginSession.Open(model({},
+            "ViewFamilyType	id=30	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FloorType	id=31	name=Ceiling	cat=OST_Ceilings	p.FLOOR_ATTR_DEFAULT_THICKNESS_PARAM:d=0.1",
+            "Ceiling	id=32	name=Ceiling	cat=OST_Ceilings	type=31	level=2	x.boundary:s=Line 0 0 9 20 0 9;Line 20 0 9 20 20 9;Line 20 20 9 0 20 9;Line 0 20 9 0 0 9	p.CEILING_HEIGHTABOVELEVEL_PARAM:d=9"))
+        PluginSession.WhenShown("roomHeightsForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomHeights"))
+        Dim office = doc.GetElement(New ElementId(14)), meeting = doc.GetElement(New ElementId(15))
+        Assert.Equal({9.0, 9}, {office.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble(), office.LookupParameter("RoomHeight_ZentaDex").AsDouble()})
+        ' Nothing above the meeting room: its limit stays.
+        Assert.Equal(0.0, meeting.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble())
+    End Sub
+    <Fact>
+    Public Sub RoomMassesPlacesAMassOfEachPickedRoomInAMaterialOfItsValue()
+        Dim doc = PluginSession.Open(model({30}, lab,
+            "ViewFamilyType	id=31	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FillPatternElement	id=32	name=<Solid fill>"))
+        PluginSession.WhenShown("roomMassesForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Name"
+                                                      press(f, "cmdPick")
+                                                  End Sub)
+        PluginSession.WhenShown("roomMassesForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomMasses"))
+        Dim mass = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Single(Function(i) i.Symbol.Family.Name.StartsWith("RoomMass_"))
+        Assert.Equal("RoomMass_Name_Lab_Lab", mass.Symbol.Family.Name)
+        Assert.Equal("RmMassMat_Name_Lab", doc.GetElement(mass.LookupParameter("RoomMassMaterial").AsElementId()).Name)
+        ' In the room's phase.
+        Assert.Equal(1, mass.CreatedPhaseId.IntegerValue)
+    End Sub
+    <Fact>
+    Public Sub AreaMassesMassesEveryAreaOfTheSchemeAndShowsEachValueInAView()
+        Dim doc = PluginSession.Open(model({},
+            "ViewFamilyType	id=30	name=3D View	x.viewfamily:s=ThreeDimensional",
+            "FillPatternElement	id=31	name=<Solid fill>",
+            "LinePatternElement	id=32	name=Dash	x.segments:s=Dash 0.01;Space 0.01",
+            "AreaScheme	id=33	name=Gross Building	cat=OST_AreaSchemes",
+            "Area	id=34	cat=OST_Areas	level=2	loc=P 20 10 0 0	x.boundary:s=Line 0 0 0 40 0 0;Line 40 0 0 40 20 0;Line 40 20 0 0 20 0;Line 0 20 0 0 0 0	p.ROOM_NUMBER@Number:s=A1	p.ROOM_NAME@Name:s=Ground	p.AREA_SCHEME_ID:e=33",
+            "Area	id=35	cat=OST_Areas	level=3	loc=P 20 10 10 0	x.boundary:s=Line 0 0 10 40 0 10;Line 40 0 10 40 20 10;Line 40 20 10 0 20 10;Line 0 20 10 0 0 10	p.ROOM_NUMBER@Number:s=A2	p.ROOM_NAME@Name:s=First	p.AREA_SCHEME_ID:e=33"))
+        PluginSession.WhenShown("areaMassesForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboAreaScheme").Text = "Gross Building"
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Name"
+                                                      press(f, "cmdAll")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.areaMasses"))
+        Dim masses = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(i) i.Symbol.Family.Name.StartsWith("AreaMass_")).ToList()
+        Assert.Equal({"AreaMass_Name_Ground_Ground_A1_Gross Building", "AreaMass_Name_First_First_A2_Gross Building"}, masses.Select(Function(m) m.Symbol.Family.Name))
+        Assert.Equal({"AreaMat_Name_Ground_Gross Building", "AreaMat_Name_First_Gross Building"}, masses.Select(Function(m) doc.GetElement(m.LookupParameter("AreaMassMaterial").AsElementId()).Name))
+        Assert.Equal({"Area Masses-Name", "Area Masses-Name-Ground", "Area Masses-Name-First"}, New FilteredElementCollector(doc).OfClass(GetType(View3D)).Select(Function(v) v.Name))
+    End Sub
+    <Fact>
+    Public Sub RoomSizesWritesEachRoomsLengthAndWidthFromItsWalls()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("roomSizesForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomSizes"))
+        Dim store = doc.GetElement(New ElementId(16))
+        Assert.Equal({40.0, 20}, {store.LookupParameter("RoomLength_ZentaDex").AsDouble(), store.LookupParameter("RoomWidth_ZentaDex").AsDouble()})
+    End Sub
+    <Fact>
+    Public Sub AreaCropsMakesADependentViewOfTheActivePlanForEachAreaOfTheTickedTypes()
+        Dim doc = PluginSession.Open(model({},
+            "AreaScheme	id=30	name=Gross Building	cat=OST_AreaSchemes",
+            "ViewPlan	id=31	name=Level 1 Areas	cat=OST_Views	level=2	x.viewtype:s=AreaPlan	x.areascheme:e=30	p:View Scale:i=100",
+            "Area	id=32	cat=OST_Areas	level=2	loc=P 10 10 0 0	x.boundary:s=Line 0 0 0 20 0 0;Line 20 0 0 20 20 0;Line 20 20 0 0 20 0;Line 0 20 0 0 0 0	p.ROOM_NUMBER@Number:s=A1	p.ROOM_NAME@Name:s=West	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Office Area",
+            "Area	id=33	cat=OST_Areas	level=2	loc=P 30 10 0 0	x.boundary:s=Line 20 0 0 40 0 0;Line 40 0 0 40 20 0;Line 40 20 0 20 20 0;Line 20 20 0 20 0 0	p.ROOM_NUMBER@Number:s=A2	p.ROOM_NAME@Name:s=East	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Store Area"))
+        PluginSession.WhenShown("areaCropsForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "lbPlanTemplate").Text = "<Active View>"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "lbAreaTemplate").Text = "<Select>"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbNameTemplate").Text = "<Name>-<Number>"
+                                                     For Each c In {"cbCommon", "cbOffice", "cbExterior", "cbFloor", "cbVertical", "cbStore"}
+                                                         PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbStore"
+                                                     Next
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        ' It stops where it sets a crop parameter that it names by a raw number only (-1005094), which the stand-in
+        ' cannot know: the view is made by then.
+        PluginSession.Run("ZentaDex.areaCrops")
+        Dim made = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.GetPrimaryViewId().IntegerValue = 20).ToList()
+        Assert.Equal("East-A2", made.Single().Name)
+        Assert.True(made(0).CropBoxActive)
+    End Sub
+    <Fact>
+    Public Sub LinesToBoundariesTurnsThePickedLinesIntoRoomSeparationLines()
+        Dim doc = PluginSession.Open(model({30, 31},
+            "ModelLine	id=30	cat=OST_Lines	loc=C Line 10 0 0 10 20 0",
+            "ModelLine	id=31	cat=OST_Lines	loc=C Line 0 10 0 10 10 0"))
+        PluginSession.WhenShown("linesToBoundariesForm", Sub(f)
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbRooms").Checked = True
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                                             press(f, "cmdOK")
+                                                         End Sub)
+        PluginSession.WhenShown("linesToBoundariesForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.linesToBoundaries"))
+        Assert.Null(doc.GetElement(New ElementId(30)))
+        Assert.Null(doc.GetElement(New ElementId(31)))
+        Dim lines = New FilteredElementCollector(doc).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
+        Assert.Equal({"(10, 0, 0)-(10, 20, 0)", "(0, 10, 0)-(10, 10, 0)"}, lines.Select(Function(l) l.GeometryCurve.GetEndPoint(0).ToString() & "-" & l.GeometryCurve.GetEndPoint(1).ToString()))
+        Assert.All(lines, Sub(l) Assert.NotNull(DirectCast(l, ModelCurve).SketchPlane))
+    End Sub
+    <Fact>
+    Public Sub DeleteLevelMovesTheRoomsOfTheLevelToAnotherAndDeletesIt()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) choose(f, "Level 2"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) choose(f, "Level 1"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.deleteLevel"))
+        Assert.Null(doc.GetElement(New ElementId(3)))
+        Dim store = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).Cast(Of Architecture.Room)().Single(Function(r) r.Name = "Store")
+        Assert.Equal({"201", "2"}, {store.Number, store.LevelId.ToString()})
+    End Sub
+    <Fact>
+    Public Sub RenumberAllDoorsNumbersTheDoorsOfEachNumberedRoomInTurn()
+        Dim door = Function(id As Integer, x As Integer, y As Integer) "FamilyInstance	id=" & id & "	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P " & x & " " & y & " 0 0	p.ALL_MODEL_MARK@Mark:s=X" & id
+        Dim doc = PluginSession.Open(model({},
+            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 50 10 0 0	x.boundary:s=Line 40 0 0 60 0 0;Line 60 0 0 60 20 0;Line 60 20 0 40 20 0;Line 40 20 0 40 0 0	p.ROOM_NUMBER@Number:s=	p.ROOM_NAME@Name:s=Void",
+            door(31, 35, 5), door(32, 5, 5), door(33, 15, 5), door(34, 50, 5), door(35, 90, 90)))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "D", "", "-", "Numeric", "")
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text = ""
+                                                      press(f, "cmdAllDoors")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaDoor"))
+        ' By room, in the rooms' order, the doors of a room in theirs; a door of an unnumbered room or of none keeps its
+        ' mark.
+        Assert.Equal({"D101-1", "D102-1", "D102-2", "D101-2", "D101-3", "X34", "X35"}, {12, 13, 31, 32, 33, 34, 35}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+    <Fact>
+    Public Sub BatchRenumberMovesOnlyThePartAfterTheDotOfADottedNumber()
+        Dim doc = PluginSession.Open(model({}, lab.Replace("Number:s=301", "Number:s=2.05")))
+        PluginSession.WhenShown("RenumRoomsBatchForm", Sub(f)
+                                                           Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbRms")
+                                                           lb.SetSelected(lb.Items.IndexOf("2.05:Lab"), True)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = "3"
+                                                           press(f, "cmdProcess")
+                                                       End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRoomsBatch"))
+        Assert.Equal("2.08", par(doc, 30, "Number"))
+    End Sub
+
+    <Fact>
+    Public Sub RoomFloorsTakesTheRoomsFloorFinishElseTheDefaultType()
+        Dim doc = PluginSession.Open(model({}, floorTypes.Concat({lab & "	p.ROOM_FINISH_FLOOR@Floor Finish:s=Tiles 20mm"}).ToArray()))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                      For Each c In {"cbDoors", "cbOffsetbyThickness", "cbUseRoomFloor", "cbUseDefaultFloor", "cbRoomNum"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbUseRoomFloor" OrElse c = "cbUseDefaultFloor"
+                                                      Next
+                                                      press(f, "cmdAllRooms")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        ' The floors of the lab (x 0 to 10) and of the office (to 20).
+        Dim typeTo = Function(y As Double, x As Double) floors(doc).Single(Function(fl) fl.get_BoundingBox(Nothing).Min.Y = y AndAlso fl.get_BoundingBox(Nothing).Max.X = x).GetTypeId().IntegerValue
+        Assert.Equal({41, 40}, {typeTo(-10, 10), typeTo(0, 20)})
+    End Sub
+
+    <Fact>
+    Public Sub AddRoomsImportWritesTheListedValuesIntoTheRoomsOfTheirUniqueIds()
+        Dim doc = PluginSession.Open()
+        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(list, "UniqueID,Name" & vbCrLf & doc.GetElement(New ElementId(14)).UniqueId & ",Board Room" & vbCrLf & "nowhere,Lost" & vbCrLf)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Assert.Equal({"Board Room", "Meeting"}, {14, 15}.Select(Function(i) par(doc, i, "Name")))
+    End Sub
+End Class
