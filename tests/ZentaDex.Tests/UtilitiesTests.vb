@@ -173,6 +173,53 @@ Public Class UtilitiesTests
         Assert.Equal({40, 41}, New FilteredElementCollector(doc).OfClass(GetType(RevisionCloud)).Cast(Of RevisionCloud).Select(Function(c) c.RevisionId.IntegerValue).OrderBy(Function(i) i))
     End Sub
 
+    ' ---- wall tape ----
+
+    Private Shared ReadOnly TapeModel As String = File.ReadAllText("sample.model").Replace("@Width:d=0.65616797900262469", "@Width:d=0.65616797900262469	p:Fire Rating:s=60") & vbLf &
+        "Family	id=40	name=line_based_text	x.familycategory:e=-2100012" & vbLf & "FamilySymbol	id=41	name=Default	cat=OST_DetailComponents	host=40	p:Line Text:s=" & vbLf &
+        "Family	id=42	name=textAtPt	x.familycategory:e=-2100024" & vbLf & "FamilySymbol	id=43	name=Default	cat=OST_GenericAnnotation	host=42	p:Line Text:s=" & vbLf
+
+    ' The wall tape dialog: one button pressed with the rating parameter of wall types, new tape types made as needed
+    ' (their line text as offered), then the dialog closed.
+    Private Shared Sub Tape(button As String)
+        PluginSession.WhenShown("firewallForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Fire Rating"
+                                                    PluginSession.Ctl(Of RadioButton)(f, "rbType").Checked = True
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = True
+                                                    Press(f, button)
+                                                End Sub)
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickRows(f))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickRows(f))
+        PluginSession.WhenShown("firewallForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Contains("firewall: Succeeded", PluginSession.Run("ZentaDex.firewall"))
+    End Sub
+
+    Private Shared Function Tapes(doc As Document) As List(Of FamilyInstance)
+        Return New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance).Where(Function(i) i.Symbol.Family.Name = "line_based_text").ToList()
+    End Function
+
+    <Fact>
+    Public Sub WallTapeTagsEveryWallOfTheViewWithItsRating()
+        Dim doc = PluginSession.Open(TapeModel)
+        Tape("cmdTagAll")
+        Dim made = Tapes(doc)
+        Assert.Equal({5, 6, 7, 8, 9}, made.Select(Function(t) CInt(Param(t, "EleId").Split("{"c)(0))).OrderBy(Function(i) i))
+        Assert.All(made, Sub(t) Assert.Equal("WallType-Fire Rating-60", t.Symbol.Name))
+        Assert.Equal("WallType{Fire Rating{60", Param(made(0), "ElePars"))
+    End Sub
+
+    <Fact>
+    Public Sub WallTapeUpdateRetypesTheTapeOfWallsWhoseRatingChanged()
+        Dim doc = PluginSession.Open(TapeModel)
+        Tape("cmdTagAll")
+        Change(doc, Sub() doc.GetElement(New ElementId(4)).LookupParameter("Fire Rating").Set("90"))
+        Tape("cmdUpdView")
+        Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType-Fire Rating-90", t.Symbol.Name))
+        Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType{Fire Rating{90", Param(t, "ElePars")))
+    End Sub
+
     ' ---- finding ----
 
     <Fact>
@@ -226,6 +273,40 @@ Public Class UtilitiesTests
         Dim saved = New FilteredElementCollector(doc).OfClass(GetType(SelectionFilterElement)).Cast(Of SelectionFilterElement).Single()
         Assert.Equal("Picked rooms", saved.Name)
         Assert.Equal({Office, Meeting}, saved.GetElementIds())
+    End Sub
+
+    <Fact>
+    Public Sub ListImportsShowsEachImportWithItsViewAndDeletesIt()
+        ' The double-click time that a Windows desktop keeps in its registry, which the form reads.
+        If Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Control Panel\Mouse") Is Nothing Then Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Control Panel\Mouse").SetValue("DoubleClickSpeed", "500")
+        Dim doc = PluginSession.Open(Model("Category	id=60	name=survey.dwg", "ElementType	id=50	name=survey.dwg", "ImportInstance	id=51	name=survey.dwg	cat=60	type=50	ownerview=20	x.linked:b=1"))
+        Assert.Contains("modalListImportsForm: Succeeded", PluginSession.Run("ZentaDex.modalListImportsForm"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickRows(f))
+        Work("ImportsForm", Sub(f)
+                                Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgImports")
+                                Assert.StartsWith("survey.dwg;51;True;True;False;NA;20;FloorPlan:Level 1: Not On Sheet: count - 1", Rows(grid))
+                                grid.Rows(0).Selected = True
+                                PluginSession.Ctl(Of Button)(f, "cmdDelImport").PerformClick()
+                            End Sub)
+        Assert.Null(doc.GetElement(New ElementId(51)))
+        Assert.Null(doc.GetElement(New ElementId(50)))
+    End Sub
+
+    <Fact>
+    Public Sub DesignOptionsColourTheirElementsInTheCurrentView()
+        Dim doc = PluginSession.Open(Model("Element	id=50	name=Entrance", "FillPatternElement	id=49	name=Solid fill",
+                                           "DesignOption	id=51	name=Canopy	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50	x.primary:b=1",
+                                           "DesignOption	id=52	name=Porch	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50",
+                                           "Wall	id=53	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 -5 0 10 -5 0	x.designoption:e=52"))
+        Assert.Contains("modaldesoptsForm: Succeeded", PluginSession.Run("ZentaDex.modaldesoptsForm"))
+        Work("desOptsForm", Sub(f)
+                                PluginSession.Ctl(Of Button)(f, "cmdOverCurrent").PerformClick()
+                                Assert.StartsWith("Entrance;Porch;Level 1;FloorPlan;52;20;", Rows(PluginSession.Ctl(Of DataGridView)(f, "dgViews")))
+                                f.Close()
+                            End Sub)
+        Dim view = doc.ActiveView
+        Assert.True(view.GetElementOverrides(New ElementId(53)).ProjectionLineColor.IsValid)
+        Assert.False(view.GetElementOverrides(New ElementId(5)).ProjectionLineColor.IsValid)
     End Sub
 
     <Fact>
