@@ -157,6 +157,53 @@ Public Class UtilitiesTests
         Assert.Equal({40, 41}, New FilteredElementCollector(doc).OfClass(GetType(RevisionCloud)).Cast(Of RevisionCloud).Select(Function(c) c.RevisionId.IntegerValue).OrderBy(Function(i) i))
     End Sub
 
+    ' ---- wall tape ----
+
+    Private Shared ReadOnly TapeModel As String = File.ReadAllText("sample.model").Replace("@Width:d=0.65616797900262469", "@Width:d=0.65616797900262469	p:Fire Rating:s=60") & vbLf &
+        "Family	id=40	name=line_based_text	x.familycategory:e=-2100012" & vbLf & "FamilySymbol	id=41	name=Default	cat=OST_DetailComponents	host=40	p:Line Text:s=" & vbLf &
+        "Family	id=42	name=textAtPt	x.familycategory:e=-2100024" & vbLf & "FamilySymbol	id=43	name=Default	cat=OST_GenericAnnotation	host=42	p:Line Text:s=" & vbLf
+
+    ' The wall tape dialog: one button pressed with the rating parameter of wall types, new tape types made as needed
+    ' (their line text as offered), then the dialog closed.
+    Private Shared Sub Tape(button As String)
+        PluginSession.WhenShown("firewallForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboPar").Text = "Fire Rating"
+                                                    PluginSession.Ctl(Of RadioButton)(f, "rbType").Checked = True
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = True
+                                                    Press(f, button)
+                                                End Sub)
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickRows(f))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickRows(f))
+        PluginSession.WhenShown("firewallForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Contains("firewall: Succeeded", PluginSession.Run("ZentaDex.firewall"))
+    End Sub
+
+    Private Shared Function Tapes(doc As Document) As List(Of FamilyInstance)
+        Return New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance).Where(Function(i) i.Symbol.Family.Name = "line_based_text").ToList()
+    End Function
+
+    <Fact>
+    Public Sub WallTapeTagsEveryWallOfTheViewWithItsRating()
+        Dim doc = PluginSession.Open(TapeModel)
+        Tape("cmdTagAll")
+        Dim made = Tapes(doc)
+        Assert.Equal({5, 6, 7, 8, 9}, made.Select(Function(t) CInt(Param(t, "EleId").Split("{"c)(0))).OrderBy(Function(i) i))
+        Assert.All(made, Sub(t) Assert.Equal("WallType-Fire Rating-60", t.Symbol.Name))
+        Assert.Equal("WallType{Fire Rating{60", Param(made(0), "ElePars"))
+    End Sub
+
+    <Fact>
+    Public Sub WallTapeUpdateRetypesTheTapeOfWallsWhoseRatingChanged()
+        Dim doc = PluginSession.Open(TapeModel)
+        Tape("cmdTagAll")
+        Change(doc, Sub() doc.GetElement(New ElementId(4)).LookupParameter("Fire Rating").Set("90"))
+        Tape("cmdUpdView")
+        Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType-Fire Rating-90", t.Symbol.Name))
+        Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType{Fire Rating{90", Param(t, "ElePars")))
+    End Sub
+
     ' ---- finding ----
 
     <Fact>
