@@ -56,10 +56,10 @@ Public Class keyParamMapper
                 Dim catName As String = CType(row.Cells(2).Value, String)
 
                 Dim paramName As String = keyForm.tbPrefix.Text & keyName & keyForm.tbSuffix.Text
-                ' The replacement applies only when both boxes are non-blank, so text cannot be
+                ' The replacement applies only when From is not empty and To is not blank, so text cannot be
                 ' replaced with nothing. For example, prefix "K_", key "Room Style", suffix "_Txt"
                 ' and " " to "_" give "K_Room_Style_Txt".
-                If Not String.IsNullOrWhiteSpace(keyForm.tbRepFrm.Text) AndAlso Not String.IsNullOrWhiteSpace(keyForm.tbRepTo.Text) Then
+                If Not String.IsNullOrEmpty(keyForm.tbRepFrm.Text) AndAlso Not String.IsNullOrWhiteSpace(keyForm.tbRepTo.Text) Then
                     paramName = paramName.Replace(keyForm.tbRepFrm.Text, keyForm.tbRepTo.Text)
                 End If
                 Dim targetCT As CategorySet = New CategorySet

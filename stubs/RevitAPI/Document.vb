@@ -154,7 +154,20 @@ Namespace Autodesk.Revit.DB
             Dim queue As New Queue(Of ElementId)(ids)
             While queue.Count > 0
                 Dim id = queue.Dequeue()
-                If id Is Nothing OrElse Not Store.Remove(id.IntegerValue) Then Continue While
+                If id Is Nothing Then Continue While
+                ' A parameter's id: its binding and values go, and its shared parameter element with them.
+                Dim def = definitions.Values.FirstOrDefault(Function(d) d.HasId(id))
+                If def IsNot Nothing AndAlso Not Store.ContainsKey(id.IntegerValue) Then
+                    If Not ParameterBindings.Remove(def) Then Continue While
+                    gone.Add(id)
+                    For Each s In Store.Values.OfType(Of SharedParameterElement)().Where(Function(x) def.SharedGuid <> Guid.Empty AndAlso x.GuidValue = def.SharedGuid)
+                        queue.Enqueue(s.IdValue)
+                    Next
+                    Continue While
+                End If
+                Dim spe = TryCast(GetElement(id), SharedParameterElement)
+                If Not Store.Remove(id.IntegerValue) Then Continue While
+                If spe IsNot Nothing Then ParameterBindings.Remove(spe.GetDefinition())
                 gone.Add(id)
                 SelectedIds.Remove(id)
                 For Each e In Store.Values

@@ -508,9 +508,13 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Display units are the document's settings, which this stand-in does not keep: an empty unit.
+        ' The document's display unit for the parameter's spec; an empty unit for a spec without one.
         Public Function GetUnitTypeId() As ForgeTypeId
-            Return New ForgeTypeId()
+            Try
+                Return Manager.Doc.GetUnits().GetFormatOptions(Definition.GetDataType()).GetUnitTypeId()
+            Catch ex As ArgumentException
+                Return New ForgeTypeId()
+            End Try
         End Function
 
         Friend Property Associations As List(Of String)

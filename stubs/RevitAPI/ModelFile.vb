@@ -441,7 +441,7 @@ Namespace Autodesk.Revit.DB
             Next
             ModelFile.LoadDocument(Me, ModelFile.ParseFields(s.DocLine.Split(ControlChars.Tab)))
             SelectedIds = s.Selected
-            NextIdValue = s.NextId
+            NextIdValue = Math.Max(NextIdValue, s.NextId) ' ids handed out (to definitions too) are not handed out again
             Dim cats = Settings.Categories
             cats.Reset(s.Cats.Select(Function(c) c.Item1))
             For Each c In s.Cats

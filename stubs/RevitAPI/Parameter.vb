@@ -42,6 +42,10 @@ Namespace Autodesk.Revit.DB
                 Return _id
             End Get
         End Property
+
+        Friend Function HasId(id As ElementId) As Boolean
+            Return _id IsNot Nothing AndAlso _id = id
+        End Function
     End Class
 
     Partial Public Class Parameter

@@ -43,10 +43,14 @@ Namespace Autodesk.Revit.DB
             Doc.SetProp(what & "|" & Key, value)
         End Sub
 
-        ' The spec kept for the definition, else the one its parameters' storage implies (a number is a length).
+        ' The spec kept for the definition, else its family parameter's, else the one its parameters' storage implies
+        ' (a number is a length).
         Public Overrides Function GetDataType() As ForgeTypeId
             Dim spec = GetData(Of String)("spec", Nothing)
             If spec IsNot Nothing Then Return New ForgeTypeId(spec)
+            ' In a family document, the spec of the family parameter of that name.
+            Dim fp = If(Doc.IsFamily AndAlso BuiltInParameter = BuiltInParameter.INVALID, Doc.FamilyManager.Parameter(Name), Nothing)
+            If fp IsNot Nothing AndAlso TypeOf fp.Data("spec") Is String Then Return New ForgeTypeId(CStr(fp.Data("spec")))
             For Each e In Doc.Elements
                 Dim p = e.Params.FirstOrDefault(Function(x) x.Definition Is Me)
                 If p Is Nothing Then Continue For

@@ -1,0 +1,173 @@
+''' <summary>
+''' The commands of families, parameters, materials, walls and the architect's schedules, run as their ribbon buttons
+''' run them (group 4).
+''' </summary>
+Public Class FamiliesTests
+
+    ' ---- models ----
+
+    ' A model file line: its fields, tab-separated.
+    Private Shared Function ln(ParamArray fields As String()) As String
+        Return String.Join(vbTab, fields) & vbLf
+    End Function
+
+    ' The sample model with more document values (x.<key>:<t>=<value>) and more element lines.
+    Private Shared Function sample(docValues As String(), Optional lines As String = "") As String
+        Dim text = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FamiliesTests).Assembly.Location), "sample.model"))
+        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))) & lines
+    End Function
+
+    ' A family document's model with its view (active), more document values and element lines.
+    Private Shared Function family(title As String, docValues As String(), Optional lines As String = "") As String
+        Return ln({"Document", "title=" & title, "family=1", "activeview=1"}.Concat(docValues).ToArray()) &
+            ln("ViewPlan", "id=1", "name=Ref. Level", "cat=OST_Views", "x.viewtype:s=FloorPlan") & lines
+    End Function
+
+    Private Const guid1 = "1b2c3d4e-0000-4000-8000-000000000001"
+
+    ' A door family's parameters: Width (type, length) and Finish (instance, text); its types 0915 and 0810.
+    Private Shared ReadOnly doorTypes As String() = {"x.fp.ids:E=50 51", "x.fp.50.name:s=Width", "x.fp.50.storage:i=2",
+        "x.fp.50.spec:s=autodesk.spec.aec:length-2.0.0", "x.fp.50.inst:b=0", "x.fp.51.name:s=Finish", "x.fp.51.storage:i=3",
+        "x.fp.51.spec:s=autodesk.spec:spec.string-2.0.0", "x.fp.51.inst:b=1",
+        "x.ft.ids:E=60 61", "x.ft.60.name:s=0915", "x.ft.60.v50:d=3", "x.ft.61.name:s=0810", "x.ft.61.v50:d=2.5"}
+
+    ' A shared parameter file of the user's with one text parameter, attached as the user attaches it.
+    Private Shared Sub userSharedFile(doc As Document, name As String, parGuid As String)
+        Dim spf = Path.Combine(Path.GetTempPath(), "zentadex-shared-" & Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllText(spf, ln("*META", "VERSION", "MINVERSION") & ln("META", "2", "1") & ln("*GROUP", "ID", "NAME") & ln("GROUP", "1", "Finishes") &
+            ln("*PARAM", "GUID", "NAME", "DATATYPE", "DATACATEGORY", "GROUP", "VISIBLE", "DESCRIPTION", "USERMODIFIABLE") &
+            ln("PARAM", parGuid, name, "TEXT", "", "1", "1", "", "1"))
+        doc.Application.SharedParametersFilename = spf
+    End Sub
+
+    ' Notepad, as the user's machine has it: here a script on the PATH that notes the files it was given.
+    Private Shared ReadOnly notepadDir As String = Path.Combine(Path.GetTempPath(), "zentadex-notepad-" & Guid.NewGuid().ToString("N"))
+
+    Private Shared Function notepad() As String
+        Dim opened = Path.Combine(notepadDir, "opened.txt")
+        If Directory.Exists(notepadDir) Then Return opened
+        Directory.CreateDirectory(notepadDir)
+        File.WriteAllText(Path.Combine(notepadDir, "notepad"), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & opened & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(notepadDir, "notepad")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", notepadDir & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Return opened
+    End Function
+
+    ' ---- reading back ----
+
+    Private Shared Function boundNames(doc As Document) As List(Of String)
+        Dim names As New List(Of String)
+        Dim it = doc.ParameterBindings.ForwardIterator()
+        While it.MoveNext()
+            names.Add(it.Key.Name)
+        End While
+        Return names
+    End Function
+
+    Private Shared Function param(e As Element, name As String) As String
+        Dim p = e.LookupParameter(name)
+        Return If(p Is Nothing, Nothing, If(p.StorageType = StorageType.String, p.AsString(), p.AsValueString()))
+    End Function
+
+    ' ---- forms ----
+
+    ' A button pressed as a user clicks it (it takes the focus).
+    Private Shared Sub press(f As Form, button As String)
+        Dim b = PluginSession.Ctl(Of Button)(f, button)
+        f.ActiveControl = b
+        b.PerformClick()
+    End Sub
+
+    Private Shared Function rows(f As Form, Optional grid As String = "DataGridView") As List(Of String)
+        Return PluginSession.Ctl(Of DataGridView)(f, grid).Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))).ToList()
+    End Function
+
+    ' The next grid form (a log or a list): its rows are kept in the list given; the rows holding the text to pick
+    ' are selected; then its button is pressed.
+    Private Shared Function whenGrid(Optional pick As String = Nothing) As List(Of String)
+        Dim kept As New List(Of String)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       kept.AddRange(rows(f))
+                                                       Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+                                                       If pick IsNot Nothing Then grid.ClearSelection()
+                                                       For Each r As DataGridViewRow In grid.Rows
+                                                           If pick IsNot Nothing AndAlso rows(f)(r.Index).Contains(pick) Then r.Selected = True
+                                                       Next
+                                                       press(f, "cmdOK")
+                                                   End Sub)
+        Return kept
+    End Function
+
+    ' ---- parameters ----
+
+    <Fact>
+    Public Sub ParDeleterRemovesTheProjectParametersNamedZentaDex()
+        ' Revised_ZentaDex is a shared project parameter (as the plug-in makes its own), Fire Rating the user's.
+        Dim doc = PluginSession.Open(sample({"x.bind|:Revised_ZentaDex:s=instance", "x.bindcats|:Revised_ZentaDex:E=-2000160", "x.guid|:Revised_ZentaDex:s=" & guid1,
+                                            "x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160"},
+                                           ln("SharedParameterElement", "id=30", "name=Revised_ZentaDex", "x.guid:s=" & guid1)))
+        Dim log = whenGrid()
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.parDeleter"))
+        Assert.Equal({"Fire Rating"}, boundNames(doc))
+        Assert.Contains("Deleted ZentaDex parameter|Revised_ZentaDex", log)
+    End Sub
+
+    <Fact>
+    Public Sub KeyParamMapperCopiesEachElementsKeyValueIntoATextParameter()
+        Dim doc = PluginSession.Open(sample({}, ln("ViewSchedule", "id=31", "name=Room Styles", "cat=OST_Views", "x.viewtype:s=Schedule",
+                                                    "x.category:s=OST_Rooms", "x.keyschedule:b=1", "x.keyparameter:s=Room Style")).
+                                     Replace("p.ROOM_NAME@Name:s=Office", "p.ROOM_NAME@Name:s=Office" & vbTab & "p:Room Style:s=Open Plan"))
+        userSharedFile(doc, "Finish Code", guid1)
+        PluginSession.WhenShown("keyParamMapperForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "K_"
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbSuffix").Text = ""
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbRepFrm").Text = " "
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbRepTo").Text = "_"
+                                                         PluginSession.Ctl(Of DataGridView)(f, "dgView").Rows(0).Selected = True
+                                                         press(f, "cmdCreate")
+                                                     End Sub)
+        ' The new parameter goes into the user's shared parameter file, in the group the user picks.
+        whenGrid("Finishes")
+        Dim log = whenGrid()
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.keyParamMapper"))
+        Assert.Equal("Open Plan", param(doc.GetElement(New ElementId(14)), "K_Room_Style"))
+        Assert.Contains("Updated value for|Office|to: Open Plan", log)
+    End Sub
+
+    <Fact>
+    Public Sub ParametersMapperGivesTheFamilyTheNestedFamiliesSharedParametersAndLinksThem()
+        Dim doc = PluginSession.Open(family("Chair", {},
+            ln("Family", "id=2", "name=Leg", "x.familycategory:e=-2100022") & ln("FamilySymbol", "id=3", "name=Leg", "cat=OST_Furniture", "host=2") &
+            ln("FamilyInstance", "id=4", "name=Leg", "cat=OST_Furniture", "type=3", "loc=P 0 0 0 0", "p:Finish Code#" & guid1 & ":s=Oak", "p:Comments:s=none")))
+        userSharedFile(doc, "Finish Code", guid1)
+        Dim report As String = Nothing
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
+                                                   press(f, "cmdOK")
+                                               End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ParametersMapper"))
+        Dim fp = doc.FamilyManager.Parameter("Finish Code")
+        Assert.True(fp.IsInstance AndAlso fp.IsShared)
+        Assert.Equal(fp.Id, doc.FamilyManager.GetAssociatedFamilyParameter(doc.GetElement(New ElementId(4)).LookupParameter("Finish Code")).Id)
+        Assert.Null(doc.FamilyManager.Parameter("Comments"))
+        Assert.Contains("Associated Instance parameter ""Finish Code"" to family instance ""Leg:Leg""", report)
+    End Sub
+
+    ' ---- families ----
+
+    <Fact>
+    Public Sub CatalogFileWritesEachTypesChosenTypeParametersBesideTheFamilyAndOpensIt()
+        Dim opened = notepad()
+        Dim doc = PluginSession.Open(family("Door", doorTypes))
+        PluginSession.WhenShown("ParsSelectOrderForm", Sub(f)
+                                                          press(f, "cmdAddAll")
+                                                          press(f, "cmdOK")
+                                                      End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.catalogFile"))
+        ' Types by name; lengths in the document's units (millimetres); Finish is an instance parameter.
+        Dim catalog = Path.ChangeExtension(doc.PathName, ".txt")
+        Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
+        Assert.Contains(catalog, File.ReadAllText(opened))
+    End Sub
+End Class
