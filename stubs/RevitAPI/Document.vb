@@ -13,6 +13,8 @@ Namespace Autodesk.Revit.DB
         ' What the user has picked of the selection since a command began (or the selection was set): each selected
         ' element is picked once, then a pick is cancelled, as Esc does.
         Friend PickedIds As New HashSet(Of ElementId)
+        ' How many of the points the model file lists ("picks") have been clicked since a command began.
+        Friend PickedPoints As Integer
         Friend Bag As New Dictionary(Of String, Object)(StringComparer.Ordinal)
         Friend OpenTransactions As Integer
         Friend TitleValue As String = ""

@@ -140,7 +140,7 @@ Namespace Autodesk.Revit.UI.Selection
         End Class
 
         ' The selected (and preselected) elements that the filter allows and that have not been picked yet, as
-        ' references; only whole elements of this document can be picked.
+        ' references (with the point clicked on them); only whole elements of this document can be picked.
         Private Function Picks(objectType As UI.Selection.ObjectType, filter As ISelectionFilter, Optional preSelected As IList(Of DB.Reference) = Nothing, Optional onlyOne As Boolean = False) As List(Of DB.Reference)
             Dim found As New List(Of DB.Reference)
             If objectType = UI.Selection.ObjectType.Element Then
@@ -148,14 +148,43 @@ Namespace Autodesk.Revit.UI.Selection
                 If preSelected IsNot Nothing Then ids = ids.Concat(preSelected.Select(Function(r) r.ElementId))
                 For Each id In ids.Distinct().Where(Function(i) Not Doc.PickedIds.Contains(i))
                     Dim e = Doc.GetElement(id)
-                    If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e))
+                    If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e.Id, "", ClickedAt(e)))
                 Next
             End If
+            If objectType = UI.Selection.ObjectType.PointOnElement OrElse objectType = UI.Selection.ObjectType.Face Then found.AddRange(FacePicks(filter, onlyOne))
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
             If onlyOne Then found.RemoveRange(1, found.Count - 1)
             For Each r In found
                 Doc.PickedIds.Add(r.ElementId)
             Next
+            Return found
+        End Function
+
+        ' Where the user clicks a picked element: its location point, the start of its curve, or else the middle of its box.
+        Private Shared Function ClickedAt(e As DB.Element) As DB.XYZ
+            If TypeOf e.Location Is DB.LocationPoint Then Return DirectCast(e.Location, DB.LocationPoint).Point
+            If TypeOf e.Location Is DB.LocationCurve Then Return DirectCast(e.Location, DB.LocationCurve).Curve.GetEndPoint(0)
+            Dim bb = e.BoundingBox(Nothing)
+            Return If(bb Is Nothing, Nothing, (bb.Min + bb.Max) / 2)
+        End Function
+
+        ' Faces are clicked at the points that the model file lists for the user to click ("picks", as PickPoint hands
+        ' them out): each click is a reference to the face there of an element that the filter allows.
+        Private Function FacePicks(filter As ISelectionFilter, onlyOne As Boolean) As List(Of DB.Reference)
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            Dim found As New List(Of DB.Reference)
+            While Doc.PickedPoints < pts.Count AndAlso Not (onlyOne AndAlso found.Count = 1)
+                Dim p = pts(Doc.PickedPoints)
+                Doc.PickedPoints += 1
+                For Each e In Doc.Elements.Where(Function(x) filter Is Nothing OrElse filter.AllowElement(x))
+                    Dim f = e.FlatGeometry(True).OfType(Of DB.Solid)().SelectMany(Function(s) s.FaceList).FirstOrDefault(Function(x) x.Ref IsNot Nothing AndAlso x.Project(p) IsNot Nothing AndAlso x.Project(p).Distance < 0.001)
+                    Dim r = If(f Is Nothing, Nothing, New DB.Reference(e.Id, f.Ref.Geo, p))
+                    If r IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowReference(r, p)) Then
+                        found.Add(r)
+                        Exit For
+                    End If
+                Next
+            End While
             Return found
         End Function
 
@@ -179,8 +208,13 @@ Namespace Autodesk.Revit.UI.Selection
             Return Picks(objectType, selectionFilter, pPreSelected)
         End Function
 
+        ' The points that the model file lists for the user to click (the Document line's "picks": "x y z;x y z"), each
+        ' handed out once in turn since the command began; then a pick is cancelled, as Esc does.
         Public Function PickPoint(Optional statusPrompt As String = "") As DB.XYZ
-            Throw New Exceptions.OperationCanceledException("The point pick was cancelled.")
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            If Doc.PickedPoints >= pts.Count Then Throw New Exceptions.OperationCanceledException("The point pick was cancelled.")
+            Doc.PickedPoints += 1
+            Return pts(Doc.PickedPoints - 1)
         End Function
 
         Public Function PickPoint(snapSettings As ObjectSnapTypes, statusPrompt As String) As DB.XYZ

@@ -25,7 +25,10 @@ Namespace Autodesk.Revit.UI
 
         Public Sub New(application As UIApplication)
             Me.Application = application
-            If application.ActiveUIDocument IsNot Nothing Then application.ActiveUIDocument.Document.PickedIds.Clear()
+            If application.ActiveUIDocument IsNot Nothing Then
+                application.ActiveUIDocument.Document.PickedIds.Clear()
+                application.ActiveUIDocument.Document.PickedPoints = 0
+            End If
         End Sub
 
         Public ReadOnly Property View As DB.View

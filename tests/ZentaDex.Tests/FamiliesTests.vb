@@ -170,4 +170,37 @@ Public Class FamiliesTests
         Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
         Assert.Contains(catalog, File.ReadAllText(opened))
     End Sub
+
+    ' ---- materials ----
+
+    ' The sample model with two materials: Plaster on the walls' type, Brick on the east wall (6) itself.
+    Private Shared Function withMaterials(picks As String, Optional lines As String = "") As String
+        Return walls(sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1") &
+                                             ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2") & lines)).
+            Replace("WallType" & vbTab & "id=4" & vbTab, "WallType" & vbTab & "id=4" & vbTab & "x.material:e=40" & vbTab).
+            Replace("Wall" & vbTab & "id=6" & vbTab, "Wall" & vbTab & "id=6" & vbTab & "x.material:e=41" & vbTab)
+    End Function
+
+    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag).
+    Private Shared Function walls(model As String) As String
+        Return model.Replace("p:Unconnected Height:d=10", "p:Unconnected Height:d=10" & vbTab & "x.height:d=10")
+    End Function
+
+    <Fact>
+    Public Sub WallPaintIdentifyTellsTheMaterialOfEachPickedFace()
+        ' The south wall's inner face, then the east wall's outer face.
+        PluginSession.Open(withMaterials("10 0.328 5;40.328 10 5"))
+        Dim out = PluginSession.Run("ZentaDex.wallPaintIdentify")
+        Assert.Contains("[ZentaDex] Material is: " & vbTab & "Plaster,P1", out)
+        Assert.Contains("[ZentaDex] Material is: " & vbTab & "Brick,B2", out)
+    End Sub
+
+    <Fact>
+    Public Sub PickAndPaintPaintsEachTargetFaceWithTheSourceFacesMaterial()
+        ' The east wall's face (Brick), then the south wall's face.
+        Dim doc = PluginSession.Open(withMaterials("40.328 10 5;10 0.328 5"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.pickAndPaint"))
+        Dim south = doc.GetElement(New ElementId(5))
+        Assert.Equal(41, doc.GetPaintedMaterial(south.Id, Nothing).IntegerValue)
+    End Sub
 End Class
