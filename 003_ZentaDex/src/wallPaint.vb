@@ -416,7 +416,7 @@ getItems:
                 fam = getFamilybyName("GenCode")
             End If
 
-            Dim types As FamilySymbolSet = getFamilySymbolSet(fam)
+            Dim types As List(Of FamilySymbol) = getFamilySymbolSet(fam)
 
             dialog.comboType.Items.Clear()
             For Each typeSym As FamilySymbol In types

@@ -69,6 +69,13 @@ Public Class FamiliesTests
         Return If(p Is Nothing, Nothing, If(p.StorageType = StorageType.String, p.AsString(), p.AsValueString()))
     End Function
 
+    ' Runs the command as its button does; it must succeed (what it printed is shown when not).
+    Private Shared Function run(command As String) As String
+        Dim out = PluginSession.Run("ZentaDex." & command)
+        Assert.True(out.Contains("ZentaDex." & command & ": Succeeded"), out)
+        Return out
+    End Function
+
     ' ---- forms ----
 
     ' A button pressed as a user clicks it (it takes the focus).
@@ -108,7 +115,7 @@ Public Class FamiliesTests
                                             "x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160"},
                                            ln("SharedParameterElement", "id=30", "name=Revised_ZentaDex", "x.guid:s=" & guid1)))
         Dim log = whenGrid()
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.parDeleter"))
+        run("parDeleter")
         Assert.Equal({"Fire Rating"}, boundNames(doc))
         Assert.Contains("Deleted ZentaDex parameter|Revised_ZentaDex", log)
     End Sub
@@ -130,7 +137,7 @@ Public Class FamiliesTests
         ' The new parameter goes into the user's shared parameter file, in the group the user picks.
         whenGrid("Finishes")
         Dim log = whenGrid()
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.keyParamMapper"))
+        run("keyParamMapper")
         Assert.Equal("Open Plan", param(doc.GetElement(New ElementId(14)), "K_Room_Style"))
         Assert.Contains("Updated value for|Office|to: Open Plan", log)
     End Sub
@@ -146,7 +153,7 @@ Public Class FamiliesTests
                                                    report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
                                                    press(f, "cmdOK")
                                                End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ParametersMapper"))
+        run("ParametersMapper")
         Dim fp = doc.FamilyManager.Parameter("Finish Code")
         Assert.True(fp.IsInstance AndAlso fp.IsShared)
         Assert.Equal(fp.Id, doc.FamilyManager.GetAssociatedFamilyParameter(doc.GetElement(New ElementId(4)).LookupParameter("Finish Code")).Id)
@@ -164,7 +171,7 @@ Public Class FamiliesTests
                                                           press(f, "cmdAddAll")
                                                           press(f, "cmdOK")
                                                       End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.catalogFile"))
+        run("catalogFile")
         ' Types by name; lengths in the document's units (millimetres); Finish is an instance parameter.
         Dim catalog = Path.ChangeExtension(doc.PathName, ".txt")
         Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
@@ -190,7 +197,7 @@ Public Class FamiliesTests
     Public Sub WallPaintIdentifyTellsTheMaterialOfEachPickedFace()
         ' The south wall's inner face, then the east wall's outer face.
         PluginSession.Open(withMaterials("10 0.328 5;40.328 10 5"))
-        Dim out = PluginSession.Run("ZentaDex.wallPaintIdentify")
+        Dim out = run("wallPaintIdentify")
         Assert.Contains("[ZentaDex] Material is: " & vbTab & "Plaster,P1", out)
         Assert.Contains("[ZentaDex] Material is: " & vbTab & "Brick,B2", out)
     End Sub
@@ -199,8 +206,75 @@ Public Class FamiliesTests
     Public Sub PickAndPaintPaintsEachTargetFaceWithTheSourceFacesMaterial()
         ' The east wall's face (Brick), then the south wall's face.
         Dim doc = PluginSession.Open(withMaterials("40.328 10 5;10 0.328 5"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.pickAndPaint"))
+        run("pickAndPaint")
         Dim south = doc.GetElement(New ElementId(5))
         Assert.Equal(41, doc.GetPaintedMaterial(south.Id, Nothing).IntegerValue)
+    End Sub
+
+    <Fact>
+    Public Sub WallPaintTagsThePickedFaceWithItsMaterialsCodeWhereTheUserClicks()
+        ' A generic annotation family Gencode with the instance parameters Code and EleId; the south wall's face, then
+        ' the tag's point.
+        Dim doc = PluginSession.Open(withMaterials("10 0.328 5;12 3 0",
+            ln("Family", "id=50", "name=Gencode", "x.familycategory:e=-2100024", "x.instparams:s=Code\t3\t-\t\nEleId\t3\t-\t") &
+            ln("AnnotationSymbolType", "id=51", "name=Gencode", "cat=OST_GenericAnnotation", "host=50")))
+        PluginSession.WhenShown("wallPaintForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboMatPar").Text = "Mark"
+                                                    PluginSession.Ctl(Of ComboBox)(f, "ComboFamPar").Text = "Code"
+                                                    press(f, "cmdTag")
+                                                End Sub)
+        PluginSession.WhenShown("wallPaintForm", Sub(f) press(f, "cmdCancel"))
+        run("wallPaint")
+        Dim tag = New FilteredElementCollector(doc).OfClass(GetType(AnnotationSymbol)).Single()
+        Assert.Equal("P1", param(tag, "Code"))
+        Assert.Equal(20, tag.OwnerViewId.IntegerValue)
+        Assert.True(DirectCast(tag.Location, LocationPoint).Point.IsAlmostEqualTo(New XYZ(12, 3, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub MatLegendWritesANoteListingTheCodedMaterialsByName()
+        Dim doc = PluginSession.Open(withMaterials("30 5 0", ln("TextNoteType", "id=45", "name=2.5mm Arial", "cat=OST_TextNotes") &
+                                                             ln("Material", "id=42", "name=Glass", "cat=OST_Materials")))
+        PluginSession.WhenShown("MaterialsForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "lbTextNotes").Text = "2.5mm Arial"
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbCodesOnly").Checked = True
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
+                                                    press(f, "OK")
+                                                End Sub)
+        Dim report As String = Nothing
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
+                                                   press(f, "cmdOK")
+                                               End Sub)
+        run("MatLegend")
+        Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
+        Assert.Equal({"Mark:B2, Description:", "Mark:P1, Description:"}, note.Text.Replace(vbCr, "").Split(ControlChars.Lf))
+        Assert.Equal("Glass has no code. Ignored.", report.Trim())
+        Assert.True(note.Coord.IsAlmostEqualTo(New XYZ(30, 5, 0)))
+    End Sub
+
+    ' ---- walls ----
+
+    <Fact>
+    Public Sub WallLegendWritesANoteListingTheMarkedWallTypes()
+        Dim doc = PluginSession.Open(withMaterials("30 5 0", ln("TextNoteType", "id=45", "name=2.5mm Arial", "cat=OST_TextNotes") &
+            ln("WallType", "id=46", "name=Exterior - Brick", "cat=OST_Walls", "p:Type Mark:s=W2", "p:Description:s=Brick cavity wall") &
+            ln("WallType", "id=47", "name=Partition", "cat=OST_Walls")).Replace("WallType" & vbTab & "id=4" & vbTab, ln("WallType", "id=4", "p:Type Mark:s=W1", "p:Description:s=Plastered block", "").TrimEnd(ControlChars.Lf)))
+        PluginSession.WhenShown("Wallsform", Sub(f)
+                                                PluginSession.Ctl(Of ComboBox)(f, "lbTextNotes").Text = "2.5mm Arial"
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbCodesOnly").Checked = True
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
+                                                press(f, "OK")
+                                            End Sub)
+        Dim report As String = Nothing
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
+                                                   press(f, "cmdOK")
+                                               End Sub)
+        run("WallLegend")
+        Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
+        ' The default parameter set shows Mark (which types lack) and Description; lines in text order.
+        Assert.Equal({"Mark:, Description:Brick cavity wall", "Mark:, Description:Plastered block"}, note.Text.Replace(vbCr, "").Trim().Split(ControlChars.Lf))
+        Assert.Equal("Partition has no code. Ignored.", report.Trim())
     End Sub
 End Class
