@@ -289,7 +289,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
                 Else
                     logstring = "Nothing to do"
                 End If
-                advancedErrorlogbox(logstring, "Fill Pattern Log", "OK",,,, False, "IMPORT EXPORT FILL PATTERNS")
+                advancedErrorlogbox(logstring, "Fill Pattern Log", "OK", "{", "}",, False, "IMPORT EXPORT FILL PATTERNS")
                 ' Only updated patterns are counted in the return value. Added and deleted ones
                 ' are not.
                 Return updgroupcount

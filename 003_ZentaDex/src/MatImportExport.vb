@@ -71,7 +71,7 @@ Public Class MatImportExport
                 ' Row 0 of vals is the header, so UBound gives the number of material rows. For
                 ' example, a header plus 10 rows gives 10.
                 advancedErrorlogbox("Processed " & UBound(vals, 1).ToString & " Materials, and a total of " & localcnt.ToString &
-                                    " parameters}" & Str, "Material Import Log")
+                                    " parameters}" & Str, "Material Import Log", fieldSplitChar:="{", rowSplitChar:="}")
             End If
         End While
     End Sub

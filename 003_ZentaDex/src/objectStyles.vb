@@ -147,6 +147,7 @@ Public Class objectStyles
                                 cat.Material = getsetMat(d(r, 7), localDoc)
 
                             End If
+                            log &= rer
                         End If
                     End If
                 End If

@@ -11,7 +11,15 @@ Namespace Autodesk.Revit.DB
     Partial Public Class Material
         Public Shared Function Create(document As Document, name As String) As ElementId
             If document.Elements.OfType(Of Material)().Any(Function(m) m.Name = name) Then Throw New ArgumentException("A material of this name exists: " & name)
-            Return document.AddElement(New Material() With {.ElementName = name, .CategoryId = New ElementId(BuiltInCategory.OST_Materials)}).Id
+            Dim mat = document.AddElement(New Material() With {.ElementName = name, .CategoryId = New ElementId(BuiltInCategory.OST_Materials)})
+            ' With the identity parameters (text) that the plug-in reads and writes by name, empty.
+            For Each bip In {BuiltInParameter.ALL_MODEL_MARK, BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS}
+                mat.PutParameter(document.GetDefinition(bip), StorageType.String, "", False)
+            Next
+            For Each n In {"Description", "Model", "Manufacturer", "Keynote", "URL"}
+                mat.PutParameter(document.GetDefinition(n), StorageType.String, "", False)
+            Next
+            Return mat.Id
         End Function
 
         Private Function IdProp(key As String) As ElementId

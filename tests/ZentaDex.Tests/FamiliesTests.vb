@@ -40,17 +40,20 @@ Public Class FamiliesTests
         doc.Application.SharedParametersFilename = spf
     End Sub
 
-    ' Notepad, as the user's machine has it: here a script on the PATH that notes the files it was given.
-    Private Shared ReadOnly notepadDir As String = Path.Combine(Path.GetTempPath(), "zentadex-notepad-" & Guid.NewGuid().ToString("N"))
+    ' Notepad and the desktop's opener of files (Excel for a workbook), as the user's machine has them: here scripts on
+    ' the PATH that note the files they were given, in the file answered.
+    Private Shared ReadOnly programs As String = Path.Combine(Path.GetTempPath(), "zentadex-programs-" & Guid.NewGuid().ToString("N"))
 
-    Private Shared Function notepad() As String
-        Dim opened = Path.Combine(notepadDir, "opened.txt")
-        If Directory.Exists(notepadDir) Then Return opened
-        Directory.CreateDirectory(notepadDir)
-        File.WriteAllText(Path.Combine(notepadDir, "notepad"), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & opened & vbLf)
-        Process.Start("chmod", "+x " & Path.Combine(notepadDir, "notepad")).WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", notepadDir & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-        Return opened
+    Private Shared Function opened() As String
+        Dim log = Path.Combine(programs, "opened.txt")
+        If Directory.Exists(programs) Then Return log
+        Directory.CreateDirectory(programs)
+        For Each prog In {"notepad", "xdg-open"}
+            File.WriteAllText(Path.Combine(programs, prog), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & log & vbLf)
+            Process.Start("chmod", "+x " & Path.Combine(programs, prog)).WaitForExit()
+        Next
+        Environment.SetEnvironmentVariable("PATH", programs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Return log
     End Function
 
     ' ---- reading back ----
@@ -75,6 +78,13 @@ Public Class FamiliesTests
         Assert.True(out.Contains("ZentaDex." & command & ": Succeeded"), out)
         Return out
     End Function
+
+    ' Runs the command as its button does, which stops where something of the desktop is called (a file opened in its
+    ' program, which this machine lacks).
+    Private Shared Sub runStopsAt(command As String, where As String)
+        Dim out = PluginSession.Run("ZentaDex." & command)
+        Assert.True(out.Contains("ZentaDex." & command & " stopped") AndAlso out.Contains(where), out)
+    End Sub
 
     ' ---- forms ----
 
@@ -165,7 +175,7 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub CatalogFileWritesEachTypesChosenTypeParametersBesideTheFamilyAndOpensIt()
-        Dim opened = notepad()
+        Dim openedLog = opened()
         Dim doc = PluginSession.Open(family("Door", doorTypes))
         PluginSession.WhenShown("ParsSelectOrderForm", Sub(f)
                                                           press(f, "cmdAddAll")
@@ -175,7 +185,7 @@ Public Class FamiliesTests
         ' Types by name; lengths in the document's units (millimetres); Finish is an instance parameter.
         Dim catalog = Path.ChangeExtension(doc.PathName, ".txt")
         Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
-        Assert.Contains(catalog, File.ReadAllText(opened))
+        Assert.Contains(catalog, File.ReadAllText(openedLog))
     End Sub
 
     ' ---- materials ----
@@ -276,5 +286,105 @@ Public Class FamiliesTests
         ' The default parameter set shows Mark (which types lack) and Description; lines in text order.
         Assert.Equal({"Mark:, Description:Brick cavity wall", "Mark:, Description:Plastered block"}, note.Text.Replace(vbCr, "").Trim().Split(ControlChars.Lf))
         Assert.Equal("Partition has no code. Ignored.", report.Trim())
+    End Sub
+
+    ' ---- import and export of materials, wall types, fill patterns and object styles ----
+
+    Private Shared Function tempFile(ext As String) As String
+        Return Path.Combine(Path.GetTempPath(), "zentadex-" & Guid.NewGuid().ToString("N") & ext)
+    End Function
+
+    ' The import/export dialog: the file is named, then the button pressed; the next showing is closed.
+    Private Shared Sub whenImpExp(file As String, button As String, Optional fill As Action(Of Form) = Nothing)
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = file
+                                                            If fill IsNot Nothing Then fill(f)
+                                                            press(f, button)
+                                                        End Sub)
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f) press(f, "cmdCancel"))
+    End Sub
+
+    <Fact>
+    Public Sub ObjectStylesExportsTheCategoriesAndAddsTheMissingOnesToAnotherModel()
+        ' Exported from a model with a subcategory of walls (red, weight 3) ...
+        PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls", "x.color:c=255 0 0", "x.weight.Projection:i=3")))
+        Dim xlsx = tempFile(".xlsx")
+        whenImpExp(xlsx, "cmdExport")
+        runStopsAt("objectStyles", "openFileInDefApp")
+        ' ... and imported into one without it, adding what is missing.
+        Dim doc = PluginSession.Open()
+        whenImpExp(xlsx, "cmdAddUpd", Sub(f)
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
+                                      End Sub)
+        Dim log = whenGrid()
+        run("objectStyles")
+        Assert.Equal({"Created|Walls|Hatch|"}, log)
+        Dim hatch = doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Item("Hatch")
+        Assert.Equal(255, hatch.LineColor.Red)
+        Assert.Equal(3, hatch.GetLineWeight(GraphicsStyleType.Projection))
+    End Sub
+
+    <Fact>
+    Public Sub MatImportExportAddsUpdatesAndDeletesTheMaterialsOfASheet()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        ' Oak is new, Plaster takes a new mark and colour, Brick is deleted.
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Mark,Delete (1 for delete),ColorRed,ColorGreen,ColorBlue", "Oak,T1,0,150,100,50", "Plaster,P9,0,250,250,240", "Brick,B2,1,0,0,0"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("MatImportExport")
+        Assert.Equal({"-- Added|Oak", "-- Deleted|Brick"}, log.Where(Function(l) l.Contains("Added") OrElse l.Contains("Deleted")))
+        Dim mats = New FilteredElementCollector(doc).OfClass(GetType(Material)).Cast(Of Material)().ToDictionary(Function(m) m.Name)
+        Assert.Equal({"Oak", "Plaster"}, mats.Keys.OrderBy(Function(n) n))
+        Assert.Equal("T1", param(mats("Oak"), "Mark"))
+        Assert.Equal(150, mats("Oak").Color.Red)
+        Assert.Equal("P9", param(mats("Plaster"), "Mark"))
+        Assert.Equal(240, mats("Plaster").Color.Blue)
+    End Sub
+
+    <Fact>
+    Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
+        ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
+        Dim doc = PluginSession.Open(withMaterials("").Replace("WallType" & vbTab & "id=4" & vbTab,
+            ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "p:Structural Material:e=41", "").TrimEnd(ControlChars.Lf)))
+        Dim csv = tempFile(".csv")
+        Dim layer = Function(n As Integer) String.Join(",", {"Material Name", "Function", "Thickness", "Material Code(RO)", "IsCore", "Wraps"}.Select(Function(h) "Layer" & n & h))
+        File.WriteAllLines(csv, {"Name,Delete," & layer(1) & "," & layer(2), "Generic - 200mm,0,Brick,Finish1,20,,False,True,Brick,Structure,200,,True,True"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = False
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
+                                     End Sub)
+        Dim log = whenGrid()
+        run("WallImport")
+        Assert.Contains("-- Layer 1 Material updated|Brick|", log)
+        Dim layers = DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetLayers()
+        Assert.Equal({41, 41}, layers.Select(Function(l) l.MaterialId.IntegerValue))
+        Assert.Equal({20.0, 200.0}, layers.Select(Function(l) Math.Round(UnitUtils.ConvertFromInternalUnits(l.Width, UnitTypeId.Millimeters), 6)))
+    End Sub
+
+    <Fact>
+    Public Sub FillPatternsImportAddsAndDeletesTheFillPatternsOfASheet()
+        Dim doc = PluginSession.Open(sample({}, ln("FillPatternElement", "id=50", "name=Old Hatch", "x.target:i=0", "x.grids:s=0 0.01")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Delete,Rename,Target,,,HostOrientation,Angle1,Spacing1,Angle2,Spacing2",
+                                 "Diagonal 3mm,0,,Drafting,,,ToView,45,3,,", "Old Hatch,1,,Drafting,,,ToView,0,3,,"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("FillPatternsImport")
+        Assert.Equal({"-- Added|Diagonal 3mm", "-- Deleted|Old Hatch"}, log.Where(Function(l) l.StartsWith("--")))
+        Dim fill = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(FillPatternElement)).Single(), FillPatternElement)
+        Assert.Equal("Diagonal 3mm", fill.Name)
+        Dim grid = fill.GetFillPattern().GetFillGrids().Single()
+        Assert.Equal(Math.PI / 4, grid.Angle, 6)
+        Assert.Equal(3 / 304.8, grid.Offset, 6)
     End Sub
 End Class
