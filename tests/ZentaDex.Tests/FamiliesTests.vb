@@ -23,6 +23,9 @@ Public Class FamiliesTests
             ln("ViewPlan", "id=1", "name=Ref. Level", "cat=OST_Views", "x.viewtype:s=FloorPlan") & lines
     End Function
 
+    ' The temporary folder as a path of this machine (the tests' TMPDIR ends in "\" for the plug-in's Windows paths).
+    Private Shared ReadOnly tmp As String = Path.GetFullPath(Path.GetTempPath())
+
     Private Const guid1 = "1b2c3d4e-0000-4000-8000-000000000001"
 
     ' A door family's parameters: Width (type, length) and Finish (instance, text); its types 0915 and 0810.
@@ -33,7 +36,7 @@ Public Class FamiliesTests
 
     ' A shared parameter file of the user's with one text parameter, attached as the user attaches it.
     Private Shared Sub userSharedFile(doc As Document, name As String, parGuid As String)
-        Dim spf = Path.Combine(Path.GetTempPath(), "zentadex-shared-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim spf = Path.Combine(tmp, "zentadex-shared-" & Guid.NewGuid().ToString("N") & ".txt")
         File.WriteAllText(spf, ln("*META", "VERSION", "MINVERSION") & ln("META", "2", "1") & ln("*GROUP", "ID", "NAME") & ln("GROUP", "1", "Finishes") &
             ln("*PARAM", "GUID", "NAME", "DATATYPE", "DATACATEGORY", "GROUP", "VISIBLE", "DESCRIPTION", "USERMODIFIABLE") &
             ln("PARAM", parGuid, name, "TEXT", "", "1", "1", "", "1"))
@@ -42,7 +45,7 @@ Public Class FamiliesTests
 
     ' Notepad and the desktop's opener of files (Excel for a workbook), as the user's machine has them: here scripts on
     ' the PATH that note the files they were given, in the file answered.
-    Private Shared ReadOnly programs As String = Path.Combine(Path.GetTempPath(), "zentadex-programs-" & Guid.NewGuid().ToString("N"))
+    Private Shared ReadOnly programs As String = Path.Combine(tmp, "zentadex-programs-" & Guid.NewGuid().ToString("N"))
 
     Private Shared Function opened() As String
         Dim log = Path.Combine(programs, "opened.txt")
@@ -291,7 +294,7 @@ Public Class FamiliesTests
     ' ---- import and export of materials, wall types, fill patterns and object styles ----
 
     Private Shared Function tempFile(ext As String) As String
-        Return Path.Combine(Path.GetTempPath(), "zentadex-" & Guid.NewGuid().ToString("N") & ext)
+        Return Path.Combine(tmp, "zentadex-" & Guid.NewGuid().ToString("N") & ext)
     End Function
 
     ' The import/export dialog: the file is named, then the button pressed; the next showing is closed.
@@ -387,4 +390,5 @@ Public Class FamiliesTests
         Assert.Equal(Math.PI / 4, grid.Angle, 6)
         Assert.Equal(3 / 304.8, grid.Offset, 6)
     End Sub
+
 End Class
