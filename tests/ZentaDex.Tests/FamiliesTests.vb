@@ -14,7 +14,8 @@ Public Class FamiliesTests
     ' The sample model with more document values (x.<key>:<t>=<value>) and more element lines.
     Private Shared Function sample(docValues As String(), Optional lines As String = "") As String
         Dim text = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FamiliesTests).Assembly.Location), "sample.model"))
-        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))) & lines
+        ' (The sample's door family names a category the stand-in does not have, -2100014; its family is of doors.)
+        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))).Replace("e=-2100014", "e=-2000023") & lines
     End Function
 
     ' A family document's model with its view (active), more document values and element lines.
@@ -391,4 +392,19 @@ Public Class FamiliesTests
         Assert.Equal(3 / 304.8, grid.Offset, 6)
     End Sub
 
+
+    <Fact>
+    Public Sub RenameSharedParSyncsAProjectParameterToItsNameInTheSharedParameterFile()
+        ' The project knows the shared parameter guid1 as "Fin Code"; the user's file names it "Finish Code".
+        Dim doc = PluginSession.Open(sample({"x.bind|:Fin Code:s=instance", "x.bindcats|:Fin Code:E=-2000160", "x.guid|:Fin Code:s=" & guid1},
+                                           ln("SharedParameterElement", "id=30", "name=Fin Code", "x.guid:s=" & guid1)).
+                                     Replace("p.ROOM_NAME@Name:s=Office", "p.ROOM_NAME@Name:s=Office" & vbTab & "p:Fin Code#" & guid1 & ":s=F2"))
+        userSharedFile(doc, "Finish Code", guid1)
+        Dim log = whenGrid()
+        run("renameSharedPar")
+        ' Unlicensed, the trial's mark is added to the new name; the value stays with the room.
+        Assert.Contains("Old Name:Fin Code|Resolved To:Finish Code", log)
+        Assert.Equal({"Finish Code-ZentaDex"}, boundNames(doc).Where(Function(n) n.Contains("Fin")))
+        Assert.Equal("F2", param(doc.GetElement(New ElementId(14)), "Finish Code-ZentaDex"))
+    End Sub
 End Class
