@@ -85,8 +85,9 @@ Namespace Autodesk.Revit.ApplicationServices
             End Get
         End Property
 
+        ' The host's content library has no place here: its library, by the name the plug-in looks for, points nowhere.
         Public Function GetLibraryPaths() As IDictionary(Of String, String)
-            Return New Dictionary(Of String, String)
+            Return New Dictionary(Of String, String) From {{"Metric Library", ""}}
         End Function
     End Class
 

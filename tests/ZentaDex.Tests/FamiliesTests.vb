@@ -3,6 +3,9 @@
 ''' run them (group 4).
 ''' </summary>
 Public Class FamiliesTests
+    Shared Sub New()
+        DebugForms.Watch()
+    End Sub
 
     ' ---- models ----
 
@@ -406,5 +409,60 @@ Public Class FamiliesTests
         Assert.Contains("Old Name:Fin Code|Resolved To:Finish Code", log)
         Assert.Equal({"Finish Code-ZentaDex"}, boundNames(doc).Where(Function(n) n.Contains("Fin")))
         Assert.Equal("F2", param(doc.GetElement(New ElementId(14)), "Finish Code-ZentaDex"))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterRenamerListsTheProjectParametersAndDeletesTheOneChosen()
+        Dim doc = PluginSession.Open(sample({"x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160", "x.bind|:Finish Floor:s=instance", "x.bindcats|:Finish Floor:E=-2000160"}))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("paramManagerForm", Sub(f)
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbProjPar").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbFamPar").Checked = False
+                                                       press(f, "cmdFind")
+                                                   End Sub)
+        PluginSession.WhenShown("paramManagerForm", Sub(f)
+                                                       listed.AddRange(rows(f, "dgview"))
+                                                       Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgview")
+                                                       grid.ClearSelection()
+                                                       grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = "Fire Rating").Selected = True
+                                                       press(f, "cmdDelete")
+                                                   End Sub)
+        Dim log = whenGrid()
+        PluginSession.WhenShown("paramManagerForm", Sub(f) press(f, "cmdClose"))
+        run("parameterRenamer")
+        Assert.Contains("Project|Fire Rating|Not Shared|False|True|True|Text|False||Rooms||||||", listed)
+        Assert.Contains("Parameter deleted|Fire Rating|", log)
+        Assert.Equal({"Finish Floor"}, boundNames(doc).Where(Function(n) Not n.EndsWith("ZentaDex")))
+    End Sub
+
+    ' A library folder holding a door family file Single-Flush.rfa (as the sample's door family, with one more type).
+    Private Shared Function doorLibrary() As String
+        Dim library = Path.Combine(tmp, "zentadex-lib-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(library, "Doors"))
+        File.WriteAllText(Path.Combine(library, "Doors", "Single-Flush.rfa"), family("Single-Flush", {"x.fp.ids:E=50", "x.fp.50.name:s=Width", "x.fp.50.storage:i=2",
+            "x.fp.50.spec:s=autodesk.spec.aec:length-2.0.0", "x.fp.50.inst:b=0", "x.ft.ids:E=60 61", "x.ft.60.name:s=0915 x 2134mm", "x.ft.60.v50:d=3",
+            "x.ft.61.name:s=0813 x 2134mm", "x.ft.61.v50:d=2.667"}, ln("Family", "id=2", "name=Single-Flush", "x.ownerfamily:b=1", "x.familycategory:e=-2000023")))
+        Return library
+    End Function
+
+    <Fact>
+    Public Sub ReloadFamiliesReloadsTheProjectsFamiliesFromTheLibrary()
+        Dim library = doorLibrary()
+        Dim doc = PluginSession.Open(sample({}))
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = library
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbOverwrite").Checked = True
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbExistingOnly").Checked = True
+                                                         press(f, "cmdReloadLib")
+                                                     End Sub)
+        Dim log = whenGrid()
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f) press(f, "cmdCancel"))
+        run("reloadFamiliesClass")
+        ' (The plug-in tells file and family names apart at "\", so on this machine's paths it reports a swap.)
+        Assert.Equal("Single-Flush|" & Path.Combine(library, "Doors", "Single-Flush.rfa") & "|Swapped", log.Single())
+        Dim types = New FilteredElementCollector(doc).OfClass(GetType(FamilySymbol)).Cast(Of FamilySymbol)().Where(Function(t) t.Family.Name = "Single-Flush")
+        Assert.Equal({"0813 x 2134mm", "0915 x 2134mm"}, types.Select(Function(t) t.Name).OrderBy(Function(n) n))
+        Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
+        Assert.Equal("Single-Flush:0915 x 2134mm", door.Symbol.Family.Name & ":" & door.Symbol.Name)
     End Sub
 End Class
