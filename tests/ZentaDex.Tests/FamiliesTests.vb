@@ -465,4 +465,27 @@ Public Class FamiliesTests
         Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
         Assert.Equal("Single-Flush:0915 x 2134mm", door.Symbol.Family.Name & ":" & door.Symbol.Name)
     End Sub
+
+    <Fact>
+    Public Sub FamilyReloaderSavesTheChosenFamiliesToAFolder()
+        Dim doc = PluginSession.Open(sample({}))
+        Dim folder = Path.Combine(tmp, "zentadex-save-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        PluginSession.WhenShown("FamilyReloaderForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirSave").Text = folder
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbCatFolders").Checked = True
+                                                         press(f, "cmdSave")
+                                                     End Sub)
+        Dim choice = whenGrid("Single-Flush")
+        Dim log = whenGrid()
+        PluginSession.WhenShown("FamilyReloaderForm", Sub(f) press(f, "cmdCancel"))
+        run("FamilyReloader")
+        Assert.Equal({"10|Single-Flush|Doors"}, choice)
+        ' In a folder of its category, as a family file with its type.
+        Dim saved = Path.Combine(folder, "Doors", "Single-Flush.rfa")
+        Assert.Equal("Saved|" & folder & "\Doors\Single-Flush.rfa|FileDoesNotExist", log.Single())
+        Dim text = File.ReadAllText(saved)
+        Assert.Contains("family=1", text)
+        Assert.Contains("0915 x 2134mm", text)
+    End Sub
 End Class
