@@ -1160,7 +1160,7 @@ nextRoom: Next
         If i = 3 Then ss = "WallFinish_South_ZentaDex"
         If i = 4 Then ss = "WallFinish_West_ZentaDex"
         ParameterChkAddSharedParamToFileForge(ss, "ZentaDex", False, True)
-        ParameterAssociateToCategories(ParameterGetSharedDefinition(ss), cats)
+        ParameterAssociateToCategories(ParameterGetSharedDefinition(ss), cats, True)
         finalMsg &= vbTab & ss & "}"
       Next
     End If
@@ -1168,13 +1168,13 @@ nextRoom: Next
     For i = 1 To 10
       param = "WallFinish" & i.ToString & "_ZentaDex"
       ParameterChkAddSharedParamToFileForge(param, "ZentaDex", False, True)
-      ParameterAssociateToCategories(ParameterGetSharedDefinition(param), cats)
+      ParameterAssociateToCategories(ParameterGetSharedDefinition(param), cats, True)
       finalMsg &= vbTab & param & "}"
     Next
     Dim final2 As String = "DisableFinishUpdate_ZentaDex"
     ' The disable flag is a text parameter, and the automatic run compares it to "1".
     ParameterChkAddSharedParamToFileForge(final2, "ZentaDex", False, True, SpecTypeId.String.Text)
-    ParameterAssociateToCategories(ParameterGetSharedDefinition(final2), cats)
+    ParameterAssociateToCategories(ParameterGetSharedDefinition(final2), cats, True)
     finalMsg &= vbTab & final2 & "}"
     setSharedParameterFileToZentaDex(True, False)
     finalMsg = finalMsg.Replace("}", vbCrLf)

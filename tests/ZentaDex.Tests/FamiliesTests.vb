@@ -123,6 +123,16 @@ Public Class FamiliesTests
         Return kept
     End Function
 
+    ' The next message log (ErrorLogForm): its text is kept in the list given, then OK is pressed.
+    Private Shared Function whenLog() As List(Of String)
+        Dim kept As New List(Of String)
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                   kept.Add(PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text)
+                                                   press(f, "cmdOK")
+                                               End Sub)
+        Return kept
+    End Function
+
     ' ---- parameters ----
 
     <Fact>
@@ -165,17 +175,13 @@ Public Class FamiliesTests
             ln("Family", "id=2", "name=Leg", "x.familycategory:e=-2100022") & ln("FamilySymbol", "id=3", "name=Leg", "cat=OST_Furniture", "host=2") &
             ln("FamilyInstance", "id=4", "name=Leg", "cat=OST_Furniture", "type=3", "loc=P 0 0 0 0", "p:Finish Code#" & guid1 & ":s=Oak", "p:Comments:s=none")))
         userSharedFile(doc, "Finish Code", guid1)
-        Dim report As String = Nothing
-        PluginSession.WhenShown("ErrorLogForm", Sub(f)
-                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
-                                                   press(f, "cmdOK")
-                                               End Sub)
+        Dim report = whenLog()
         run("ParametersMapper")
         Dim fp = doc.FamilyManager.Parameter("Finish Code")
         Assert.True(fp.IsInstance AndAlso fp.IsShared)
         Assert.Equal(fp.Id, doc.FamilyManager.GetAssociatedFamilyParameter(doc.GetElement(New ElementId(4)).LookupParameter("Finish Code")).Id)
         Assert.Null(doc.FamilyManager.Parameter("Comments"))
-        Assert.Contains("Associated Instance parameter ""Finish Code"" to family instance ""Leg:Leg""", report)
+        Assert.Contains("Associated Instance parameter ""Finish Code"" to family instance ""Leg:Leg""", report.Single())
     End Sub
 
     ' ---- families ----
@@ -199,14 +205,19 @@ Public Class FamiliesTests
 
     ' The sample model with two materials: Plaster on the walls' type, Brick on the east wall (6) itself.
     Private Shared Function withMaterials(picks As String, Optional lines As String = "") As String
-        Return walls(sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1") &
-                                             ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2") & lines)).
+        Return walls(sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1", "p:Description:s=Gypsum plaster") &
+                                             ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2", "p:Description:s=Face brick") & lines)).
             Replace("WallType" & vbTab & "id=4" & vbTab, "WallType" & vbTab & "id=4" & vbTab & "x.material:e=40" & vbTab).
             Replace("Wall" & vbTab & "id=6" & vbTab, "Wall" & vbTab & "id=6" & vbTab & "x.material:e=41" & vbTab)
     End Function
 
-    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag).
+    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag)
+    ' (and have their lengths, which the stand-in keeps as stored parameters).
     Private Shared Function walls(model As String) As String
+        For Each w In {"5" & vbTab & "name=Generic - 200mm|40", "6" & vbTab & "name=Generic - 200mm|20", "7" & vbTab & "name=Generic - 200mm|40", "8" & vbTab & "name=Generic - 200mm|20", "9" & vbTab & "name=Generic - 200mm|20"}
+            Dim parts = w.Split("|"c)
+            model = model.Replace("Wall" & vbTab & "id=" & parts(0), "Wall" & vbTab & "id=" & parts(0) & vbTab & "p:Length:d=" & parts(1))
+        Next
         Return model.Replace("p:Unconnected Height:d=10", "p:Unconnected Height:d=10" & vbTab & "x.height:d=10")
     End Function
 
@@ -258,15 +269,11 @@ Public Class FamiliesTests
                                                     PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
                                                     press(f, "OK")
                                                 End Sub)
-        Dim report As String = Nothing
-        PluginSession.WhenShown("ErrorLogForm", Sub(f)
-                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
-                                                   press(f, "cmdOK")
-                                               End Sub)
+        Dim report = whenLog()
         run("MatLegend")
         Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
-        Assert.Equal({"Mark:B2, Description:", "Mark:P1, Description:"}, note.Text.Replace(vbCr, "").Split(ControlChars.Lf))
-        Assert.Equal("Glass has no code. Ignored.", report.Trim())
+        Assert.Equal({"Mark:B2, Description:Face brick", "Mark:P1, Description:Gypsum plaster"}, note.Text.Replace(vbCr, "").Split(ControlChars.Lf))
+        Assert.Equal("Glass has no code. Ignored.", report.Single().Trim())
         Assert.True(note.Coord.IsAlmostEqualTo(New XYZ(30, 5, 0)))
     End Sub
 
@@ -283,16 +290,12 @@ Public Class FamiliesTests
                                                 PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
                                                 press(f, "OK")
                                             End Sub)
-        Dim report As String = Nothing
-        PluginSession.WhenShown("ErrorLogForm", Sub(f)
-                                                   report = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
-                                                   press(f, "cmdOK")
-                                               End Sub)
+        Dim report = whenLog()
         run("WallLegend")
         Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
         ' The default parameter set shows Mark (which types lack) and Description; lines in text order.
         Assert.Equal({"Mark:, Description:Brick cavity wall", "Mark:, Description:Plastered block"}, note.Text.Replace(vbCr, "").Trim().Split(ControlChars.Lf))
-        Assert.Equal("Partition has no code. Ignored.", report.Trim())
+        Assert.Equal("Partition has no code. Ignored.", report.Single().Trim())
     End Sub
 
     ' ---- import and export of materials, wall types, fill patterns and object styles ----
@@ -487,5 +490,26 @@ Public Class FamiliesTests
         Dim text = File.ReadAllText(saved)
         Assert.Contains("family=1", text)
         Assert.Contains("0915 x 2134mm", text)
+    End Sub
+
+    <Fact>
+    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
+        ' The office's boundary at its walls' finish faces (as the host gives it for finishes); its east wall is brick.
+        Dim doc = PluginSession.Open(withMaterials("", ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")).
+            Replace("x.boundary:s=Line 0 0 0 20 0 0@5;Line 20 0 0 20 20 0@9;Line 20 20 0 0 20 0@7;Line 0 20 0 0 0 0@8",
+                    "x.boundary:s=Line 0.328 0.328 0 19.672 0.328 0@5;Line 19.672 0.328 0 19.672 19.672 0@9;Line 19.672 19.672 0 0.328 19.672 0@7;Line 0.328 19.672 0 0.328 0.328 0@8").
+            Replace("Wall" & vbTab & "id=9" & vbTab, "Wall" & vbTab & "id=9" & vbTab & "x.material:e=41" & vbTab))
+        PluginSession.WhenShown("WallFinishesForm", Sub(f)
+                                                       PluginSession.Ctl(Of RadioButton)(f, "rbSeq").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = False
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbMinLength").Text = "0"
+                                                       press(f, "cmdRoom")
+                                                   End Sub)
+        PluginSession.WhenShown("WallFinishesForm", Sub(f) press(f, "cmdCancel"))
+        run("wallFinishes")
+        ' From the north wall round: plaster, the brick east wall, plaster, plaster; the other slots emptied.
+        Dim room = doc.GetElement(New ElementId(14))
+        Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) param(room, "WallFinish" & i & "_ZentaDex")))
     End Sub
 End Class
