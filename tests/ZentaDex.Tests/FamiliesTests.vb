@@ -510,6 +510,6 @@ Public Class FamiliesTests
         run("wallFinishes")
         ' From the north wall round: plaster, the brick east wall, plaster, plaster; the other slots emptied.
         Dim room = doc.GetElement(New ElementId(14))
-        Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) param(room, "WallFinish" & i & "_ZentaDex")))
+        Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
     End Sub
 End Class
