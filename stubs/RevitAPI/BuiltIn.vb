@@ -194,6 +194,10 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.TEXT_STYLE_BOLD, "Bold"}, {BuiltInParameter.TEXT_STYLE_ITALIC, "Italic"},
             {BuiltInParameter.TEXT_STYLE_UNDERLINE, "Underline"}, {BuiltInParameter.TEXT_WIDTH_SCALE, "Width Factor"}}
 
+        Friend Function Named(name As String) As IEnumerable(Of BuiltInParameter)
+            Return Names.Where(Function(kv) kv.Value = name).Select(Function(kv) kv.Key)
+        End Function
+
         Friend Function DisplayName(bip As BuiltInParameter) As String
             Dim n As String = Nothing
             Return If(Names.TryGetValue(bip, n), n, bip.ToString())

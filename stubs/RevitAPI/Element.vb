@@ -215,11 +215,14 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function LookupParameter(name As String) As Parameter
-            Return Params.FirstOrDefault(Function(p) p.Definition.Name = name)
+            Return GetParameters(name).FirstOrDefault()
         End Function
 
+        ' The stored parameters of that name, else the built-in parameters of that name that the element has (BoundParameter).
         Public Function GetParameters(name As String) As IList(Of Parameter)
-            Return Params.Where(Function(p) p.Definition.Name = name).ToList()
+            Dim found = Params.Where(Function(p) p.Definition.Name = name).ToList()
+            If found.Count = 0 Then found = BuiltInNames.Named(name).Select(Function(bip) Parameter(bip)).Where(Function(p) p IsNot Nothing).ToList()
+            Return found
         End Function
 
         ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.

@@ -47,15 +47,15 @@ Public Class FamiliesTests
         doc.Application.SharedParametersFilename = spf
     End Sub
 
-    ' Notepad and the desktop's opener of files (Excel for a workbook), as the user's machine has them: here scripts on
-    ' the PATH that note the files they were given, in the file answered.
+    ' Notepad, as the user's machine has it: here a script on the PATH that notes the files it was given, in the file
+    ' answered.
     Private Shared ReadOnly programs As String = Path.Combine(tmp, "zentadex-programs-" & Guid.NewGuid().ToString("N"))
 
     Private Shared Function opened() As String
         Dim log = Path.Combine(programs, "opened.txt")
         If Directory.Exists(programs) Then Return log
         Directory.CreateDirectory(programs)
-        For Each prog In {"notepad", "xdg-open"}
+        For Each prog In {"notepad"}
             File.WriteAllText(Path.Combine(programs, prog), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & log & vbLf)
             Process.Start("chmod", "+x " & Path.Combine(programs, prog)).WaitForExit()
         Next
@@ -198,6 +198,10 @@ Public Class FamiliesTests
         ' Types by name; lengths in the document's units (millimetres); Finish is an instance parameter.
         Dim catalog = Path.ChangeExtension(doc.PathName, ".txt")
         Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
+        For i = 1 To 50
+            If File.Exists(openedLog) AndAlso File.ReadAllText(openedLog).Contains(catalog) Then Exit For
+            Thread.Sleep(100)
+        Next
         Assert.Contains(catalog, File.ReadAllText(openedLog))
     End Sub
 
@@ -511,5 +515,25 @@ Public Class FamiliesTests
         ' From the north wall round: plaster, the brick east wall, plaster, plaster; the other slots emptied.
         Dim room = doc.GetElement(New ElementId(14))
         Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
+    End Sub
+
+    ' ---- schedules ----
+
+    <Fact>
+    Public Sub ARCWScheduleRenumbersCurtainWallsWhoseViewNamesWouldClash()
+        ' Two curtain walls share the mark CW1, a third has none.
+        Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") &
+            ln("Wall", "id=61", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 0 -5 0 10 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
+            ln("Wall", "id=62", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 12 -5 0 22 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
+            ln("Wall", "id=63", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 24 -5 0 34 -5 0")))
+        PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbPlanNamingTemplate").Text = "<Mark>"
+                                                       press(f, "cmdOK")
+                                                   End Sub)
+        PluginSession.WhenShown("ARCWinputform", Sub(f) press(f, "cmdRenumber"))
+        PluginSession.WhenShown("InputLineForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("[ZentaDex] Please restart command to use remarked Curtain Walls", run("ARCWSchedule"))
+        ' The first CW1 kept, the other walls numbered on past it.
+        Assert.Equal({"CW1", "CW2", "CW3"}, {61, 62, 63}.Select(Function(i) param(doc.GetElement(New ElementId(i)), "Mark")))
     End Sub
 End Class
