@@ -1500,7 +1500,7 @@ Public Class faceUtils
             If thelength > minlength Then
 
                 Dim kindOfWall As Autodesk.Revit.DB.WallKind = fi.WallType.Kind
-                If kindOfWall.Equals(WallKind.Stacked) Then
+                If kindOfWall.Equals(WallKind.Basic) Then
 
                     Try
                         Dim x As Integer = 0
@@ -1577,14 +1577,14 @@ cont1:
 
                         transStart("NonBasicWall", False)
 
-                        ' Non-stacked walls report a prefix by kind, followed by GetSetParVal's
-                        ' result for "Type Mark": "CW-" for curtain, "SW-" for basic, "UW-" for
+                        ' Walls other than basic ones report a prefix by kind, followed by GetSetParVal's
+                        ' result for "Type Mark": "CW-" for curtain, "SW-" for stacked, "UW-" for
                         ' unknown.
                         Select Case fi.WallType.Kind
 
                             Case WallKind.Curtain
                                 Return "CW-" & GetSetParVal(fi.WallType, "Type Mark", "NotSet", False, Nothing, False, Nothing, False, -1, , False, Nothing, False, False)
-                            Case WallKind.Basic
+                            Case WallKind.Stacked
                                 Return "SW-" & GetSetParVal(fi.WallType, "Type Mark", "NotSet", False, Nothing, False, Nothing, False, -1, , False, Nothing, False, False)
                             Case WallKind.Unknown
                                 Return "UW-" & GetSetParVal(fi.WallType, "Type Mark", "NotSet", False, Nothing, False, Nothing, False, -1, , False, Nothing, False, False)

@@ -1,7 +1,8 @@
 ' Plain stand-in for the host API's categories (Category, Categories, CategoryNameMap, Settings), written
 ' from the plug-in's calls. Each document has one Category object for every BuiltInCategory value (id =
 ' the enum value, name from the enum name: OST_GenericModel -> "Generic Model", unless the model file
-' names it) and the subcategories that the model file or NewSubcategory adds (positive ids).
+' names it), the host's own Reference subcategories of rooms and areas, and the subcategories that the model file or
+' NewSubcategory adds (positive ids).
 ' Category data that others add goes into Bag, which the model file saves on "Category" lines.
 Namespace Autodesk.Revit.DB
 
@@ -61,6 +62,9 @@ Namespace Autodesk.Revit.DB
                 If bic = BuiltInCategory.INVALID Then Continue For
                 Add(New Category(doc, New ElementId(bic), Category.DefaultName(bic), Nothing))
             Next
+            ' The host's own subcategories that the plug-in asks for by name (ids of this stand-in's scheme).
+            Add(New Category(doc, New ElementId(-2200001), "Reference", Item(BuiltInCategory.OST_Rooms)))
+            Add(New Category(doc, New ElementId(-2200002), "Reference", Item(BuiltInCategory.OST_Areas)))
         End Sub
 
         Friend Sub Add(c As Category)

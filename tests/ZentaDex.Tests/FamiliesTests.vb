@@ -496,13 +496,17 @@ Public Class FamiliesTests
         Assert.Contains("0915 x 2134mm", text)
     End Sub
 
-    <Fact>
-    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
-        ' The office's boundary at its walls' finish faces (as the host gives it for finishes); its east wall is brick.
-        Dim doc = PluginSession.Open(withMaterials("", ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")).
+    ' The office's boundary at its walls' finish faces (as the host gives it for finishes); its east wall is brick.
+    Private Shared Function finishes(lines As String) As String
+        Return withMaterials("", lines).
             Replace("x.boundary:s=Line 0 0 0 20 0 0@5;Line 20 0 0 20 20 0@9;Line 20 20 0 0 20 0@7;Line 0 20 0 0 0 0@8",
                     "x.boundary:s=Line 0.328 0.328 0 19.672 0.328 0@5;Line 19.672 0.328 0 19.672 19.672 0@9;Line 19.672 19.672 0 0.328 19.672 0@7;Line 0.328 19.672 0 0.328 0.328 0@8").
-            Replace("Wall" & vbTab & "id=9" & vbTab, "Wall" & vbTab & "id=9" & vbTab & "x.material:e=41" & vbTab))
+            Replace("Wall" & vbTab & "id=9" & vbTab, "Wall" & vbTab & "id=9" & vbTab & "x.material:e=41" & vbTab)
+    End Function
+
+    <Fact>
+    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
+        Dim doc = PluginSession.Open(finishes(ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")))
         PluginSession.WhenShown("WallFinishesForm", Sub(f)
                                                        PluginSession.Ctl(Of RadioButton)(f, "rbSeq").Checked = True
                                                        PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = True
@@ -535,5 +539,36 @@ Public Class FamiliesTests
         Assert.Contains("[ZentaDex] Please restart command to use remarked Curtain Walls", run("ARCWSchedule"))
         ' The first CW1 kept, the other walls numbered on past it.
         Assert.Equal({"CW1", "CW2", "CW3"}, {61, 62, 63}.Select(Function(i) param(doc.GetElement(New ElementId(i)), "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub WallFinishesTapeTapesEachWallOfThePickedRoomWithItsFinishType()
+        ' The tape families as the user loaded them, with a type for each finish mark.
+        Dim doc = PluginSession.Open(finishes(ln("Family", "id=70", "name=line_based_text", "x.familycategory:e=-2100012") &
+            ln("FamilySymbol", "id=71", "name=Material-Mark-P1", "cat=OST_DetailComponents", "host=70") &
+            ln("FamilySymbol", "id=72", "name=Material-Mark-B2", "cat=OST_DetailComponents", "host=70") &
+            ln("Family", "id=73", "name=textAtPt", "x.familycategory:e=-2100024") &
+            ln("AnnotationSymbolType", "id=74", "name=Material-Mark-P1", "cat=OST_GenericAnnotation", "host=73") &
+            ln("AnnotationSymbolType", "id=75", "name=Material-Mark-B2", "cat=OST_GenericAnnotation", "host=73")))
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbMulti").Checked = False
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = False
+                                                           press(f, "cmdTag")
+                                                       End Sub)
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f) press(f, "cmdCancel"))
+        ' The logs the run shows (after each room picked: the office, then the meeting room; the categories made visible).
+        For i = 1 To 3
+            whenGrid()
+        Next
+        run("wallFinishesTape")
+        ' Along the office's four walls, in its plan: plaster on three, brick on the east wall.
+        Dim tapes = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().
+            Where(Function(t) t.Symbol.Family.Name = "line_based_text" AndAlso t.OwnerViewId.IntegerValue = 20).
+            Select(Function(t) DirectCast(t.Location, LocationCurve).Curve).Where(Function(c) c.GetEndPoint(0).X < 19.7 AndAlso c.GetEndPoint(0).Y > 0.3).ToList()
+        Assert.Equal(4, tapes.Count)
+        Dim east = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().
+            Single(Function(t) t.Symbol.Name = "Material-Mark-B2" AndAlso Math.Abs(DirectCast(t.Location, LocationCurve).Curve.GetEndPoint(0).X - 19.672) < 0.001)
+        Assert.Equal(19.672, DirectCast(east.Location, LocationCurve).Curve.GetEndPoint(1).X, 3)
     End Sub
 End Class
