@@ -571,4 +571,47 @@ Public Class FamiliesTests
             Single(Function(t) t.Symbol.Name = "Material-Mark-B2" AndAlso Math.Abs(DirectCast(t.Location, LocationCurve).Curve.GetEndPoint(0).X - 19.672) < 0.001)
         Assert.Equal(19.672, DirectCast(east.Location, LocationCurve).Curve.GetEndPoint(1).X, 3)
     End Sub
+
+    ' ---- references ----
+
+    Private Shared Function descendants(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(descendants(x)))
+    End Function
+
+    ' A file dialog answered as a user types a path and presses its Open button.
+    Private Shared Sub whenFileDialog(file As String)
+        PluginSession.WhenShown("DialogForm", Sub(f)
+                                                 descendants(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = file
+                                                 DirectCast(f.AcceptButton, Button).PerformClick()
+                                             End Sub)
+    End Sub
+
+    ' A folder dialog answered as a user chooses the folder and presses OK.
+    Private Shared Sub whenFolderDialog(folder As String)
+        PluginSession.WhenShown("DialogForm", Sub(f)
+                                                 Dim owner = DirectCast(f.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), FolderBrowserDialog)
+                                                 owner.SelectedPath = folder
+                                                 f.DialogResult = DialogResult.OK
+                                             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateReferencesPointsTheLinksOfAClosedModelAtTheFilesInANewFolder()
+        PluginSession.Open()
+        ' A closed model whose link points at a folder that is gone; the linked file now lies in another folder.
+        Dim dir = Path.Combine(tmp, "zentadex-refs-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "new"))
+        File.WriteAllText(Path.Combine(dir, "new", "linked.rvt"), ln("Document", "title=linked"))
+        Dim host = Path.Combine(dir, "host.rvt")
+        File.WriteAllText(host, ln("Document", "title=host") & ln("RevitLinkType", "id=2", "name=linked.rvt", "x.extpath:s=C:\\old\\linked.rvt"))
+        whenFileDialog(host)
+        whenFolderDialog(Path.Combine(dir, "new"))
+        Dim log = whenGrid()
+        run("updateReferences")
+        Dim found = Path.Combine(dir, "new", "linked.rvt")
+        Assert.Contains("Replaced|C:\old\linked.rvt|with|" & found, log)
+        Dim td = TransmissionData.ReadTransmissionData(ModelPathUtils.ConvertUserVisiblePathToModelPath(host))
+        Assert.True(td.IsTransmitted)
+        Assert.Equal(found, ModelPathUtils.ConvertModelPathToUserVisiblePath(td.GetLastSavedReferenceData(New ElementId(2)).GetPath()))
+    End Sub
 End Class
