@@ -87,7 +87,7 @@ Public Class extraFams
                                 advancedErrorlogbox(logstr, "Ghost log", "OK", "{", "}", "Information", False, "GHOST FAMILIES")
                                 Exit While
                             End If
-                            ghosttype = stringToArray(k)(0, 0)
+                            ghosttype = stringToArray(k, False, "}", "{")(0, 0)
 
                         End If
                         ' This keeps assigning the same value to picked rooms until a pick returns

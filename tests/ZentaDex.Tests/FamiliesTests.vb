@@ -109,7 +109,7 @@ Public Class FamiliesTests
 
     ' The next grid form (a log or a list): its rows are kept in the list given; the rows holding the text to pick
     ' are selected; then its button is pressed.
-    Private Shared Function whenGrid(Optional pick As String = Nothing) As List(Of String)
+    Private Shared Function whenGrid(Optional pick As String = Nothing, Optional button As String = "cmdOK") As List(Of String)
         Dim kept As New List(Of String)
         PluginSession.WhenShown("dataViewGridForm", Sub(f)
                                                        kept.AddRange(rows(f))
@@ -118,7 +118,7 @@ Public Class FamiliesTests
                                                        For Each r As DataGridViewRow In grid.Rows
                                                            If pick IsNot Nothing AndAlso rows(f)(r.Index).Contains(pick) Then r.Selected = True
                                                        Next
-                                                       press(f, "cmdOK")
+                                                       press(f, button)
                                                    End Sub)
         Return kept
     End Function
@@ -613,5 +613,26 @@ Public Class FamiliesTests
         Dim td = TransmissionData.ReadTransmissionData(ModelPathUtils.ConvertUserVisiblePathToModelPath(host))
         Assert.True(td.IsTransmitted)
         Assert.Equal(found, ModelPathUtils.ConvertModelPathToUserVisiblePath(td.GetLastSavedReferenceData(New ElementId(2)).GetPath()))
+    End Sub
+
+    ' ---- ghost families ----
+
+    <Fact>
+    Public Sub ExtraFamsGivesThePickedRoomsTheChosenGhostType()
+        ' The project has no extra families file yet: the plug-in's sample is copied beside it.
+        Dim doc = PluginSession.Open(sample({}))
+        PluginSession.WhenShown("extraFamsForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboGhostPar").Text = "Comments"
+                                                    press(f, "cmdAssignType")
+                                                End Sub)
+        whenGrid("*Workstation")
+        ' The types again after the picks: closed; then the log.
+        whenGrid(button:="cmdCancel")
+        Dim log = whenGrid()
+        PluginSession.WhenShown("extraFamsForm", Sub(f) press(f, "cmdCancel"))
+        run("extraFams")
+        ' The picks: the office and the meeting room.
+        Assert.Equal({"*Workstation", "*Workstation", ""}, {14, 15, 16}.Select(Function(n) If(param(doc.GetElement(New ElementId(n)), "Comments"), "")))
+        Assert.Contains("Assigned ghost room value ""*Workstation"" to room ""Office""", log)
     End Sub
 End Class
