@@ -172,6 +172,9 @@ Public Class MatImportExport
                             matelems = getAllMats(localDoc)
                         Else
                             tmpstr &= prefix & "Would be Added{" & matName & "}"
+                            ' There is no material to compare the other columns with, so the row ends here.
+                            Temp1 &= tmpstr
+                            Continue For
                         End If
                     Else
                         ' Without add, a material that is not in the document is skipped with its

@@ -170,6 +170,19 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub KeyParamMapperStopsAtAKeyScheduleWhoseCategoryHasNoElements()
+        Dim doc = PluginSession.Open(sample({}, ln("ViewSchedule", "id=31", "name=Furniture Styles", "cat=OST_Views", "x.viewtype:s=Schedule",
+                                                    "x.category:s=OST_Furniture", "x.keyschedule:b=1", "x.keyparameter:s=Style")))
+        PluginSession.WhenShown("keyParamMapperForm", Sub(f)
+                                                         PluginSession.Ctl(Of DataGridView)(f, "dgView").Rows(0).Selected = True
+                                                         press(f, "cmdCreate")
+                                                     End Sub)
+        whenGrid()
+        Assert.Contains("[ZentaDex] No instance items of category Furniture exist in this project.", run("keyParamMapper"))
+        Assert.DoesNotContain(boundNames(doc), Function(n) n.Contains("Style"))
+    End Sub
+
+    <Fact>
     Public Sub ParametersMapperGivesTheFamilyTheNestedFamiliesSharedParametersAndLinksThem()
         Dim doc = PluginSession.Open(family("Chair", {},
             ln("Family", "id=2", "name=Leg", "x.familycategory:e=-2100022") & ln("FamilySymbol", "id=3", "name=Leg", "cat=OST_Furniture", "host=2") &
@@ -360,6 +373,24 @@ Public Class FamiliesTests
         Assert.Equal(150, mats("Oak").Color.Red)
         Assert.Equal("P9", param(mats("Plaster"), "Mark"))
         Assert.Equal(240, mats("Plaster").Color.Blue)
+    End Sub
+
+    <Fact>
+    Public Sub MatImportExportWithoutUpdateOnlyReportsWhatWouldChange()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Mark,Delete (1 for delete),ColorRed,ColorGreen,ColorBlue", "Oak,T1,0,150,100,50", "Plaster,P9,0,250,250,240", "Brick,B2,1,0,0,0"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("MatImportExport")
+        Assert.Equal({"Brick", "Plaster"}, New FilteredElementCollector(doc).OfClass(GetType(Material)).Select(Function(m) m.Name).OrderBy(Function(n) n))
+        Assert.Equal("P1", param(doc.GetElement(New ElementId(40)), "Mark"))
+        Assert.Contains("-- Would be Added|Oak", log)
+        Assert.Contains("-- Would be deleted|Brick", log)
     End Sub
 
     <Fact>
