@@ -3,9 +3,6 @@
 ''' run them (group 4).
 ''' </summary>
 Public Class FamiliesTests
-    Shared Sub New()
-        DebugForms.Watch()
-    End Sub
 
     ' ---- models ----
 
