@@ -83,6 +83,7 @@ Namespace Autodesk.Revit.DB
         OST_Walls = -2100072
         OST_WallTags = -2005011
         OST_Windows = -2100073
+        OST_Viewports = -2100074
     End Enum
 
     Public Enum BuiltInParameter
@@ -187,20 +188,20 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, "Comments"}, {BuiltInParameter.ALL_MODEL_MARK, "Mark"},
             {BuiltInParameter.ALL_MODEL_TYPE_MARK, "Type Mark"}, {BuiltInParameter.ROOM_NUMBER, "Number"},
             {BuiltInParameter.ROOM_NAME, "Name"}, {BuiltInParameter.SHEET_NUMBER, "Sheet Number"},
-            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEW_NAME, "View Name"},
+            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEWER_SHEET_NUMBER, "Sheet Number"}, {BuiltInParameter.VIEW_NAME, "View Name"},
             {BuiltInParameter.VIEW_PHASE, "Phase"}, {BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, "Far Clip Offset"},
             {BuiltInParameter.VIEWPORT_DETAIL_NUMBER, "Detail Number"}, {BuiltInParameter.PLAN_VIEW_LEVEL, "Associated Level"},
             {BuiltInParameter.TEXT_SIZE, "Text Size"}, {BuiltInParameter.TEXT_FONT, "Text Font"},
             {BuiltInParameter.TEXT_STYLE_BOLD, "Bold"}, {BuiltInParameter.TEXT_STYLE_ITALIC, "Italic"},
             {BuiltInParameter.TEXT_STYLE_UNDERLINE, "Underline"}, {BuiltInParameter.TEXT_WIDTH_SCALE, "Width Factor"}}
 
-        Friend Function Named(name As String) As IEnumerable(Of BuiltInParameter)
-            Return Names.Where(Function(kv) kv.Value = name).Select(Function(kv) kv.Key)
-        End Function
-
         Friend Function DisplayName(bip As BuiltInParameter) As String
             Dim n As String = Nothing
             Return If(Names.TryGetValue(bip, n), n, bip.ToString())
+        End Function
+
+        Friend Function Named(name As String) As IEnumerable(Of BuiltInParameter)
+            Return Names.Where(Function(kv) kv.Value = name).Select(Function(kv) kv.Key)
         End Function
     End Module
 

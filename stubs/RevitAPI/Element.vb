@@ -218,11 +218,11 @@ Namespace Autodesk.Revit.DB
             Return GetParameters(name).FirstOrDefault()
         End Function
 
-        ' The stored parameters of that name, else the built-in parameters of that name that the element has (BoundParameter).
+        ' The stored parameters of that name, else the element's built-in ones that go by it.
         Public Function GetParameters(name As String) As IList(Of Parameter)
-            Dim found = Params.Where(Function(p) p.Definition.Name = name).ToList()
-            If found.Count = 0 Then found = BuiltInNames.Named(name).Select(Function(bip) Parameter(bip)).Where(Function(p) p IsNot Nothing).ToList()
-            Return found
+            Dim l = Params.Where(Function(p) p.Definition.Name = name).ToList()
+            If l.Count = 0 Then l = BuiltInNames.Named(name).Select(Function(b) Parameter(b)).Where(Function(p) p IsNot Nothing).ToList()
+            Return l
         End Function
 
         ' Element.Parameter(...) and get_Parameter(...) in the forms the plug-in calls them.
