@@ -67,6 +67,8 @@ Public Class dataViewGridForm
             ' was.
             Dim selSetArray(,) As Object = stringToArray(selectVal, False, "}", "{", -1, -1)
             Dim success As Boolean = selectDataGridRowsByArray(Me.DataGridView, selSetArray, False)
+            ' The saved selection is this form's own: a later grid of another list does not take it.
+            selectVal = Nothing
         End If
     End Sub
 
