@@ -93,10 +93,10 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' A project shows its active view only while it is the active document.
+        ' A document shows its active view only while it is the active document.
         Public ReadOnly Property ActiveView As View
             Get
-                If Not IsFamily AndAlso Application?.ActiveDocument IsNot Nothing AndAlso Application.ActiveDocument IsNot Me Then Return Nothing
+                If Application?.ActiveDocument IsNot Nothing AndAlso Application.ActiveDocument IsNot Me Then Return Nothing
                 Return TryCast(GetElement(ActiveViewId), View)
             End Get
         End Property
