@@ -17,6 +17,10 @@ Public Class PluginSession
     Private Shared Sub Start()
         If started Then Return
         started = True
+        ' A user of its own: the plug-in's saved settings (Mono's file registry) start empty in each run, not as earlier
+        ' runs on this machine left them.
+        Type.GetType("Microsoft.Win32.KeyHandler")?.GetField("user_store", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)?.
+            SetValue(Nothing, Path.Combine(Path.GetTempPath(), "zentadex-registry-" & Guid.NewGuid().ToString("N")))
         Dim bin = Path.GetDirectoryName(GetType(PluginSession).Assembly.Location)
         File.WriteAllText(Path.Combine(bin, "data", "request.xml"), "<license />")
         Dim ui As New Thread(Sub()
