@@ -663,4 +663,23 @@ Public Class FamiliesTests
         Assert.Equal({"*Workstation", "*Workstation", ""}, {14, 15, 16}.Select(Function(n) If(param(doc.GetElement(New ElementId(n)), "Comments"), "")))
         Assert.Contains("Assigned ghost room value ""*Workstation"" to room ""Office""", log)
     End Sub
+
+    ' ---- favourites ----
+
+    <Fact>
+    Public Sub MyFavouritesAddsTheActiveViewToTheFavouritesItLists()
+        ' The favourites file is named after the project's file, cut from its path at the last "\": this machine's path
+        ' stays whole, so its folders are made in the temporary folder.
+        Dim doc = PluginSession.Open()
+        Directory.CreateDirectory(Path.GetTempPath() & "myfavs" & Path.GetDirectoryName(doc.PathName))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddCurView"))
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
+                                                           listed.AddRange(PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().
+                                                               Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(x) x.Text))))
+                                                           press(f, "cmdCancel")
+                                                       End Sub)
+        run("myFavourites")
+        Assert.Equal({"Level 1|FloorPlan|20"}, listed)
+    End Sub
 End Class
