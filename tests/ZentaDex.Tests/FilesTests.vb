@@ -1,0 +1,68 @@
+Imports ClosedXML.Excel
+
+''' <summary>
+''' Command group 5 (import/export, files, health, cleanup), run as their ribbon buttons run them.
+''' </summary>
+Public Class FilesTests
+
+    Private Shared Function tempDir() As String
+        Dim d = Path.Combine(Path.GetTempPath(), "zentadex-files-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    ' The cells of a workbook's first sheet, row by row.
+    Private Shared Function sheetRows(file As String) As List(Of String())
+        Using wb As New XLWorkbook(file)
+            Return wb.Worksheet(1).RangeUsed().Rows().Select(Function(r) r.Cells().Select(Function(c) c.GetString()).ToArray()).ToList()
+        End Using
+    End Function
+
+    Private Shared Sub press(f As Form, button As String)
+        Dim b = PluginSession.Ctl(Of Button)(f, button)
+        f.ActiveControl = b
+        b.PerformClick()
+    End Sub
+
+    Private Shared Function room(doc As Document, number As String) As Element
+        Return New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).First(Function(r) r.LookupParameter("Number").AsString() = number)
+    End Function
+
+    <Fact>
+    Public Sub AnythingExportsRoomsToExcelAndImportsTheEditedSheet()
+        Dim doc = PluginSession.Open()
+        Dim xlsx = Path.Combine(tempDir(), "rooms.xlsx")
+        Dim fill = Sub(f As Form, button As String)
+                       PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
+                       Dim cats = PluginSession.Ctl(Of CheckedListBox)(f, "comboCat")
+                       For i = 0 To cats.Items.Count - 1
+                           cats.SetItemChecked(i, cats.Items(i).ToString() = "Rooms")
+                       Next
+                       PluginSession.Ctl(Of RadioButton)(f, "rbIns").Checked = True
+                       For Each c In {"cbNames", "cbHeaders", "cbPickPar", "cbPickElements", "cbSaveExport", "cbType", "cbHost", "cbHostType", "cbRoom", "cbNull"}
+                           PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+                       Next
+                       PluginSession.Ctl(Of CheckBox)(f, "cbWriteOnly").Checked = True
+                       PluginSession.Ctl(Of CheckBox)(f, "cbOverWrite").Checked = True
+                       press(f, button)
+                   End Sub
+        PluginSession.WhenShown("ImportExportAnythingForm", Sub(f) fill(f, "cmdExport"))
+        PluginSession.WhenShown("ImportExportAnythingForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExportAnything"))
+        Dim rows = sheetRows(xlsx)
+        Assert.Equal({"UniqueID", "Name", "Number"}, rows(0).Take(3))
+        Assert.Equal({"uid-14", "Office", "101"}, rows(1).Take(3))
+        Assert.Equal(4, rows.Count)
+        ' The sheet edited as a user would, then read back in.
+        Using wb As New XLWorkbook(xlsx)
+            wb.Worksheet(1).Cell(2, 2).Value = "Lab"
+            wb.Save()
+        End Using
+        PluginSession.WhenShown("ImportExportAnythingForm", Sub(f) fill(f, "cmdImport"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("ImportExportAnythingForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExportAnything"))
+        Assert.Equal("Lab", room(doc, "101").LookupParameter("Name").AsString())
+        Assert.Equal("Meeting", room(doc, "102").LookupParameter("Name").AsString())
+    End Sub
+End Class
