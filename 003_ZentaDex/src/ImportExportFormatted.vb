@@ -1047,7 +1047,7 @@ startAgain:
                     End If
                 Next
                 Dim maxrow As Integer = myFirstAutoGenRow
-                Dim itemStrings() As String = newRows.Trim.Split(newlinesep)
+                Dim itemStrings() As String = newRows.Trim.Split({newlinesep}, StringSplitOptions.None)
                 progress.pBar.Value = 0
                 progress.Text = "Clearing cells in Excel file"
                 progress.pBar.Maximum = itemStrings.GetUpperBound(0)
