@@ -120,4 +120,15 @@ Public Class FilesTests
             Assert.Equal({"Total for 0915 x 2134mm - Count 2", "2"}, {data(3)(1), data(3)(6)})
         End Using
     End Sub
+    ' The project's settings objects, each with its properties, written to the plug-in's log (revit.log in its temp
+    ' folder), which the command starts afresh.
+    <Fact>
+    Public Sub ImportExportSettingsLogsTheProjectSettings()
+        PluginSession.Open()
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.importExportSettings"))
+        Dim log = File.ReadAllLines(Path.Combine(Path.GetTempPath(), "revit.log"))
+        Assert.Equal({"AreaVolumeSettings", "EnergyDataSettings", "DuctSettings", "DuctSizeSettings", "ElectricalSetting", "PipeSettings", "StructuralSettings"},
+                     log.Where(Function(l) l.EndsWith("Settings") OrElse l.EndsWith("Setting")))
+        Assert.Contains("-- ComputeVolumes,", log)
+    End Sub
 End Class
