@@ -131,4 +131,39 @@ Public Class FilesTests
                      log.Where(Function(l) l.EndsWith("Settings") OrElse l.EndsWith("Setting")))
         Assert.Contains("-- ComputeVolumes,", log)
     End Sub
+    ' The sheet is drawn in the active drafting view: each cell's text as a text note in its place (columns left to
+    ' right, rows downwards), the grid as detail lines, bordered edges in a line style named after the border.
+    <Fact>
+    Public Sub DrawExcelDrawsTheSheetInTheDraftingView()
+        Dim doc = PluginSession.Open(IO.File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "sample.model")).Replace("activeview=20", "activeview=30") &
+            "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
+            "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p:View Scale:i=1" & vbLf &
+            "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LEADER_LINE_COMPOUND_STYLE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
+            "FillPatternElement" & vbTab & "id=32" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
+            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "p.ALL_MODEL_TYPE_COMMENTS:s=" & vbTab & "p.FILLED_REGION_FOREGROUND_PATTERN_ID:e=32" & vbTab & "p.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE:i=1" & vbLf)
+        Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
+        Using wb As New XLWorkbook()
+            Dim ws = wb.AddWorksheet("Doors")
+            ws.Cell(1, 1).Value = "Door"
+            ws.Cell(1, 2).Value = "Width"
+            ws.Cell(2, 1).Value = "D1"
+            ws.Cell(2, 2).Value = 900
+            ws.Range("A1:B2").Style.Border.OutsideBorder = XLBorderStyleValues.Thin
+            wb.SaveAs(xlsx)
+        End Using
+        PluginSession.WhenShown("drawExcelForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
+                                                      For Each c In {"cbHeaders", "cbPickPt", "cbAutosplit", "cbCreateSheets"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+                                                      Next
+                                                      press(f, "cmdAddUpd")
+                                                  End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.drawExcel"))
+        Dim notes = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)().ToDictionary(Function(t) t.Text, Function(t) t.Coord)
+        Assert.Equal({"900", "D1", "Door", "Width"}, notes.Keys.OrderBy(Function(k) k))
+        Assert.True(notes("Door").X < notes("Width").X AndAlso notes("Door").Y > notes("D1").Y)
+        Dim lines = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
+        Assert.NotEmpty(lines)
+        Assert.Contains(lines, Function(l) l.LineStyle.Name = "XL-Thin-0-0-0")
+    End Sub
 End Class
