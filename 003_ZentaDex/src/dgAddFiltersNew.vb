@@ -674,7 +674,6 @@ ende:
             LinkedFilts.Item(i).alignCombo()
         Next
 ende:
-        handlerControl(True)
         ' After a scroll or a column move the combos are only realigned and saved, not
         ' re-filtered; the move flag is reset here.
         If scrollevent = False And moveColEvent = False Then
@@ -684,6 +683,7 @@ ende:
             moveColEvent = False
             getSetFilters(True)
         End If
+        handlerControl(True)
 
 
     End Sub

@@ -26,17 +26,19 @@ Public Class FilesTests
 
     ' A file dialog answered as a user types a path and presses its Open/Save button.
     Private Shared Sub fileDialog(f As Form, file As String)
-        Dim all = New List(Of Control)
-        Dim walk As Action(Of Control) = Sub(c)
-                                             all.Add(c)
-                                             For Each x As Control In c.Controls
-                                                 walk(x)
-                                             Next
-                                         End Sub
-        walk(f)
-        all.OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = file
+        Descendants(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = file
         DirectCast(f.AcceptButton, Button).PerformClick()
     End Sub
+
+    ' The cells of a form's grid, row by row, as the user reads them.
+    Private Shared Function gridRows(f As Form) As List(Of String())
+        Dim g = Descendants(f).OfType(Of DataGridView)().First()
+        Return g.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) If(c.Value, "").ToString()).ToArray()).ToList()
+    End Function
+
+    Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
+    End Function
 
     Private Shared Function room(doc As Document, number As String) As Element
         Return New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).First(Function(r) r.LookupParameter("Number").AsString() = number)
@@ -165,5 +167,32 @@ Public Class FilesTests
         Dim lines = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
         Assert.NotEmpty(lines)
         Assert.Contains(lines, Function(l) l.LineStyle.Name = "XL-Thin-0-0-0")
+    End Sub
+    ' The chosen schedules as sheets of one workbook (title row, headings, rows), with the creation log; the run ends
+    ' where the plug-in shows the workbook in Explorer (no desktop shell here).
+    <Fact>
+    Public Sub ScheduleExportWritesEachChosenScheduleAsASheet()
+        PluginSession.Open()
+        Dim xlsx = Path.Combine(tempDir(), "P01.xlsx")
+        Dim logged As String() = Nothing
+        PluginSession.WhenShown("scheduleExportForm", Sub(f)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbProject").Text = "P01"
+                                                           For Each c In {"cbMultiSheet", "cbXlsx", "cbTitle", "cbCSV", "cbTxt"}
+                                                               PluginSession.Ctl(Of CheckBox)(f, c).Checked = c.Length > 5
+                                                           Next
+                                                           PluginSession.Ctl(Of DataGridView)(f, "dgv").Rows(0).Selected = True
+                                                           press(f, "cmdExport")
+                                                       End Sub)
+        PluginSession.WhenShown("DialogForm", Sub(f) fileDialog(f, xlsx))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         logged = gridRows(f).Select(Function(r) String.Join("|", r)).ToArray()
+                                                         press(f, "cmdOK")
+                                                     End Sub)
+        Assert.Contains("Shell", PluginSession.Run("ZentaDex.scheduleExport"))
+        Assert.Contains(logged, Function(l) l.EndsWith("Created Sheet|Room Schedule"))
+        Using wb As New XLWorkbook(xlsx)
+            Dim rows = wb.Worksheet("Room Schedule").RangeUsed().Rows().Select(Function(r) String.Join("|", r.Cells().Select(Function(c) c.GetString()))).ToList()
+            Assert.Equal({"Room Schedule|", "Number|Name", "101|Office", "102|Meeting", "201|Store"}, rows)
+        End Using
     End Sub
 End Class
