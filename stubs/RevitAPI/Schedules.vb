@@ -626,6 +626,7 @@ Namespace Autodesk.Revit.DB
         Public Shared Function Create(document As Document, viewSheetId As ElementId, scheduleId As ElementId, origin As XYZ, segmentIndex As Integer) As ScheduleSheetInstance
             Dim schedule = TryCast(document.GetElement(scheduleId), ViewSchedule)
             If schedule Is Nothing OrElse Not TypeOf document.GetElement(viewSheetId) Is ViewSheet Then Throw New ArgumentException("A schedule is placed on a sheet.")
+            If origin Is Nothing Then Throw New ArgumentNullException(NameOf(origin))
             If segmentIndex >= schedule.GetSegmentCount() OrElse (segmentIndex >= 0 AndAlso Not schedule.IsSplit) Then Throw New ArgumentOutOfRangeException(NameOf(segmentIndex))
             Dim s As New ScheduleSheetInstance() With {.ElementName = schedule.Name, .OwnerViewIdValue = viewSheetId, .HostId = scheduleId,
                                                       .LocationValue = New LocationPoint(origin, 0)}

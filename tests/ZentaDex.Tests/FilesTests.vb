@@ -40,6 +40,10 @@ Public Class FilesTests
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
     End Function
 
+    Private Shared Function sampleModel() As String
+        Return File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "sample.model"))
+    End Function
+
     Private Shared Function room(doc As Document, number As String) As Element
         Return New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).First(Function(r) r.LookupParameter("Number").AsString() = number)
     End Function
@@ -137,7 +141,7 @@ Public Class FilesTests
     ' right, rows downwards), the grid as detail lines, bordered edges in a line style named after the border.
     <Fact>
     Public Sub DrawExcelDrawsTheSheetInTheDraftingView()
-        Dim doc = PluginSession.Open(IO.File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "sample.model")).Replace("activeview=20", "activeview=30") &
+        Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
             "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
             "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p:View Scale:i=1" & vbLf &
             "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LEADER_LINE_COMPOUND_STYLE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
@@ -194,5 +198,29 @@ Public Class FilesTests
             Dim rows = wb.Worksheet("Room Schedule").RangeUsed().Rows().Select(Function(r) String.Join("|", r.Cells().Select(Function(c) c.GetString()))).ToList()
             Assert.Equal({"Room Schedule|", "Number|Name", "101|Office", "102|Meeting", "201|Store"}, rows)
         End Using
+    End Sub
+    ' The room schedule stands in three segments on sheet A101; splitting it into two deletes its last segment and
+    ' its place on the sheet, and the split log says so.
+    <Fact>
+    Public Sub SplitScheduleIntoFewerSegmentsDeletesTheLast()
+        Dim segments = String.Join("", Enumerable.Range(0, 3).Select(Function(n) "ScheduleSheetInstance" & vbTab & "id=" & (40 + n) & vbTab & "name=Room Schedule" & vbTab & "host=22" & vbTab & "ownerview=21" & vbTab & "loc=P " & n & " 1 0" & vbTab & "x.segment:i=" & n & vbLf))
+        Dim doc = PluginSession.Open(sampleModel().Replace("x.nextfield:i=2", "x.nextfield:i=2" & vbTab & "x.segments:i=3") & segments)
+        Dim logged As List(Of String()) = Nothing
+        PluginSession.WhenShown("scheduleSplitForm", Sub(f)
+                                                          PluginSession.Ctl(Of DataGridView)(f, "dgv").Rows(0).Selected = True
+                                                          press(f, "cmdChangeSplit")
+                                                      End Sub)
+        PluginSession.WhenShown("InputLineForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text = "2"
+                                                      press(f, "cmdOK")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         logged = gridRows(f)
+                                                         press(f, "cmdOK")
+                                                     End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.schedulesplit"))
+        Assert.Equal(2, DirectCast(doc.GetElement(New ElementId(22)), ViewSchedule).GetSegmentCount())
+        Assert.Equal({0, 1}, New FilteredElementCollector(doc).OfClass(GetType(ScheduleSheetInstance)).Cast(Of ScheduleSheetInstance)().Select(Function(s) s.SegmentIndex).OrderBy(Function(n) n))
+        Assert.Equal({"Processing", "Deleting last segment"}, logged.Select(Function(r) r(0)))
     End Sub
 End Class
