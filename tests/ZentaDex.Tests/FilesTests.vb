@@ -223,4 +223,36 @@ Public Class FilesTests
         Assert.Equal({0, 1}, New FilteredElementCollector(doc).OfClass(GetType(ScheduleSheetInstance)).Cast(Of ScheduleSheetInstance)().Select(Function(s) s.SegmentIndex).OrderBy(Function(n) n))
         Assert.Equal({"Processing", "Deleting last segment"}, logged.Select(Function(r) r(0)))
     End Sub
+    ' A scan of a folder of families with updating disabled: each family is opened and listed with its size in the
+    ' report families.csv of the control folder, and the log names each file processed. (Saving a processed family
+    ' reads the file's Windows access rules, which Mono does not have: with updating on, no family is saved here.)
+    <Fact>
+    Public Sub ProcessFilesScansEachFamilyIntoTheReport()
+        PluginSession.Open()
+        Dim dir = tempDir(), fams = Path.Combine(dir, "fams")
+        Directory.CreateDirectory(fams)
+        For Each n In {"Door A", "Door B", "Door B.0001"}
+            File.WriteAllText(Path.Combine(fams, n & ".rfa"), "Document" & vbTab & "title=" & n & vbTab & "family=1" & vbLf &
+                              "Family" & vbTab & "id=1" & vbTab & "name=" & n & vbTab & "x.ownerfamily:b=1" & vbTab & "x.familycategory:e=-2000023" & vbLf)
+        Next
+        Dim log As String = Nothing
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f)
+                                                         For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                             c.Checked = c.Name = "cbDisable"
+                                                         Next
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = fams
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = dir
+                                                         press(f, "cmdAll")
+                                                     End Sub)
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                     log = PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f) press(f, "Cancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
+        Dim report = File.ReadAllLines(Path.Combine(dir, "families.csv")).Where(Function(l) l.Contains(".rfa")).Select(Function(l) Path.GetFileName(l)).OrderBy(Function(l) l)
+        Assert.Equal({"Door A.rfa,0KB,*", "Door B.rfa,0KB,*"}, report)
+        Assert.Contains("Processing 3 files.", log)
+        Assert.DoesNotContain("Door B.0001", log)
+    End Sub
 End Class
