@@ -255,4 +255,35 @@ Public Class FilesTests
         Assert.Contains("Processing 3 files.", log)
         Assert.DoesNotContain("Door B.0001", log)
     End Sub
+    ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
+    ' already starts with the prefix is left alone.
+    <Fact>
+    Public Sub ChangeFileNamesPreviewsThenRenames()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        For Each n In {"door single.rfa", "Wall basic.rfa", "ARU-KEEP.RFA"}
+            File.WriteAllText(Path.Combine(dir, n), "x")
+        Next
+        Dim preview As List(Of String()) = Nothing
+        PluginSession.WhenShown("filecaseForm", Sub(f)
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbdir").Text = dir
+                                                     PluginSession.Ctl(Of RadioButton)(f, "rbCaseUpper").Checked = True
+                                                     For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                         c.Checked = c.Name = "cbPrefix" OrElse c.Name = "cbReplace"
+                                                     Next
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "aru-"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbFrom").Text = "basic"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbTo").Text = "std"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSeps").Text = "1"
+                                                     press(f, "cmdPreview")
+                                                 End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         preview = gridRows(f)
+                                                         press(f, "cmdOK")
+                                                     End Sub)
+        PluginSession.WhenShown("filecaseForm", Sub(f) press(f, "Cancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.FileCase"))
+        Assert.Equal({"door single.rfa|ARU-DOOR SINGLE.RFA", "Wall basic.rfa|ARU-WALL STD.RFA"}, preview.Take(2).Select(Function(r) String.Join("|", r)))
+        Assert.Equal({"ARU-DOOR SINGLE.RFA", "ARU-KEEP.RFA", "ARU-WALL STD.RFA"}, Directory.GetFiles(dir).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x, StringComparer.Ordinal))
+    End Sub
 End Class
