@@ -286,4 +286,36 @@ Public Class FilesTests
         Assert.Equal({"door single.rfa|ARU-DOOR SINGLE.RFA", "Wall basic.rfa|ARU-WALL STD.RFA"}, preview.Take(2).Select(Function(r) String.Join("|", r)))
         Assert.Equal({"ARU-DOOR SINGLE.RFA", "ARU-KEEP.RFA", "ARU-WALL STD.RFA"}, Directory.GetFiles(dir).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x, StringComparer.Ordinal))
     End Sub
+    ' A central model opened with the workset set "Arch" of its control workbook: the worksets ticked in that column
+    ' open, the others stay closed.
+    <Fact>
+    Public Sub WorksetFileOpenOpensTheSetsWorksets()
+        Dim doc = PluginSession.Open()
+        Dim dir = tempDir(), central = Path.Combine(dir, "central.rvt"), control = Path.Combine(dir, "worksets.xlsx")
+        File.WriteAllText(central, "Document" & vbTab & "title=central" & vbTab & "x.workshared:b=1" & vbTab & "x.central:b=1" & vbTab & "x.workset.1:s=Shared Levels" & vbTab & "x.workset.2:s=Furniture" & vbTab & "x.workset.3:s=Site" & vbLf &
+                          "Level" & vbTab & "id=2" & vbTab & "name=Level 1" & vbTab & "cat=OST_Levels" & vbTab & "x.elevation:d=0" & vbLf)
+        Dim setNames As String() = Nothing
+        Using wb As New XLWorkbook()
+            Dim ws = wb.AddWorksheet("Sets")
+            ws.Cell(1, 1).Value = "Workset" : ws.Cell(1, 2).Value = "Site only" : ws.Cell(1, 3).Value = "Arch"
+            ws.Cell(2, 1).Value = "Shared Levels" : ws.Cell(2, 2).Value = "N" : ws.Cell(2, 3).Value = "Y"
+            ws.Cell(3, 1).Value = "Furniture" : ws.Cell(3, 2).Value = "N" : ws.Cell(3, 3).Value = "N"
+            ws.Cell(4, 1).Value = "Site" : ws.Cell(4, 2).Value = "Y" : ws.Cell(4, 3).Value = "Y"
+            wb.SaveAs(control)
+        End Using
+        PluginSession.WhenShown("sharedFileOpenForm", Sub(f)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbRvtPath").Text = central
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbControlFile").Text = control
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbDetach").Checked = False
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbLocal").Checked = False
+                                                           Dim sets = PluginSession.Ctl(Of ComboBox)(f, "comboWorksetSet")
+                                                           setNames = sets.Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToArray()
+                                                           sets.Text = "Arch"
+                                                           press(f, "cmdOpen")
+                                                       End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.sharedFileOpen"))
+        Assert.Equal({"<LastViewed>", "Site only", "Arch"}, setNames)
+        Dim table = doc.Application.Documents.Cast(Of Document)().Last(Function(d) d.Title = "central").GetWorksetTable()
+        Assert.Equal({True, False, True}, {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen))
+    End Sub
 End Class
