@@ -33,14 +33,14 @@ Public Class RevitFileVersionForm
         getsetForm(Me, mode, setFormLocationType.resizeAndLoadData)
 
         Call getSetStrVar("FileVer", tbDir.Text, "Directory", mode)
-        Call getSetStrVar("FileVer", cbSub.Checked, "Subdir", mode)
-        Call getSetStrVar("FileVer", cbExt.Checked, "ExtInf", mode)
-        Call getSetStrVar("FileVer", cbPreview.Checked, "Preview", mode)
+        Call getSetStrVar("FileVer", cbSub.Checked, "Subdir", mode, False)
+        Call getSetStrVar("FileVer", cbExt.Checked, "ExtInf", mode, False)
+        Call getSetStrVar("FileVer", cbPreview.Checked, "Preview", mode, False)
         Call getSetStrVar("FileVer", exportDir, "ExportDir", mode)
         Call getSetStrVar("FileVer", exportFile, "ExportFile", mode)
         Call getSetStrVar("FileVer", cbFamilies.Checked, "Families", mode, True)
         Call getSetStrVar("FileVer", cbProjects.Checked, "Projects", mode, True)
-        Call getSetStrVar("FileVer", cbNoScan.Checked, "NoInfo", mode)
+        Call getSetStrVar("FileVer", cbNoScan.Checked, "NoInfo", mode, False)
     End Sub
 
     ''' <summary>

@@ -318,4 +318,71 @@ Public Class FilesTests
         Dim table = doc.Application.Documents.Cast(Of Document)().Last(Function(d) d.Title = "central").GetWorksetTable()
         Assert.Equal({True, False, True}, {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen))
     End Sub
+    ' The folder offered is the model's; the host here has no NavisWorks exporter, so the export of the file named
+    ' after the project is refused and the command fails with that file's name.
+    <Fact>
+    Public Sub NwcExportExportsTheModelNamedAfterTheProject()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("DialogForm", Sub(f) DirectCast(f.AcceptButton, Button).PerformClick())
+        Dim shown = PluginSession.Run("ZentaDex.NWCExport")
+        Assert.Contains("Failed - Unable to export", shown)
+        Assert.Contains(Path.GetFileNameWithoutExtension(doc.PathName) & ".nwc", shown)
+    End Sub
+
+    ' DXF chosen, the current view exported to the folder given: the export is handed the folder's name as its file
+    ' name (the stand-in host writes no DXF and refuses), and the folder is kept for the next export.
+    <Fact>
+    Public Sub NamedExportExportsTheCurrentViewInTheChosenFormat()
+        PluginSession.Open()
+        Dim dir = Path.Combine(tempDir(), "Job1")
+        Directory.CreateDirectory(dir)
+        Dim title As String = Nothing
+        PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
+                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "DXF"
+                                                              press(f, "cmdOK")
+                                                          End Sub)
+        PluginSession.WhenShown("ExportWithViewsForm", Sub(f)
+                                                            title = f.Text
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbExportFolder").Text = dir
+                                                            PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
+                                                            press(f, "buttonSave")
+                                                        End Sub)
+        Dim shown = PluginSession.Run("ZentaDex.ImportExport")
+        Assert.Contains("Succeeded", shown)
+        Assert.Equal("Export DXF", title)
+        Assert.Contains("cannot be exported to Job1 in current settings", shown)
+        Assert.Equal(dir, GetSetting("ZentaDex", "ExportName", "SaveAsPath"))
+    End Sub
+
+    ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
+    ' file, sets its preview to its first sheet and saves it in this version.
+    <Fact>
+    Public Sub FileVersionListsModelFilesAndUpdatesTheChosenOne()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        File.WriteAllText(Path.Combine(dir, "office.rvt"), sampleModel())
+        File.WriteAllText(Path.Combine(dir, "door.rfa"), "Document" & vbTab & "title=door" & vbTab & "family=1" & vbLf)
+        File.WriteAllText(Path.Combine(dir, "door.0001.rfa"), "x")
+        File.WriteAllText(Path.Combine(dir, "notes.txt"), "x")
+        Dim listed As List(Of String()) = Nothing
+        PluginSession.WhenShown("RevitFileVersionForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = dir
+                                                             For Each c In {"cbProjects", "cbFamilies", "cbNoScan", "cbSub", "cbPreview", "cbExt"}
+                                                                 PluginSession.Ctl(Of CheckBox)(f, c).Checked = c.Length > 5
+                                                             Next
+                                                             press(f, "cmdOK")
+                                                             listed = gridRows(f)
+                                                             Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgFams")
+                                                             g.ClearSelection()
+                                                             For Each r As DataGridViewRow In g.Rows
+                                                                 r.Selected = CStr(r.Cells(2).Value).EndsWith("office.rvt")
+                                                             Next
+                                                             press(f, "cmdUpdate")
+                                                             press(f, "cmdCancel")
+                                                         End Sub)
+        Dim shown = PluginSession.Run("ZentaDex.revitFileVersion")
+        Assert.Contains("Updated 1 files", shown)
+        Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) Path.GetFileName(r(2)) & "|" & r(1)).OrderBy(Function(x) x))
+        Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
+    End Sub
 End Class
