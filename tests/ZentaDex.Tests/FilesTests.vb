@@ -385,4 +385,26 @@ Public Class FilesTests
         Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) Path.GetFileName(r(2)) & "|" & r(1)).OrderBy(Function(x) x))
         Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
     End Sub
+    ' The review form stays open beside the model, offering the project's title blocks and text styles for the clash
+    ' sheets and asking for a report when the last one is gone. (Listing a report's clashes makes each one's preview
+    ' image through WPF, which Mono lacks: the rest of the review, driven from that list, can't run here.)
+    <Fact>
+    Public Sub NavisWorksReviewOffersTheTitleBlocksAndAsksForAReport()
+        PluginSession.Open(sampleModel() &
+            "Family" & vbTab & "id=50" & vbTab & "name=A1 Title" & vbTab & "x.familycategory:e=-2100067" & vbLf &
+            "FamilySymbol" & vbTab & "id=51" & vbTab & "name=A1" & vbTab & "cat=OST_TitleBlocks" & vbTab & "host=50" & vbLf &
+            "TextNoteType" & vbTab & "id=52" & vbTab & "name=2.5mm Arial" & vbLf)
+        SaveSetting("ZentaDex", "nwcReview", "HtmlFile", Path.Combine(tempDir(), "gone.html"))
+        Dim shown = PluginSession.Run("ZentaDex.nwcReview")
+        Assert.Contains("File does not exist. Please browse to a Navis Works report file.", shown)
+        Assert.Contains("Succeeded", shown)
+        Dim sheets As String() = Nothing, styles As String() = Nothing
+        PluginSession.Drive("nwcform", Sub(f)
+                                           sheets = PluginSession.Ctl(Of ComboBox)(f, "comboSheets").Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToArray()
+                                           styles = PluginSession.Ctl(Of ComboBox)(f, "comboTextStyle").Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToArray()
+                                           press(f, "cmdCancel")
+                                       End Sub)
+        Assert.Equal({"A1 Title:A1"}, sheets)
+        Assert.Equal({"2.5mm Arial"}, styles)
+    End Sub
 End Class

@@ -103,6 +103,20 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
+    ''' Fills a form that a command left open (a modeless one) as a user would, on the host's thread; the dialogs it
+    ''' opens are handed to the drivers registered before, as in Run.
+    ''' </summary>
+    Public Shared Sub Drive(formClass As String, fill As Action(Of Form))
+        OnUi(Sub()
+                 Try
+                     fill(Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType().Name = formClass))
+                 Finally
+                     drivers.Clear()
+                 End Try
+             End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Runs a command class as its ribbon button does and returns the line that RevitHost prints for it.
     ''' </summary>
     Public Shared Function Run(className As String) As String
