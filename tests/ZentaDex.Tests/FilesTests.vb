@@ -390,10 +390,14 @@ Public Class FilesTests
     ' image through WPF, which Mono lacks: the rest of the review, driven from that list, can't run here.)
     <Fact>
     Public Sub NavisWorksReviewOffersTheTitleBlocksAndAsksForAReport()
-        PluginSession.Open(sampleModel() &
+        Dim doc = PluginSession.Open(sampleModel() &
             "Family" & vbTab & "id=50" & vbTab & "name=A1 Title" & vbTab & "x.familycategory:e=-2100067" & vbLf &
             "FamilySymbol" & vbTab & "id=51" & vbTab & "name=A1" & vbTab & "cat=OST_TitleBlocks" & vbTab & "host=50" & vbLf &
             "TextNoteType" & vbTab & "id=52" & vbTab & "name=2.5mm Arial" & vbLf)
+        ' The form takes the first open model with an active view as the user's: the models of earlier tests are closed.
+        For Each other In doc.Application.Documents.Cast(Of Document)().Where(Function(d) d IsNot doc).ToList()
+            other.Close(False)
+        Next
         SaveSetting("ZentaDex", "nwcReview", "HtmlFile", Path.Combine(tempDir(), "gone.html"))
         Dim shown = PluginSession.Run("ZentaDex.nwcReview")
         Assert.Contains("File does not exist. Please browse to a Navis Works report file.", shown)
