@@ -6,9 +6,14 @@ Imports ClosedXML.Excel
 Public Class FilesTests
 
     Private Shared Function tempDir() As String
-        Dim d = Path.Combine(Path.GetTempPath(), "zentadex-files-" & Guid.NewGuid().ToString("N"))
+        Dim d = Path.Combine(Path.GetTempPath().TrimEnd("/"c, "\"c), "zentadex-files-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(d)
         Return d
+    End Function
+
+    ' A path as Windows writes it, which the plug-in splits at its "\" (Mono maps it back, MONO_IOMAP).
+    Private Shared Function winPath(p As String) As String
+        Return p.Replace("/", "\")
     End Function
 
     ' The cells of a workbook's first sheet, row by row.
@@ -410,5 +415,32 @@ Public Class FilesTests
                                        End Sub)
         Assert.Equal({"A1 Title:A1"}, sheets)
         Assert.Equal({"2.5mm Arial"}, styles)
+    End Sub
+    ' A script submitted to the server's folder: the job file carries its owner, start and priority, then the script.
+    ' The submission then starts the log watcher ooWatcher.exe, which is no part of the project (it throws here); a
+    ' run of the script in this session (OK) looks for the host's process "Revit", which the stand-in host is not.
+    <Fact>
+    Public Sub OutOfHoursSubmitsTheScriptToTheServerFolder()
+        PluginSession.Open()
+        Dim dir = tempDir(), submitted = Path.Combine(dir, "submitted")
+        Directory.CreateDirectory(submitted)
+        Dim script = Path.Combine(dir, "nightly.dat")
+        File.WriteAllText(script, "process{export" & vbCrLf & "file{c:\temp\office.rvt" & vbCrLf & "exporttype{NWC" & vbCrLf & "export")
+        PluginSession.WhenShown("outOfHoursForm", Sub(f)
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbControlFile").Text = winPath(script)
+                                                       ' Pressed once this driver is done, so the submission dialog it opens is driven in turn.
+                                                       f.BeginInvoke(Sub() press(f, "cmdSubmit"))
+                                                   End Sub)
+        PluginSession.WhenShown("outOfHoursSubmitForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbSubFolder").Text = winPath(submitted)
+                                                             PluginSession.Ctl(Of RadioButton)(f, "rbLow").Checked = True
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbAsap").Checked = True
+                                                             Assert.Throws(Of FileNotFoundException)(Sub() press(f, "cmdSubmit"))
+                                                             press(f, "cmdCancel")
+                                                         End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.outofhours"))
+        Dim job = File.ReadAllLines(Path.Combine(submitted, "nightly.dat"))
+        Assert.StartsWith("Owner{", job(0))
+        Assert.Equal({"Start{ASAP", "Priority{Low", "process{export", "file{c:\temp\office.rvt", "exporttype{NWC", "export"}, job.Skip(1))
     End Sub
 End Class
