@@ -443,4 +443,22 @@ Public Class FilesTests
         Assert.StartsWith("Owner{", job(0))
         Assert.Equal({"Start{ASAP", "Priority{Low", "process{export", "file{c:\temp\office.rvt", "exporttype{NWC", "export"}, job.Skip(1))
     End Sub
+    ' The health check, with the settings the plug-in ships (copied in on first use), lists each measure with its
+    ' total and its issues: the unplaced room, the wall type without a type mark, the views off sheets.
+    <Fact>
+    Public Sub HealthCheckListsEachMeasureWithItsIssues()
+        PluginSession.Open(sampleModel().Replace("p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469", "p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469" & vbTab & "p.ALL_MODEL_TYPE_MARK:s=") &
+            "Architecture.Room" & vbTab & "id=30" & vbTab & "name=" & vbTab & "cat=OST_Rooms" & vbTab & "level=3" & vbTab & "p.ROOM_NUMBER@Number:s=202" & vbTab & "p.ROOM_NAME@Name:s=Unplaced" & vbLf)
+        Dim rows As Dictionary(Of String, String) = Nothing
+        PluginSession.WhenShown("healthCheckForm", Sub(f)
+                                                        rows = gridRows(f).GroupBy(Function(r) r(0)).ToDictionary(Function(g) g.Key, Function(g) g.First()(1) & "|" & g.First()(2))
+                                                        f.Close()
+                                                    End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.healthCheck"))
+        Assert.Equal("4|1", rows("Rooms"))
+        Assert.Equal("1|1", rows("TypeMark"))
+        Assert.Equal("3|2", rows("Views"))
+        Assert.Equal("0|0", rows("Groups"))
+        Assert.True(rows.ContainsKey("No Worksets"))
+    End Sub
 End Class
