@@ -249,7 +249,10 @@ Public Class healthCheckMulti
 							errlogString = errlogString & "Purged Item Count: " & purgeCount & vbCrLf
 						End If
 
+						' The scans read the active document: each file is made active while it is checked.
+						MYactiveDoc.doc = projDoc
 						Dim res As String = healthCheck.main(projDoc, True, cbIncWarnings, familyExport, ProjFolder)
+						MYactiveDoc.doc = currdoc
 						' Exits at once. No report is written, and the marker stays for a resume.
 						If res.Equals("Aborted") Then
 							projDoc.Close(False)

@@ -461,4 +461,39 @@ Public Class FilesTests
         Assert.Equal("0|0", rows("Groups"))
         Assert.True(rows.ContainsKey("No Worksets"))
     End Sub
+    ' Each model of a folder checked in turn, the measures of all written to healthchk.xlsx in that folder (the run
+    ' ends where the plug-in opens the workbook in Excel, which needs a desktop).
+    <Fact>
+    Public Sub MultiHealthCheckReportsEachModelOfAFolder()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        File.WriteAllText(Path.Combine(dir, "a.rvt"), sampleModel())
+        File.WriteAllText(Path.Combine(dir, "b.rvt"), sampleModel() & "Architecture.Room" & vbTab & "id=30" & vbTab & "name=" & vbTab & "cat=OST_Rooms" & vbTab & "level=3" & vbTab & "p.ROOM_NUMBER@Number:s=202" & vbLf)
+        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = winPath(dir)
+                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                                 c.Checked = False
+                                                             Next
+                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
+                                                             press(f, "cmdAll")
+                                                         End Sub)
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+        Dim rows = sheetRows(Path.Combine(dir, "healthchk.xlsx"))
+        Assert.Equal({"Category", "Total Items", "Issue Items"}, rows(0).Take(3))
+        Assert.Equal({"a.rvt", "b.rvt"}, rows.Where(Function(r) r(0) = "File").Select(Function(r) Path.GetFileName(r(1))))
+        Assert.Equal({"3|0", "4|1"}, rows.Where(Function(r) r(0) = "Rooms").Select(Function(r) r(1) & "|" & r(2)))
+    End Sub
+    ' The settings workbook is opened for editing in Excel (no desktop here: the run ends there); when it is gone the
+    ' user is told which file is missing.
+    <Fact>
+    Public Sub HealthCheckSettingsOpensTheSettingsWorkbook()
+        PluginSession.Open()
+        Dim settings = Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "data", "HealthCheckSettings.xlsx")
+        File.Copy(Path.Combine(Path.GetDirectoryName(settings), "sampleHealthCheckSettings.xlsx"), settings, True)
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckSettings"))
+        File.Delete(settings)
+        Dim shown = PluginSession.Run("ZentaDex.healthCheckSettings")
+        Assert.Contains("HealthCheckSettings.xlsx""does not exist", shown)
+        Assert.Contains("Succeeded", shown)
+    End Sub
 End Class

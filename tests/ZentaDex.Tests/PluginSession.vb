@@ -12,6 +12,9 @@ Public Class PluginSession
     Private Shared uiapp As UIApplication
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
+    ' The forms filled so far: once closed they are disposed after the command, as the host's session goes on (Mono
+    ' finalizing a form that was shown can fail at exit).
+    Private Shared ReadOnly filled As New List(Of Form)
     Private Shared started As Boolean
 
     Private Shared Sub Start()
@@ -62,8 +65,16 @@ Public Class PluginSession
             If d.Value Is Nothing Then Continue For
             drivers.Remove(d)
             driven.Add(f)
+            filled.Add(f)
             AddHandler f.VisibleChanged, AddressOf hidden
             d.Value.Invoke(f)
+        Next
+    End Sub
+
+    Private Shared Sub disposeClosed()
+        For Each f In filled.Where(Function(x) Not x.Visible).ToList()
+            filled.Remove(f)
+            f.Dispose()
         Next
     End Sub
 
@@ -112,6 +123,7 @@ Public Class PluginSession
                      fill(Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType().Name = formClass))
                  Finally
                      drivers.Clear()
+                     disposeClosed()
                  End Try
              End Sub)
     End Sub
@@ -130,6 +142,7 @@ Public Class PluginSession
                  Finally
                      System.Console.SetOut(console)
                      drivers.Clear()
+                     disposeClosed()
                  End Try
              End Sub)
         Return output.ToString()
