@@ -496,4 +496,21 @@ Public Class FilesTests
         Assert.Contains("HealthCheckSettings.xlsx""does not exist", shown)
         Assert.Contains("Succeeded", shown)
     End Sub
+    ' The ticked Performance Adviser rules are run and what they flag is listed in the find form; the rules are the
+    ' host's own, which the stand-in host has none of, so the list is empty.
+    <Fact>
+    Public Sub CheckPerformanceListsWhatTheRulesFlag()
+        PluginSession.Open()
+        PluginSession.WhenShown("checkPerformanceForm", Sub(f)
+                                                             press(f, "cmdChkAll")
+                                                             press(f, "cmdOK")
+                                                         End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.checkperformance"))
+        Dim listed As List(Of String()) = Nothing
+        PluginSession.Drive("FindForm", Sub(f)
+                                            listed = gridRows(f)
+                                            f.Close()
+                                        End Sub)
+        Assert.Empty(listed)
+    End Sub
 End Class
