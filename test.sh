@@ -6,6 +6,7 @@ export MONO_IOMAP=all
 # The plug-in splits its paths at "\": a temp folder that ends in one (as Windows gives it) lets it find its log and
 # temp folders (Command.arLogfolder, artemp).
 tmp='/tmp/\'
+mkdir -p "$tmp"
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 status=0
