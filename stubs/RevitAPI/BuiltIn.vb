@@ -166,6 +166,7 @@ Namespace Autodesk.Revit.DB
         VIEWER_CROP_REGION_VISIBLE = -1100075
         VIEWER_PHASE_FILTER = -1100076
         VIEWER_SECTION_ID = -1100077
+        VIEWER_SHEET_NAME = -1105078
         VIEWER_SHEET_NUMBER = -1100078
         VIEWER_VOLUME_OF_INTEREST_CROP = -1100079
         VIEWPORT_ATTR_ORIENTATION_ON_SHEET = -1100080
@@ -188,7 +189,7 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.ALL_MODEL_INSTANCE_COMMENTS, "Comments"}, {BuiltInParameter.ALL_MODEL_MARK, "Mark"},
             {BuiltInParameter.ALL_MODEL_TYPE_MARK, "Type Mark"}, {BuiltInParameter.ROOM_NUMBER, "Number"},
             {BuiltInParameter.ROOM_NAME, "Name"}, {BuiltInParameter.SHEET_NUMBER, "Sheet Number"},
-            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEWER_SHEET_NUMBER, "Sheet Number"}, {BuiltInParameter.VIEW_NAME, "View Name"},
+            {BuiltInParameter.SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEWER_SHEET_NUMBER, "Sheet Number"}, {BuiltInParameter.VIEWER_SHEET_NAME, "Sheet Name"}, {BuiltInParameter.VIEW_NAME, "View Name"},
             {BuiltInParameter.VIEW_PHASE, "Phase"}, {BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, "Far Clip Offset"},
             {BuiltInParameter.VIEWPORT_DETAIL_NUMBER, "Detail Number"}, {BuiltInParameter.PLAN_VIEW_LEVEL, "Associated Level"},
             {BuiltInParameter.TEXT_SIZE, "Text Size"}, {BuiltInParameter.TEXT_FONT, "Text Font"},

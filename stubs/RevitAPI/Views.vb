@@ -565,6 +565,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.String, Function() If(GenLevel Is Nothing, "", GenLevel.Name), Nothing)
                 Case BuiltInParameter.VIEWER_SHEET_NUMBER, BuiltInParameter.VIEWPORT_SHEET_NUMBER
                     Return MakeBound(bip, StorageType.String, Function() ViewUtil.SheetNumberOf(Me), Nothing)
+                Case BuiltInParameter.VIEWER_SHEET_NAME
+                    If TypeOf Me Is ViewSheet Then Exit Select
+                    Return MakeBound(bip, StorageType.String, Function() ViewUtil.SheetNameOf(Me), Nothing)
             End Select
             Return MyBase.BoundParameter(bip)
         End Function
@@ -619,6 +622,12 @@ Namespace Autodesk.Revit.DB
                 End If
             Next
             Return "---"
+        End Function
+
+        ' Name of the sheet that the view is placed on, empty when it is on none.
+        Friend Function SheetNameOf(v As View) As String
+            Dim s = v.Doc.Elements.OfType(Of Viewport)().Where(Function(vp) vp.HostId = v.Id).Select(Function(vp) TryCast(v.Doc.GetElement(vp.OwnerViewIdValue), ViewSheet)).FirstOrDefault(Function(x) x IsNot Nothing)
+            Return If(s Is Nothing, "", s.Name)
         End Function
 
     End Module

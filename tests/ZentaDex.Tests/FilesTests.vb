@@ -513,4 +513,32 @@ Public Class FilesTests
                                         End Sub)
         Assert.Empty(listed)
     End Sub
+    ' Views on no sheet are offered for deletion, but for the active one and those matching an exclude pattern; the
+    ' chosen ones are deleted.
+    <Fact>
+    Public Sub CleanupDeletesTheViewsOnNoSheetButTheExcluded()
+        Dim doc = PluginSession.Open(sampleModel() &
+            "ViewPlan" & vbTab & "id=25" & vbTab & "name=Level 2" & vbTab & "cat=OST_Views" & vbTab & "type=17" & vbTab & "level=3" & vbTab & "x.viewtype:s=FloorPlan" & vbLf &
+            "ViewPlan" & vbTab & "id=26" & vbTab & "name=Keep Me" & vbTab & "cat=OST_Views" & vbTab & "type=17" & vbTab & "level=3" & vbTab & "x.viewtype:s=FloorPlan" & vbLf &
+            "ViewPlan" & vbTab & "id=27" & vbTab & "name=Placed Plan" & vbTab & "cat=OST_Views" & vbTab & "type=17" & vbTab & "level=3" & vbTab & "x.viewtype:s=FloorPlan" & vbLf &
+            "Viewport" & vbTab & "id=28" & vbTab & "name=" & vbTab & "host=27" & vbTab & "ownerview=21" & vbTab & "loc=P 0.5 0.5 0 0" & vbLf)
+        PluginSession.WhenShown("CleanupForm", Sub(f)
+                                                    For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                        c.Checked = c.Name = "cbNonSheetViews"
+                                                    Next
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbViews").Text = "keep*"
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbIncViews").Text = ""
+                                                    press(f, "cmdDelete")
+                                                End Sub)
+        Dim offered As List(Of String()) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         offered = gridRows(f)
+                                                         Descendants(f).OfType(Of DataGridView)().First().SelectAll()
+                                                         press(f, "cmdOK")
+                                                     End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.cleanup"))
+        Assert.Equal({"Room Schedule", "Level 2"}, offered.Select(Function(r) r(1)))
+        Assert.Equal({"Level 1", "Ground Floor Plan", "Keep Me", "Placed Plan"}, New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Select(Function(v) v.Name))
+    End Sub
 End Class
