@@ -183,17 +183,26 @@ Namespace Autodesk.Revit.DB
             Return session
         End Function
 
+        ' The one rule the plug-in names (by its guid, PurgeTool): the types that no element uses, which a purge deletes.
+        Private Shared ReadOnly Unused As New PerformanceAdviserRuleId(New Guid("e8c63650-70b7-435a-9010-ec97660c1bda"))
+
         Public Function GetAllRuleIds() As IList(Of PerformanceAdviserRuleId)
-            Return New List(Of PerformanceAdviserRuleId)
+            Return New List(Of PerformanceAdviserRuleId) From {Unused}
         End Function
 
         Public Function GetRuleName(id As PerformanceAdviserRuleId) As String
-            Return ""
+            Return If(id.Guid = Unused.Guid, "Project contains unused families and types", "")
         End Function
 
-        ' Runs the given rules (none is known) and returns the warnings posted since the last run.
+        ' Runs the given rules and returns what they flag, then the warnings posted since the last run.
         Public Function ExecuteRules(document As Document, rules As IList(Of PerformanceAdviserRuleId)) As IList(Of FailureMessage)
-            Dim result As New List(Of FailureMessage)(posted)
+            Dim result As New List(Of FailureMessage)
+            If rules.Any(Function(r) r.Guid = Unused.Guid) Then
+                Dim used = New HashSet(Of ElementId)(document.Elements.Select(Function(e) e.GetTypeId()))
+                Dim ids = document.Elements.OfType(Of ElementType)().Where(Function(t) Not used.Contains(t.Id)).Select(Function(t) t.Id).ToList()
+                If ids.Count > 0 Then result.Add(New FailureMessage(New FailureDefinitionId(Unused.Guid)).SetFailingElements(ids))
+            End If
+            result.AddRange(posted)
             posted.Clear()
             Return result
         End Function

@@ -496,11 +496,11 @@ Public Class FilesTests
         Assert.Contains("HealthCheckSettings.xlsx""does not exist", shown)
         Assert.Contains("Succeeded", shown)
     End Sub
-    ' The ticked Performance Adviser rules are run and what they flag is listed in the find form; the rules are the
-    ' host's own, which the stand-in host has none of, so the list is empty.
+    ' The ticked Performance Adviser rules are run and what they flag is listed in the find form (the stand-in host has
+    ' the unused types rule only).
     <Fact>
     Public Sub CheckPerformanceListsWhatTheRulesFlag()
-        PluginSession.Open()
+        PluginSession.Open(sampleModel() & "WallType" & vbTab & "id=25" & vbTab & "name=Unused Wall" & vbTab & "cat=OST_Walls" & vbLf)
         PluginSession.WhenShown("checkPerformanceForm", Sub(f)
                                                              press(f, "cmdChkAll")
                                                              press(f, "cmdOK")
@@ -511,7 +511,8 @@ Public Class FilesTests
                                             listed = gridRows(f)
                                             f.Close()
                                         End Sub)
-        Assert.Empty(listed)
+        Assert.StartsWith("Project contains unused families and types", listed(0)(0))
+        Assert.Equal({"Unused Wall", "25"}, {listed(1)(0), listed(1)(2)})
     End Sub
     ' Views on no sheet are offered for deletion, but for the active one and those matching an exclude pattern; the
     ' chosen ones are deleted.
@@ -540,5 +541,20 @@ Public Class FilesTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.cleanup"))
         Assert.Equal({"Room Schedule", "Level 2"}, offered.Select(Function(r) r(1)))
         Assert.Equal({"Level 1", "Ground Floor Plan", "Keep Me", "Placed Plan"}, New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Select(Function(v) v.Name))
+    End Sub
+    ' Auto Purge deletes the types that nothing uses (what the host's purge rule lists), pass after pass, and tells how
+    ' many went.
+    <Fact>
+    Public Sub AutoPurgeDeletesTheUnusedTypes()
+        Dim doc = PluginSession.Open(sampleModel() &
+            "WallType" & vbTab & "id=25" & vbTab & "name=Unused Wall" & vbTab & "cat=OST_Walls" & vbLf &
+            "FamilySymbol" & vbTab & "id=26" & vbTab & "name=Unused Door" & vbTab & "cat=OST_Doors" & vbTab & "host=10" & vbLf)
+        Dim shown = PluginSession.Run("ZentaDex.autopurge")
+        Assert.Contains("Deleted 2 items.", shown)
+        Dim left = New FilteredElementCollector(doc).WhereElementIsElementType().Select(Function(t) t.Name).ToList()
+        Assert.DoesNotContain("Unused Wall", left)
+        Assert.DoesNotContain("Unused Door", left)
+        Assert.Contains("Generic - 200mm", left)
+        Assert.Contains("0915 x 2134mm", left)
     End Sub
 End Class
