@@ -349,6 +349,12 @@ Namespace Autodesk.Revit.DB
             Return Doc.Elements.Where(Function(e) e.GroupId = Id).Select(Function(e) e.Id).ToList()
         End Function
 
+        ' The group type an attached detail group belongs to, empty for any other group (a stored value names it).
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.GROUP_ATTACHED_PARENT_NAME Then Return MakeBound(bip, StorageType.String, Function() ParamOr(bip, ""), Nothing)
+            Return MyBase.BoundParameter(bip)
+        End Function
+
         ' The members stay, freed of the group, which is deleted.
         Public Function UngroupMembers() As ICollection(Of ElementId)
             Dim ids = GetMemberIds()

@@ -557,4 +557,26 @@ Public Class FilesTests
         Assert.Contains("Generic - 200mm", left)
         Assert.Contains("0915 x 2134mm", left)
     End Sub
+    ' Group Cleanup lists the group types with their instance counts (used ones first); the chosen ones are ungrouped,
+    ' their members kept, and the types deleted.
+    <Fact>
+    Public Sub GroupCleanupUngroupsAndDeletesTheChosenTypes()
+        Dim doc = PluginSession.Open(sampleModel() &
+            "GroupType" & vbTab & "id=25" & vbTab & "name=Unused Group" & vbLf &
+            "GroupType" & vbTab & "id=26" & vbTab & "name=Bath" & vbLf &
+            "Group" & vbTab & "id=27" & vbTab & "name=" & vbTab & "type=26" & vbTab & "level=2" & vbTab & "loc=P 5 5 0 0" & vbLf &
+            "Wall" & vbTab & "id=28" & vbTab & "name=Generic - 200mm" & vbTab & "cat=OST_Walls" & vbTab & "type=4" & vbTab & "level=2" & vbTab & "loc=C Line 2 2 0 8 2 0" & vbTab & "x.group:e=27" & vbLf)
+        Dim listed As List(Of String()) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         listed = gridRows(f)
+                                                         Descendants(f).OfType(Of DataGridView)().First().SelectAll()
+                                                         press(f, "cmdOK")
+                                                     End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.groupCleanup"))
+        Assert.Equal({"26|Bath|1", "25|Unused Group|0"}, listed.Select(Function(r) String.Join("|", r.Take(3))))
+        Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(Group)).ToElements())
+        Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(GroupType)).ToElements())
+        Assert.Equal(ElementId.InvalidElementId, doc.GetElement(New ElementId(28)).GroupId)
+    End Sub
 End Class
