@@ -579,4 +579,17 @@ Public Class FilesTests
         Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(GroupType)).ToElements())
         Assert.Equal(ElementId.InvalidElementId, doc.GetElement(New ElementId(28)).GroupId)
     End Sub
+    ' DB Link Auto keeps the database of each direction in the project information, then hands the export one to the
+    ' DBLink runner (dbautorun.exe), which is no part of this checkout.
+    <Fact>
+    Public Sub DbLinkAutoKeepsTheExportDatabaseInTheProjectInformation()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("dbAutoForm", Sub(f)
+                                                   PluginSession.Ctl(Of TextBox)(f, "tbExportDB").Text = "Proj"
+                                                   press(f, "cmdExport")
+                                               End Sub)
+        Assert.Contains("dblinkAuto stopped: System.ComponentModel.Win32Exception: Cannot find the specified file", PluginSession.Run("ZentaDex.dblinkAuto"))
+        Dim info = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_ProjectInformation).First()
+        Assert.Equal("export{ODBC{Proj", info.LookupParameter("ZentaDex-DBLinkExport").AsString())
+    End Sub
 End Class
