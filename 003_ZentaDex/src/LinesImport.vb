@@ -323,7 +323,7 @@ Public Class LinesImport
         For i = 1 To CInt((items.GetUpperBound(1) - 1) / 2)
             tstring1 = tstring1 & ",Length" & i.ToString & ",Type" & i.ToString
         Next
-        Dim headerString As String() = stringToSingleArray(tstring1)
+        Dim headerString As String() = stringToSingleArray(tstring1, ",")
         ExcelWrite(ex, items, headerString, True, False, False, Nothing, True, False, True, tmatch)
         ExcelOpen(ex)
     End Sub

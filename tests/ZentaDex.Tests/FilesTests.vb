@@ -592,4 +592,23 @@ Public Class FilesTests
         Dim info = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_ProjectInformation).First()
         Assert.Equal("export{ODBC{Proj", info.LookupParameter("ZentaDex-DBLinkExport").AsString())
     End Sub
+    ' Import/Export Line Patterns writes each pattern, by name, with its segments' lengths (mm) and types, under a
+    ' header of one cell a column, to the workbook named in its dialog; it then opens the workbook in its program,
+    ' which a document can't be opened in here.
+    <Fact>
+    Public Sub LinesImportExportsEachPatternWithItsSegments()
+        PluginSession.Open(sampleModel() &
+            "LinePatternElement" & vbTab & "id=25" & vbTab & "name=Dash Dot" & vbTab & "x.segments:s=Dash 0.02;Space 0.01;Dot 0;Space 0.01" & vbLf &
+            "LinePatternElement" & vbTab & "id=26" & vbTab & "name=Center" & vbTab & "x.segments:s=Dash 0.03;Space 0.01" & vbLf)
+        Dim book = Path.Combine(tempDir(), "lines.xlsx")
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f)
+                                                              PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = winPath(book)
+                                                              press(f, "cmdExport")
+                                                          End Sub)
+        Assert.Contains("LinesImport stopped: System.ComponentModel.Win32Exception", PluginSession.Run("ZentaDex.LinesImport"))
+        Dim rows = sheetRows(book)
+        Assert.Equal({"Name", "Delete", "Rename", "Length1", "Type1"}, rows(0).Take(5))
+        Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
+        Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
+    End Sub
 End Class
