@@ -459,15 +459,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
         End Property
 
         Friend Shared Function Read(cell As IXLCell) As Object
-            Dim v As XLCellValue = cell.Value
-            Select Case v.Type
-                Case XLDataType.Blank : Return Nothing
-                Case XLDataType.Boolean : Return v.GetBoolean()
-                Case XLDataType.Number : Return v.GetNumber()
-                Case XLDataType.Text : Return v.GetText()
-                Case XLDataType.DateTime : Return v.GetDateTime()
-                Case XLDataType.TimeSpan : Return v.GetTimeSpan().TotalDays
-                Case Else : Return v.ToString()
+            If cell.IsEmpty() Then Return Nothing
+            Select Case cell.DataType
+                Case XLDataType.Boolean : Return cell.GetBoolean()
+                Case XLDataType.Number : Return cell.GetDouble()
+                Case XLDataType.DateTime : Return cell.GetDateTime()
+                Case XLDataType.TimeSpan : Return cell.GetTimeSpan().TotalDays
+                Case Else : Return cell.GetString()
             End Select
         End Function
 
@@ -479,13 +477,13 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If v Is Nothing OrElse s = "" Then
                 cell.Clear(XLClearOptions.Contents)
             ElseIf s Is Nothing Then
-                cell.Value = XLCellValue.FromObject(v)
+                cell.Value = v
             ElseIf s.StartsWith("'") Then
-                cell.Value = s.Substring(1)
+                cell.SetValue(s.Substring(1))
             ElseIf Double.TryParse(s, d) Then
-                cell.Value = d
+                cell.SetValue(d)
             Else
-                cell.Value = s
+                cell.SetValue(s)
             End If
         End Sub
 
