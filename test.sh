@@ -3,11 +3,6 @@
 cd "$(dirname "$0")" || exit 1
 dotnet build ZentaDex.sln -c Release -nologo -v q || exit 1
 export MONO_IOMAP=all
-# The plug-in splits its paths at "\": its tests get a temp folder that ends in one (as Windows gives it), so it finds
-# its log and temp folders (Command.arLogfolder, artemp). Mono maps the "\" of a file's path (MONO_IOMAP) but not of a
-# folder it is asked about, nor what other programs are given: the folder is made, and the other tests keep their own.
-win_tmp='/tmp/\'
-mkdir -p "$win_tmp"
 # The programs keep their settings in Mono's registry under the home folder: each run starts from none, as on a clean
 # machine (a setting one run saves can change what the next one shows).
 home=$(mktemp -d)
@@ -16,9 +11,8 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 status=0
 for t in tests/*/bin/Release/*.Tests.dll; do
   [ -f "$t" ] || continue
-  case "$t" in */ZentaDex.Tests.dll) tmp="$win_tmp" ;; *) tmp="${TMPDIR:-/tmp}" ;; esac
-  if [ -n "$DISPLAY" ]; then HOME="$home" TMPDIR="$tmp" mono "$runner" "$t" -noappdomain || status=1
-  else xvfb-run -a env HOME="$home" TMPDIR="$tmp" mono "$runner" "$t" -noappdomain || status=1; fi
+  if [ -n "$DISPLAY" ]; then HOME="$home" mono "$runner" "$t" -noappdomain || status=1
+  else xvfb-run -a env HOME="$home" mono "$runner" "$t" -noappdomain || status=1; fi
 done
 rm -rf "$home"
 exit $status
