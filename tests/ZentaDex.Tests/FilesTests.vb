@@ -611,4 +611,17 @@ Public Class FilesTests
         Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
+    ' Save Groups lists the model and detail groups for the group tool (rvtGroups.exe, no part of this checkout), which
+    ' it starts on the Groups folder that it makes in the project's folder (named after the project's path up to its
+    ' last "\", which a path here lacks: the folder takes the file's name before "Groups").
+    <Fact>
+    Public Sub SaveGroupsMakesTheGroupsFolderForTheGroupTool()
+        Dim doc = PluginSession.Open(sampleModel() &
+            "GroupType" & vbTab & "id=25" & vbTab & "name=Bath" & vbLf &
+            "Group" & vbTab & "id=26" & vbTab & "name=" & vbTab & "type=25" & vbTab & "level=2" & vbTab & "loc=P 5 5 0 0" & vbLf)
+        Dim dir = tempDir()
+        doc.SaveAs(Path.Combine(dir, "project.rvt"))
+        Assert.Contains("grpsProc stopped: System.IO.FileNotFoundException", PluginSession.Run("ZentaDex.grpsProc"))
+        Assert.EndsWith("Groups", Directory.GetDirectories(dir).Single())
+    End Sub
 End Class
