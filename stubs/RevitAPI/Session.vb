@@ -152,6 +152,7 @@ Namespace Autodesk.Revit.UI.Selection
                 Next
             End If
             If objectType = UI.Selection.ObjectType.PointOnElement OrElse objectType = UI.Selection.ObjectType.Face Then found.AddRange(FacePicks(filter, onlyOne))
+            If objectType = UI.Selection.ObjectType.Element AndAlso found.Count = 0 Then found.AddRange(ElementClick(filter))
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
             If onlyOne Then found.RemoveRange(1, found.Count - 1)
             For Each r In found
@@ -166,6 +167,21 @@ Namespace Autodesk.Revit.UI.Selection
             If TypeOf e.Location Is DB.LocationCurve Then Return DirectCast(e.Location, DB.LocationCurve).Curve.GetEndPoint(0)
             Dim bb = e.BoundingBox(Nothing)
             Return If(bb Is Nothing, Nothing, (bb.Min + bb.Max) / 2)
+        End Function
+
+        ' With nothing of the selection left to pick (a command may clear it first), the element placed at the next point
+        ' that the model file lists ("picks") is clicked there.
+        Private Function ElementClick(filter As ISelectionFilter) As List(Of DB.Reference)
+            Dim found As New List(Of DB.Reference)
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            If Doc.PickedPoints >= pts.Count Then Return found
+            Dim p = pts(Doc.PickedPoints)
+            Dim e = Doc.Elements.FirstOrDefault(Function(x) (TypeOf x.Location Is DB.LocationPoint OrElse TypeOf x.Location Is DB.LocationCurve) AndAlso
+                                                    ClickedAt(x).IsAlmostEqualTo(p) AndAlso (filter Is Nothing OrElse filter.AllowElement(x)))
+            If e Is Nothing Then Return found
+            Doc.PickedPoints += 1
+            found.Add(New DB.Reference(e.Id, "", p))
+            Return found
         End Function
 
         ' Faces are clicked at the points that the model file lists for the user to click ("picks", as PickPoint hands
