@@ -643,6 +643,26 @@ Public Class FamiliesTests
         Assert.Equal(found, ModelPathUtils.ConvertModelPathToUserVisiblePath(td.GetLastSavedReferenceData(New ElementId(2)).GetPath()))
     End Sub
 
+    <Fact>
+    Public Sub FixRefHidesThePickedViewsMarkInTheViewChosenFromItsReferences()
+        ' A section whose mark the user clicks in the plan; the plan is on a sheet.
+        Dim doc = PluginSession.Open(sample({"x.picks:s=5 5 0"}, ln("ViewSection", "id=30", "name=Section 1", "cat=OST_Views", "loc=P 5 5 0 0", "x.viewtype:s=Section")).
+            Replace("ViewPlan" & vbTab & "id=20", "ViewPlan" & vbTab & "id=20" & vbTab & "uid=6a1f0c2e-0000-4000-8000-000000000020"))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("fixRefForm", Sub(f)
+                                                 Dim lv = PluginSession.Ctl(Of ListView)(f, "lvFind")
+                                                 For Each i As ListViewItem In lv.Items
+                                                     listed.Add(i.Text & "|" & i.SubItems(1).Text)
+                                                     i.Selected = i.SubItems(1).Text = """Level 1"""
+                                                 Next
+                                                 press(f, "cmdHide")
+                                             End Sub)
+        run("fixRef")
+        ' The views of sheets where the mark shows, quoted as listed.
+        Assert.Contains("""A101 - Ground Floor Plan""|""Level 1""", listed)
+        Assert.True(doc.GetElement(New ElementId(30)).IsHidden(DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View)))
+    End Sub
+
     ' ---- ghost families ----
 
     <Fact>
