@@ -600,6 +600,36 @@ Public Class FamiliesTests
         Assert.Equal(19.672, DirectCast(east.Location, LocationCurve).Curve.GetEndPoint(1).X, 3)
     End Sub
 
+    <Fact>
+    Public Sub ARScheduleParametersAddTheChosenTypeParameterToTheLegendText()
+        ' A door legend template view; the door type has a Width. (The legend itself is drawn from legend components,
+        ' which the stand-in host does not place.)
+        PluginSession.Open(sample({}, ln("View", "id=40", "name=Door Legend Template", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")).
+            Replace("host=10", "host=10" & vbTab & "p:Width:d=3"))
+        Dim pars As String = Nothing
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("parsFormatForm", Sub(f)
+                                                     Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbPars")
+                                                     listed.AddRange(lb.Items.Cast(Of Object)().Select(Function(x) x.ToString()))
+                                                     lb.SelectedItem = lb.Items.Cast(Of Object)().FirstOrDefault(Function(x) x.ToString().StartsWith("Width"))
+                                                     press(f, "cmdAdd")
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegTemplateName").Text = "Doors"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Door Legend Template"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegType").Text = "Doors"
+                                                     press(f, "cmdParSet")
+                                                 End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     pars = PluginSession.Ctl(Of TextBox)(f, "tbPars").Text
+                                                     press(f, "cmdCancel")
+                                                 End Sub)
+        run("ARSchedule")
+        Assert.Contains("Width", listed)
+        Assert.EndsWith("Width: 3", pars.TrimEnd())
+    End Sub
+
     ' ---- references ----
 
     Private Shared Function descendants(c As Control) As IEnumerable(Of Control)
