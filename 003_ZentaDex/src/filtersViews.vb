@@ -139,7 +139,7 @@ Public Class viewFilters
 						Next
 					Next
 					transStop()
-					advancedErrorlogbox(alog, "Override log", , , , "Message{View Name", , , , , , , "No overrides applied", , , , , False, False)
+					advancedErrorlogbox(alog, "Override log", , "{", "}", "Message{View Name", , , , , , , "No overrides applied", , , , , False, False)
 				Else
 					Dim errStr As String = ""
 					' View templates cannot be made the active view, so they are collected into
@@ -243,7 +243,7 @@ Public Class viewportOutline
 				End If
 			Next
 			transStop()
-			advancedErrorlogbox(log, "Override log", , , , "Result{View")
+			advancedErrorlogbox(log, "Override log", , "{", "}", "Result{View")
 		End If
 	End Sub
 End Class

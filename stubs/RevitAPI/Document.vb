@@ -91,8 +91,10 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' Only the document in front has an active view.
         Public ReadOnly Property ActiveView As View
             Get
+                If Application IsNot Nothing AndAlso Application.ActiveDocument IsNot Nothing AndAlso Application.ActiveDocument IsNot Me Then Return Nothing
                 Return TryCast(GetElement(ActiveViewId), View)
             End Get
         End Property

@@ -518,4 +518,43 @@ Public Class ViewsTests
         Assert.Equal({"Room Name = Meeting - Rooms", "Room Name = Office - Rooms", "Room Name = Store - Rooms"}, plan.GetFilters().Select(Function(i) doc.GetElement(i).Name))
         Assert.Equal(3, plan.GetFilters().Select(Function(i) plan.GetFilterOverrides(i).SurfaceForegroundPatternColor).Select(Function(c) c.Red * 65536 + c.Green * 256 + c.Blue).Distinct().Count())
     End Sub
+
+    <Fact>
+    Public Sub SiteDrapesThePickedLinesOntoThePickedTopography()
+        ' A surface rising 1 foot in 10 eastwards; a line across it at height 0.
+        Dim doc = Open("Category	id=300	name=Site Lines	parent=OST_Lines", "GraphicsStyle	id=301	name=Site Lines	x.cat:e=300	x.styletype:i=0",
+                       "Architecture.TopographySurface	id=180	cat=OST_Topography	x.points:s=0 0 0;40 0 4;40 20 4;0 20 0	sel=1",
+                       "ModelLine	id=181	cat=OST_Lines	loc=C Line 5 10 0 35 10 0	sel=1")
+        PluginSession.WhenShown("siteForm", Sub(f)
+                                               PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                               PluginSession.Ctl(Of TextBox)(f, "tbMinDist").Text = "3000"
+                                               PluginSession.Ctl(Of ComboBox)(f, "comboLStyle").Text = "Site Lines"
+                                               Check(f, "-cbDelLine")
+                                               Press(f, "cmdDropLine")
+                                           End Sub)
+        PluginSession.WhenShown("siteForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.site"))
+        ' Points every 3 metres along the line, each lifted onto the surface, joined in the style chosen.
+        Dim draped = Elements(Of ModelLine)(doc).Where(Function(l) l.Id.IntegerValue <> 181).ToList()
+        Assert.Equal({"(5, 10, 0.5)", "(15, 10, 1.5)", "(25, 10, 2.5)"}, draped.Select(Function(l) l.GeometryCurve.GetEndPoint(0).ToString()))
+        Assert.Equal("(35, 10, 3.5)", draped.Last().GeometryCurve.GetEndPoint(1).ToString())
+        Assert.All(draped, Sub(l) Assert.Equal(301, l.LineStyle.Id.IntegerValue))
+    End Sub
+
+    ' Printing needs an installed printer, which this machine has none of: the command says so and stops.
+    <Fact>
+    Public Sub ViewPrinterStopsWhereNoPrinterIsInstalled()
+        Open()
+        Dim output = PluginSession.Run("ZentaDex.ViewPrinter")
+        Assert.Contains("No installed printer", output)
+        Assert.Contains("ZentaDex.ViewPrinter: Cancelled", output)
+    End Sub
+
+    ' "Par View Name" works out the parameterised name of the sheet "Sheet1" and keeps it to itself.
+    <Fact>
+    Public Sub ParameterisedViewNameLeavesTheSheetAsItIs()
+        Dim doc = Open("ViewSheet	id=21	name=Sheet1	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A101")
+        Assert.Contains("ZentaDex.viewtest: Succeeded", PluginSession.Run("ZentaDex.viewtest"))
+        Assert.Equal("Sheet1", doc.GetElement(New ElementId(21)).Name)
+    End Sub
 End Class
