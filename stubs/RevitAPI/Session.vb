@@ -151,6 +151,14 @@ Namespace Autodesk.Revit.UI.Selection
                     If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e))
                 Next
             End If
+            ' A face is clicked where the model file says (the Document line's "facepicks": references in their stable
+            ' form, joined by ";"), each on an element not yet picked since the command began.
+            If objectType = UI.Selection.ObjectType.Face Then
+                For Each s In If(TryCast(Doc.GetProp("facepicks"), String), "").Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim r = DB.Reference.ParseFromStableRepresentation(Doc, s)
+                    If Not Doc.PickedIds.Contains(r.ElementId) AndAlso (filter Is Nothing OrElse filter.AllowReference(r, Nothing)) Then found.Add(r)
+                Next
+            End If
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
             If onlyOne Then found.RemoveRange(1, found.Count - 1)
             For Each r In found

@@ -169,6 +169,12 @@ Namespace Autodesk.Revit.DB
             SetProp("up", up.Normalize()) : SetProp("viewdir", viewDirection.Normalize())
         End Sub
 
+        ' A view moved or turned (with its elevation marker) takes its frame along; its crop stays about the frame.
+        Friend Overrides Sub TransformBy(t As Transform)
+            Orient(t.OfPoint(Origin), t.OfVector(RightDirection), t.OfVector(UpDirection), t.OfVector(ViewDirection))
+            MyBase.TransformBy(t)
+        End Sub
+
         ' View coordinates (right, up, view direction about the origin) to model coordinates.
         Friend ReadOnly Property Frame As Transform
             Get

@@ -557,4 +557,33 @@ Public Class ViewsTests
         Assert.Contains("ZentaDex.viewtest: Succeeded", PluginSession.Run("ZentaDex.viewtest"))
         Assert.Equal("Sheet1", doc.GetElement(New ElementId(21)).Name)
     End Sub
+
+    ' The south face of the south wall (10 feet high) is clicked.
+    <Fact>
+    Public Sub SectionFromFaceLooksAtThePickedWallFace()
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE", Section, "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.makeSect"))
+        ' A new section, opened, centred on the 40 by 10 foot face and cropped to 1.2 times it.
+        Dim v = DirectCast(doc.ActiveView, ViewSection)
+        Assert.StartsWith("tmpSect-", v.Name)
+        Assert.True(v.Origin.IsAlmostEqualTo(New XYZ(20, -0.328083989501312, 5)))
+        Assert.Equal({-24.0, -6, 24, 6}, {v.CropBox.Min.X, v.CropBox.Min.Y, v.CropBox.Max.X, v.CropBox.Max.Y})
+    End Sub
+
+    ' The south face of the south wall is clicked, then the pointer of an elevation that looks east from south of it.
+    <Fact>
+    Public Sub AlignElevationTurnsThePickedElevationToFaceThePickedWallFace()
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE",
+                       "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10",
+                       "ViewFamilyType	id=195	name=Elevation	x.viewfamily:s=Elevation",
+                       "ElevationMarker	id=190	cat=OST_Elev	type=195	loc=P 20 -20 0 0	x.view2:e=192",
+                       "Element	id=191	name=East	cat=OST_Viewers	ownerview=20	sel=1",
+                       "ViewSection	id=192	name=East	cat=OST_Views	type=195	host=190	level=2	x.viewtype:s=Elevation	x.origin:x=20 -20 0	x.right:x=0 -1 0	x.up:x=0 0 1	x.viewdir:x=-1 0 0	x.crop.min:x=-10 0 0	x.crop.max:x=10 10 30	p.VIEWER_CROP_REGION:i=1	p.VIEWER_BOTTOM_CLIP_OFFSET:d=30	p:View Scale:i=50")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.alignElev"))
+        ' The marker turns a quarter, the elevation now looks north at the face, its cut plane just off it.
+        Dim v = DirectCast(doc.GetElement(New ElementId(192)), ViewSection)
+        Assert.True(v.ViewDirection.IsAlmostEqualTo(New XYZ(0, -1, 0)))
+        Assert.InRange(v.Origin.Y, -0.33, -0.3)
+        Assert.Equal(20.0, v.Origin.X, 6)
+    End Sub
 End Class
