@@ -553,6 +553,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() ViewTemplateId, Function(v) SetTo(Sub() ViewTemplateId = DirectCast(v, ElementId)))
                 Case BuiltInParameter.VIEW_NAME
                     Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
+                Case BuiltInParameter.SHEET_NAME
+                    If Not TypeOf Me Is ViewSheet Then Exit Select
+                    Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
                 Case BuiltInParameter.VIEW_DETAIL_LEVEL
                     Return MakeBound(bip, StorageType.Integer, Function() CInt(DetailLevel), Function(v) SetTo(Sub() DetailLevel = CType(v, ViewDetailLevel)))
                 Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE

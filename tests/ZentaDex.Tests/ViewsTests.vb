@@ -586,4 +586,64 @@ Public Class ViewsTests
         Assert.InRange(v.Origin.Y, -0.33, -0.3)
         Assert.Equal(20.0, v.Origin.X, 6)
     End Sub
+
+    ' ---- the rules the jobs rest on ----
+
+    <Fact>
+    Public Sub SheetImportUpdatesTheSheetsOfTheFileByTheirUniqueIdsAndSkipsUnknownOnes()
+        Dim doc = Open(Sheets)
+        Dim list = Path.Combine(dir, "project-sheets.csv")
+        File.WriteAllText(list, "UniqueID,Sheet Name,Sheet Number" & vbCrLf & "uid-97,Second Floor Plan (Revised),A102" & vbCrLf & "uid-999,Lost,Z1" & vbCrLf)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Assert.Equal("Second Floor Plan (Revised)", doc.GetElement(New ElementId(97)).Name)
+        Assert.Equal("Ground Floor Plan", doc.GetElement(New ElementId(21)).Name)
+        Assert.Equal({"Updated Second Floor Plan (Revised)||", "-- Updated Sheet Name|Second Floor Plan (Revised)|", "FAILED - Sheet of UniqueID uid-999 not found.||"}, log)
+    End Sub
+
+    <Fact>
+    Public Sub SheetCreationSkipsRowsWhoseTitleBlockIsNotInTheProject()
+        Dim doc = Open(TitleBlock)
+        Dim list = Path.Combine(dir, "sheets-missing.csv")
+        File.WriteAllText(list, "Sheet Name,titleBlockFamily,titleBlockType,Sheet Number" & vbCrLf & "Sections,A0 Sheet,A0,A201" & vbCrLf & "Details,A1 Sheet,A1,A301" & vbCrLf)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdCreate")
+                                                End Sub)
+        Dim output = PluginSession.Run("ZentaDex.AddSheets")
+        Assert.Contains("Title Block ""A0 Sheet:A0"" not found", output)
+        Assert.Contains("Created 1 sheets", output)
+        Assert.Equal({"A101", "A301"}, Elements(Of ViewSheet)(doc).Select(Function(s) s.SheetNumber))
+    End Sub
+
+    <Fact>
+    Public Sub PlaceElevationsStartsANewSheetForViewsThatNoLongerFit()
+        ' Two sections of 2 by 1.2 feet on paper; the sheet holds one.
+        Dim big = "	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-50 0 0	x.crop.max:x=50 60 30	p:View Scale:i=50"
+        Dim doc = Open(TitleBlock, "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section", "ElementType	id=80	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1",
+                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 -5 0" & big,
+                       "ViewSection	id=42	name=Section B	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 25 0" & big)
+        PluginSession.WhenShown("placeElevsForm", Sub(f)
+                                                     PickRows(f, "dgrid", 41, 42)
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbShtNamePrefix").Text = "Sections "
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSheetNameSuffix").Text = ""
+                                                     PluginSession.Ctl(Of RadioButton)(f, "rbAutoInc").Checked = True
+                                                     Press(f, "Button1")
+                                                 End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.placeElevsNew"))
+        Dim placed = Elements(Of ViewSheet)(doc).Where(Function(s) s.Id.IntegerValue <> 21).ToDictionary(Function(s) s.Name, Function(s) s.GetAllPlacedViews().Single().IntegerValue)
+        Assert.Equal(2, placed.Count)
+        Assert.Equal({41, 42}, placed.Values.OrderBy(Function(i) i))
+    End Sub
 End Class
