@@ -646,4 +646,47 @@ Public Class ViewsTests
         Assert.Equal(2, placed.Count)
         Assert.Equal({41, 42}, placed.Values.OrderBy(Function(i) i))
     End Sub
+
+    <Fact>
+    Public Sub ViewDuplicatorMakesTheAskedNumberOfDependentCopiesOfEachPickedView()
+        Dim doc = Open(SecondPlan)
+        PluginSession.WhenShown("dupviewspecForm", Sub(f) Press(f, "cmdMulti"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1 - Furniture"))
+        PluginSession.WhenShown("InputLineForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text = "2"
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dupviewspec"))
+        Assert.Equal({50, 50}, Elements(Of ViewPlan)(doc).Where(Function(v) v.Id.IntegerValue > 50).Select(Function(v) v.GetPrimaryViewId().IntegerValue))
+        Assert.Empty(DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View).GetDependentViewIds())
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateViewDetailsReplacesOnlyTheKindsTicked()
+        Dim doc = Open(SecondPlan, "TextNote	id=51	cat=OST_TextNotes	ownerview=20	loc=P 5 5 0 0	x.text:s=North",
+                       "DetailLine	id=52	cat=OST_Lines	ownerview=20	loc=C Line 0 0 0 5 0 0",
+                       "TextNote	id=55	cat=OST_TextNotes	ownerview=50	loc=P 9 9 0 0	x.text:s=Old",
+                       "DetailLine	id=56	cat=OST_Lines	ownerview=50	loc=C Line 0 9 0 5 9 0")
+        PluginSession.WhenShown("dupviewspecForm", Sub(f)
+                                                      PickRows(f, "dgv", 50)
+                                                      Check(f, "cbAnn", "-cbDet", "cbDel", "-cbOver", "-cbOpen", "-cbCheckDiff", "-cbDims", "-cbTags", "-cbFills", "-cbGroups", "-cbPlan")
+                                                      Press(f, "cmdOK")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dupviewspec"))
+        ' The old note goes and the active view's comes; the lines, not ticked, stay as they were.
+        Dim target = Owned(doc, 50)
+        Assert.Equal({"North"}, target.OfType(Of TextNote).Select(Function(t) t.Text))
+        Assert.Equal({56}, target.OfType(Of DetailLine).Select(Function(l) l.Id.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub Isolate3dCanSelectEverythingButThePickedRooms()
+        Dim doc = Open(ThreeDType)
+        Iso3dSettings("5", "rbReverse")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Isolate3d"))
+        ' Levels, walls, doors and room 201 shown in the new view; not rooms 101 and 102.
+        Assert.Equal({2, 3, 5, 6, 7, 8, 9, 12, 13, 16}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
+    End Sub
 End Class
