@@ -689,4 +689,43 @@ Public Class ViewsTests
         ' Levels, walls, doors and room 201 shown in the new view; not rooms 101 and 102.
         Assert.Equal({2, 3, 5, 6, 7, 8, 9, 12, 13, 16}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
     End Sub
+
+    <Fact>
+    Public Sub ViewTo3dBoxesTheActiveSectionsCropAndDepth()
+        Dim doc = Open(ThreeDType, "Document	title=sample	activeview=41", "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section",
+                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 -30	x.crop.max:x=12 12 0	p:View Scale:i=50")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTo3d"))
+        Dim b = DirectCast(doc.ActiveView, View3D).GetSectionBox()
+        ' Across and up the crop, and from the cut plane back 30 feet to the far clip, at the section's place.
+        Assert.Equal("(-2, -5, -1) (22, 25, 12)", b.Transform.OfPoint(b.Min).ToString() & " " & b.Transform.OfPoint(b.Max).ToString())
+    End Sub
+
+    <Fact>
+    Public Sub GetOverriddenElementsRevealsAndSelectsTheHiddenOnesWhenAsked()
+        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.ovr.e.5:s=projlineweight=i5	x.hidden:E=6")
+        Dim output = PluginSession.Run("ZentaDex.getOverriddenElements")
+        Assert.Contains("NOTE: 1 were hidden", output)
+        Assert.Equal({6}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+        Assert.True(doc.ActiveView.IsInTemporaryViewMode(TemporaryViewMode.RevealHiddenElements))
+    End Sub
+
+    <Fact>
+    Public Sub AnIsolatingVisibilitySetIsolatesItsCategoriesAndItsButtonEndsTheIsolation()
+        Dim doc = Open()
+        PluginSession.WhenShown("visibilityForm", Sub(f)
+                                                     PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = 5
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = "Doors only"
+                                                     PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = True
+                                                     For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
+                                                         n.Checked = False
+                                                     Next
+                                                     PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Doors").Checked = True
+                                                     Press(f, "cmdOK")
+                                                 End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Visibility"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
+        Assert.Equal({0, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
+        Assert.Equal({5, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
+    End Sub
 End Class
