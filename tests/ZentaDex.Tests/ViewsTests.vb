@@ -16,20 +16,25 @@ Public Class ViewsTests
         Return PluginSession.Open(String.Join(vbLf, model) & vbLf)
     End Function
 
-    ' A button of a dialog pressed as a user presses it: it takes the focus, then clicks.
+    ' A button of a dialog pressed as a user presses it: it takes the focus and clicks, and the dialog closes with its
+    ' result once the click is handled (as on Windows; Mono would close the dialog before running the handlers).
     Private Shared Sub Press(f As Form, name As String)
         Dim b = PluginSession.Ctl(Of Button)(f, name)
         f.ActiveControl = b
+        Dim result = b.DialogResult
+        b.DialogResult = DialogResult.None
         b.PerformClick()
+        b.DialogResult = result
+        If result <> DialogResult.None Then f.DialogResult = result
     End Sub
 
     ' The rows of a grid whose first cell holds one of the ids, selected as a user picks them.
     Private Shared Sub PickRows(f As Form, grid As String, ParamArray ids() As Integer)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, grid)
+        Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso ids.Contains(CInt(r.Cells(0).Value))).ToList()
+        g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
-        For Each r As DataGridViewRow In g.Rows
-            If ids.Contains(CInt(r.Cells(0).Value)) Then r.Selected = True
-        Next
+        picked.ForEach(Sub(r) r.Selected = True)
     End Sub
 
     Public Shared Sub DumpGrid(f As Form)
@@ -42,12 +47,13 @@ Public Class ViewsTests
     End Sub
 
     ' The rows of a pick list (the plug-in's grid dialog) that show one of the texts, picked, then its button pressed.
+    ' A click makes the first of them the grid's current row.
     Private Shared Sub PickFromList(f As Form, ParamArray texts() As String)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & ""))).ToList()
+        g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
-        For Each r As DataGridViewRow In g.Rows
-            If r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & "")) Then r.Selected = True
-        Next
+        picked.ForEach(Sub(r) r.Selected = True)
         Press(f, "cmdOK")
     End Sub
 
@@ -727,5 +733,36 @@ Public Class ViewsTests
         Assert.Equal({0, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
         Assert.Equal({5, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
+    End Sub
+
+    <Fact>
+    Public Sub GoToSheetFindsTheSheetOfTheActiveScheduleByItsPlacement()
+        Dim doc = Open("Document	title=sample	activeview=22", "ViewSheet	id=97	name=Schedules	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A901",
+                       "ScheduleSheetInstance	id=200	name=Room Schedule	host=22	ownerview=97	loc=P 0.5 1.5 0 0")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.goToSheet"))
+        Assert.Equal(97, doc.ActiveView.Id.IntegerValue)
+        Assert.Equal({200}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub SheetManagerMovesTheChosenSheetsContentsToAlignTheirTitleBlocksWithTheActiveOne()
+        Dim doc = Open(Sheets, SecondPlan, "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0.5 0.2 0 0",
+                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0	p.VIEWPORT_ATTR_ORIENTATION_ON_SHEET:i=0")
+        PluginSession.WhenShown("copyLegendForm", Sub(f)
+                                                     Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgSheets")
+                                                     g.ClearSelection()
+                                                     g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(1).Value) = "A102").Selected = True
+                                                     Check(f, "-cbZero")
+                                                     Press(f, "cmdAlignTblocks")
+                                                 End Sub)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+        Assert.Equal({"A102|Second Floor Plan|Moved"}, log)
+        Assert.True(DirectCast(doc.GetElement(New ElementId(98)).Location, LocationPoint).Point.IsAlmostEqualTo(XYZ.Zero))
+        Assert.True(DirectCast(doc.GetElement(New ElementId(99)), Viewport).GetBoxCenter().IsAlmostEqualTo(New XYZ(1, 1, 0)))
     End Sub
 End Class
