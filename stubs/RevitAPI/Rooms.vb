@@ -213,6 +213,15 @@ Namespace Autodesk.Revit.DB
                                                                              End Function)
                 Case BuiltInParameter.ROOM_LEVEL_ID
                     Return MakeBound(bip, StorageType.ElementId, Function() LevelIdValue, Nothing)
+                Case BuiltInParameter.ROOM_UPPER_OFFSET, BuiltInParameter.ROOM_LOWER_OFFSET
+                    ' Every room has its limit offsets (stored as 0 when first asked for) and its floor finish (empty).
+                    Return SetParameter(bip, StorageType.Double, 0.0)
+                Case BuiltInParameter.ROOM_FINISH_FLOOR
+                    Return SetParameter(bip, StorageType.String, "")
+                Case BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE
+                    ' The room's phase under either name, as the model file stores it.
+                    Dim other = If(bip = BuiltInParameter.ROOM_PHASE, BuiltInParameter.ROOM_PHASE_ID, BuiltInParameter.ROOM_PHASE)
+                    Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(other, ElementId.InvalidElementId), Nothing)
             End Select
             Return MyBase.BoundParameter(bip)
         End Function
@@ -240,10 +249,10 @@ Namespace Autodesk.Revit.DB.Architecture
             Return point.Z >= Bottom - XYZ.Tolerance AndAlso point.Z <= Bottom + h + XYZ.Tolerance
         End Function
 
-        ' The room's solid is not built here.
+        ' The room's solid (its outline raised through its height), as its geometry is built; empty when unplaced.
         Public ReadOnly Property ClosedShell As GeometryElement
             Get
-                Return Nothing
+                Return Geometry(Nothing)
             End Get
         End Property
 
