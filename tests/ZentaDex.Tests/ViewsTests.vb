@@ -765,4 +765,43 @@ Public Class ViewsTests
         Assert.True(DirectCast(doc.GetElement(New ElementId(98)).Location, LocationPoint).Point.IsAlmostEqualTo(XYZ.Zero))
         Assert.True(DirectCast(doc.GetElement(New ElementId(99)), Viewport).GetBoxCenter().IsAlmostEqualTo(New XYZ(1, 1, 0)))
     End Sub
+
+    <Fact>
+    Public Sub ForeBackInTheActiveViewOnlyBringsItsImportsForwardAndLeavesOtherViews()
+        Dim doc = Open(SecondPlan, "ElementType	id=141	name=survey.dwg", "ImportInstance	id=140	name=survey.dwg	type=141	ownerview=20	p.IMPORT_BACKGROUND:i=1",
+                       "ImportInstance	id=143	name=survey.dwg	type=141	ownerview=50	p.IMPORT_BACKGROUND:i=1")
+        PluginSession.WhenShown("foreBackForm", Sub(f)
+                                                   PluginSession.Ctl(Of RadioButton)(f, "rbThisView").Checked = True
+                                                   Press(f, "cmdFore")
+                                               End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.foreback"))
+        Assert.Equal({0, 1}, {140, 143}.Select(Function(i) doc.GetElement(New ElementId(i)).Parameter(BuiltInParameter.IMPORT_BACKGROUND).AsInteger()))
+    End Sub
+
+    <Fact>
+    Public Sub ColourFillSchemeImportUpdatesTheSchemeOfTheSameName()
+        Dim book = Path.Combine(dir, "scheme-update.xlsx")
+        Dim entries = "storage=i3;value=sOffice;color=c255%200%200;fill=e170"
+        Open(Fill, Scheme(160, "By Name", entries))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
+                                                            g.CurrentCell = g.Rows(0).Cells(0)
+                                                            Press(f, "cmdExport")
+                                                        End Sub)
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Exported 1 Color Fill Schemes", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        ' The other project colours offices green: the import gives them red again, in the same scheme.
+        Dim doc = Open(Fill, Scheme(160, "By Name", entries.Replace("c255%200%200", "c0%20255%200")))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            Press(f, "cmdImport")
+                                                        End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        Dim kept = Elements(Of ColorFillScheme)(doc).Single()
+        Assert.Equal(160, kept.Id.IntegerValue)
+        Assert.Equal({"Office 255 0"}, kept.GetEntries().Select(Function(e) e.GetStringValue() & " " & e.Color.Red & " " & e.Color.Green))
+    End Sub
 End Class
