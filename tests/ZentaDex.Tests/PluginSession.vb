@@ -13,6 +13,7 @@ Public Class PluginSession
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
     Private Shared started As Boolean
+    Private Shared driverFailure As Exception
 
     Private Shared Sub Start()
         If started Then Return
@@ -63,7 +64,13 @@ Public Class PluginSession
             drivers.Remove(d)
             driven.Add(f)
             AddHandler f.VisibleChanged, AddressOf hidden
-            d.Value.Invoke(f)
+            ' A driver that fails closes its form, so that the command ends and its test fails instead of hanging.
+            Try
+                d.Value.Invoke(f)
+            Catch ex As Exception
+                If driverFailure Is Nothing Then driverFailure = ex
+                f.Close()
+            End Try
         Next
     End Sub
 
@@ -118,6 +125,9 @@ Public Class PluginSession
                      drivers.Clear()
                  End Try
              End Sub)
+        Dim failure = driverFailure
+        driverFailure = Nothing
+        If failure IsNot Nothing Then Throw New Exception("a form's driver failed: " & failure.Message & vbLf & output.ToString(), failure)
         Return output.ToString()
     End Function
 End Class

@@ -47,9 +47,13 @@ Public Class ViewsTests
     End Sub
 
     ' The rows of a pick list (the plug-in's grid dialog) that show one of the texts, picked, then its button pressed.
-    ' A click makes the first of them the grid's current row.
+    ' A click makes the first of them the grid's current row. Filters that an earlier run left (the grid keeps its filter
+    ' texts in the settings) are cleared first, as a user clears them when rows are hidden.
     Private Shared Sub PickFromList(f As Form, ParamArray texts() As String)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        For Each c In f.Controls.OfType(Of ComboBox)().Where(Function(x) x.Name.StartsWith("cbFil"))
+            c.Text = ""
+        Next
         Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & ""))).ToList()
         g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
