@@ -28,9 +28,18 @@ Public Class ViewsTests
         If result <> DialogResult.None Then f.DialogResult = result
     End Sub
 
+    ' The filter boxes beside a grid emptied, as a user empties them when an earlier run's filters (kept in the
+    ' settings) hide its rows.
+    Private Shared Sub ClearFilters(g As DataGridView)
+        For Each c In g.Parent.Controls.OfType(Of ComboBox)().Where(Function(x) x.Name.StartsWith("cbFil"))
+            c.Text = ""
+        Next
+    End Sub
+
     ' The rows of a grid whose first cell holds one of the ids, selected as a user picks them.
     Private Shared Sub PickRows(f As Form, grid As String, ParamArray ids() As Integer)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, grid)
+        ClearFilters(g)
         Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso ids.Contains(CInt(r.Cells(0).Value))).ToList()
         g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
@@ -47,13 +56,10 @@ Public Class ViewsTests
     End Sub
 
     ' The rows of a pick list (the plug-in's grid dialog) that show one of the texts, picked, then its button pressed.
-    ' A click makes the first of them the grid's current row. Filters that an earlier run left (the grid keeps its filter
-    ' texts in the settings) are cleared first, as a user clears them when rows are hidden.
+    ' A click makes the first of them the grid's current row.
     Private Shared Sub PickFromList(f As Form, ParamArray texts() As String)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
-        For Each c In f.Controls.OfType(Of ComboBox)().Where(Function(x) x.Name.StartsWith("cbFil"))
-            c.Text = ""
-        Next
+        ClearFilters(g)
         Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & ""))).ToList()
         g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
