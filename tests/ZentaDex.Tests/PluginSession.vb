@@ -12,8 +12,12 @@ Public Class PluginSession
     Private Shared uiapp As UIApplication
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
+    ' The forms filled so far: once closed they are disposed after the command, as the host's session goes on (Mono
+    ' finalizing a form that was shown can fail at exit).
+    Private Shared ReadOnly filled As New List(Of Form)
     Private Shared started As Boolean
     Private Shared driverFailure As Exception
+    Private Shared stuck As Boolean
 
     Private Shared Sub Start()
         If started Then Return
@@ -49,7 +53,13 @@ Public Class PluginSession
                          End Try
                          done.Set()
                      End Sub)
-            If Not done.Wait(120000) Then Throw New TimeoutException("the host's thread did not finish (a form left open?)")
+            If Not done.Wait(120000) Then
+                ' A form left open blocks every later test: its forms are closed so that the session goes on.
+                stuck = True
+                done.Wait(30000)
+                stuck = False
+                Throw New TimeoutException("the host's thread did not finish (a form left open, now closed)")
+            End If
         End Using
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
@@ -57,12 +67,19 @@ Public Class PluginSession
     ' Each showing of a form that a driver waits for is handed to the first such driver, as a user fills it and presses
     ' its button.
     Private Shared Sub driveForms(sender As Object, e As EventArgs)
+        If stuck Then
+            For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                f.Close()
+            Next
+            Return
+        End If
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse driven.Contains(f) Then Continue For
             Dim d = drivers.FirstOrDefault(Function(x) x.Key = f.GetType().Name)
             If d.Value Is Nothing Then Continue For
             drivers.Remove(d)
             driven.Add(f)
+            filled.Add(f)
             AddHandler f.VisibleChanged, AddressOf hidden
             ' A driver that fails closes its form, so that the command ends and its test fails instead of hanging.
             Try
@@ -71,6 +88,13 @@ Public Class PluginSession
                 If driverFailure Is Nothing Then driverFailure = ex
                 f.Close()
             End Try
+        Next
+    End Sub
+
+    Private Shared Sub disposeClosed()
+        For Each f In filled.Where(Function(x) Not x.Visible).ToList()
+            filled.Remove(f)
+            f.Dispose()
         Next
     End Sub
 
@@ -110,6 +134,21 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
+    ''' Fills a form that a command left open (a modeless one) as a user would, on the host's thread; the dialogs it
+    ''' opens are handed to the drivers registered before, as in Run.
+    ''' </summary>
+    Public Shared Sub Drive(formClass As String, fill As Action(Of Form))
+        OnUi(Sub()
+                 Try
+                     fill(Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType().Name = formClass))
+                 Finally
+                     drivers.Clear()
+                     disposeClosed()
+                 End Try
+             End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Runs a command class as its ribbon button does and returns the line that RevitHost prints for it.
     ''' </summary>
     Public Shared Function Run(className As String) As String
@@ -123,6 +162,7 @@ Public Class PluginSession
                  Finally
                      System.Console.SetOut(console)
                      drivers.Clear()
+                     disposeClosed()
                  End Try
              End Sub)
         Dim failure = driverFailure
