@@ -222,7 +222,7 @@ Public Class listimportsRequestHandler
                     End If
                 Next
                 t.Commit()
-                advancedErrorlogbox(dmsg, "Deleted Items", "OK", , , Nothing, , "IMPORTS", False, 2)
+                advancedErrorlogbox(dmsg, "Deleted Items", "OK", "{", "}", Nothing, , "IMPORTS", False, 2)
                 If typeCount > 0 Then
                     MsgBox("Imported Types have been deleted. Please PURGE project to remove additional information.")
                 End If
