@@ -151,7 +151,16 @@ Namespace Autodesk.Revit.UI.Selection
                     If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e.Id, "", ClickedAt(e)))
                 Next
             End If
-            If objectType = UI.Selection.ObjectType.PointOnElement OrElse objectType = UI.Selection.ObjectType.Face Then found.AddRange(FacePicks(filter, onlyOne))
+            ' A face is clicked where the model file says (the Document line's "facepicks": references in their stable
+            ' form, joined by ";"), each on an element not yet picked since the command began.
+            If objectType = UI.Selection.ObjectType.Face Then
+                For Each s In If(TryCast(Doc.GetProp("facepicks"), String), "").Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim r = DB.Reference.ParseFromStableRepresentation(Doc, s)
+                    If Not Doc.PickedIds.Contains(r.ElementId) AndAlso (filter Is Nothing OrElse filter.AllowReference(r, Nothing)) Then found.Add(r)
+                Next
+            End If
+            ' Else faces are clicked at the points that the model file lists (see FacePicks).
+            If found.Count = 0 AndAlso (objectType = UI.Selection.ObjectType.PointOnElement OrElse objectType = UI.Selection.ObjectType.Face) Then found.AddRange(FacePicks(filter, onlyOne))
             If objectType = UI.Selection.ObjectType.Element AndAlso found.Count = 0 Then found.AddRange(ElementClick(filter))
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
             If onlyOne Then found.RemoveRange(1, found.Count - 1)

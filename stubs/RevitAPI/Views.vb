@@ -169,6 +169,12 @@ Namespace Autodesk.Revit.DB
             SetProp("up", up.Normalize()) : SetProp("viewdir", viewDirection.Normalize())
         End Sub
 
+        ' A view moved or turned (with its elevation marker) takes its frame along; its crop stays about the frame.
+        Friend Overrides Sub TransformBy(t As Transform)
+            Orient(t.OfPoint(Origin), t.OfVector(RightDirection), t.OfVector(UpDirection), t.OfVector(ViewDirection))
+            MyBase.TransformBy(t)
+        End Sub
+
         ' View coordinates (right, up, view direction about the origin) to model coordinates.
         Friend ReadOnly Property Frame As Transform
             Get
@@ -546,6 +552,9 @@ Namespace Autodesk.Revit.DB
                 Case BuiltInParameter.VIEW_TEMPLATE
                     Return MakeBound(bip, StorageType.ElementId, Function() ViewTemplateId, Function(v) SetTo(Sub() ViewTemplateId = DirectCast(v, ElementId)))
                 Case BuiltInParameter.VIEW_NAME
+                    Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
+                Case BuiltInParameter.SHEET_NAME
+                    If Not TypeOf Me Is ViewSheet Then Exit Select
                     Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
                 Case BuiltInParameter.VIEW_DETAIL_LEVEL
                     Return MakeBound(bip, StorageType.Integer, Function() CInt(DetailLevel), Function(v) SetTo(Sub() DetailLevel = CType(v, ViewDetailLevel)))

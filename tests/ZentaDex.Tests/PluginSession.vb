@@ -16,6 +16,7 @@ Public Class PluginSession
     ' finalizing a form that was shown can fail at exit).
     Private Shared ReadOnly filled As New List(Of Form)
     Private Shared started As Boolean
+    Private Shared driverFailure As Exception
     Private Shared stuck As Boolean
 
     Private Shared Sub Start()
@@ -84,7 +85,13 @@ Public Class PluginSession
             driven.Add(f)
             filled.Add(f)
             AddHandler f.VisibleChanged, AddressOf hidden
-            d.Value.Invoke(f)
+            ' A driver that fails closes its form, so that the command ends and its test fails instead of hanging.
+            Try
+                d.Value.Invoke(f)
+            Catch ex As Exception
+                If driverFailure Is Nothing Then driverFailure = ex
+                f.Close()
+            End Try
         Next
     End Sub
 
@@ -162,6 +169,9 @@ Public Class PluginSession
                      disposeClosed()
                  End Try
              End Sub)
+        Dim failure = driverFailure
+        driverFailure = Nothing
+        If failure IsNot Nothing Then Throw New Exception("a form's driver failed: " & failure.Message & vbLf & output.ToString(), failure)
         Return output.ToString()
     End Function
 End Class

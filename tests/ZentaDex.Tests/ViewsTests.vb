@@ -16,20 +16,34 @@ Public Class ViewsTests
         Return PluginSession.Open(String.Join(vbLf, model) & vbLf)
     End Function
 
-    ' A button of a dialog pressed as a user presses it: it takes the focus, then clicks.
+    ' A button of a dialog pressed as a user presses it: it takes the focus and clicks, and the dialog closes with its
+    ' result once the click is handled (as on Windows; Mono would close the dialog before running the handlers).
     Private Shared Sub Press(f As Form, name As String)
         Dim b = PluginSession.Ctl(Of Button)(f, name)
         f.ActiveControl = b
+        Dim result = b.DialogResult
+        b.DialogResult = DialogResult.None
         b.PerformClick()
+        b.DialogResult = result
+        If result <> DialogResult.None Then f.DialogResult = result
+    End Sub
+
+    ' The filter boxes beside a grid emptied, as a user empties them when an earlier run's filters (kept in the
+    ' settings) hide its rows.
+    Private Shared Sub ClearFilters(g As DataGridView)
+        For Each c In g.Parent.Controls.OfType(Of ComboBox)().Where(Function(x) x.Name.StartsWith("cbFil"))
+            c.Text = ""
+        Next
     End Sub
 
     ' The rows of a grid whose first cell holds one of the ids, selected as a user picks them.
     Private Shared Sub PickRows(f As Form, grid As String, ParamArray ids() As Integer)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, grid)
+        ClearFilters(g)
+        Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow AndAlso ids.Contains(CInt(r.Cells(0).Value))).ToList()
+        g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
-        For Each r As DataGridViewRow In g.Rows
-            If ids.Contains(CInt(r.Cells(0).Value)) Then r.Selected = True
-        Next
+        picked.ForEach(Sub(r) r.Selected = True)
     End Sub
 
     Public Shared Sub DumpGrid(f As Form)
@@ -42,12 +56,14 @@ Public Class ViewsTests
     End Sub
 
     ' The rows of a pick list (the plug-in's grid dialog) that show one of the texts, picked, then its button pressed.
+    ' A click makes the first of them the grid's current row.
     Private Shared Sub PickFromList(f As Form, ParamArray texts() As String)
         Dim g = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        ClearFilters(g)
+        Dim picked = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & ""))).ToList()
+        g.CurrentCell = picked(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
         g.ClearSelection()
-        For Each r As DataGridViewRow In g.Rows
-            If r.Cells.Cast(Of DataGridViewCell).Any(Function(c) texts.Contains(c.Value & "")) Then r.Selected = True
-        Next
+        picked.ForEach(Sub(r) r.Selected = True)
         Press(f, "cmdOK")
     End Sub
 
@@ -517,5 +533,285 @@ Public Class ViewsTests
         Dim plan = DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View)
         Assert.Equal({"Room Name = Meeting - Rooms", "Room Name = Office - Rooms", "Room Name = Store - Rooms"}, plan.GetFilters().Select(Function(i) doc.GetElement(i).Name))
         Assert.Equal(3, plan.GetFilters().Select(Function(i) plan.GetFilterOverrides(i).SurfaceForegroundPatternColor).Select(Function(c) c.Red * 65536 + c.Green * 256 + c.Blue).Distinct().Count())
+    End Sub
+
+    <Fact>
+    Public Sub SiteDrapesThePickedLinesOntoThePickedTopography()
+        ' A surface rising 1 foot in 10 eastwards; a line across it at height 0.
+        Dim doc = Open("Category	id=300	name=Site Lines	parent=OST_Lines", "GraphicsStyle	id=301	name=Site Lines	x.cat:e=300	x.styletype:i=0",
+                       "Architecture.TopographySurface	id=180	cat=OST_Topography	x.points:s=0 0 0;40 0 4;40 20 4;0 20 0	sel=1",
+                       "ModelLine	id=181	cat=OST_Lines	loc=C Line 5 10 0 35 10 0	sel=1")
+        PluginSession.WhenShown("siteForm", Sub(f)
+                                               PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                               PluginSession.Ctl(Of TextBox)(f, "tbMinDist").Text = "3000"
+                                               PluginSession.Ctl(Of ComboBox)(f, "comboLStyle").Text = "Site Lines"
+                                               Check(f, "-cbDelLine")
+                                               Press(f, "cmdDropLine")
+                                           End Sub)
+        PluginSession.WhenShown("siteForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.site"))
+        ' Points every 3 metres along the line, each lifted onto the surface, joined in the style chosen.
+        Dim draped = Elements(Of ModelLine)(doc).Where(Function(l) l.Id.IntegerValue <> 181).ToList()
+        Assert.Equal({"(5, 10, 0.5)", "(15, 10, 1.5)", "(25, 10, 2.5)"}, draped.Select(Function(l) l.GeometryCurve.GetEndPoint(0).ToString()))
+        Assert.Equal("(35, 10, 3.5)", draped.Last().GeometryCurve.GetEndPoint(1).ToString())
+        Assert.All(draped, Sub(l) Assert.Equal(301, l.LineStyle.Id.IntegerValue))
+    End Sub
+
+    ' Printing needs an installed printer, which this machine has none of: the command says so and stops.
+    <Fact>
+    Public Sub ViewPrinterStopsWhereNoPrinterIsInstalled()
+        Open()
+        Dim output = PluginSession.Run("ZentaDex.ViewPrinter")
+        Assert.Contains("No installed printer", output)
+        Assert.Contains("ZentaDex.ViewPrinter: Cancelled", output)
+    End Sub
+
+    ' "Par View Name" works out the parameterised name of the sheet "Sheet1" and keeps it to itself.
+    <Fact>
+    Public Sub ParameterisedViewNameLeavesTheSheetAsItIs()
+        Dim doc = Open("ViewSheet	id=21	name=Sheet1	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A101")
+        Assert.Contains("ZentaDex.viewtest: Succeeded", PluginSession.Run("ZentaDex.viewtest"))
+        Assert.Equal("Sheet1", doc.GetElement(New ElementId(21)).Name)
+    End Sub
+
+    ' The south face of the south wall (10 feet high) is clicked.
+    <Fact>
+    Public Sub SectionFromFaceLooksAtThePickedWallFace()
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE", Section, "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.makeSect"))
+        ' A new section, opened, centred on the 40 by 10 foot face and cropped to 1.2 times it.
+        Dim v = DirectCast(doc.ActiveView, ViewSection)
+        Assert.StartsWith("tmpSect-", v.Name)
+        Assert.True(v.Origin.IsAlmostEqualTo(New XYZ(20, -0.328083989501312, 5)))
+        Assert.Equal({-24.0, -6, 24, 6}, {v.CropBox.Min.X, v.CropBox.Min.Y, v.CropBox.Max.X, v.CropBox.Max.Y})
+    End Sub
+
+    ' The south face of the south wall is clicked, then the pointer of an elevation that looks east from south of it.
+    <Fact>
+    Public Sub AlignElevationTurnsThePickedElevationToFaceThePickedWallFace()
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE",
+                       "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10",
+                       "ViewFamilyType	id=195	name=Elevation	x.viewfamily:s=Elevation",
+                       "ElevationMarker	id=190	cat=OST_Elev	type=195	loc=P 20 -20 0 0	x.view2:e=192",
+                       "Element	id=191	name=East	cat=OST_Viewers	ownerview=20	sel=1",
+                       "ViewSection	id=192	name=East	cat=OST_Views	type=195	host=190	level=2	x.viewtype:s=Elevation	x.origin:x=20 -20 0	x.right:x=0 -1 0	x.up:x=0 0 1	x.viewdir:x=-1 0 0	x.crop.min:x=-10 0 0	x.crop.max:x=10 10 30	p.VIEWER_CROP_REGION:i=1	p.VIEWER_BOTTOM_CLIP_OFFSET:d=30	p:View Scale:i=50")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.alignElev"))
+        ' The marker turns a quarter, the elevation now looks north at the face, its cut plane just off it.
+        Dim v = DirectCast(doc.GetElement(New ElementId(192)), ViewSection)
+        Assert.True(v.ViewDirection.IsAlmostEqualTo(New XYZ(0, -1, 0)))
+        Assert.InRange(v.Origin.Y, -0.33, -0.3)
+        Assert.Equal(20.0, v.Origin.X, 6)
+    End Sub
+
+    ' ---- the rules the jobs rest on ----
+
+    <Fact>
+    Public Sub SheetImportUpdatesTheSheetsOfTheFileByTheirUniqueIdsAndSkipsUnknownOnes()
+        Dim doc = Open(Sheets)
+        Dim list = Path.Combine(dir, "project-sheets.csv")
+        File.WriteAllText(list, "UniqueID,Sheet Name,Sheet Number" & vbCrLf & "uid-97,Second Floor Plan (Revised),A102" & vbCrLf & "uid-999,Lost,Z1" & vbCrLf)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Assert.Equal("Second Floor Plan (Revised)", doc.GetElement(New ElementId(97)).Name)
+        Assert.Equal("Ground Floor Plan", doc.GetElement(New ElementId(21)).Name)
+        Assert.Equal({"Updated Second Floor Plan (Revised)||", "-- Updated Sheet Name|Second Floor Plan (Revised)|", "FAILED - Sheet of UniqueID uid-999 not found.||"}, log)
+    End Sub
+
+    <Fact>
+    Public Sub SheetCreationSkipsRowsWhoseTitleBlockIsNotInTheProject()
+        Dim doc = Open(TitleBlock)
+        Dim list = Path.Combine(dir, "sheets-missing.csv")
+        File.WriteAllText(list, "Sheet Name,titleBlockFamily,titleBlockType,Sheet Number" & vbCrLf & "Sections,A0 Sheet,A0,A201" & vbCrLf & "Details,A1 Sheet,A1,A301" & vbCrLf)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdCreate")
+                                                End Sub)
+        Dim output = PluginSession.Run("ZentaDex.AddSheets")
+        Assert.Contains("Title Block ""A0 Sheet:A0"" not found", output)
+        Assert.Contains("Created 1 sheets", output)
+        Assert.Equal({"A101", "A301"}, Elements(Of ViewSheet)(doc).Select(Function(s) s.SheetNumber))
+    End Sub
+
+    <Fact>
+    Public Sub PlaceElevationsStartsANewSheetForViewsThatNoLongerFit()
+        ' Two sections of 2 by 1.2 feet on paper; the sheet holds one.
+        Dim big = "	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-50 0 0	x.crop.max:x=50 60 30	p:View Scale:i=50"
+        Dim doc = Open(TitleBlock, "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section", "ElementType	id=80	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1",
+                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 -5 0" & big,
+                       "ViewSection	id=42	name=Section B	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 25 0" & big)
+        PluginSession.WhenShown("placeElevsForm", Sub(f)
+                                                     PickRows(f, "dgrid", 41, 42)
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbShtNamePrefix").Text = "Sections "
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSheetNameSuffix").Text = ""
+                                                     PluginSession.Ctl(Of RadioButton)(f, "rbAutoInc").Checked = True
+                                                     Press(f, "Button1")
+                                                 End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.placeElevsNew"))
+        Dim placed = Elements(Of ViewSheet)(doc).Where(Function(s) s.Id.IntegerValue <> 21).ToDictionary(Function(s) s.Name, Function(s) s.GetAllPlacedViews().Single().IntegerValue)
+        Assert.Equal(2, placed.Count)
+        Assert.Equal({41, 42}, placed.Values.OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub ViewDuplicatorMakesTheAskedNumberOfDependentCopiesOfEachPickedView()
+        Dim doc = Open(SecondPlan)
+        PluginSession.WhenShown("dupviewspecForm", Sub(f) Press(f, "cmdMulti"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1 - Furniture"))
+        PluginSession.WhenShown("InputLineForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text = "2"
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dupviewspec"))
+        Assert.Equal({50, 50}, Elements(Of ViewPlan)(doc).Where(Function(v) v.Id.IntegerValue > 50).Select(Function(v) v.GetPrimaryViewId().IntegerValue))
+        Assert.Empty(DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View).GetDependentViewIds())
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateViewDetailsReplacesOnlyTheKindsTicked()
+        Dim doc = Open(SecondPlan, "TextNote	id=51	cat=OST_TextNotes	ownerview=20	loc=P 5 5 0 0	x.text:s=North",
+                       "DetailLine	id=52	cat=OST_Lines	ownerview=20	loc=C Line 0 0 0 5 0 0",
+                       "TextNote	id=55	cat=OST_TextNotes	ownerview=50	loc=P 9 9 0 0	x.text:s=Old",
+                       "DetailLine	id=56	cat=OST_Lines	ownerview=50	loc=C Line 0 9 0 5 9 0")
+        PluginSession.WhenShown("dupviewspecForm", Sub(f)
+                                                      PickRows(f, "dgv", 50)
+                                                      Check(f, "cbAnn", "-cbDet", "cbDel", "-cbOver", "-cbOpen", "-cbCheckDiff", "-cbDims", "-cbTags", "-cbFills", "-cbGroups", "-cbPlan")
+                                                      Press(f, "cmdOK")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.dupviewspec"))
+        ' The old note goes and the active view's comes; the lines, not ticked, stay as they were.
+        Dim target = Owned(doc, 50)
+        Assert.Equal({"North"}, target.OfType(Of TextNote).Select(Function(t) t.Text))
+        Assert.Equal({56}, target.OfType(Of DetailLine).Select(Function(l) l.Id.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub Isolate3dCanSelectEverythingButThePickedRooms()
+        Dim doc = Open(ThreeDType)
+        Iso3dSettings("5", "rbReverse")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Isolate3d"))
+        ' Levels, walls, doors and room 201 shown in the new view; not rooms 101 and 102.
+        Assert.Equal({2, 3, 5, 6, 7, 8, 9, 12, 13, 16}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
+    End Sub
+
+    <Fact>
+    Public Sub ViewTo3dBoxesTheActiveSectionsCropAndDepth()
+        Dim doc = Open(ThreeDType, "Document	title=sample	activeview=41", "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section",
+                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 -30	x.crop.max:x=12 12 0	p:View Scale:i=50")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTo3d"))
+        Dim b = DirectCast(doc.ActiveView, View3D).GetSectionBox()
+        ' Across and up the crop, and from the cut plane back 30 feet to the far clip, at the section's place.
+        Assert.Equal("(-2, -5, -1) (22, 25, 12)", b.Transform.OfPoint(b.Min).ToString() & " " & b.Transform.OfPoint(b.Max).ToString())
+    End Sub
+
+    <Fact>
+    Public Sub GetOverriddenElementsRevealsAndSelectsTheHiddenOnesWhenAsked()
+        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.ovr.e.5:s=projlineweight=i5	x.hidden:E=6")
+        Dim output = PluginSession.Run("ZentaDex.getOverriddenElements")
+        Assert.Contains("NOTE: 1 were hidden", output)
+        Assert.Equal({6}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+        Assert.True(doc.ActiveView.IsInTemporaryViewMode(TemporaryViewMode.RevealHiddenElements))
+    End Sub
+
+    <Fact>
+    Public Sub AnIsolatingVisibilitySetIsolatesItsCategoriesAndItsButtonEndsTheIsolation()
+        Dim doc = Open()
+        PluginSession.WhenShown("visibilityForm", Sub(f)
+                                                     PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = 5
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = "Doors only"
+                                                     PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = True
+                                                     For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
+                                                         n.Checked = False
+                                                     Next
+                                                     PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Doors").Checked = True
+                                                     Press(f, "cmdOK")
+                                                 End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Visibility"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
+        Assert.Equal({0, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
+        Assert.Equal({5, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
+    End Sub
+
+    <Fact>
+    Public Sub GoToSheetFindsTheSheetOfTheActiveScheduleByItsPlacement()
+        Dim doc = Open("Document	title=sample	activeview=22", "ViewSheet	id=97	name=Schedules	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A901",
+                       "ScheduleSheetInstance	id=200	name=Room Schedule	host=22	ownerview=97	loc=P 0.5 1.5 0 0")
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.goToSheet"))
+        Assert.Equal(97, doc.ActiveView.Id.IntegerValue)
+        Assert.Equal({200}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
+    End Sub
+
+    <Fact>
+    Public Sub SheetManagerMovesTheChosenSheetsContentsToAlignTheirTitleBlocksWithTheActiveOne()
+        Dim doc = Open(Sheets, SecondPlan, "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0.5 0.2 0 0",
+                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0	p.VIEWPORT_ATTR_ORIENTATION_ON_SHEET:i=0")
+        PluginSession.WhenShown("copyLegendForm", Sub(f)
+                                                     Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgSheets")
+                                                     g.ClearSelection()
+                                                     g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(1).Value) = "A102").Selected = True
+                                                     Check(f, "-cbZero")
+                                                     Press(f, "cmdAlignTblocks")
+                                                 End Sub)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+        Assert.Equal({"A102|Second Floor Plan|Moved"}, log)
+        Assert.True(DirectCast(doc.GetElement(New ElementId(98)).Location, LocationPoint).Point.IsAlmostEqualTo(XYZ.Zero))
+        Assert.True(DirectCast(doc.GetElement(New ElementId(99)), Viewport).GetBoxCenter().IsAlmostEqualTo(New XYZ(1, 1, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub ForeBackInTheActiveViewOnlyBringsItsImportsForwardAndLeavesOtherViews()
+        Dim doc = Open(SecondPlan, "ElementType	id=141	name=survey.dwg", "ImportInstance	id=140	name=survey.dwg	type=141	ownerview=20	p.IMPORT_BACKGROUND:i=1",
+                       "ImportInstance	id=143	name=survey.dwg	type=141	ownerview=50	p.IMPORT_BACKGROUND:i=1")
+        PluginSession.WhenShown("foreBackForm", Sub(f)
+                                                   PluginSession.Ctl(Of RadioButton)(f, "rbThisView").Checked = True
+                                                   Press(f, "cmdFore")
+                                               End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.foreback"))
+        Assert.Equal({0, 1}, {140, 143}.Select(Function(i) doc.GetElement(New ElementId(i)).Parameter(BuiltInParameter.IMPORT_BACKGROUND).AsInteger()))
+    End Sub
+
+    <Fact>
+    Public Sub ColourFillSchemeImportUpdatesTheSchemeOfTheSameName()
+        Dim book = Path.Combine(dir, "scheme-update.xlsx")
+        Dim entries = "storage=i3;value=sOffice;color=c255%200%200;fill=e170"
+        Open(Fill, Scheme(160, "By Name", entries))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
+                                                            g.CurrentCell = g.Rows(0).Cells(0)
+                                                            Press(f, "cmdExport")
+                                                        End Sub)
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Exported 1 Color Fill Schemes", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        ' The other project colours offices green: the import gives them red again, in the same scheme.
+        Dim doc = Open(Fill, Scheme(160, "By Name", entries.Replace("c255%200%200", "c0%20255%200")))
+        PluginSession.WhenShown("colourFillSchemesForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = book
+                                                            Press(f, "cmdImport")
+                                                        End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.colourFillSchemes"))
+        Dim kept = Elements(Of ColorFillScheme)(doc).Single()
+        Assert.Equal(160, kept.Id.IntegerValue)
+        Assert.Equal({"Office 255 0"}, kept.GetEntries().Select(Function(e) e.GetStringValue() & " " & e.Color.Red & " " & e.Color.Green))
     End Sub
 End Class
