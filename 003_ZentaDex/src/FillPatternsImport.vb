@@ -454,7 +454,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
         For i = 1 To 4
             headerstring &= ",Angle" & i.ToString & ",Spacing" & i.ToString
         Next
-        header = stringToSingleArray(headerstring)
+        header = stringToSingleArray(headerstring, ",")
         Dim refMatched As String = ""
         Dim matchRef As New SortedList(Of String, Integer)
         Dim fparray As String(,) = listfillPatterns(MYactiveDoc.doc, True, refMatched, matchRef)
