@@ -289,7 +289,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
                 Else
                     logstring = "Nothing to do"
                 End If
-                advancedErrorlogbox(logstring, "Fill Pattern Log", "OK",,,, False, "IMPORT EXPORT FILL PATTERNS")
+                advancedErrorlogbox(logstring, "Fill Pattern Log", "OK", "{", "}",, False, "IMPORT EXPORT FILL PATTERNS")
                 ' Only updated patterns are counted in the return value. Added and deleted ones
                 ' are not.
                 Return updgroupcount
@@ -454,7 +454,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
         For i = 1 To 4
             headerstring &= ",Angle" & i.ToString & ",Spacing" & i.ToString
         Next
-        header = stringToSingleArray(headerstring)
+        header = stringToSingleArray(headerstring, ",")
         Dim refMatched As String = ""
         Dim matchRef As New SortedList(Of String, Integer)
         Dim fparray As String(,) = listfillPatterns(MYactiveDoc.doc, True, refMatched, matchRef)

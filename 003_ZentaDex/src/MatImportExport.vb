@@ -71,7 +71,7 @@ Public Class MatImportExport
                 ' Row 0 of vals is the header, so UBound gives the number of material rows. For
                 ' example, a header plus 10 rows gives 10.
                 advancedErrorlogbox("Processed " & UBound(vals, 1).ToString & " Materials, and a total of " & localcnt.ToString &
-                                    " parameters}" & Str, "Material Import Log")
+                                    " parameters}" & Str, "Material Import Log", fieldSplitChar:="{", rowSplitChar:="}")
             End If
         End While
     End Sub
@@ -172,6 +172,9 @@ Public Class MatImportExport
                             matelems = getAllMats(localDoc)
                         Else
                             tmpstr &= prefix & "Would be Added{" & matName & "}"
+                            ' There is no material to compare the other columns with, so the row ends here.
+                            Temp1 &= tmpstr
+                            Continue For
                         End If
                     Else
                         ' Without add, a material that is not in the document is skipped with its

@@ -151,6 +151,17 @@ Namespace Autodesk.Revit.UI.Selection
                     If e IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowElement(e)) Then found.Add(New DB.Reference(e.Id, "", ClickedAt(e)))
                 Next
             End If
+            ' A face is clicked where the model file says (the Document line's "facepicks": references in their stable
+            ' form, joined by ";"), each on an element not yet picked since the command began.
+            If objectType = UI.Selection.ObjectType.Face Then
+                For Each s In If(TryCast(Doc.GetProp("facepicks"), String), "").Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim r = DB.Reference.ParseFromStableRepresentation(Doc, s)
+                    If Not Doc.PickedIds.Contains(r.ElementId) AndAlso (filter Is Nothing OrElse filter.AllowReference(r, Nothing)) Then found.Add(r)
+                Next
+            End If
+            ' Else faces are clicked at the points that the model file lists (see FacePicks).
+            If found.Count = 0 AndAlso (objectType = UI.Selection.ObjectType.PointOnElement OrElse objectType = UI.Selection.ObjectType.Face) Then found.AddRange(FacePicks(filter, onlyOne))
+            If objectType = UI.Selection.ObjectType.Element AndAlso found.Count = 0 Then found.AddRange(ElementClick(filter))
             If found.Count = 0 Then Throw New Exceptions.OperationCanceledException("The pick was cancelled.")
             If onlyOne Then found.RemoveRange(1, found.Count - 1)
             For Each r In found
@@ -165,6 +176,41 @@ Namespace Autodesk.Revit.UI.Selection
             If TypeOf e.Location Is DB.LocationCurve Then Return DirectCast(e.Location, DB.LocationCurve).Curve.GetEndPoint(0)
             Dim bb = e.BoundingBox(Nothing)
             Return If(bb Is Nothing, Nothing, (bb.Min + bb.Max) / 2)
+        End Function
+
+        ' With nothing of the selection left to pick (a command may clear it first), the element placed at the next point
+        ' that the model file lists ("picks") is clicked there.
+        Private Function ElementClick(filter As ISelectionFilter) As List(Of DB.Reference)
+            Dim found As New List(Of DB.Reference)
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            If Doc.PickedPoints >= pts.Count Then Return found
+            Dim p = pts(Doc.PickedPoints)
+            Dim e = Doc.Elements.FirstOrDefault(Function(x) (TypeOf x.Location Is DB.LocationPoint OrElse TypeOf x.Location Is DB.LocationCurve) AndAlso
+                                                    ClickedAt(x).IsAlmostEqualTo(p) AndAlso (filter Is Nothing OrElse filter.AllowElement(x)))
+            If e Is Nothing Then Return found
+            Doc.PickedPoints += 1
+            found.Add(New DB.Reference(e.Id, "", p))
+            Return found
+        End Function
+
+        ' Faces are clicked at the points that the model file lists for the user to click ("picks", as PickPoint hands
+        ' them out): each click is a reference to the face there of an element that the filter allows.
+        Private Function FacePicks(filter As ISelectionFilter, onlyOne As Boolean) As List(Of DB.Reference)
+            Dim pts = DB.ModelFile.Points(If(TryCast(Doc.GetProp("picks"), String), ""))
+            Dim found As New List(Of DB.Reference)
+            While Doc.PickedPoints < pts.Count AndAlso Not (onlyOne AndAlso found.Count = 1)
+                Dim p = pts(Doc.PickedPoints)
+                Doc.PickedPoints += 1
+                For Each e In Doc.Elements.Where(Function(x) filter Is Nothing OrElse filter.AllowElement(x))
+                    Dim f = e.FlatGeometry(True).OfType(Of DB.Solid)().SelectMany(Function(s) s.FaceList).FirstOrDefault(Function(x) x.Ref IsNot Nothing AndAlso x.Project(p) IsNot Nothing AndAlso x.Project(p).Distance < 0.001)
+                    Dim r = If(f Is Nothing, Nothing, New DB.Reference(e.Id, f.Ref.Geo, p))
+                    If r IsNot Nothing AndAlso (filter Is Nothing OrElse filter.AllowReference(r, p)) Then
+                        found.Add(r)
+                        Exit For
+                    End If
+                Next
+            End While
+            Return found
         End Function
 
         Public Function PickObject(objectType As UI.Selection.ObjectType, Optional statusPrompt As String = "") As DB.Reference

@@ -169,6 +169,12 @@ Namespace Autodesk.Revit.DB
             SetProp("up", up.Normalize()) : SetProp("viewdir", viewDirection.Normalize())
         End Sub
 
+        ' A view moved or turned (with its elevation marker) takes its frame along; its crop stays about the frame.
+        Friend Overrides Sub TransformBy(t As Transform)
+            Orient(t.OfPoint(Origin), t.OfVector(RightDirection), t.OfVector(UpDirection), t.OfVector(ViewDirection))
+            MyBase.TransformBy(t)
+        End Sub
+
         ' View coordinates (right, up, view direction about the origin) to model coordinates.
         Friend ReadOnly Property Frame As Transform
             Get
@@ -547,6 +553,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.ElementId, Function() ViewTemplateId, Function(v) SetTo(Sub() ViewTemplateId = DirectCast(v, ElementId)))
                 Case BuiltInParameter.VIEW_NAME
                     Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
+                Case BuiltInParameter.SHEET_NAME
+                    If Not TypeOf Me Is ViewSheet Then Exit Select
+                    Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
                 Case BuiltInParameter.VIEW_DETAIL_LEVEL
                     Return MakeBound(bip, StorageType.Integer, Function() CInt(DetailLevel), Function(v) SetTo(Sub() DetailLevel = CType(v, ViewDetailLevel)))
                 Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE
@@ -565,6 +574,9 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.String, Function() If(GenLevel Is Nothing, "", GenLevel.Name), Nothing)
                 Case BuiltInParameter.VIEWER_SHEET_NUMBER, BuiltInParameter.VIEWPORT_SHEET_NUMBER
                     Return MakeBound(bip, StorageType.String, Function() ViewUtil.SheetNumberOf(Me), Nothing)
+                Case BuiltInParameter.VIEWER_SHEET_NAME
+                    If TypeOf Me Is ViewSheet Then Exit Select
+                    Return MakeBound(bip, StorageType.String, Function() ViewUtil.SheetNameOf(Me), Nothing)
             End Select
             Return MyBase.BoundParameter(bip)
         End Function
@@ -619,6 +631,12 @@ Namespace Autodesk.Revit.DB
                 End If
             Next
             Return "---"
+        End Function
+
+        ' Name of the sheet that the view is placed on, empty when it is on none.
+        Friend Function SheetNameOf(v As View) As String
+            Dim s = v.Doc.Elements.OfType(Of Viewport)().Where(Function(vp) vp.HostId = v.Id).Select(Function(vp) TryCast(v.Doc.GetElement(vp.OwnerViewIdValue), ViewSheet)).FirstOrDefault(Function(x) x IsNot Nothing)
+            Return If(s Is Nothing, "", s.Name)
         End Function
 
     End Module

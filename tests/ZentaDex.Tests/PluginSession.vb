@@ -12,12 +12,20 @@ Public Class PluginSession
     Private Shared uiapp As UIApplication
     Private Shared ReadOnly drivers As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private Shared ReadOnly driven As New HashSet(Of Form)
+    ' The forms filled so far: once closed they are disposed after the command, as the host's session goes on (Mono
+    ' finalizing a form that was shown can fail at exit).
+    Private Shared ReadOnly filled As New List(Of Form)
     Private Shared started As Boolean
+    Private Shared driverFailure As Exception
     Private Shared stuck As Boolean
 
     Private Shared Sub Start()
         If started Then Return
         started = True
+        ' A user of its own: the plug-in's saved settings (Mono's file registry) start empty in each run, not as earlier
+        ' runs on this machine left them.
+        Type.GetType("Microsoft.Win32.KeyHandler")?.GetField("user_store", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)?.
+            SetValue(Nothing, Path.Combine(Path.GetTempPath(), "zentadex-registry-" & Guid.NewGuid().ToString("N")))
         Dim bin = Path.GetDirectoryName(GetType(PluginSession).Assembly.Location)
         File.WriteAllText(Path.Combine(bin, "data", "request.xml"), "<license />")
         ' Its user has filtered no grid yet: the grid filters that earlier runs saved would hide the rows the tests pick.
@@ -80,8 +88,22 @@ Public Class PluginSession
             If d.Value Is Nothing Then Continue For
             drivers.Remove(d)
             driven.Add(f)
+            filled.Add(f)
             AddHandler f.VisibleChanged, AddressOf hidden
-            d.Value.Invoke(f)
+            ' A driver that fails closes its form, so that the command ends and its test fails instead of hanging.
+            Try
+                d.Value.Invoke(f)
+            Catch ex As Exception
+                If driverFailure Is Nothing Then driverFailure = ex
+                f.Close()
+            End Try
+        Next
+    End Sub
+
+    Private Shared Sub disposeClosed()
+        For Each f In filled.Where(Function(x) Not x.Visible).ToList()
+            filled.Remove(f)
+            f.Dispose()
         Next
     End Sub
 
@@ -121,6 +143,21 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
+    ''' Fills a form that a command left open (a modeless one) as a user would, on the host's thread; the dialogs it
+    ''' opens are handed to the drivers registered before, as in Run.
+    ''' </summary>
+    Public Shared Sub Drive(formClass As String, fill As Action(Of Form))
+        OnUi(Sub()
+                 Try
+                     fill(Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType().Name = formClass))
+                 Finally
+                     drivers.Clear()
+                     disposeClosed()
+                 End Try
+             End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Runs a command class as its ribbon button does and returns the line that RevitHost prints for it.
     ''' </summary>
     Public Shared Function Run(className As String) As String
@@ -134,8 +171,12 @@ Public Class PluginSession
                  Finally
                      System.Console.SetOut(console)
                      drivers.Clear()
+                     disposeClosed()
                  End Try
              End Sub)
+        Dim failure = driverFailure
+        driverFailure = Nothing
+        If failure IsNot Nothing Then Throw New Exception("a form's driver failed: " & failure.Message & vbLf & output.ToString(), failure)
         Return output.ToString()
     End Function
 End Class

@@ -1,0 +1,735 @@
+''' <summary>
+''' The commands of families, parameters, materials, walls and the architect's schedules, run as their ribbon buttons
+''' run them (group 4).
+''' </summary>
+Public Class FamiliesTests
+
+    ' ---- models ----
+
+    ' A model file line: its fields, tab-separated.
+    Private Shared Function ln(ParamArray fields As String()) As String
+        Return String.Join(vbTab, fields) & vbLf
+    End Function
+
+    ' The sample model with more document values (x.<key>:<t>=<value>) and more element lines.
+    Private Shared Function sample(docValues As String(), Optional lines As String = "") As String
+        Dim text = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FamiliesTests).Assembly.Location), "sample.model"))
+        ' (The sample's door family names a category the stand-in does not have, -2100014; its family is of doors.)
+        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))).Replace("e=-2100014", "e=-2000023") & lines
+    End Function
+
+    ' A family document's model with its view (active), more document values and element lines.
+    Private Shared Function family(title As String, docValues As String(), Optional lines As String = "") As String
+        Return ln({"Document", "title=" & title, "family=1", "activeview=1"}.Concat(docValues).ToArray()) &
+            ln("ViewPlan", "id=1", "name=Ref. Level", "cat=OST_Views", "x.viewtype:s=FloorPlan") & lines
+    End Function
+
+    ' The temporary folder as a path of this machine (the tests' TMPDIR ends in "\" for the plug-in's Windows paths).
+    Private Shared ReadOnly tmp As String = Path.GetFullPath(Path.GetTempPath())
+
+    Private Const guid1 = "1b2c3d4e-0000-4000-8000-000000000001"
+
+    ' A door family's parameters: Width (type, length) and Finish (instance, text); its types 0915 and 0810.
+    Private Shared ReadOnly doorTypes As String() = {"x.fp.ids:E=50 51", "x.fp.50.name:s=Width", "x.fp.50.storage:i=2",
+        "x.fp.50.spec:s=autodesk.spec.aec:length-2.0.0", "x.fp.50.inst:b=0", "x.fp.51.name:s=Finish", "x.fp.51.storage:i=3",
+        "x.fp.51.spec:s=autodesk.spec:spec.string-2.0.0", "x.fp.51.inst:b=1",
+        "x.ft.ids:E=60 61", "x.ft.60.name:s=0915", "x.ft.60.v50:d=3", "x.ft.61.name:s=0810", "x.ft.61.v50:d=2.5"}
+
+    ' A shared parameter file of the user's with one text parameter, attached as the user attaches it.
+    Private Shared Sub userSharedFile(doc As Document, name As String, parGuid As String)
+        Dim spf = Path.Combine(tmp, "zentadex-shared-" & Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllText(spf, ln("*META", "VERSION", "MINVERSION") & ln("META", "2", "1") & ln("*GROUP", "ID", "NAME") & ln("GROUP", "1", "Finishes") &
+            ln("*PARAM", "GUID", "NAME", "DATATYPE", "DATACATEGORY", "GROUP", "VISIBLE", "DESCRIPTION", "USERMODIFIABLE") &
+            ln("PARAM", parGuid, name, "TEXT", "", "1", "1", "", "1"))
+        doc.Application.SharedParametersFilename = spf
+    End Sub
+
+    ' Notepad, as the user's machine has it: here a script on the PATH that notes the files it was given, in the file
+    ' answered.
+    Private Shared ReadOnly programs As String = Path.Combine(tmp, "zentadex-programs-" & Guid.NewGuid().ToString("N"))
+
+    Private Shared Function opened() As String
+        Dim log = Path.Combine(programs, "opened.txt")
+        If Directory.Exists(programs) Then Return log
+        Directory.CreateDirectory(programs)
+        For Each prog In {"notepad"}
+            File.WriteAllText(Path.Combine(programs, prog), "#!/bin/sh" & vbLf & "echo ""$@"" >> " & log & vbLf)
+            Process.Start("chmod", "+x " & Path.Combine(programs, prog)).WaitForExit()
+        Next
+        Environment.SetEnvironmentVariable("PATH", programs & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Return log
+    End Function
+
+    ' ---- reading back ----
+
+    Private Shared Function boundNames(doc As Document) As List(Of String)
+        Dim names As New List(Of String)
+        Dim it = doc.ParameterBindings.ForwardIterator()
+        While it.MoveNext()
+            names.Add(it.Key.Name)
+        End While
+        Return names
+    End Function
+
+    Private Shared Function param(e As Element, name As String) As String
+        Dim p = e.LookupParameter(name)
+        Return If(p Is Nothing, Nothing, If(p.StorageType = StorageType.String, p.AsString(), p.AsValueString()))
+    End Function
+
+    ' Runs the command as its button does; it must succeed (what it printed is shown when not).
+    Private Shared Function run(command As String) As String
+        Dim out = PluginSession.Run("ZentaDex." & command)
+        Assert.True(out.Contains("ZentaDex." & command & ": Succeeded"), out)
+        Return out
+    End Function
+
+    ' Runs the command as its button does, which stops where something of the desktop is called (a file opened in its
+    ' program, which this machine lacks).
+    Private Shared Sub runStopsAt(command As String, where As String)
+        Dim out = PluginSession.Run("ZentaDex." & command)
+        Assert.True(out.Contains("ZentaDex." & command & " stopped") AndAlso out.Contains(where), out)
+    End Sub
+
+    ' ---- forms ----
+
+    ' A button pressed as a user clicks it (it takes the focus).
+    Private Shared Sub press(f As Form, button As String)
+        Dim b = PluginSession.Ctl(Of Button)(f, button)
+        f.ActiveControl = b
+        b.PerformClick()
+    End Sub
+
+    Private Shared Function rows(f As Form, Optional grid As String = "DataGridView") As List(Of String)
+        Return PluginSession.Ctl(Of DataGridView)(f, grid).Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))).ToList()
+    End Function
+
+    ' The next grid form (a log or a list): its rows are kept in the list given; the rows holding the text to pick
+    ' are selected; then its button is pressed.
+    Private Shared Function whenGrid(Optional pick As String = Nothing, Optional button As String = "cmdOK") As List(Of String)
+        Dim kept As New List(Of String)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       kept.AddRange(rows(f))
+                                                       Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+                                                       If pick IsNot Nothing Then grid.ClearSelection()
+                                                       For Each r As DataGridViewRow In grid.Rows
+                                                           If pick IsNot Nothing AndAlso rows(f)(r.Index).Contains(pick) Then r.Selected = True
+                                                       Next
+                                                       press(f, button)
+                                                   End Sub)
+        Return kept
+    End Function
+
+    ' The next message log (ErrorLogForm): its text is kept in the list given, then OK is pressed.
+    Private Shared Function whenLog() As List(Of String)
+        Dim kept As New List(Of String)
+        PluginSession.WhenShown("ErrorLogForm", Sub(f)
+                                                   kept.Add(PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text)
+                                                   press(f, "cmdOK")
+                                               End Sub)
+        Return kept
+    End Function
+
+    ' ---- parameters ----
+
+    <Fact>
+    Public Sub ParDeleterRemovesTheProjectParametersNamedZentaDex()
+        ' Revised_ZentaDex is a shared project parameter (as the plug-in makes its own), Fire Rating the user's.
+        Dim doc = PluginSession.Open(sample({"x.bind|:Revised_ZentaDex:s=instance", "x.bindcats|:Revised_ZentaDex:E=-2000160", "x.guid|:Revised_ZentaDex:s=" & guid1,
+                                            "x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160"},
+                                           ln("SharedParameterElement", "id=30", "name=Revised_ZentaDex", "x.guid:s=" & guid1)))
+        Dim log = whenGrid()
+        run("parDeleter")
+        Assert.Equal({"Fire Rating"}, boundNames(doc))
+        Assert.Contains("Deleted ZentaDex parameter|Revised_ZentaDex", log)
+    End Sub
+
+    <Fact>
+    Public Sub KeyParamMapperCopiesEachElementsKeyValueIntoATextParameter()
+        Dim doc = PluginSession.Open(sample({}, ln("ViewSchedule", "id=31", "name=Room Styles", "cat=OST_Views", "x.viewtype:s=Schedule",
+                                                    "x.category:s=OST_Rooms", "x.keyschedule:b=1", "x.keyparameter:s=Room Style")).
+                                     Replace("p.ROOM_NAME@Name:s=Office", "p.ROOM_NAME@Name:s=Office" & vbTab & "p:Room Style:s=Open Plan"))
+        userSharedFile(doc, "Finish Code", guid1)
+        PluginSession.WhenShown("keyParamMapperForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "K_"
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbSuffix").Text = ""
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbRepFrm").Text = " "
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbRepTo").Text = "_"
+                                                         PluginSession.Ctl(Of DataGridView)(f, "dgView").Rows(0).Selected = True
+                                                         press(f, "cmdCreate")
+                                                     End Sub)
+        ' The new parameter goes into the user's shared parameter file, in the group the user picks.
+        whenGrid("Finishes")
+        Dim log = whenGrid()
+        run("keyParamMapper")
+        Assert.Equal("Open Plan", param(doc.GetElement(New ElementId(14)), "K_Room_Style"))
+        Assert.Contains("Updated value for|Office|to: Open Plan", log)
+    End Sub
+
+    <Fact>
+    Public Sub KeyParamMapperStopsAtAKeyScheduleWhoseCategoryHasNoElements()
+        Dim doc = PluginSession.Open(sample({}, ln("ViewSchedule", "id=31", "name=Furniture Styles", "cat=OST_Views", "x.viewtype:s=Schedule",
+                                                    "x.category:s=OST_Furniture", "x.keyschedule:b=1", "x.keyparameter:s=Style")))
+        PluginSession.WhenShown("keyParamMapperForm", Sub(f)
+                                                         PluginSession.Ctl(Of DataGridView)(f, "dgView").Rows(0).Selected = True
+                                                         press(f, "cmdCreate")
+                                                     End Sub)
+        whenGrid()
+        Assert.Contains("[ZentaDex] No instance items of category Furniture exist in this project.", run("keyParamMapper"))
+        Assert.DoesNotContain(boundNames(doc), Function(n) n.Contains("Style"))
+    End Sub
+
+    <Fact>
+    Public Sub ParametersMapperGivesTheFamilyTheNestedFamiliesSharedParametersAndLinksThem()
+        Dim doc = PluginSession.Open(family("Chair", {},
+            ln("Family", "id=2", "name=Leg", "x.familycategory:e=-2100022") & ln("FamilySymbol", "id=3", "name=Leg", "cat=OST_Furniture", "host=2") &
+            ln("FamilyInstance", "id=4", "name=Leg", "cat=OST_Furniture", "type=3", "loc=P 0 0 0 0", "p:Finish Code#" & guid1 & ":s=Oak", "p:Comments:s=none")))
+        userSharedFile(doc, "Finish Code", guid1)
+        Dim report = whenLog()
+        run("ParametersMapper")
+        Dim fp = doc.FamilyManager.Parameter("Finish Code")
+        Assert.True(fp.IsInstance AndAlso fp.IsShared)
+        Assert.Equal(fp.Id, doc.FamilyManager.GetAssociatedFamilyParameter(doc.GetElement(New ElementId(4)).LookupParameter("Finish Code")).Id)
+        Assert.Null(doc.FamilyManager.Parameter("Comments"))
+        Assert.Contains("Associated Instance parameter ""Finish Code"" to family instance ""Leg:Leg""", report.Single())
+    End Sub
+
+    ' ---- families ----
+
+    <Fact>
+    Public Sub CatalogFileWritesEachTypesChosenTypeParametersBesideTheFamilyAndOpensIt()
+        Dim openedLog = opened()
+        Dim doc = PluginSession.Open(family("Door", doorTypes))
+        PluginSession.WhenShown("ParsSelectOrderForm", Sub(f)
+                                                          press(f, "cmdAddAll")
+                                                          press(f, "cmdOK")
+                                                      End Sub)
+        run("catalogFile")
+        ' Types by name; lengths in the document's units (millimetres); Finish is an instance parameter.
+        Dim catalog = Path.ChangeExtension(doc.PathName, ".txt")
+        Assert.Equal({",Width##LENGTH##MILLIMETERS", "0810,762", "0915,914.4"}, File.ReadAllLines(catalog))
+        For i = 1 To 50
+            If File.Exists(openedLog) AndAlso File.ReadAllText(openedLog).Contains(catalog) Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.Contains(catalog, File.ReadAllText(openedLog))
+    End Sub
+
+    ' ---- materials ----
+
+    ' The sample model with two materials: Plaster on the walls' type, Brick on the east wall (6) itself.
+    Private Shared Function withMaterials(picks As String, Optional lines As String = "") As String
+        Return walls(sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1", "p:Description:s=Gypsum plaster") &
+                                             ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2", "p:Description:s=Face brick") & lines)).
+            Replace("WallType" & vbTab & "id=4" & vbTab, "WallType" & vbTab & "id=4" & vbTab & "x.material:e=40" & vbTab).
+            Replace("Wall" & vbTab & "id=6" & vbTab, "Wall" & vbTab & "id=6" & vbTab & "x.material:e=41" & vbTab)
+    End Function
+
+    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag)
+    ' (and have their lengths, which the stand-in keeps as stored parameters).
+    Private Shared Function walls(model As String) As String
+        For Each w In {"5" & vbTab & "name=Generic - 200mm|40", "6" & vbTab & "name=Generic - 200mm|20", "7" & vbTab & "name=Generic - 200mm|40", "8" & vbTab & "name=Generic - 200mm|20", "9" & vbTab & "name=Generic - 200mm|20"}
+            Dim parts = w.Split("|"c)
+            model = model.Replace("Wall" & vbTab & "id=" & parts(0), "Wall" & vbTab & "id=" & parts(0) & vbTab & "p:Length:d=" & parts(1))
+        Next
+        Return model.Replace("p:Unconnected Height:d=10", "p:Unconnected Height:d=10" & vbTab & "x.height:d=10")
+    End Function
+
+    <Fact>
+    Public Sub WallPaintIdentifyTellsTheMaterialOfEachPickedFace()
+        ' The south wall's inner face, then the east wall's outer face.
+        PluginSession.Open(withMaterials("10 0.328 5;40.328 10 5"))
+        Dim out = run("wallPaintIdentify")
+        Assert.Contains("[ZentaDex] Material is: " & vbTab & "Plaster,P1", out)
+        Assert.Contains("[ZentaDex] Material is: " & vbTab & "Brick,B2", out)
+    End Sub
+
+    <Fact>
+    Public Sub PickAndPaintPaintsEachTargetFaceWithTheSourceFacesMaterial()
+        ' The east wall's face (Brick), then the south wall's face.
+        Dim doc = PluginSession.Open(withMaterials("40.328 10 5;10 0.328 5"))
+        run("pickAndPaint")
+        Dim south = doc.GetElement(New ElementId(5))
+        Assert.Equal(41, doc.GetPaintedMaterial(south.Id, Nothing).IntegerValue)
+    End Sub
+
+    <Fact>
+    Public Sub WallPaintTagsThePickedFaceWithItsMaterialsCodeWhereTheUserClicks()
+        ' A generic annotation family Gencode with the instance parameters Code and EleId; the south wall's face, then
+        ' the tag's point.
+        Dim doc = PluginSession.Open(withMaterials("10 0.328 5;12 3 0",
+            ln("Family", "id=50", "name=Gencode", "x.familycategory:e=-2100024", "x.instparams:s=Code\t3\t-\t\nEleId\t3\t-\t") &
+            ln("AnnotationSymbolType", "id=51", "name=Gencode", "cat=OST_GenericAnnotation", "host=50")))
+        PluginSession.WhenShown("wallPaintForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboMatPar").Text = "Mark"
+                                                    PluginSession.Ctl(Of ComboBox)(f, "ComboFamPar").Text = "Code"
+                                                    press(f, "cmdTag")
+                                                End Sub)
+        PluginSession.WhenShown("wallPaintForm", Sub(f) press(f, "cmdCancel"))
+        run("wallPaint")
+        Dim tag = New FilteredElementCollector(doc).OfClass(GetType(AnnotationSymbol)).Single()
+        Assert.Equal("P1", param(tag, "Code"))
+        Assert.Equal(20, tag.OwnerViewId.IntegerValue)
+        Assert.True(DirectCast(tag.Location, LocationPoint).Point.IsAlmostEqualTo(New XYZ(12, 3, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub MatLegendWritesANoteListingTheCodedMaterialsByName()
+        Dim doc = PluginSession.Open(withMaterials("30 5 0", ln("TextNoteType", "id=45", "name=2.5mm Arial", "cat=OST_TextNotes") &
+                                                             ln("Material", "id=42", "name=Glass", "cat=OST_Materials")))
+        PluginSession.WhenShown("MaterialsForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "lbTextNotes").Text = "2.5mm Arial"
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbCodesOnly").Checked = True
+                                                    PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
+                                                    press(f, "OK")
+                                                End Sub)
+        Dim report = whenLog()
+        run("MatLegend")
+        Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
+        Assert.Equal({"Mark:B2, Description:Face brick", "Mark:P1, Description:Gypsum plaster"}, note.Text.Replace(vbCr, "").Split(ControlChars.Lf))
+        Assert.Equal("Glass has no code. Ignored.", report.Single().Trim())
+        Assert.True(note.Coord.IsAlmostEqualTo(New XYZ(30, 5, 0)))
+    End Sub
+
+    ' ---- walls ----
+
+    <Fact>
+    Public Sub WallLegendWritesANoteListingTheMarkedWallTypes()
+        Dim doc = PluginSession.Open(withMaterials("30 5 0", ln("TextNoteType", "id=45", "name=2.5mm Arial", "cat=OST_TextNotes") &
+            ln("WallType", "id=46", "name=Exterior - Brick", "cat=OST_Walls", "p:Type Mark:s=W2", "p:Description:s=Brick cavity wall") &
+            ln("WallType", "id=47", "name=Partition", "cat=OST_Walls")).Replace("WallType" & vbTab & "id=4" & vbTab, ln("WallType", "id=4", "p:Type Mark:s=W1", "p:Description:s=Plastered block", "").TrimEnd(ControlChars.Lf)))
+        PluginSession.WhenShown("Wallsform", Sub(f)
+                                                PluginSession.Ctl(Of ComboBox)(f, "lbTextNotes").Text = "2.5mm Arial"
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbCodesOnly").Checked = True
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbHeader").Checked = False
+                                                press(f, "OK")
+                                            End Sub)
+        Dim report = whenLog()
+        run("WallLegend")
+        Dim note = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Single(), TextNote)
+        ' The default parameter set shows Mark (which types lack) and Description; lines in text order.
+        Assert.Equal({"Mark:, Description:Brick cavity wall", "Mark:, Description:Plastered block"}, note.Text.Replace(vbCr, "").Trim().Split(ControlChars.Lf))
+        Assert.Equal("Partition has no code. Ignored.", report.Single().Trim())
+    End Sub
+
+    ' ---- import and export of materials, wall types, fill patterns and object styles ----
+
+    Private Shared Function tempFile(ext As String) As String
+        Return Path.Combine(tmp, "zentadex-" & Guid.NewGuid().ToString("N") & ext)
+    End Function
+
+    ' The import/export dialog: the file is named, then the button pressed; the next showing is closed.
+    Private Shared Sub whenImpExp(file As String, button As String, Optional fill As Action(Of Form) = Nothing)
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f)
+                                                            PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = file
+                                                            If fill IsNot Nothing Then fill(f)
+                                                            press(f, button)
+                                                        End Sub)
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f) press(f, "cmdCancel"))
+    End Sub
+
+    <Fact>
+    Public Sub ObjectStylesExportsTheCategoriesAndAddsTheMissingOnesToAnotherModel()
+        ' Exported from a model with a subcategory of walls (red, weight 3) ...
+        PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls", "x.color:c=255 0 0", "x.weight.Projection:i=3")))
+        Dim xlsx = tempFile(".xlsx")
+        whenImpExp(xlsx, "cmdExport")
+        runStopsAt("objectStyles", "openFileInDefApp")
+        ' ... and imported into one without it, adding what is missing.
+        Dim doc = PluginSession.Open()
+        whenImpExp(xlsx, "cmdAddUpd", Sub(f)
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
+                                      End Sub)
+        Dim log = whenGrid()
+        run("objectStyles")
+        Assert.Equal({"Created|Walls|Hatch|"}, log)
+        Dim hatch = doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Item("Hatch")
+        Assert.Equal(255, hatch.LineColor.Red)
+        Assert.Equal(3, hatch.GetLineWeight(GraphicsStyleType.Projection))
+    End Sub
+
+    <Fact>
+    Public Sub MatImportExportAddsUpdatesAndDeletesTheMaterialsOfASheet()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        ' Oak is new, Plaster takes a new mark and colour, Brick is deleted.
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Mark,Delete (1 for delete),ColorRed,ColorGreen,ColorBlue", "Oak,T1,0,150,100,50", "Plaster,P9,0,250,250,240", "Brick,B2,1,0,0,0"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("MatImportExport")
+        Assert.Equal({"-- Added|Oak", "-- Deleted|Brick"}, log.Where(Function(l) l.Contains("Added") OrElse l.Contains("Deleted")))
+        Dim mats = New FilteredElementCollector(doc).OfClass(GetType(Material)).Cast(Of Material)().ToDictionary(Function(m) m.Name)
+        Assert.Equal({"Oak", "Plaster"}, mats.Keys.OrderBy(Function(n) n))
+        Assert.Equal("T1", param(mats("Oak"), "Mark"))
+        Assert.Equal(150, mats("Oak").Color.Red)
+        Assert.Equal("P9", param(mats("Plaster"), "Mark"))
+        Assert.Equal(240, mats("Plaster").Color.Blue)
+    End Sub
+
+    <Fact>
+    Public Sub MatImportExportWithoutUpdateOnlyReportsWhatWouldChange()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Mark,Delete (1 for delete),ColorRed,ColorGreen,ColorBlue", "Oak,T1,0,150,100,50", "Plaster,P9,0,250,250,240", "Brick,B2,1,0,0,0"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("MatImportExport")
+        Assert.Equal({"Brick", "Plaster"}, New FilteredElementCollector(doc).OfClass(GetType(Material)).Select(Function(m) m.Name).OrderBy(Function(n) n))
+        Assert.Equal("P1", param(doc.GetElement(New ElementId(40)), "Mark"))
+        Assert.Contains("-- Would be Added|Oak", log)
+        Assert.Contains("-- Would be deleted|Brick", log)
+    End Sub
+
+    <Fact>
+    Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
+        ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
+        Dim doc = PluginSession.Open(withMaterials("").Replace("WallType" & vbTab & "id=4" & vbTab,
+            ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "p:Structural Material:e=41", "").TrimEnd(ControlChars.Lf)))
+        Dim csv = tempFile(".csv")
+        Dim layer = Function(n As Integer) String.Join(",", {"Material Name", "Function", "Thickness", "Material Code(RO)", "IsCore", "Wraps"}.Select(Function(h) "Layer" & n & h))
+        File.WriteAllLines(csv, {"Name,Delete," & layer(1) & "," & layer(2), "Generic - 200mm,0,Brick,Finish1,20,,False,True,Brick,Structure,200,,True,True"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = False
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
+                                     End Sub)
+        Dim log = whenGrid()
+        run("WallImport")
+        Assert.Contains("-- Layer 1 Material updated|Brick|", log)
+        Dim layers = DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetLayers()
+        Assert.Equal({41, 41}, layers.Select(Function(l) l.MaterialId.IntegerValue))
+        Assert.Equal({20.0, 200.0}, layers.Select(Function(l) Math.Round(UnitUtils.ConvertFromInternalUnits(l.Width, UnitTypeId.Millimeters), 6)))
+    End Sub
+
+    <Fact>
+    Public Sub FillPatternsImportAddsAndDeletesTheFillPatternsOfASheet()
+        Dim doc = PluginSession.Open(sample({}, ln("FillPatternElement", "id=50", "name=Old Hatch", "x.target:i=0", "x.grids:s=0 0.01")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Delete,Rename,Target,,,HostOrientation,Angle1,Spacing1,Angle2,Spacing2",
+                                 "Diagonal 3mm,0,,Drafting,,,ToView,45,3,,", "Old Hatch,1,,Drafting,,,ToView,0,3,,"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
+        run("FillPatternsImport")
+        Assert.Equal({"-- Added|Diagonal 3mm", "-- Deleted|Old Hatch"}, log.Where(Function(l) l.StartsWith("--")))
+        Dim fill = DirectCast(New FilteredElementCollector(doc).OfClass(GetType(FillPatternElement)).Single(), FillPatternElement)
+        Assert.Equal("Diagonal 3mm", fill.Name)
+        Dim grid = fill.GetFillPattern().GetFillGrids().Single()
+        Assert.Equal(Math.PI / 4, grid.Angle, 6)
+        Assert.Equal(3 / 304.8, grid.Offset, 6)
+    End Sub
+
+
+    <Fact>
+    Public Sub RenameSharedParSyncsAProjectParameterToItsNameInTheSharedParameterFile()
+        ' The project knows the shared parameter guid1 as "Fin Code"; the user's file names it "Finish Code".
+        Dim doc = PluginSession.Open(sample({"x.bind|:Fin Code:s=instance", "x.bindcats|:Fin Code:E=-2000160", "x.guid|:Fin Code:s=" & guid1},
+                                           ln("SharedParameterElement", "id=30", "name=Fin Code", "x.guid:s=" & guid1)).
+                                     Replace("p.ROOM_NAME@Name:s=Office", "p.ROOM_NAME@Name:s=Office" & vbTab & "p:Fin Code#" & guid1 & ":s=F2"))
+        userSharedFile(doc, "Finish Code", guid1)
+        Dim log = whenGrid()
+        run("renameSharedPar")
+        ' Unlicensed, the trial's mark is added to the new name; the value stays with the room.
+        Assert.Contains("Old Name:Fin Code|Resolved To:Finish Code", log)
+        Assert.Equal({"Finish Code-ZentaDex"}, boundNames(doc).Where(Function(n) n.Contains("Fin")))
+        Assert.Equal("F2", param(doc.GetElement(New ElementId(14)), "Finish Code-ZentaDex"))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterRenamerListsTheProjectParametersAndDeletesTheOneChosen()
+        Dim doc = PluginSession.Open(sample({"x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160", "x.bind|:Finish Floor:s=instance", "x.bindcats|:Finish Floor:E=-2000160"}))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("paramManagerForm", Sub(f)
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbProjPar").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbFamPar").Checked = False
+                                                       press(f, "cmdFind")
+                                                   End Sub)
+        PluginSession.WhenShown("paramManagerForm", Sub(f)
+                                                       listed.AddRange(rows(f, "dgview"))
+                                                       Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgview")
+                                                       grid.ClearSelection()
+                                                       grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = "Fire Rating").Selected = True
+                                                       press(f, "cmdDelete")
+                                                   End Sub)
+        Dim log = whenGrid()
+        PluginSession.WhenShown("paramManagerForm", Sub(f) press(f, "cmdClose"))
+        run("parameterRenamer")
+        Assert.Contains("Project|Fire Rating|Not Shared|False|True|True|Text|False||Rooms||||||", listed)
+        Assert.Contains("Parameter deleted|Fire Rating|", log)
+        Assert.Equal({"Finish Floor"}, boundNames(doc).Where(Function(n) Not n.EndsWith("ZentaDex")))
+    End Sub
+
+    ' A library folder holding a door family file Single-Flush.rfa (as the sample's door family, with one more type).
+    Private Shared Function doorLibrary() As String
+        Dim library = Path.Combine(tmp, "zentadex-lib-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(library, "Doors"))
+        File.WriteAllText(Path.Combine(library, "Doors", "Single-Flush.rfa"), family("Single-Flush", {"x.fp.ids:E=50", "x.fp.50.name:s=Width", "x.fp.50.storage:i=2",
+            "x.fp.50.spec:s=autodesk.spec.aec:length-2.0.0", "x.fp.50.inst:b=0", "x.ft.ids:E=60 61", "x.ft.60.name:s=0915 x 2134mm", "x.ft.60.v50:d=3",
+            "x.ft.61.name:s=0813 x 2134mm", "x.ft.61.v50:d=2.667"}, ln("Family", "id=2", "name=Single-Flush", "x.ownerfamily:b=1", "x.familycategory:e=-2000023")))
+        Return library
+    End Function
+
+    <Fact>
+    Public Sub ReloadFamiliesReloadsTheProjectsFamiliesFromTheLibrary()
+        Dim library = doorLibrary()
+        Dim doc = PluginSession.Open(sample({}))
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = library
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbOverwrite").Checked = True
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbExistingOnly").Checked = True
+                                                         press(f, "cmdReloadLib")
+                                                     End Sub)
+        Dim log = whenGrid()
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f) press(f, "cmdCancel"))
+        run("reloadFamiliesClass")
+        ' (The plug-in tells file and family names apart at "\", so on this machine's paths it reports a swap.)
+        Assert.Equal("Single-Flush|" & Path.Combine(library, "Doors", "Single-Flush.rfa") & "|Swapped", log.Single())
+        Dim types = New FilteredElementCollector(doc).OfClass(GetType(FamilySymbol)).Cast(Of FamilySymbol)().Where(Function(t) t.Family.Name = "Single-Flush")
+        Assert.Equal({"0813 x 2134mm", "0915 x 2134mm"}, types.Select(Function(t) t.Name).OrderBy(Function(n) n))
+        Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
+        Assert.Equal("Single-Flush:0915 x 2134mm", door.Symbol.Family.Name & ":" & door.Symbol.Name)
+    End Sub
+
+    <Fact>
+    Public Sub FamilyReloaderSavesTheChosenFamiliesToAFolder()
+        Dim doc = PluginSession.Open(sample({}))
+        Dim folder = Path.Combine(tmp, "zentadex-save-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        PluginSession.WhenShown("FamilyReloaderForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirSave").Text = folder
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbCatFolders").Checked = True
+                                                         press(f, "cmdSave")
+                                                     End Sub)
+        Dim choice = whenGrid("Single-Flush")
+        Dim log = whenGrid()
+        PluginSession.WhenShown("FamilyReloaderForm", Sub(f) press(f, "cmdCancel"))
+        run("FamilyReloader")
+        Assert.Equal({"10|Single-Flush|Doors"}, choice)
+        ' In a folder of its category, as a family file with its type.
+        Dim saved = Path.Combine(folder, "Doors", "Single-Flush.rfa")
+        Assert.Equal("Saved|" & folder & "\Doors\Single-Flush.rfa|FileDoesNotExist", log.Single())
+        Dim text = File.ReadAllText(saved)
+        Assert.Contains("family=1", text)
+        Assert.Contains("0915 x 2134mm", text)
+    End Sub
+
+    ' The office's boundary at its walls' finish faces (as the host gives it for finishes); its east wall is brick.
+    Private Shared Function finishes(lines As String) As String
+        Return withMaterials("", lines).
+            Replace("x.boundary:s=Line 0 0 0 20 0 0@5;Line 20 0 0 20 20 0@9;Line 20 20 0 0 20 0@7;Line 0 20 0 0 0 0@8",
+                    "x.boundary:s=Line 0.328 0.328 0 19.672 0.328 0@5;Line 19.672 0.328 0 19.672 19.672 0@9;Line 19.672 19.672 0 0.328 19.672 0@7;Line 0.328 19.672 0 0.328 0.328 0@8").
+            Replace("Wall" & vbTab & "id=9" & vbTab, "Wall" & vbTab & "id=9" & vbTab & "x.material:e=41" & vbTab)
+    End Function
+
+    <Fact>
+    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
+        Dim doc = PluginSession.Open(finishes(ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")))
+        PluginSession.WhenShown("WallFinishesForm", Sub(f)
+                                                       PluginSession.Ctl(Of RadioButton)(f, "rbSeq").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = False
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbMinLength").Text = "0"
+                                                       press(f, "cmdRoom")
+                                                   End Sub)
+        PluginSession.WhenShown("WallFinishesForm", Sub(f) press(f, "cmdCancel"))
+        run("wallFinishes")
+        ' From the north wall round: plaster, the brick east wall, plaster, plaster; the other slots emptied.
+        Dim room = doc.GetElement(New ElementId(14))
+        Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
+    End Sub
+
+    ' ---- schedules ----
+
+    <Fact>
+    Public Sub ARCWScheduleRenumbersCurtainWallsWhoseViewNamesWouldClash()
+        ' Two curtain walls share the mark CW1, a third has none.
+        Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") &
+            ln("Wall", "id=61", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 0 -5 0 10 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
+            ln("Wall", "id=62", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 12 -5 0 22 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
+            ln("Wall", "id=63", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 24 -5 0 34 -5 0")))
+        PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbPlanNamingTemplate").Text = "<Mark>"
+                                                       press(f, "cmdOK")
+                                                   End Sub)
+        PluginSession.WhenShown("ARCWinputform", Sub(f) press(f, "cmdRenumber"))
+        PluginSession.WhenShown("InputLineForm", Sub(f) press(f, "cmdOK"))
+        Assert.Contains("[ZentaDex] Please restart command to use remarked Curtain Walls", run("ARCWSchedule"))
+        ' The first CW1 kept, the other walls numbered on past it.
+        Assert.Equal({"CW1", "CW2", "CW3"}, {61, 62, 63}.Select(Function(i) param(doc.GetElement(New ElementId(i)), "Mark")))
+    End Sub
+
+    <Fact>
+    Public Sub WallFinishesTapeTapesEachWallOfThePickedRoomWithItsFinishType()
+        ' The tape families as the user loaded them, with a type for each finish mark.
+        Dim doc = PluginSession.Open(finishes(ln("Family", "id=70", "name=line_based_text", "x.familycategory:e=-2100012") &
+            ln("FamilySymbol", "id=71", "name=Material-Mark-P1", "cat=OST_DetailComponents", "host=70") &
+            ln("FamilySymbol", "id=72", "name=Material-Mark-B2", "cat=OST_DetailComponents", "host=70") &
+            ln("Family", "id=73", "name=textAtPt", "x.familycategory:e=-2100024") &
+            ln("AnnotationSymbolType", "id=74", "name=Material-Mark-P1", "cat=OST_GenericAnnotation", "host=73") &
+            ln("AnnotationSymbolType", "id=75", "name=Material-Mark-B2", "cat=OST_GenericAnnotation", "host=73")))
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbMulti").Checked = False
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = False
+                                                           press(f, "cmdTag")
+                                                       End Sub)
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f) press(f, "cmdCancel"))
+        ' The logs the run shows (after each room picked: the office, then the meeting room; the categories made visible).
+        For i = 1 To 3
+            whenGrid()
+        Next
+        run("wallFinishesTape")
+        ' Along the office's four walls, in its plan: plaster on three, brick on the east wall.
+        Dim tapes = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().
+            Where(Function(t) t.Symbol.Family.Name = "line_based_text" AndAlso t.OwnerViewId.IntegerValue = 20).
+            Select(Function(t) DirectCast(t.Location, LocationCurve).Curve).Where(Function(c) c.GetEndPoint(0).X < 19.7 AndAlso c.GetEndPoint(0).Y > 0.3).ToList()
+        Assert.Equal(4, tapes.Count)
+        Dim east = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().
+            Single(Function(t) t.Symbol.Name = "Material-Mark-B2" AndAlso Math.Abs(DirectCast(t.Location, LocationCurve).Curve.GetEndPoint(0).X - 19.672) < 0.001)
+        Assert.Equal(19.672, DirectCast(east.Location, LocationCurve).Curve.GetEndPoint(1).X, 3)
+    End Sub
+
+    <Fact>
+    Public Sub ARScheduleParametersAddTheChosenTypeParameterToTheLegendText()
+        ' A door legend template view; the door type has a Width. (The legend itself is drawn from legend components,
+        ' which the stand-in host does not place.)
+        PluginSession.Open(sample({}, ln("View", "id=40", "name=Door Legend Template", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")).
+            Replace("host=10", "host=10" & vbTab & "p:Width:d=3"))
+        Dim pars As String = Nothing
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("parsFormatForm", Sub(f)
+                                                     Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbPars")
+                                                     listed.AddRange(lb.Items.Cast(Of Object)().Select(Function(x) x.ToString()))
+                                                     lb.SelectedItem = lb.Items.Cast(Of Object)().FirstOrDefault(Function(x) x.ToString().StartsWith("Width"))
+                                                     press(f, "cmdAdd")
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegTemplateName").Text = "Doors"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Door Legend Template"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegType").Text = "Doors"
+                                                     press(f, "cmdParSet")
+                                                 End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     pars = PluginSession.Ctl(Of TextBox)(f, "tbPars").Text
+                                                     press(f, "cmdCancel")
+                                                 End Sub)
+        run("ARSchedule")
+        Assert.Contains("Width", listed)
+        Assert.EndsWith("Width: 3", pars.TrimEnd())
+    End Sub
+
+    ' ---- references ----
+
+    Private Shared Function descendants(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(descendants(x)))
+    End Function
+
+    ' A file dialog answered as a user types a path and presses its Open button.
+    Private Shared Sub whenFileDialog(file As String)
+        PluginSession.WhenShown("DialogForm", Sub(f)
+                                                 descendants(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*")).Text = file
+                                                 DirectCast(f.AcceptButton, Button).PerformClick()
+                                             End Sub)
+    End Sub
+
+    ' A folder dialog answered as a user chooses the folder and presses OK.
+    Private Shared Sub whenFolderDialog(folder As String)
+        PluginSession.WhenShown("DialogForm", Sub(f)
+                                                 Dim owner = DirectCast(f.GetType().GetField("owner", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f), FolderBrowserDialog)
+                                                 owner.SelectedPath = folder
+                                                 f.DialogResult = DialogResult.OK
+                                             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateReferencesPointsTheLinksOfAClosedModelAtTheFilesInANewFolder()
+        PluginSession.Open()
+        ' A closed model whose link points at a folder that is gone; the linked file now lies in another folder.
+        Dim dir = Path.Combine(tmp, "zentadex-refs-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(dir, "new"))
+        File.WriteAllText(Path.Combine(dir, "new", "linked.rvt"), ln("Document", "title=linked"))
+        Dim host = Path.Combine(dir, "host.rvt")
+        File.WriteAllText(host, ln("Document", "title=host") & ln("RevitLinkType", "id=2", "name=linked.rvt", "x.extpath:s=C:\\old\\linked.rvt"))
+        whenFileDialog(host)
+        whenFolderDialog(Path.Combine(dir, "new"))
+        Dim log = whenGrid()
+        run("updateReferences")
+        Dim found = Path.Combine(dir, "new", "linked.rvt")
+        Assert.Contains("Replaced|C:\old\linked.rvt|with|" & found, log)
+        Dim td = TransmissionData.ReadTransmissionData(ModelPathUtils.ConvertUserVisiblePathToModelPath(host))
+        Assert.True(td.IsTransmitted)
+        Assert.Equal(found, ModelPathUtils.ConvertModelPathToUserVisiblePath(td.GetLastSavedReferenceData(New ElementId(2)).GetPath()))
+    End Sub
+
+    <Fact>
+    Public Sub FixRefHidesThePickedViewsMarkInTheViewChosenFromItsReferences()
+        ' A section whose mark the user clicks in the plan; the plan is on a sheet.
+        Dim doc = PluginSession.Open(sample({"x.picks:s=5 5 0"}, ln("ViewSection", "id=30", "name=Section 1", "cat=OST_Views", "loc=P 5 5 0 0", "x.viewtype:s=Section")).
+            Replace("ViewPlan" & vbTab & "id=20", "ViewPlan" & vbTab & "id=20" & vbTab & "uid=6a1f0c2e-0000-4000-8000-000000000020"))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("fixRefForm", Sub(f)
+                                                 Dim lv = PluginSession.Ctl(Of ListView)(f, "lvFind")
+                                                 For Each i As ListViewItem In lv.Items
+                                                     listed.Add(i.Text & "|" & i.SubItems(1).Text)
+                                                     i.Selected = i.SubItems(1).Text = """Level 1"""
+                                                 Next
+                                                 press(f, "cmdHide")
+                                             End Sub)
+        run("fixRef")
+        ' The views of sheets where the mark shows, quoted as listed.
+        Assert.Contains("""A101 - Ground Floor Plan""|""Level 1""", listed)
+        Assert.True(doc.GetElement(New ElementId(30)).IsHidden(DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View)))
+    End Sub
+
+    ' ---- ghost families ----
+
+    <Fact>
+    Public Sub ExtraFamsGivesThePickedRoomsTheChosenGhostType()
+        ' The project has no extra families file yet: the plug-in's sample is copied beside it.
+        Dim doc = PluginSession.Open(sample({}))
+        PluginSession.WhenShown("extraFamsForm", Sub(f)
+                                                    PluginSession.Ctl(Of ComboBox)(f, "comboGhostPar").Text = "Comments"
+                                                    press(f, "cmdAssignType")
+                                                End Sub)
+        whenGrid("*Workstation")
+        ' The types again after the picks: closed; then the log.
+        whenGrid(button:="cmdCancel")
+        Dim log = whenGrid()
+        PluginSession.WhenShown("extraFamsForm", Sub(f) press(f, "cmdCancel"))
+        run("extraFams")
+        ' The picks: the office and the meeting room.
+        Assert.Equal({"*Workstation", "*Workstation", ""}, {14, 15, 16}.Select(Function(n) If(param(doc.GetElement(New ElementId(n)), "Comments"), "")))
+        Assert.Contains("Assigned ghost room value ""*Workstation"" to room ""Office""", log)
+    End Sub
+
+    ' ---- favourites ----
+
+    <Fact>
+    Public Sub MyFavouritesAddsTheActiveViewToTheFavouritesItLists()
+        ' The favourites file is named after the project's file, cut from its path at the last "\": this machine's path
+        ' stays whole, so its folders are made in the temporary folder.
+        Dim doc = PluginSession.Open()
+        Directory.CreateDirectory(Path.GetTempPath() & "myfavs" & Path.GetDirectoryName(doc.PathName))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddCurView"))
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
+                                                           listed.AddRange(PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().
+                                                               Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(x) x.Text))))
+                                                           press(f, "cmdCancel")
+                                                       End Sub)
+        run("myFavourites")
+        Assert.Equal({"Level 1|FloorPlan|20"}, listed)
+    End Sub
+End Class
