@@ -32,10 +32,6 @@ Namespace Autodesk.Revit.ApplicationServices
         Friend ReadOnly DocumentList As New List(Of DB.Document)
         Friend ActiveDocument As DB.Document
 
-        Public Sub New()
-            Current = Me
-        End Sub
-
         Public ReadOnly Property VersionName As String = "CAD host stand-in 2023"
         Public ReadOnly Property VersionBuild As String = "23.0.1.318"
         Public ReadOnly Property Language As LanguageType = LanguageType.English_USA

@@ -9,7 +9,8 @@
 ' Document events are sent by the Application, view events by a UIApplication, as the handlers cast them.
 Namespace Autodesk.Revit.ApplicationServices
     Partial Public Class Application
-        ' The session's application (the last one made): external events and schemas reach the session through it.
+        ' The session's application (the last one a user interface was made over; an application that only reads a model
+        ' file is none): external events and schemas reach the session through it.
         Friend Shared Current As Application
         Private ReadOnly handlers As New Dictionary(Of String, [Delegate])
 

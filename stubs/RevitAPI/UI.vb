@@ -44,6 +44,7 @@ Namespace Autodesk.Revit.UI
 
         Public Sub New(application As ApplicationServices.Application)
             Me.Application = application
+            ApplicationServices.Application.Current = application
         End Sub
 
         Public ReadOnly Property ActiveUIDocument As UIDocument

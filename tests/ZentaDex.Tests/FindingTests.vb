@@ -1,0 +1,148 @@
+''' <summary>
+''' The modeless forms of group 6 (finding): each command leaves its form open, which then works the model through its
+''' external event as a user works it between commands; each test closes the form it opened, as the user closes it.
+''' The sample model: rooms 101 Office (14) and 102 Meeting (15) selected, 201 Store (16) not; five walls of type 4 on
+''' Level 1, whose plan (20) is the active view.
+''' </summary>
+Public Class FindingTests
+
+    Private Shared ReadOnly Office As New ElementId(14), Meeting As New ElementId(15)
+
+    Private Shared Function Model(ParamArray lines As String()) As String
+        Return File.ReadAllText("sample.model") & vbLf & String.Join(vbLf, lines) & vbLf
+    End Function
+
+    ' The form that the command left open, worked and then closed; what the host printed meanwhile (its message boxes)
+    ' is returned.
+    Private Shared Function Work(formClass As String, use As Action(Of Form)) As String
+        Dim output As New StringWriter()
+        PluginSession.Drive(formClass, Sub(f)
+                                           Dim console = System.Console.Out
+                                           System.Console.SetOut(output)
+                                           Try
+                                               use(f)
+                                           Finally
+                                               If Not f.IsDisposed Then f.Close()
+                                               System.Console.SetOut(console)
+                                           End Try
+                                       End Sub)
+        Return output.ToString()
+    End Function
+
+    ' A grid dialog: every row picked and its button pressed (its click handled before the dialog closes, as on Windows).
+    Private Shared Sub PickAll(f As Form)
+        Dim grid = PluginSession.Ctl(Of DataGridView)(f, "DataGridView")
+        For Each r As DataGridViewRow In grid.Rows
+            r.Selected = True
+        Next
+        Dim ok = PluginSession.Ctl(Of Button)(f, "cmdOK"), result = ok.DialogResult
+        ok.DialogResult = DialogResult.None
+        ok.PerformClick()
+        f.DialogResult = result
+    End Sub
+
+    Private Shared Function Rows(grid As DataGridView) As String
+        Return String.Join(" | ", grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join(";", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))))
+    End Function
+
+    <Fact>
+    Public Sub IdShowsTheTextTyped()
+        PluginSession.Open()
+        Assert.Contains("modelessID: Succeeded", PluginSession.Run("ZentaDex.modelessID"))
+        Assert.Contains("[ZentaDex] 1234 -> OK", Work("modelessIDForm", Sub(f)
+                                                                          PluginSession.Ctl(Of TextBox)(f, "tbText").Text = "1234"
+                                                                          PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                                                                      End Sub))
+    End Sub
+
+    <Fact>
+    Public Sub FindListsMatchesAndDeletesThePickedOne()
+        Dim doc = PluginSession.Open()
+        Assert.Contains("modalFindForm: Succeeded", PluginSession.Run("ZentaDex.modalFindForm"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf PickAll)
+        Dim listed As String = Nothing
+        Work("FindForm", Sub(f)
+                             PluginSession.Ctl(Of TextBox)(f, "tbFind").Text = "office"
+                             PluginSession.Ctl(Of Button)(f, "cmdAll").PerformClick()
+                             PluginSession.Ctl(Of CheckBox)(f, "cbIncPars").Checked = False
+                             PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                             Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgFind")
+                             listed = Rows(grid)
+                             grid.SelectAll()
+                             grid.ContextMenuStrip.Items("miDelete").PerformClick()
+                         End Sub)
+        Assert.Equal("Office;Room;14;", listed)
+        Assert.Null(doc.GetElement(Office))
+        Assert.NotNull(doc.GetElement(Meeting))
+    End Sub
+
+    <Fact>
+    Public Sub QuickSelectSavesTheTickedGroupAsASelectionSet()
+        Dim doc = PluginSession.Open()
+        Assert.Contains("modalQSForm: Succeeded", PluginSession.Run("ZentaDex.modalQSForm"))
+        PluginSession.WhenShown("InputLineForm", Sub(f)
+                                                     PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text = "Picked rooms"
+                                                     f.AcceptButton.PerformClick()
+                                                 End Sub)
+        Assert.Contains("Selected 2 items", Work("modelessQuickSelectForm", Sub(f)
+                                                                               PluginSession.Ctl(Of ComboBox)(f, "comboGroup").SelectedItem = "Category"
+                                                                               PluginSession.Ctl(Of ListView)(f, "tv").Items.Cast(Of ListViewItem).Single(Function(i) i.Text.Contains("Rooms")).Checked = True
+                                                                               PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = False
+                                                                               PluginSession.Ctl(Of CheckBox)(f, "cbSaveSet").Checked = True
+                                                                               PluginSession.Ctl(Of Button)(f, "cmdSelect").PerformClick()
+                                                                           End Sub))
+        Dim saved = New FilteredElementCollector(doc).OfClass(GetType(SelectionFilterElement)).Cast(Of SelectionFilterElement).Single()
+        Assert.Equal("Picked rooms", saved.Name)
+        Assert.Equal({Office, Meeting}, saved.GetElementIds())
+    End Sub
+
+    <Fact>
+    Public Sub ListImportsShowsEachImportWithItsViewAndDeletesIt()
+        Dim doc = PluginSession.Open(Model("Category	id=60	name=survey.dwg", "ElementType	id=50	name=survey.dwg", "ImportInstance	id=51	name=survey.dwg	cat=60	type=50	ownerview=20	x.linked:b=1"))
+        ' The double-click time that a Windows desktop keeps in its registry, which the form reads (the session's own).
+        If Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Control Panel\Mouse") Is Nothing Then Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Control Panel\Mouse").SetValue("DoubleClickSpeed", "500")
+        Assert.Contains("modalListImportsForm: Succeeded", PluginSession.Run("ZentaDex.modalListImportsForm"))
+        PluginSession.WhenShown("dataViewGridForm", AddressOf PickAll)
+        Dim listed As String = Nothing
+        Work("ImportsForm", Sub(f)
+                                Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgImports")
+                                listed = Rows(grid)
+                                grid.Rows(0).Selected = True
+                                PluginSession.Ctl(Of Button)(f, "cmdDelImport").PerformClick()
+                            End Sub)
+        Assert.StartsWith("survey.dwg;51;True;True;False;NA;20;FloorPlan:Level 1: On Sheet: ""Ground Floor Plan"": count - 1", listed)
+        Assert.Null(doc.GetElement(New ElementId(51)))
+        Assert.Null(doc.GetElement(New ElementId(50)))
+    End Sub
+
+    <Fact>
+    Public Sub DesignOptionsColourTheirElementsInTheCurrentView()
+        Dim doc = PluginSession.Open(Model("Element	id=50	name=Entrance", "FillPatternElement	id=49	name=Solid fill",
+                                           "DesignOption	id=51	name=Canopy	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50	x.primary:b=1",
+                                           "DesignOption	id=52	name=Porch	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50",
+                                           "Wall	id=53	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 -5 0 10 -5 0	x.designoption:e=52"))
+        Assert.Contains("modaldesoptsForm: Succeeded", PluginSession.Run("ZentaDex.modaldesoptsForm"))
+        Dim listed As String = Nothing
+        Work("desOptsForm", Sub(f)
+                                PluginSession.Ctl(Of Button)(f, "cmdOverCurrent").PerformClick()
+                                listed = Rows(PluginSession.Ctl(Of DataGridView)(f, "dgViews"))
+                            End Sub)
+        Assert.StartsWith("Entrance;Porch;Level 1;FloorPlan;52;20;", listed)
+        Assert.True(doc.ActiveView.GetElementOverrides(New ElementId(53)).ProjectionLineColor.IsValid)
+        Assert.False(doc.ActiveView.GetElementOverrides(New ElementId(5)).ProjectionLineColor.IsValid)
+    End Sub
+
+    ' The family finder's search draws each family's thumbnail through WPF, which Mono lacks; its Cancel button closes
+    ' the form through its external event.
+    <Fact>
+    Public Sub FindFamilyCancelClosesTheFormThroughItsRequest()
+        PluginSession.Open()
+        Assert.Contains("modalfindfamForm: Succeeded", PluginSession.Run("ZentaDex.modalfindfamForm"))
+        Dim open = True
+        Work("findfamForm", Sub(f)
+                                PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                                open = Application.OpenForms.Cast(Of Form)().Contains(f)
+                            End Sub)
+        Assert.False(open)
+    End Sub
+End Class
