@@ -8,7 +8,8 @@
 ' does when the button is pressed, calls Execute over the opened model, prints the Result and message, and saves the
 ' model file. OnShutdown is called at the end.
 ' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
-' each message box is printed and answered with its default button, as Enter would; forms stay for the user.
+' each message box and each modal form of the add-ins is printed and answered with its default button (a form's
+' AcceptButton), as Enter would; modeless forms stay for the user.
 Public Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
@@ -16,7 +17,7 @@ Public Module RevitHost
     <STAThread>
     Function Main(args As String()) As Integer
         If args.FirstOrDefault() = "-answer" Then
-            AnswerMessageBoxes()
+            AnswerMessageBoxes(True)
             args = args.Skip(1).ToArray()
         End If
         If args.Length = 0 Then
@@ -94,17 +95,26 @@ Public Module RevitHost
     End Function
 
     ' A timer of this thread, which ticks while a modal message box waits: Mono's message box is the form that holds
-    ' its text in msgbox_text.
-    Public Sub AnswerMessageBoxes()
+    ' its text in msgbox_text. With dialogs (-answer), the add-ins' own modal form on top, when no message box is open,
+    ' is answered the same way, with its AcceptButton; the tests' session fills those forms itself.
+    Public Sub AnswerMessageBoxes(Optional dialogs As Boolean = False)
         Dim timer As New Windows.Forms.Timer With {.Interval = 200}
         AddHandler timer.Tick,
             Sub()
-                For Each box In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToList()
+                Dim shown = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f.Visible).ToList()
+                Dim boxes = shown.Where(Function(f) f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance) IsNot Nothing).ToList()
+                If dialogs AndAlso boxes.Count = 0 Then boxes = shown.Where(Function(f) f.Modal).Reverse().Take(1).ToList()
+                For Each box In boxes
                     Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                    If text Is Nothing OrElse Not box.Visible OrElse box.AcceptButton Is Nothing Then Continue For
-                    Console.WriteLine("[" & box.Text & "] " & CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " -> " &
+                    If box.AcceptButton Is Nothing Then Continue For
+                    Console.WriteLine("[" & box.Text & "] " & If(text Is Nothing, "", CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " ") & "-> " &
                                       DirectCast(box.AcceptButton, Windows.Forms.Control).Text)
-                    box.AcceptButton.PerformClick()
+                    If text IsNot Nothing Then
+                        box.AcceptButton.PerformClick()
+                    Else
+                        ' Pressed after this tick, so that the timer ticks again for the message boxes that it shows.
+                        box.BeginInvoke(New Action(AddressOf box.AcceptButton.PerformClick))
+                    End If
                 Next
             End Sub
         timer.Start()

@@ -9,19 +9,19 @@ Public Class RevitHostTests
 
     ''' <summary>
     ''' A fresh install: RevitHost.exe, the plug-in, its manifest, data folder and dependencies in a folder of their own,
-    ''' with the request file that the registration dialog leaves in the data folder and no licence, so that the plug-in
-    ''' starts unlicensed (authlevel -2) instead of showing the dialog. Its message boxes are answered as Enter would
-    ''' (-answer). Returns what RevitHost printed.
+    ''' no licence and, with request, the request file that the registration dialog leaves in the data folder, so that the
+    ''' plug-in starts unlicensed (authlevel -2) instead of showing the dialog. Its message boxes and dialogs are answered
+    ''' as Enter would (-answer). Returns what RevitHost printed.
     ''' </summary>
-    Private Function runHost(model As String, ParamArray commands() As String) As String
+    Private Function runHost(request As Boolean, model As String, ParamArray commands() As String) As String
         For Each f In Directory.GetFiles(bin).Where(Function(x) {".dll", ".exe", ".config", ".addin"}.Contains(Path.GetExtension(x)))
             File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
         Next
         Dim data = Directory.CreateDirectory(Path.Combine(dir, "data")).FullName
-        For Each f In Directory.GetFiles(Path.Combine(bin, "data"))
+        For Each f In Directory.GetFiles(Path.Combine(bin, "data")).Where(Function(x) Not Path.GetFileName(x).StartsWith("request"))
             File.Copy(f, Path.Combine(data, Path.GetFileName(f)))
         Next
-        File.WriteAllText(Path.Combine(data, "request.xml"), "<license />")
+        If request Then File.WriteAllText(Path.Combine(data, "request.xml"), "<license />")
         Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "RevitHost.exe"), "-answer", model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -47,7 +47,7 @@ Public Class RevitHostTests
     Public Sub RemovesTheRevisionMarksOfThePickedElements()
         Dim model = Path.Combine(dir, "sample.model")
         File.Copy(Path.Combine(bin, "sample.model"), model)
-        Dim output = runHost(model, "ZentaDex.RemoveRevisionMarker")
+        Dim output = runHost(True, model, "ZentaDex.RemoveRevisionMarker")
         ' Unlicensed, the plug-in goes on to its ribbon (until the first icon, which needs WPF).
         Assert.Contains("Tab ZentaDex" & vbLf & "  Panel Find" & vbLf, output)
         Assert.Contains("ZentaDex.RemoveRevisionMarker: Succeeded", output)
@@ -57,5 +57,23 @@ Public Class RevitHostTests
         Assert.Equal({"", "", "", ""}, {param(doc, 14, "Revised_ZentaDex"), param(doc, 14, "RevisedBy_ZentaDex"), param(doc, 15, "Revised_ZentaDex"), param(doc, 15, "RevisedBy_ZentaDex")})
         Assert.Equal("2024/05/15 09:12", param(doc, 16, "Revised_ZentaDex"))
         Assert.Equal("akhan", param(doc, 16, "RevisedBy_ZentaDex"))
+    End Sub
+
+    <Fact>
+    Public Sub WithoutLicenceOrRequestOffersRegistrationAndGoesOnUnlicensed()
+        Dim model = Path.Combine(dir, "sample.model")
+        File.Copy(Path.Combine(bin, "sample.model"), model)
+        Dim output = runHost(False, model)
+        ' Enter requests a licence, and in the request form a trial: the request is written to data/request<host>.xml.
+        Assert.Contains("[ZentaDex Registration] -> Request License" & vbLf & "[ZentaDex License Generator] -> Request ZentaDex Trial" & vbLf, output)
+        Dim data = Path.Combine(dir, "data")
+        Dim request = Path.Combine(data, "request" & Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().HostName & ".xml")
+        Assert.Equal({request}, Directory.GetFiles(data, "request*.xml"))
+        Assert.Contains("<trial>True</trial>", File.ReadAllText(request))
+        ' No licence comes of it: the plug-in finds its request, asks no more and goes on unlicensed to its ribbon.
+        Assert.Empty(Directory.GetFiles(data, "license*.xml"))
+        Assert.Single(output.Split(ControlChars.Lf).Where(Function(l) l.StartsWith("[ZentaDex Registration]")))
+        Assert.Contains("Tab ZentaDex" & vbLf & "  Panel Find" & vbLf, output)
+        Assert.Contains("Opened " & model, output)
     End Sub
 End Class
