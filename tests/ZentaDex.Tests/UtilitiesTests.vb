@@ -338,4 +338,39 @@ Public Class UtilitiesTests
         Assert.Contains("Creator:         jsmith", output)
     End Sub
 
+    ' The Windows program that a command starts by name (Notepad, the help viewer) is found on the PATH, as there: a
+    ' script of that name in a folder put first stands for it and notes what it was asked to open.
+    Private Shared Function Opened(program As String, className As String) As String
+        Dim dir = Path.Combine(Path.GetTempPath(), "zentadex-bin-" & Guid.NewGuid().ToString("N")), said = Path.Combine(dir, "args")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, program), "#!/bin/sh" & vbLf & "printf '%s' ""$*"" > " & said & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(dir, program)).WaitForExit()
+        Dim path0 = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & path0)
+        Try
+            Assert.Contains(className & ": Succeeded", PluginSession.Run("ZentaDex." & className))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", path0)
+        End Try
+        For i = 1 To 100
+            If File.Exists(said) AndAlso File.ReadAllText(said) <> "" Then Exit For
+            Thread.Sleep(100)
+        Next
+        Dim args = If(File.Exists(said), File.ReadAllText(said), Nothing)
+        Directory.Delete(dir, True)
+        Return args
+    End Function
+
+    <Fact>
+    Public Sub OpenLogFileOpensTheLogInNotepad()
+        PluginSession.Open()
+        Assert.Equal(Path.Combine(Path.GetTempPath(), "revit.log"), Opened("notepad", "openlogfile"))
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheHelpFileInTheHelpViewer()
+        PluginSession.Open()
+        Assert.Equal(Path.GetDirectoryName(GetType(UtilitiesTests).Assembly.Location) & "\help\zentadex2013.chm", Opened("hh.exe", "Help"))
+    End Sub
+
 End Class
