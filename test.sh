@@ -11,8 +11,8 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 status=0
 for t in tests/*/bin/Release/*.Tests.dll; do
   [ -f "$t" ] || continue
-  if [ -n "$DISPLAY" ]; then HOME="$home" timeout 1800 mono "$runner" "$t" -noappdomain || status=1
-  else xvfb-run -a env HOME="$home" timeout 1800 mono "$runner" "$t" -noappdomain || status=1; fi
+  if [ -n "$DISPLAY" ]; then HOME="$home" timeout 1200 mono "$runner" "$t" -noappdomain || status=1
+  else xvfb-run -a env HOME="$home" timeout 1200 mono "$runner" "$t" -noappdomain || status=1; fi
 done
 rm -rf "$home"
 exit $status
