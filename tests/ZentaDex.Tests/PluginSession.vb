@@ -28,8 +28,6 @@ Public Class PluginSession
             SetValue(Nothing, Path.Combine(Path.GetTempPath(), "zentadex-registry-" & Guid.NewGuid().ToString("N")))
         Dim bin = Path.GetDirectoryName(GetType(PluginSession).Assembly.Location)
         File.WriteAllText(Path.Combine(bin, "data", "request.xml"), "<license />")
-        ' Its user has filtered no grid yet: the grid filters that earlier runs saved would hide the rows the tests pick.
-        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\VB and VBA Program Settings\ZentaDex\DGFilters", False)
         Dim ui As New Thread(Sub()
                                  For Each a In work.GetConsumingEnumerable()
                                      a()

@@ -325,19 +325,22 @@ Public Class ViewsTests
         Return New FilteredElementCollector(doc, New ElementId(view)).OfCategory(cat).WhereElementIsNotElementType().ToElementIds().Count
     End Function
 
+    ' The visibility dialog: set number, name, isolate or not, the one category ticked, then the button pressed.
+    Private Shared Sub FillVisibilitySet(f As Form, number As Integer, name As String, isolate As Boolean, category As String, button As String)
+        PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = number
+        PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = name
+        PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = isolate
+        For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
+            n.Checked = False
+        Next
+        PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = category).Checked = True
+        Press(f, button)
+    End Sub
+
     <Fact>
     Public Sub VisibilitySetsAreChosenInTheirDialogAndEachButtonTogglesItsSetInTheActiveView()
         Dim doc = Open()
-        PluginSession.WhenShown("visibilityForm", Sub(f)
-                                                     PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = 4
-                                                     PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = "Walls"
-                                                     PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = False
-                                                     For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
-                                                         n.Checked = False
-                                                     Next
-                                                     PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Walls").Checked = True
-                                                     Press(f, "cmdSetVis")
-                                                 End Sub)
+        PluginSession.WhenShown("visibilityForm", Sub(f) FillVisibilitySet(f, 4, "Walls", False, "Walls", "cmdSetVis"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Visibility"))
         Assert.Equal(0, ShownIn(doc, 20, BuiltInCategory.OST_Walls))
         Assert.Equal(2, ShownIn(doc, 20, BuiltInCategory.OST_Doors))
@@ -728,16 +731,7 @@ Public Class ViewsTests
     <Fact>
     Public Sub AnIsolatingVisibilitySetIsolatesItsCategoriesAndItsButtonEndsTheIsolation()
         Dim doc = Open()
-        PluginSession.WhenShown("visibilityForm", Sub(f)
-                                                     PluginSession.Ctl(Of NumericUpDown)(f, "nsVisGrp").Value = 5
-                                                     PluginSession.Ctl(Of TextBox)(f, "tbSetName").Text = "Doors only"
-                                                     PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = True
-                                                     For Each n As TreeNode In PluginSession.Ctl(Of TreeView)(f, "tvSelected").Nodes
-                                                         n.Checked = False
-                                                     Next
-                                                     PluginSession.Ctl(Of TreeView)(f, "tvAll").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = "Doors").Checked = True
-                                                     Press(f, "cmdOK")
-                                                 End Sub)
+        PluginSession.WhenShown("visibilityForm", Sub(f) FillVisibilitySet(f, 5, "Doors only", True, "Doors", "cmdOK"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.Visibility"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.v5"))
         Assert.Equal({0, 2}, {ShownIn(doc, 20, BuiltInCategory.OST_Walls), ShownIn(doc, 20, BuiltInCategory.OST_Doors)})
