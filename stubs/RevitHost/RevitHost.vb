@@ -1,6 +1,6 @@
 ' Plain stand-in for the CAD host program itself: the short example that does the host's part and no more, over the
 ' stand-in host API (stubs/RevitAPI).
-'   mono RevitHost.exe [-answer] <model file> [command class ...]
+'   mono Revit.exe [-answer] <model file> [command class ...]
 ' It reads the .addin manifests in its own folder (as the host reads its add-ins folder), loads each Application
 ' entry's assembly (its path relative to the manifest), calls OnStartup, lists the ribbon that the add-ins made and,
 ' where an OnStartup stops, what stopped it. Then it opens the model file and activates its view, as the host does
@@ -21,7 +21,7 @@ Public Module RevitHost
             args = args.Skip(1).ToArray()
         End If
         If args.Length = 0 Then
-            Console.Error.WriteLine("usage: mono RevitHost.exe [-answer] <model file> [command class ...]")
+            Console.Error.WriteLine("usage: mono Revit.exe [-answer] <model file> [command class ...]")
             Return 2
         End If
         Dim app As New Application()
@@ -57,7 +57,7 @@ Public Module RevitHost
         Return 0
     End Function
 
-    ' The add-ins of the .addin manifests in the add-ins folder (beside RevitHost.exe): each Application entry's assembly is loaded, its
+    ' The add-ins of the .addin manifests in the add-ins folder (beside Revit.exe): each Application entry's assembly is loaded, its
     ' OnStartup called, and the ribbon that they made listed.
     Public Function StartAddIns(app As Application, uicapp As UIControlledApplication, addinsFolder As String) As List(Of IExternalApplication)
         Dim started As New List(Of IExternalApplication)

@@ -8,7 +8,7 @@ Public Class RevitHostTests
     Private ReadOnly dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "revithost-" & Guid.NewGuid.ToString("N"))).FullName
 
     ''' <summary>
-    ''' A fresh install: RevitHost.exe, the plug-in, its manifest, data folder and dependencies in a folder of their own,
+    ''' A fresh install: Revit.exe, the plug-in, its manifest, data folder and dependencies in a folder of their own,
     ''' no licence and, with request, the request file that the registration dialog leaves in the data folder, so that the
     ''' plug-in starts unlicensed (authlevel -2) instead of showing the dialog. Its message boxes and dialogs are answered
     ''' as Enter would (-answer). Returns what RevitHost printed.
@@ -22,7 +22,7 @@ Public Class RevitHostTests
             File.Copy(f, Path.Combine(data, Path.GetFileName(f)))
         Next
         If request Then File.WriteAllText(Path.Combine(data, "request.xml"), "<license />")
-        Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "RevitHost.exe"), "-answer", model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
+        Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "Revit.exe"), "-answer", model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(start)
