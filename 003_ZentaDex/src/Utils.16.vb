@@ -411,7 +411,7 @@ Partial Public Class Utils
             If LastDotpos = 0 Then Return str
             str = Left(str, LastDotpos - 1)
         End If
-        LastBSpos = InStrRev(str, "\")
+        LastBSpos = Math.Max(InStrRev(str, "\"), InStrRev(str, "/"))
         If LastBSpos = 0 Then Return str
         If ReturnPath Then
             Return Left(str, LastBSpos)
