@@ -254,8 +254,8 @@ Public Class RevitFileVersionForm
             Dim i As Integer = InStrRev(str, ".")
             str = Strings.Left(str, i - 1)
         End If
-        Dim j As Integer = InStrRev(str, "\")
-        ' A string without a backslash is returned whole in both modes.
+        Dim j As Integer = Math.Max(InStrRev(str, "\"), InStrRev(str, "/"))
+        ' A string without a backslash or slash is returned whole in both modes.
         If j = 0 Then Return str
         If ReturnPath Then
             Return Strings.Left(str, j)

@@ -697,8 +697,10 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub ExtraFamsGivesThePickedRoomsTheChosenGhostType()
-        ' The project has no extra families file yet: the plug-in's sample is copied beside it.
+        ' The project has no extra families file yet: the plug-in's sample is copied beside it, into its folder.
         Dim doc = PluginSession.Open(sample({}))
+        Dim dir = Directory.CreateDirectory(tempFile("")).FullName
+        doc.SaveAs(Path.Combine(dir, "project.rvt"))
         PluginSession.WhenShown("extraFamsForm", Sub(f)
                                                     PluginSession.Ctl(Of ComboBox)(f, "comboGhostPar").Text = "Comments"
                                                     press(f, "cmdAssignType")
@@ -712,6 +714,7 @@ Public Class FamiliesTests
         ' The picks: the office and the meeting room.
         Assert.Equal({"*Workstation", "*Workstation", ""}, {14, 15, 16}.Select(Function(n) If(param(doc.GetElement(New ElementId(n)), "Comments"), "")))
         Assert.Contains("Assigned ghost room value ""*Workstation"" to room ""Office""", log)
+        Assert.Equal({Path.Combine(dir, "extrafamilies.xlsx")}, Directory.GetFiles(dir, "*.xlsx"))
     End Sub
 
     ' ---- favourites ----

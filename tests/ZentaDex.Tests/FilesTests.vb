@@ -324,30 +324,33 @@ Public Class FilesTests
         Assert.Equal({True, False, True}, {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen))
     End Sub
     ' The folder offered is the model's; the host here has no NavisWorks exporter, so the export of the file named
-    ' after the project is refused and the command fails with that file's name.
+    ' after the project is refused and the command fails with that file's name in the model's folder (with the "\" the
+    ' plug-in adds to a folder).
     <Fact>
     Public Sub NwcExportExportsTheModelNamedAfterTheProject()
         Dim doc = PluginSession.Open()
         PluginSession.WhenShown("DialogForm", Sub(f) DirectCast(f.AcceptButton, Button).PerformClick())
         Dim shown = PluginSession.Run("ZentaDex.NWCExport")
         Assert.Contains("Failed - Unable to export", shown)
-        Assert.Contains(Path.GetFileNameWithoutExtension(doc.PathName) & ".nwc", shown)
+        Assert.Contains("export " & Path.GetTempPath() & "\" & Path.GetFileNameWithoutExtension(doc.PathName) & ".nwc", shown)
     End Sub
 
-    ' DXF chosen, the current view exported to the folder given: the export is handed the folder's name as its file
-    ' name (the stand-in host writes no DXF and refuses), and the folder is kept for the next export.
+    ' DXF chosen, the dialog offers the model's folder (with the plug-in's "\"); the current view exported to the folder
+    ' given: the export is handed the folder's name as its file name (the stand-in host writes no DXF and refuses), and
+    ' the folder is kept for the next export.
     <Fact>
     Public Sub NamedExportExportsTheCurrentViewInTheChosenFormat()
         PluginSession.Open()
         Dim dir = Path.Combine(tempDir(), "Job1")
         Directory.CreateDirectory(dir)
-        Dim title As String = Nothing
+        Dim title As String = Nothing, offered As String = Nothing
         PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
                                                               PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "DXF"
                                                               press(f, "cmdOK")
                                                           End Sub)
         PluginSession.WhenShown("ExportWithViewsForm", Sub(f)
                                                             title = f.Text
+                                                            offered = PluginSession.Ctl(Of TextBox)(f, "tbExportFolder").Text
                                                             PluginSession.Ctl(Of TextBox)(f, "tbExportFolder").Text = dir
                                                             PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
                                                             press(f, "buttonSave")
@@ -355,6 +358,7 @@ Public Class FilesTests
         Dim shown = PluginSession.Run("ZentaDex.ImportExport")
         Assert.Contains("Succeeded", shown)
         Assert.Equal("Export DXF", title)
+        Assert.Equal(Path.GetTempPath() & "\", offered)
         Assert.Contains("cannot be exported to Job1 in current settings", shown)
         Assert.Equal(dir, GetSetting("ZentaDex", "ExportName", "SaveAsPath"))
     End Sub
@@ -387,7 +391,7 @@ Public Class FilesTests
                                                          End Sub)
         Dim shown = PluginSession.Run("ZentaDex.revitFileVersion")
         Assert.Contains("Updated 1 files", shown)
-        Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) Path.GetFileName(r(2)) & "|" & r(1)).OrderBy(Function(x) x))
+        Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x))
         Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
     End Sub
     ' The review form stays open beside the model, offering the project's title blocks and text styles for the clash
@@ -444,10 +448,11 @@ Public Class FilesTests
         Assert.Equal({"Start{ASAP", "Priority{Low", "process{export", "file{c:\temp\office.rvt", "exporttype{NWC", "export"}, job.Skip(1))
     End Sub
     ' The health check, with the settings the plug-in ships (copied in on first use), lists each measure with its
-    ' total and its issues: the unplaced room, the wall type without a type mark, the views off sheets.
+    ' total and its issues: the unplaced room, the wall type without a type mark, the views off sheets; the families
+    ' go to a folder named after the model, in its folder. (The sample's door family is of doors here.)
     <Fact>
     Public Sub HealthCheckListsEachMeasureWithItsIssues()
-        PluginSession.Open(sampleModel().Replace("p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469", "p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469" & vbTab & "p.ALL_MODEL_TYPE_MARK:s=") &
+        Dim doc = PluginSession.Open(sampleModel().Replace("e=-2100014", "e=-2000023").Replace("p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469", "p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469" & vbTab & "p.ALL_MODEL_TYPE_MARK:s=") &
             "Architecture.Room" & vbTab & "id=30" & vbTab & "name=" & vbTab & "cat=OST_Rooms" & vbTab & "level=3" & vbTab & "p.ROOM_NUMBER@Number:s=202" & vbTab & "p.ROOM_NAME@Name:s=Unplaced" & vbLf)
         Dim rows As Dictionary(Of String, String) = Nothing
         PluginSession.WhenShown("healthCheckForm", Sub(f)
@@ -460,6 +465,7 @@ Public Class FilesTests
         Assert.Equal("3|2", rows("Views"))
         Assert.Equal("0|0", rows("Groups"))
         Assert.True(rows.ContainsKey("No Worksets"))
+        Assert.True(Directory.Exists(Path.ChangeExtension(doc.PathName, Nothing) & "-HealthCheckFamilies"))
     End Sub
     ' Each model of a folder checked in turn, the measures of all written to healthchk.xlsx in that folder (the run
     ' ends where the plug-in opens the workbook in Excel, which needs a desktop).
@@ -612,8 +618,7 @@ Public Class FilesTests
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
     ' Save Groups lists the model and detail groups for the group tool (rvtGroups.exe, no part of this checkout), which
-    ' it starts on the Groups folder that it makes in the project's folder (named after the project's path up to its
-    ' last "\", which a path here lacks: the folder takes the file's name before "Groups").
+    ' it starts on the Groups folder that it makes in the project's folder.
     <Fact>
     Public Sub SaveGroupsMakesTheGroupsFolderForTheGroupTool()
         Dim doc = PluginSession.Open(sampleModel() &
@@ -622,6 +627,6 @@ Public Class FilesTests
         Dim dir = tempDir()
         doc.SaveAs(Path.Combine(dir, "project.rvt"))
         Assert.Contains("grpsProc stopped: System.IO.FileNotFoundException", PluginSession.Run("ZentaDex.grpsProc"))
-        Assert.EndsWith("Groups", Directory.GetDirectories(dir).Single())
+        Assert.Equal(Path.Combine(dir, "Groups"), Directory.GetDirectories(dir).Single())
     End Sub
 End Class
