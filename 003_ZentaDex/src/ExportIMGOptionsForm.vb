@@ -383,12 +383,12 @@ Public Class ExportIMGOptionsForm
     End Sub
 
     ''' <summary>
-    ''' Builds a file name from the template held in ExportWithViewsForm. Returns Nothing when every
+    ''' Builds a file name from this form's name template. Returns Nothing when every
     ''' non-revision parameter is blank, and the caller then skips the export.
     ''' </summary>
     Public Shared Function makeFileName(cView As View) As String
         Dim r As String
-        Dim ss = ExportWithViewsForm.namPrefix
+        Dim ss = namPrefix
         Dim ok As Boolean = False
         Dim s As String = GetSetParVal(cView, "Current Revision", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
 
@@ -396,19 +396,19 @@ Public Class ExportIMGOptionsForm
         ' set ok, so a template made only of revisions yields Nothing.
         If IsNumeric(s) Then s = padNum(CInt(s), 2)
         For i As Integer = 1 To 6
-            If ExportWithViewsForm.par(i).Contains("Current Revision") Then
-                ss = ss & s & ExportWithViewsForm.suf(i)
+            If par(i).Contains("Current Revision") Then
+                ss = ss & s & suf(i)
                 Continue For
             End If
 
-            Select Case ExportWithViewsForm.par(i)
+            Select Case par(i)
                 Case "None",
                     wrap("None", False, False, ",")
                     Exit For
                 Case Else
-                    Dim t As String = GetSetParVal(cView, CStr(ExportWithViewsForm.par(i)), "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                    Dim t As String = GetSetParVal(cView, CStr(par(i)), "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                     If Not String.IsNullOrWhiteSpace(t) Then ok = True
-                    ss = ss & t & ExportWithViewsForm.suf(i)
+                    ss = ss & t & suf(i)
             End Select
 
         Next

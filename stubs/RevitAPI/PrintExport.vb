@@ -1,9 +1,12 @@
 ' Plain stand-in for the host API's printing and exporting (PrintManager, PrintSetup, PrintSetting, PrintParameters,
 ' PaperSize, ViewSheetSetting, ViewSheetSet, the export options, ExportPDFSettings, Document.Export/ExportImage,
 ' ExporterIFCUtils), written from the plug-in's calls.
-' Printing and exporting to the host's formats (images, PDF, DWG, DXF, DGN, DWF, FBX, SAT, IFC, Navisworks, gbXML)
-' have no plain meaning here: nothing is written and the exports answer False. No printer driver is installed, so
-' there are no paper sizes. The print manager's settings are kept in the Document line's bag: print.range (i),
+' Printing has no plain meaning here. The exports to the host's formats (PDF, DWG, DXF, DGN, DWF, FBX, SAT, IFC,
+' Navisworks, gbXML) only write one file a call where the host writes it (folder, name, the format's extension; for
+' a set of views one file a view, "name-kind-view"; a PDF a view named by its naming rule), in plain text naming the
+' document and the views, and answer True: nothing of the formats is rebuilt. An image export writes a blank white
+' image of PixelSize pixels square, in the options' file type, to FilePath (a set of views: "FilePath - kind - view").
+' No printer driver is installed, so there are no paper sizes. The print manager's settings are kept in the Document line's bag: print.range (i),
 ' print.printer (s), print.tofile (b), print.tofilename (s), print.combined (b), print.copies (i), print.papersize
 ' (s), print.setting (e: the current named print setting), print.viewsheetset (e: the current view/sheet set),
 ' print.insession (E: the in-session views). Named print settings (PrintSetting: papersize (s)), view/sheet sets
@@ -24,47 +27,108 @@ Namespace Autodesk.Revit.DB
         End Function
 
         Public Function Export(folder As String, name As String, options As NavisworksExportOptions) As Boolean
-            Return False
+            Return WriteExport(folder, name, ".nwc", {})
         End Function
 
         Public Function Export(folder As String, name As String, options As GBXMLExportOptions) As Boolean
-            Return False
+            Return WriteExport(folder, name, ".xml", {})
         End Function
 
         Public Function Export(folder As String, name As String, options As IFCExportOptions) As Boolean
-            Return False
+            Return WriteExport(folder, name, ".ifc", {})
         End Function
 
+        ' One file a view, named by the options' naming rule (else as a set's files are named).
         Public Function Export(folder As String, viewIds As IList(Of ElementId), options As PDFExportOptions) As Boolean
-            Return False
+            For Each v In viewIds.Select(Function(id) DirectCast(GetElement(id), View))
+                Dim rule = options.NamingRule
+                Dim n = String.Concat(rule.Select(Function(r, i) r.Prefix & ParamText(New ParameterValueProvider(r.ParamId).Find(v)) & r.Suffix & If(i < rule.Count - 1, r.Separator, "")))
+                WriteExport(folder, If(n = "", Title & "-" & KindAndName(v, "-"), n), ".pdf", {v})
+            Next
+            Return True
         End Function
 
         Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DWGExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".dwg", ViewsOf(viewIds))
         End Function
 
         Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DXFExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".dxf", ViewsOf(viewIds))
         End Function
 
         Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As DGNExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".dgn", ViewsOf(viewIds))
         End Function
 
         Public Function Export(folder As String, name As String, viewIds As ICollection(Of ElementId), options As SATExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".sat", ViewsOf(viewIds))
         End Function
 
         Public Function Export(folder As String, name As String, views As ViewSet, options As DWFExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".dwf", views.ToList())
         End Function
 
         Public Function Export(folder As String, name As String, views As ViewSet, options As FBXExportOptions) As Boolean
-            Return False
+            Return WriteViews(folder, name, ".fbx", views.ToList())
         End Function
 
+        ' A blank image of the asked size (PixelSize square), in the file type of the options: the active view to
+        ' FilePath, or each of a set of views to "FilePath - kind - view".
         Public Sub ExportImage(options As ImageExportOptions)
+            Dim type = options.HLRandWFViewsFileType
+            Dim ext = {".bmp", ".jpg", ".jpg", ".jpg", ".png", ".tga", ".tif"}(CInt(type))
+            Dim path = If(options.FilePath.EndsWith(ext, StringComparison.OrdinalIgnoreCase), options.FilePath.Substring(0, options.FilePath.Length - 4), options.FilePath)
+            Dim files = If(options.ExportRange = ExportRange.SetOfViews, ViewsOf(options.ViewIds).Select(Function(v) path & " - " & KindAndName(v, " - ") & ext).ToList(), {path & ext}.ToList())
+            Dim size = options.PixelSize
+            For Each f In files
+                If type = ImageFileType.TARGA Then
+                    ' An uncompressed 24-bit TARGA: its 18-byte header, then white pixels.
+                    Dim tga = Enumerable.Repeat(CByte(255), 18 + size * size * 3).ToArray()
+                    Array.Clear(tga, 0, 18)
+                    tga(2) = 2 : tga(12) = CByte(size And 255) : tga(13) = CByte(size >> 8) : tga(14) = tga(12) : tga(15) = tga(13) : tga(16) = 24
+                    IO.File.WriteAllBytes(f, tga)
+                    Continue For
+                End If
+                ' Saved through a stream, so that the file is written as the other exports are (a backslash path included).
+                Using bmp As New Drawing.Bitmap(size, size), g = Drawing.Graphics.FromImage(bmp), m As New IO.MemoryStream()
+                    g.Clear(Drawing.Color.White)
+                    bmp.Save(m, {Drawing.Imaging.ImageFormat.Bmp, Drawing.Imaging.ImageFormat.Jpeg, Drawing.Imaging.ImageFormat.Jpeg, Drawing.Imaging.ImageFormat.Jpeg,
+                             Drawing.Imaging.ImageFormat.Png, Nothing, Drawing.Imaging.ImageFormat.Tiff}(CInt(type)))
+                    IO.File.WriteAllBytes(f, m.ToArray())
+                End Using
+            Next
         End Sub
+
+        Private Shared Function ParamText(p As Parameter) As String
+            Return If(p Is Nothing, "", If(If(p.StorageType = StorageType.String, p.AsString(), p.AsValueString()), ""))
+        End Function
+
+        Private Function ViewsOf(ids As IEnumerable(Of ElementId)) As List(Of View)
+            Return ids.Select(Function(id) TryCast(GetElement(id), View)).Where(Function(v) v IsNot Nothing).ToList()
+        End Function
+
+        ' A view as the host names its file in a set: "Sheet - number - name", or its kind and name.
+        Private Shared Function KindAndName(v As View, separator As String) As String
+            If TypeOf v Is ViewSheet Then Return "Sheet - " & DirectCast(v, ViewSheet).SheetNumber & " - " & v.Name
+            Return v.ViewType.ToString() & separator & v.Name
+        End Function
+
+        ' One file for one view, else one a view named "name-kind-view"; no name: the document's title.
+        Private Function WriteViews(folder As String, name As String, ext As String, views As List(Of View)) As Boolean
+            If name = "" Then name = Title
+            If views.Count < 2 Then Return WriteExport(folder, name, ext, views)
+            For Each v In views
+                WriteExport(folder, name & "-" & KindAndName(v, "-"), ext, {v})
+            Next
+            Return True
+        End Function
+
+        ' The file folder\name with the format's extension, in plain text naming the document and the views.
+        Private Function WriteExport(folder As String, name As String, ext As String, views As IEnumerable(Of View)) As Boolean
+            If Not name.EndsWith(ext, StringComparison.OrdinalIgnoreCase) Then name &= ext
+            IO.File.WriteAllLines(IO.Path.Combine(folder, name), {ext.Substring(1).ToUpperInvariant() & " export (stand-in: no drawing data) of " & Title}.Concat(views.Select(Function(v) "View " & v.Title)))
+            Return True
+        End Function
 
         ' The named export setups listed in the bag.
         Friend Function SetupNames(key As String) As List(Of String)
@@ -349,8 +413,8 @@ Namespace Autodesk.Revit.DB
         Public Property ExportRange As ExportRange
         Public Property FilePath As String = ""
         Public Property FitDirection As FitDirectionType
-        Public Property HLRandWFViewsFileType As ImageFileType
-        Public Property ShadowViewsFileType As ImageFileType
+        Public Property HLRandWFViewsFileType As ImageFileType = ImageFileType.JPEGMedium
+        Public Property ShadowViewsFileType As ImageFileType = ImageFileType.JPEGMedium
         Public Property ImageResolution As ImageResolution
         Public Property PixelSize As Integer
         Public Property ViewName As String = ""
