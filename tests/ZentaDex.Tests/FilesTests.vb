@@ -323,40 +323,79 @@ Public Class FilesTests
         Dim table = doc.Application.Documents.Cast(Of Document)().Last(Function(d) d.Title = "central").GetWorksetTable()
         Assert.Equal({True, False, True}, {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen))
     End Sub
-    ' The folder offered is the model's; the host here has no NavisWorks exporter, so the export of the file named
-    ' after the project is refused and the command fails with that file's name.
+    ' The folder offered is the model's: the model is exported there to the NavisWorks file named after the project.
     <Fact>
     Public Sub NwcExportExportsTheModelNamedAfterTheProject()
         Dim doc = PluginSession.Open()
         PluginSession.WhenShown("DialogForm", Sub(f) DirectCast(f.AcceptButton, Button).PerformClick())
         Dim shown = PluginSession.Run("ZentaDex.NWCExport")
-        Assert.Contains("Failed - Unable to export", shown)
-        Assert.Contains(Path.GetFileNameWithoutExtension(doc.PathName) & ".nwc", shown)
+        Dim nwc = Path.GetFileNameWithoutExtension(doc.PathName) & ".nwc"
+        Assert.Contains("Succeeded", shown)
+        Assert.Matches("Exported .*" & nwc, shown)
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(doc.PathName), nwc)))
     End Sub
 
-    ' DXF chosen, the current view exported to the folder given: the export is handed the folder's name as its file
-    ' name (the stand-in host writes no DXF and refuses), and the folder is kept for the next export.
+    ' DWG chosen, the plan and the sheet picked, exported to the folder given: the export is handed the folder's name,
+    ' which begins the name of each view's file, and the folder is kept for the next export.
     <Fact>
-    Public Sub NamedExportExportsTheCurrentViewInTheChosenFormat()
+    Public Sub NamedExportExportsTheChosenViewsInTheChosenFormat()
         PluginSession.Open()
         Dim dir = Path.Combine(tempDir(), "Job1")
         Directory.CreateDirectory(dir)
         Dim title As String = Nothing
         PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
-                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "DXF"
+                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "DWG"
                                                               press(f, "cmdOK")
                                                           End Sub)
         PluginSession.WhenShown("ExportWithViewsForm", Sub(f)
                                                             title = f.Text
                                                             PluginSession.Ctl(Of TextBox)(f, "tbExportFolder").Text = dir
-                                                            PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
-                                                            press(f, "buttonSave")
+                                                            PluginSession.Ctl(Of RadioButton)(f, "radioButtonSelectView").Checked = True
+                                                            ' Pressed once this driver is done, so the views dialog it opens is driven in turn.
+                                                            f.BeginInvoke(Sub()
+                                                                              press(f, "buttonSelectViews")
+                                                                              press(f, "buttonSave")
+                                                                          End Sub)
                                                         End Sub)
+        PluginSession.WhenShown("viewSheetSetForm", Sub(f)
+                                                         Descendants(f).OfType(Of CheckBox)().Single().Checked = True
+                                                         For Each r As DataGridViewRow In Descendants(f).OfType(Of DataGridView)().Single().Rows
+                                                             r.Selected = {"Level 1", "A101 - Ground Floor Plan"}.Contains(CStr(r.Cells(1).Value))
+                                                         Next
+                                                         Descendants(f).OfType(Of Button)().Single().PerformClick()
+                                                     End Sub)
         Dim shown = PluginSession.Run("ZentaDex.ImportExport")
         Assert.Contains("Succeeded", shown)
-        Assert.Equal("Export DXF", title)
-        Assert.Contains("cannot be exported to Job1 in current settings", shown)
+        Assert.Equal("Export DWG", title)
+        Assert.DoesNotContain("cannot be exported", shown)
+        Assert.Equal({"Job1-FloorPlan-Level 1.dwg", "Job1-Sheet - A101 - Ground Floor Plan.dwg"}, Directory.GetFiles(dir).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
         Assert.Equal(dir, GetSetting("ZentaDex", "ExportName", "SaveAsPath"))
+    End Sub
+
+    ' Image chosen: its options dialog exports the current view to the folder given, named by the name template that
+    ' the naming dialog saved (a prefix, then the view's name), as an image of the size asked in the type chosen.
+    <Fact>
+    Public Sub NamedExportExportsTheCurrentViewAsAnImageNamedByTheTemplate()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
+        SaveSetting("ZentaDex", "ExportName", "Par1", "View Name")
+        PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
+                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "Image"
+                                                              press(f, "cmdOK")
+                                                          End Sub)
+        PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
+                                                             PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
+                                                             PluginSession.Ctl(Of RadioButton)(f, "fitToOption").Checked = True
+                                                             PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = "300"
+                                                             PluginSession.Ctl(Of ComboBox)(f, "noShadedCom").Text = "PNG"
+                                                             press(f, "okButton")
+                                                         End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExport"))
+        Using img = Drawing.Image.FromFile(Path.Combine(dir, "IMG-Level 1.png"))
+            Assert.Equal({300, 300}, {img.Width, img.Height})
+        End Using
     End Sub
 
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
