@@ -9,7 +9,8 @@
 ' model file. OnShutdown is called at the end.
 ' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
 ' each message box and each modal form of the add-ins is printed and answered with its default button (a form's
-' AcceptButton), as Enter would; modeless forms stay for the user.
+' AcceptButton, as Enter would; a form without one, with its button that closes it as OK); modeless forms stay for
+' the user.
 Public Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
@@ -106,19 +107,31 @@ Public Module RevitHost
                 If dialogs AndAlso boxes.Count = 0 Then boxes = shown.Where(Function(f) f.Modal).Reverse().Take(1).ToList()
                 For Each box In boxes
                     Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                    If box.AcceptButton Is Nothing Then Continue For
+                    Dim accept = If(box.AcceptButton, If(text Is Nothing, OkButton(box), Nothing))
+                    If accept Is Nothing Then Continue For
                     Console.WriteLine("[" & box.Text & "] " & If(text Is Nothing, "", CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " ") & "-> " &
-                                      DirectCast(box.AcceptButton, Windows.Forms.Control).Text)
+                                      DirectCast(accept, Windows.Forms.Control).Text)
                     If text IsNot Nothing Then
-                        box.AcceptButton.PerformClick()
+                        accept.PerformClick()
                     Else
                         ' Pressed after this tick, so that the timer ticks again for the message boxes that it shows.
-                        box.BeginInvoke(New Action(AddressOf box.AcceptButton.PerformClick))
+                        box.BeginInvoke(New Action(AddressOf accept.PerformClick))
                     End If
                 Next
             End Sub
         timer.Start()
     End Sub
+
+    ' The first button of a form (by tab order) that closes it as OK, or Nothing.
+    Private Function OkButton(c As Windows.Forms.Control) As Windows.Forms.IButtonControl
+        For Each child In c.Controls.Cast(Of Windows.Forms.Control)().OrderBy(Function(x) x.TabIndex)
+            Dim b = TryCast(child, Windows.Forms.Button)
+            If b IsNot Nothing AndAlso b.Visible AndAlso b.DialogResult = Windows.Forms.DialogResult.OK Then Return b
+            Dim inner = OkButton(child)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
 
     ' What stopped and where: the innermost frame outside the framework.
     Private Sub Stopped(what As String, ex As Exception)

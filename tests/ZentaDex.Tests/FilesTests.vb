@@ -456,8 +456,8 @@ Public Class FilesTests
         Assert.Equal({"2.5mm Arial"}, styles)
     End Sub
     ' A script submitted to the server's folder: the job file carries its owner, start and priority, then the script.
-    ' The submission then starts the log watcher ooWatcher.exe, which is no part of the project (it throws here); a
-    ' run of the script in this session (OK) looks for the host's process "Revit", which the stand-in host is not.
+    ' The submission then starts the log watcher ooWatcher.exe, which is no part of the project (it throws here). A run
+    ' of the script (Process) looks for the host's process "Revit", which this session is not: RevitHostTests runs one.
     <Fact>
     Public Sub OutOfHoursSubmitsTheScriptToTheServerFolder()
         PluginSession.Open()

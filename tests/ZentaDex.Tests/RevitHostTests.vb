@@ -11,7 +11,8 @@ Public Class RevitHostTests
     ''' A fresh install: Revit.exe, the plug-in, its manifest, data folder and dependencies in a folder of their own,
     ''' no licence and, with request, the request file that the registration dialog leaves in the data folder, so that the
     ''' plug-in starts unlicensed (authlevel -2) instead of showing the dialog. Its message boxes and dialogs are answered
-    ''' as Enter would (-answer). Returns what RevitHost printed.
+    ''' as Enter would (-answer). A user of its own: home (saved settings) and temp folder (the plug-in's log) are this
+    ''' test's folder. Returns what RevitHost printed.
     ''' </summary>
     Private Function runHost(request As Boolean, model As String, ParamArray commands() As String) As String
         For Each f In Directory.GetFiles(bin).Where(Function(x) {".dll", ".exe", ".config", ".addin"}.Contains(Path.GetExtension(x)))
@@ -25,6 +26,8 @@ Public Class RevitHostTests
         Dim start As New ProcessStartInfo("mono", String.Join(" ", {Path.Combine(dir, "Revit.exe"), "-answer", model}.Concat(commands).Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         start.EnvironmentVariables("MONO_IOMAP") = "all"
+        start.EnvironmentVariables("HOME") = dir
+        start.EnvironmentVariables("TMPDIR") = dir
         Using p = Process.Start(start)
             Dim output = p.StandardOutput.ReadToEndAsync()
             If Not p.WaitForExit(180000) Then
@@ -57,6 +60,24 @@ Public Class RevitHostTests
         Assert.Equal({"", "", "", ""}, {param(doc, 14, "Revised_ZentaDex"), param(doc, 14, "RevisedBy_ZentaDex"), param(doc, 15, "Revised_ZentaDex"), param(doc, 15, "RevisedBy_ZentaDex")})
         Assert.Equal("2024/05/15 09:12", param(doc, 16, "Revised_ZentaDex"))
         Assert.Equal("akhan", param(doc, 16, "RevisedBy_ZentaDex"))
+    End Sub
+
+    ' OutofHours runs the script of the control file that its dialog offers (on first use data/Outofhours.dat) in the
+    ' host's process, Revit: each parameter row's value is set on the project information, the unknown keyword is
+    ' reported and ends the run; the log and the saved model show it.
+    <Fact>
+    Public Sub OutOfHoursRunsTheScriptOnTheModel()
+        Dim model = Path.Combine(dir, "sample.model")
+        File.Copy(Path.Combine(bin, "sample.model"), model)
+        Directory.CreateDirectory(Path.Combine(dir, "data"))
+        File.WriteAllText(Path.Combine(dir, "data", "Outofhours.dat"), String.Join(vbCrLf, "parameter{Project Name{Night Build", "parameter{Project Number{2025-007", "update{now", "frobnicate{x"))
+        Dim output = runHost(True, model, "ZentaDex.outofhours")
+        Assert.Contains("[Out of Hours] -> Process" & vbLf & "[ZentaDex] ERROR - Definition - Unknown keyword - frobnicate -> OK" & vbLf, output)
+        Assert.Contains("ZentaDex.outofhours: Succeeded", output)
+        Assert.Contains("Information,Updated Parameter,Project Name,Night Build" & vbLf & "Information,Updated Parameter,Project Number,2025-007" & vbLf &
+                        "ERROR,Definition,Unknown keyword frobnicate" & vbLf, File.ReadAllText(Path.Combine(dir, "revit.log")).Replace(vbCr, ""))
+        Dim doc = New Autodesk.Revit.ApplicationServices.Application().OpenDocumentFile(model)
+        Assert.Equal({"Night Build", "2025-007"}, {param(doc, 24, "Project Name"), param(doc, 24, "Project Number")})
     End Sub
 
     <Fact>
