@@ -31,7 +31,7 @@ Public Class textOnCurveForm
         Next
         ' Get the families
         Dim f As Family
-        Dim fname As String = "Letter"
+        Dim fname As String = "letter"
         f = getFamilybyName(fname, Nothing)
         Dim ff As FamilySymbol = getFamilybyNameandType(fname, fname, False, True)
         ' No Letter family in the project, so the user is offered the bundled one.

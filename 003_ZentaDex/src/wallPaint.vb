@@ -375,7 +375,7 @@ getItems:
         If al.Count = 0 Then
             If MsgBox("No available annotation symbols. Load default ZentaDex Gencode family?", vbYesNoCancel) = MsgBoxResult.Yes Then
                 transStart("Load Generic Family")
-                mdoc.Document.LoadFamily("c:\program files\zentadex\families\gencode.rfa")
+                mdoc.Document.LoadFamily(Command.arInstall & "families\gencode.rfa")
                 transStop(False, False)
                 MYactiveDoc.doc = mdoc.Document
                 MYactiveUIDoc.uidoc = mdoc
@@ -406,7 +406,7 @@ getItems:
             ' If the chosen family cannot be found, Gencode is loaded and selected instead.
             If fam Is Nothing Then
                 transStart("Load Generic Family")
-                mdoc.Document.LoadFamily("c:\program files\zentadex\families\gencode.rfa")
+                mdoc.Document.LoadFamily(Command.arInstall & "families\gencode.rfa")
                 transStop(True, False)
                 MYactiveDoc.doc = mdoc.Document
                 MYactiveUIDoc.uidoc = mdoc

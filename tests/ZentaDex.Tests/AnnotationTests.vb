@@ -302,9 +302,8 @@ Public Class AnnotationTests
 
     <Fact>
     Public Sub TextOnCurveTagsEveryRoomWithItsNameInModelText()
-        Dim doc = PluginSession.Open(model(roomsAndDoors.Concat({
-            "Family	id=32	name=Letter	x.familycategory:e=-2100025	x.instparams:s=Letter\t3\t-\t\nDepth\t2\t-\t0\nSize\t2\t-\t0\nRoomID\t3\t-\t\nComments\t3\t-\t",
-            "FamilySymbol	id=33	name=Letter	cat=OST_GenericModel	host=32"}).ToArray()))
+        ' No Letter family yet: the plug-in's is loaded (Yes).
+        Dim doc = PluginSession.Open(model(roomsAndDoors))
         PluginSession.WhenShown("textOnCurveForm", Sub(f)
                                                       PluginSession.Ctl(Of ComboBox)(f, "comboLetterType").Text = "Letter"
                                                       PluginSession.Ctl(Of TextBox)(f, "tbElev").Text = "0"
@@ -319,7 +318,7 @@ Public Class AnnotationTests
         PluginSession.WhenShown("textOnCurveForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
         run("textOnCurve")
         ' A letter instance at each room's point, reading its name and keeping its reference.
-        Dim letters = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Id.IntegerValue = 33).
+        Dim letters = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Name = "letter").
             OrderBy(Function(n) DirectCast(n.Location, LocationPoint).Point.X).ToList()
         Assert.Equal({"Office", "Meeting"}, letters.Select(Function(n) n.LookupParameter("Letter").AsString()))
         Assert.Equal({10.0, 30.0}, letters.Select(Function(n) DirectCast(n.Location, LocationPoint).Point.X))
@@ -334,9 +333,7 @@ Public Class AnnotationTests
             "Family	id=36	name=Column	x.familycategory:e=-2100061",
             "FamilySymbol	id=37	name=600 x 600	cat=OST_StructuralColumns	host=36",
             "FamilyInstance	id=38	name=600 x 600	cat=OST_StructuralColumns	type=37	level=2	loc=P 10 10 0 0	x.bbmin:x=9 9 0	x.bbmax:x=11 11 10	x.material:e=35",
-            "FamilyInstance	id=39	name=600 x 600	cat=OST_StructuralColumns	type=37	level=2	loc=P 30 10 0 0	x.bbmin:x=29 9 0	x.bbmax:x=31 11 10",
-            "Family	id=40	name=SetoutPoint	x.familycategory:e=-2100025	x.instparams:s=Mark\t3\t-\t\nSetoutX\t3\t-\t\nSetoutY\t3\t-\t\nSetoutZ\t3\t-\t",
-            "FamilySymbol	id=41	name=SetoutPoint	cat=OST_GenericModel	host=40"))
+            "FamilyInstance	id=39	name=600 x 600	cat=OST_StructuralColumns	type=37	level=2	loc=P 30 10 0 0	x.bbmin:x=29 9 0	x.bbmax:x=31 11 10"))
         PluginSession.WhenShown("setupPointsForm", Sub(f)
                                                       PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "SOP"
                                                       PluginSession.Ctl(Of TextBox)(f, "tbStartNo").Text = "1"
@@ -350,7 +347,7 @@ Public Class AnnotationTests
                                                    End Sub)
         run("setupPoints")
         ' The corners of the concrete column 38, each at its base; the first is the major point. Column 39 is not concrete.
-        Dim marks = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Id.IntegerValue = 41).
+        Dim marks = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(x) x.Symbol.Family.Name = "SetoutPoint").
             OrderBy(Function(m) m.LookupParameter("Mark").AsString()).ToList()
         Assert.Equal({"SOP1", "SOP1.1", "SOP1.2", "SOP1.3"}, marks.Select(Function(m) m.LookupParameter("Mark").AsString()))
         Assert.Equal({"9 11 0", "9 9 0", "11 11 0", "11 9 0"}, marks.Select(Function(m) DirectCast(m.Location, LocationPoint).Point).Select(Function(p) p.X & " " & p.Y & " " & p.Z))
@@ -530,7 +527,7 @@ Public Class AnnotationTests
     Public Sub SetupPointsImportPlacesMarkersAtTheWorkbooksPointsFromTheFirstAsOrigin()
         Dim points = Path.Combine(Path.GetTempPath(), "points-" & Guid.NewGuid().ToString("N") & ".csv")
         File.WriteAllText(points, "X,Y,Z" & vbCrLf & "1000,2000,0" & vbCrLf & "4048,2000,304.8" & vbCrLf)
-        Dim doc = PluginSession.Open(model(setoutMarkers.Take(2).ToArray()))
+        Dim doc = PluginSession.Open(model())
         PluginSession.WhenShown("setupPointsForm", Sub(f)
                                                       PluginSession.Ctl(Of TextBox)(f, "tbImportFile").Text = points
                                                       PluginSession.Ctl(Of TextBox)(f, "tbMapFile").Text = ""

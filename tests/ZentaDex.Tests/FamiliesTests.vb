@@ -255,11 +255,8 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub WallPaintTagsThePickedFaceWithItsMaterialsCodeWhereTheUserClicks()
-        ' A generic annotation family Gencode with the instance parameters Code and EleId; the south wall's face, then
-        ' the tag's point.
-        Dim doc = PluginSession.Open(withMaterials("10 0.328 5;12 3 0",
-            ln("Family", "id=50", "name=Gencode", "x.familycategory:e=-2100024", "x.instparams:s=Code\t3\t-\t\nEleId\t3\t-\t") &
-            ln("AnnotationSymbolType", "id=51", "name=Gencode", "cat=OST_GenericAnnotation", "host=50")))
+        ' No annotation family yet: the plug-in's Gencode is loaded (Yes); the south wall's face, then the tag's point.
+        Dim doc = PluginSession.Open(withMaterials("10 0.328 5;12 3 0"))
         PluginSession.WhenShown("wallPaintForm", Sub(f)
                                                     PluginSession.Ctl(Of ComboBox)(f, "comboMatPar").Text = "Mark"
                                                     PluginSession.Ctl(Of ComboBox)(f, "ComboFamPar").Text = "Code"
@@ -571,19 +568,16 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub WallFinishesTapeTapesEachWallOfThePickedRoomWithItsFinishType()
-        ' The tape families as the user loaded them, with a type for each finish mark.
-        Dim doc = PluginSession.Open(finishes(ln("Family", "id=70", "name=line_based_text", "x.familycategory:e=-2100012") &
-            ln("FamilySymbol", "id=71", "name=Material-Mark-P1", "cat=OST_DetailComponents", "host=70") &
-            ln("FamilySymbol", "id=72", "name=Material-Mark-B2", "cat=OST_DetailComponents", "host=70") &
-            ln("Family", "id=73", "name=textAtPt", "x.familycategory:e=-2100024") &
-            ln("AnnotationSymbolType", "id=74", "name=Material-Mark-P1", "cat=OST_GenericAnnotation", "host=73") &
-            ln("AnnotationSymbolType", "id=75", "name=Material-Mark-B2", "cat=OST_GenericAnnotation", "host=73")))
+        ' No tape families yet: the plug-in's are loaded (Yes), and a type made for each finish mark (its line text as offered).
+        Dim doc = PluginSession.Open(finishes(""))
         PluginSession.WhenShown("wallFinishesTapeForm", Sub(f)
                                                            PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
                                                            PluginSession.Ctl(Of CheckBox)(f, "cbMulti").Checked = False
-                                                           PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = False
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = True
                                                            press(f, "cmdTag")
                                                        End Sub)
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
         PluginSession.WhenShown("wallFinishesTapeForm", Sub(f) press(f, "cmdCancel"))
         ' The logs the run shows (after each room picked: the office, then the meeting room; the categories made visible).
         For i = 1 To 3

@@ -159,9 +159,8 @@ Public Class UtilitiesTests
 
     ' ---- wall tape ----
 
-    Private Shared ReadOnly TapeModel As String = File.ReadAllText("sample.model").Replace("@Width:d=0.65616797900262469", "@Width:d=0.65616797900262469	p:Fire Rating:s=60") & vbLf &
-        "Family	id=40	name=line_based_text	x.familycategory:e=-2100012" & vbLf & "FamilySymbol	id=41	name=Default	cat=OST_DetailComponents	host=40	p:Line Text:s=" & vbLf &
-        "Family	id=42	name=textAtPt	x.familycategory:e=-2100024" & vbLf & "FamilySymbol	id=43	name=Default	cat=OST_GenericAnnotation	host=42	p:Line Text:s=" & vbLf
+    ' Without the tape families, which the first run loads from the plug-in's families folder.
+    Private Shared ReadOnly TapeModel As String = File.ReadAllText("sample.model").Replace("@Width:d=0.65616797900262469", "@Width:d=0.65616797900262469	p:Fire Rating:s=60")
 
     ' The wall tape dialog: one button pressed with the rating parameter of wall types, new tape types made as needed
     ' (their line text as offered), then the dialog closed.
