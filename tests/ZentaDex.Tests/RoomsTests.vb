@@ -337,6 +337,8 @@ Public Class RoomsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomSizes"))
         Dim store = doc.GetElement(New ElementId(16))
         Assert.Equal({40.0, 20}, {store.LookupParameter("RoomLength_ZentaDex").AsDouble(), store.LookupParameter("RoomWidth_ZentaDex").AsDouble()})
+        ' Each room tagged (Yes) with the plug-in's Room Tag-WithSizes, which the model lacked.
+        Assert.Equal(3, New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Where(Function(t) DirectCast(doc.GetElement(t.GetTypeId()), FamilySymbol).Family.Name = "Room Tag-WithSizes").Count())
     End Sub
     <Fact>
     Public Sub AreaCropsMakesADependentViewOfTheActivePlanForEachAreaOfTheTickedTypes()
