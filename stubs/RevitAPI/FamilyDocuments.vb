@@ -377,10 +377,16 @@ Namespace Autodesk.Revit.Creation
             Dim members = source.GetMemberIds()
             Dim g = DB.CopyOf(source, Doc)
             g.Location.Move(offset)
+            Dim copies As New Dictionary(Of DB.ElementId, DB.ElementId)
             For Each m In members
                 Dim c = DB.CopyOf(Doc.GetElement(m), Doc)
                 If c.Location IsNot Nothing Then c.Location.Move(offset)
                 c.SetProp("group", g.Id)
+                copies(m) = c.Id
+            Next
+            ' A copied dimension measures the copies of the members it measured.
+            For Each c In copies.Values.Select(AddressOf Doc.GetElement).OfType(Of DB.Dimension)()
+                c.SetProp("refs", c.IdList("refs").Select(Function(r) If(copies.ContainsKey(r), copies(r), r)).ToList())
             Next
             Return DirectCast(g, DB.Group)
         End Function

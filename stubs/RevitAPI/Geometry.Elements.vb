@@ -156,7 +156,7 @@ Namespace Autodesk.Revit.DB
             Return out
         End Function
 
-        Friend Function GeometryObjects(refs As Boolean) As List(Of GeometryObject)
+        Friend Overridable Function GeometryObjects(refs As Boolean) As List(Of GeometryObject)
             Dim out As New List(Of GeometryObject)
             If Doc Is Nothing OrElse TypeOf Me Is ElementType OrElse TypeOf Me Is View Then Return out
             Dim solid As Solid = Nothing, z0, z1 As Double

@@ -601,33 +601,53 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
-    Public Sub ARScheduleParametersAddTheChosenTypeParameterToTheLegendText()
-        ' A door legend template view; the door type has a Width. (The legend itself is drawn from legend components,
-        ' which the stand-in host does not place.)
-        PluginSession.Open(sample({}, ln("View", "id=40", "name=Door Legend Template", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")).
-            Replace("host=10", "host=10" & vbTab & "p:Width:d=3"))
-        Dim pars As String = Nothing
-        Dim listed As New List(Of String)
+    Public Sub ARScheduleDrawsOneLegendPerDoorTypeFromTheTemplate()
+        ' A legend template view "Doors Template": a plan and an elevation component of door type 11 and a sample text; two
+        ' door types (3 and 2.5 wide, boxes in their family's coordinates), one placed of each; a dimension type, a line
+        ' style. The chosen type parameter, Width, is added to the legend's text first.
+        Dim doc = PluginSession.Open(sample({}, ln("FamilySymbol", "id=30", "name=0810 x 2134mm", "cat=OST_Doors", "host=10", "p:Width:d=2.5", "p:Height:d=7",
+                                                   "x.bbmin:x=-1.25 0 0", "x.bbmax:x=1.25 0.5 7") &
+            ln("FamilyInstance", "id=31", "name=0810 x 2134mm", "cat=OST_Doors", "type=30", "level=2", "host=6", "loc=P 40 10 0 1.5707963267949") &
+            ln("DimensionType", "id=35", "name=Linear", "p:Text Size:d=0.01") &
+            ln("Category", "id=36", "name=Thin Lines", "parent=OST_Lines") & ln("GraphicsStyle", "id=37", "name=Thin Lines", "x.cat:e=36", "x.styletype:i=0") &
+            ln("View", "id=40", "name=Doors Template", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50") &
+            ln("LegendComponent", "id=41", "cat=OST_LegendComponents", "ownerview=40", "loc=P 0 0 0", "x.component:e=11", "x.view:s=Floor Plan", "x.length:d=4") &
+            ln("LegendComponent", "id=42", "cat=OST_LegendComponents", "ownerview=40", "loc=P 0 2 0", "x.component:e=11", "x.view:s=Elevation: Front") &
+            ln("TextNote", "id=43", "cat=OST_TextNotes", "ownerview=40", "loc=P 3 5 0", "x.text:s=Sample")).
+            Replace("host=10", "host=10" & vbTab & "p:Width:d=3" & vbTab & "p:Height:d=7" & vbTab & "x.bbmin:x=-1.5 0 0" & vbTab & "x.bbmax:x=1.5 0.5 7"))
         PluginSession.WhenShown("parsFormatForm", Sub(f)
                                                      Dim lb = PluginSession.Ctl(Of ListBox)(f, "lbPars")
-                                                     listed.AddRange(lb.Items.Cast(Of Object)().Select(Function(x) x.ToString()))
                                                      lb.SelectedItem = lb.Items.Cast(Of Object)().FirstOrDefault(Function(x) x.ToString().StartsWith("Width"))
                                                      press(f, "cmdAdd")
                                                      press(f, "cmdOK")
                                                  End Sub)
         PluginSession.WhenShown("ARScheduleForm", Sub(f)
-                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegTemplateName").Text = "Doors"
-                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Door Legend Template"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Doors Template"
                                                      PluginSession.Ctl(Of ComboBox)(f, "comboLegType").Text = "Doors"
                                                      press(f, "cmdParSet")
                                                  End Sub)
-        PluginSession.WhenShown("ARScheduleForm", Sub(f)
-                                                     pars = PluginSession.Ctl(Of TextBox)(f, "tbPars").Text
-                                                     press(f, "cmdCancel")
-                                                 End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f) press(f, "cmdOK"))
+        whenGrid()
+        PluginSession.WhenShown("ARScheduleForm", Sub(f) press(f, "cmdCancel"))
         run("ARSchedule")
-        Assert.Contains("Width", listed)
-        Assert.EndsWith("Width: 3", pars.TrimEnd())
+        Dim legend = DirectCast(doc.GetElement(New ElementId(40)), Autodesk.Revit.DB.View)
+        Dim shown = New FilteredElementCollector(doc, legend.Id).ToElements()
+        Dim comps = shown.Where(Function(e) e.Category?.Name = "Legend Components").ToList()
+        Dim width = Function(e As Element) e.BoundingBox(legend).Max.X - e.BoundingBox(legend).Min.X
+        For Each t In {11, 30}
+            Dim mine = comps.Where(Function(e) e.Parameter(BuiltInParameter.LEGEND_COMPONENT).AsElementId().IntegerValue = t).ToList()
+            Dim elevation = mine.Single(Function(e) e.Name.Contains("(Elevation"))
+            Dim plan = mine.Single(Function(e) Not e.Name.Contains("(Elevation"))
+            Assert.Equal(If(t = 11, 3.0, 2.5), width(elevation), 6)
+            Assert.Equal(width(elevation), width(plan), 6)
+        Next
+        Assert.Equal(4, comps.Count)
+        Dim texts = shown.OfType(Of TextNote)().Select(Function(n) n.Text).ToList()
+        Assert.Equal(2, texts.Count)
+        Assert.Contains(texts, Function(x) x.EndsWith("Width: 914"))
+        Assert.Contains(texts, Function(x) x.EndsWith("Width: 762"))
+        Dim dims = shown.OfType(Of Dimension)().Select(Function(d) Math.Round(d.Value.Value, 6)).ToList()
+        Assert.Equal({2.5, 2.5, 3.0, 3.0, 7.0, 7.0}, dims.OrderBy(Function(v) v))
     End Sub
 
     ' ---- references ----
