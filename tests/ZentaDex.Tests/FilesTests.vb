@@ -341,6 +341,8 @@ Public Class FilesTests
     <Fact>
     Public Sub NamedExportExportsTheChosenViewsInTheChosenFormat()
         PluginSession.Open()
+        ' No folder kept from an earlier export.
+        If GetSetting("ZentaDex", "ExportName", "SaveAsPath") <> "" Then DeleteSetting("ZentaDex", "ExportName", "SaveAsPath")
         Dim dir = Path.Combine(tempDir(), "Job1")
         Directory.CreateDirectory(dir)
         Dim title As String = Nothing, offered As String = Nothing
