@@ -149,7 +149,7 @@ Public Class LinesImport
             End If
             If tDelete And Not tlinePatternSource Is Nothing Then
                 If cbDel Then
-                    wset0.Insert(tlinePatternSource)
+                    MYactiveDoc.doc.Delete(tlinePatternSource.Id)
                     SingleResult = SingleResult & "-- Deleting" & "{" & items(q, 0) & "}"
                 Else
                     SingleResult = SingleResult & "-- Would be Deleted" & "{" & items(q, 0) & "}"

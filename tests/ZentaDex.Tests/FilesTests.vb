@@ -611,6 +611,24 @@ Public Class FilesTests
         Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
+    ' Its import deletes the patterns that the sheet marks for delete, with Delete ticked.
+    <Fact>
+    Public Sub LinesImportDeletesThePatternsMarkedForDelete()
+        Dim doc = PluginSession.Open(sampleModel() &
+            "LinePatternElement" & vbTab & "id=25" & vbTab & "name=Dash Dot" & vbTab & "x.segments:s=Dash 0.02;Space 0.01;Dot 0;Space 0.01" & vbLf &
+            "LinePatternElement" & vbTab & "id=26" & vbTab & "name=Center" & vbTab & "x.segments:s=Dash 0.03;Space 0.01" & vbLf)
+        Dim csv = Path.Combine(tempDir(), "lines.csv")
+        File.WriteAllLines(csv, {"Name,Delete,Rename,Length1,Type1,Length2,Type2", "Center,1,,9.144,Dash,3.048,Space"})
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f)
+                                                              PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = winPath(csv)
+                                                              PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                                              press(f, "cmdAddUpd")
+                                                          End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.LinesImport"))
+        Assert.Equal({"Dash Dot"}, New FilteredElementCollector(doc).OfClass(GetType(LinePatternElement)).Select(Function(e) e.Name))
+    End Sub
     ' Save Groups lists the model and detail groups for the group tool (rvtGroups.exe, no part of this checkout), which
     ' it starts on the Groups folder that it makes in the project's folder (named after the project's path up to its
     ' last "\", which a path here lacks: the folder takes the file's name before "Groups").
