@@ -791,7 +791,7 @@ getout3:
         ' comma-separated, so quotes and the lone "Color" entry are stripped before splitting.
         For Each matel In matels
             ' Run parameters - to find what is the standard list'
-            spars = ListPars(matel.Parameters).ToString.Replace("""Color"",", "").Replace(Chr(34), "").Split(",")
+            spars = ListPars(matel.Parameters, "", False, True).ToString.Replace("""Color"",", "").Replace(Chr(34), "").Split(",")
             Exit For
         Next
         ' Create default sorted list of materials to process
@@ -832,7 +832,7 @@ getout3:
         ' values come from the fallback Select below.
         reqcols = reqcols.Concat(extraParams).ToArray 'to be returned in vals later
 
-        Dim prevalspars As String() = commonStringVals(reqcols, spars)
+        Dim prevalspars As String() = commonStringVals(reqcols, spars, True)
 
         Dim pvs As List(Of String) = prevalspars.ToList
 
@@ -859,7 +859,7 @@ getout3:
             If pvs.Contains(pa) Then pvs.Remove(pa)
         Next
         ' Fix up colour so that exports red-green blue instead of blue-green-red
-        Dim currentblueindex = pvs.IndexOf("ColorBlue")
+        Dim currentblueindex = Math.Min(pvs.IndexOf("ColorBlue"), pvs.IndexOf("ColorRed"))
         pvs(currentblueindex) = "ColorRed"
         pvs(currentblueindex + 1) = "ColorGreen"
         pvs(currentblueindex + 2) = "ColorBlue"
@@ -1029,7 +1029,7 @@ getout3:
         Next 'one material done (a row)
         ' all rows done
         If Not externalCall Then pb.Close
-        initArray(tvals)
+        initArray(tvals, "", True)
         ' With returnVals the array is returned and nothing is written to disk.
         If returnVals Then Return tvals
         ' Write the data out

@@ -373,6 +373,31 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub MatImportExportExportsTheMaterialsAndReimportsThemUnchanged()
+        Dim doc = PluginSession.Open(withMaterials("").Replace("name=Brick" & vbTab, "name=Brick" & vbTab & "x.color:c=200 80 40" & vbTab))
+        Dim mats = Function() New FilteredElementCollector(doc).OfClass(GetType(Material)).Cast(Of Material)().
+            Select(Function(m) String.Join("|", m.Name, param(m, "Mark"), param(m, "Description"), m.Color.Red, m.Color.Green, m.Color.Blue)).ToList()
+        Dim before = mats()
+        Dim xlsx = tempFile(".xlsx")
+        whenImpExp(xlsx, "cmdExport")
+        runStopsAt("MatImportExport", "openFileInDefApp")
+        Using wb As New ClosedXML.Excel.XLWorkbook(xlsx)
+            Dim sheet = wb.Worksheet(1)
+            Dim head = sheet.Row(1).CellsUsed().Select(Function(c) c.GetString()).ToList()
+            Dim red = head.IndexOf("ColorRed")
+            Assert.Equal({"ColorRed", "ColorGreen", "ColorBlue", "Glow"}, head.Skip(red).Take(4))
+            Assert.Equal({"Brick", "200", "80", "40"}, {sheet.Cell(2, 1).GetString()}.Concat(sheet.Row(2).Cells(red + 1, red + 3).Select(Function(c) c.GetString())))
+        End Using
+        whenImpExp(xlsx, "cmdAddUpd", Sub(f)
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                      End Sub)
+        whenGrid()
+        run("MatImportExport")
+        Assert.Equal(before, mats())
+    End Sub
+
+    <Fact>
     Public Sub MatImportExportWithoutUpdateOnlyReportsWhatWouldChange()
         Dim doc = PluginSession.Open(withMaterials(""))
         Dim csv = tempFile(".csv")
