@@ -84,6 +84,7 @@ Namespace Autodesk.Revit.DB
         OST_WallTags = -2005011
         OST_Windows = -2100073
         OST_Viewports = -2100074
+        OST_RoomSeparationLines = -2100075
     End Enum
 
     Public Enum BuiltInParameter

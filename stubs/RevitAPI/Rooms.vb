@@ -458,11 +458,13 @@ Namespace Autodesk.Revit.Creation
             Return tag
         End Function
 
-        ' Room separation lines: model lines on the sketch plane, one a curve.
+        ' Room separation lines: model lines on the sketch plane, one a curve, of the room separation lines' category.
         Public Function NewRoomBoundaryLines(sketchPlane As DB.SketchPlane, curves As DB.CurveArray, view As DB.View) As DB.ModelCurveArray
             Dim result As New DB.ModelCurveArray()
             For Each c In curves
-                result.Insert(NewModelCurve(c, sketchPlane))
+                Dim line = NewModelCurve(c, sketchPlane)
+                line.CategoryId = New DB.ElementId(DB.BuiltInCategory.OST_RoomSeparationLines)
+                result.Insert(line)
             Next
             Return result
         End Function

@@ -375,7 +375,7 @@ Public Class RoomsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.linesToBoundaries"))
         Assert.Null(doc.GetElement(New ElementId(30)))
         Assert.Null(doc.GetElement(New ElementId(31)))
-        Dim lines = New FilteredElementCollector(doc).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
+        Dim lines = New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_RoomSeparationLines).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
         Assert.Equal({"(10, 0, 0)-(10, 20, 0)", "(0, 10, 0)-(10, 10, 0)"}, lines.Select(Function(l) l.GeometryCurve.GetEndPoint(0).ToString() & "-" & l.GeometryCurve.GetEndPoint(1).ToString()))
         Assert.All(lines, Sub(l) Assert.NotNull(DirectCast(l, ModelCurve).SketchPlane))
     End Sub
