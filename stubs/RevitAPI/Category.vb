@@ -2,7 +2,7 @@
 ' from the plug-in's calls. Each document has one Category object for every BuiltInCategory value (id =
 ' the enum value, name from the enum name: OST_GenericModel -> "Generic Model", unless the model file
 ' names it), the host's own Reference subcategories of rooms and areas, and the subcategories that the model file or
-' NewSubcategory adds (positive ids).
+' NewSubcategory adds (positive ids); Document.Delete deletes a subcategory by its id.
 ' Category data that others add goes into Bag, which the model file saves on "Category" lines.
 Namespace Autodesk.Revit.DB
 
@@ -104,13 +104,22 @@ Namespace Autodesk.Revit.DB
             Return c
         End Function
 
-        ' Drops the categories that are not in the list (a transaction's rollback).
+        ' Drops the categories that are not in the list and brings back the deleted ones that are (a transaction's rollback).
         Friend Sub Reset(keep As IEnumerable(Of Category))
             Dim k = New HashSet(Of Category)(keep)
             For Each c In idMap.Values.Where(Function(x) Not k.Contains(x)).ToList()
-                idMap.Remove(c.Id.IntegerValue)
-                If c.Parent Is Nothing Then Map.Remove(c.Name) Else c.Parent.SubCategories.Map.Remove(c.Name)
+                Remove(c)
             Next
+            For Each c In k.Where(Function(x) Not idMap.ContainsKey(x.Id.IntegerValue))
+                Add(c)
+                c.Parent.SubCategories.Map(c.Name) = c
+            Next
+        End Sub
+
+        ' Drops a category (a deleted subcategory).
+        Friend Sub Remove(c As Category)
+            idMap.Remove(c.Id.IntegerValue)
+            If c.Parent Is Nothing Then Map.Remove(c.Name) Else c.Parent.SubCategories.Map.Remove(c.Name)
         End Sub
 
         ' Renames a category in the name map (the model file may name built-in categories).

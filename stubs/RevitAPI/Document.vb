@@ -169,6 +169,16 @@ Namespace Autodesk.Revit.DB
                     Next
                     Continue While
                 End If
+                ' A subcategory's id: it goes, with its graphics styles.
+                Dim subcat = Settings.Categories.ById(id)
+                If subcat IsNot Nothing AndAlso subcat.Parent IsNot Nothing AndAlso Not subcat.IsBuiltIn Then
+                    Settings.Categories.Remove(subcat)
+                    gone.Add(id)
+                    For Each g In Store.Values.OfType(Of GraphicsStyle)().Where(Function(x) x.GetProp(Of ElementId)("cat", Nothing) = id)
+                        queue.Enqueue(g.IdValue)
+                    Next
+                    Continue While
+                End If
                 Dim spe = TryCast(GetElement(id), SharedParameterElement)
                 If Not Store.Remove(id.IntegerValue) Then Continue While
                 If spe IsNot Nothing Then ParameterBindings.Remove(spe.GetDefinition())

@@ -351,6 +351,18 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub ObjectStylesDeletesTheSubcategoriesMarkedForDelete()
+        Dim doc = PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls") & ln("Category", "id=901", "name=Trim", "parent=OST_Walls")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Category,Sub Category,Red,Green,Blue,Projection Weight,Cut Weight,Material,Line Pattern,Delete", "Walls,Hatch,0,0,0,1,1,,,1"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True)
+        Dim log = whenGrid()
+        run("objectStyles")
+        Assert.Contains("Deleted|Walls|Hatch||", log)
+        Assert.Equal({"Trim"}, doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Cast(Of Category)().Select(Function(c) c.Name))
+    End Sub
+
+    <Fact>
     Public Sub MatImportExportAddsUpdatesAndDeletesTheMaterialsOfASheet()
         Dim doc = PluginSession.Open(withMaterials(""))
         ' Oak is new, Plaster takes a new mark and colour, Brick is deleted.
