@@ -14,8 +14,7 @@ Public Class FamiliesTests
     ' The sample model with more document values (x.<key>:<t>=<value>) and more element lines.
     Private Shared Function sample(docValues As String(), Optional lines As String = "") As String
         Dim text = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FamiliesTests).Assembly.Location), "sample.model"))
-        ' (The sample's door family names a category the stand-in does not have, -2100014; its family is of doors.)
-        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))).Replace("e=-2100014", "e=-2000023") & lines
+        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))) & lines
     End Function
 
     ' A family document's model with its view (active), more document values and element lines.
