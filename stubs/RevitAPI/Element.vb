@@ -62,6 +62,10 @@ Namespace Autodesk.Revit.DB
                 Return ElementName
             End Get
             Set(value As String)
+                ' A view's name is refused when another view of its kind has it, as the host does (sheets' names may repeat).
+                Dim v = TryCast(Me, View)
+                If v IsNot Nothing AndAlso Not TypeOf v Is ViewSheet AndAlso Doc IsNot Nothing AndAlso
+                   Doc.Elements.OfType(Of View)().Any(Function(o) o IsNot v AndAlso o.ViewType = v.ViewType AndAlso o.Name = value) Then Throw New ArgumentException("The name is in use: " & value)
                 ElementName = value
             End Set
         End Property

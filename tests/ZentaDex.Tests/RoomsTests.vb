@@ -196,8 +196,9 @@ Public Class RoomsTests
     End Sub
 
     ' The Room Data dialog with the room of this number picked in its grid, a button of one of its tabs pressed as a user would (the
-    ' tab shown first), the log closed and the dialog closed when it comes back.
-    Private Shared Sub roomDataRun(number As String, button As String, fill As Action(Of Form))
+    ' tab shown first), the log read and closed and the dialog closed when it comes back; the log's rows are returned.
+    Private Shared Function roomDataRun(number As String, button As String, fill As Action(Of Form)) As List(Of String)
+        Dim log As New List(Of String)
         PluginSession.WhenShown("RoomDataForm", Sub(f)
                                                     ' Clicked: the row becomes the grid's current one, which Mono keeps selected as it closes.
                                                     Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgv")
@@ -207,29 +208,46 @@ Public Class RoomsTests
                                                     DirectCast(b.Parent.Parent, TabControl).SelectedTab = DirectCast(b.Parent, TabPage)
                                                     press(f, button)
                                                 End Sub)
-        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                        log.AddRange(PluginSession.Ctl(Of DataGridView)(f, "DataGridView").Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+                                                            Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell)().Select(Function(c) c.Value))))
+                                                        ok(f)
+                                                    End Sub)
         PluginSession.WhenShown("RoomDataForm", Sub(f) press(f, "cmdCancel"))
         PluginSession.Run("ZentaDex.roomData")
+        Return log
+    End Function
+
+    ' Create Views with plans alone, named from the room.
+    Private Shared Sub plansOnly(f As Form)
+        For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
+            PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+        Next
+        PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = True
+        PluginSession.Ctl(Of TextBox)(f, "tbPlanName").Text = "<Number>-<Name>-Plan"
+        PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
     End Sub
 
     <Fact>
     Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
         Dim doc = PluginSession.Open(model({},
             lab))
-        roomDataRun("301", "cmdViewCreate", Sub(f)
-                                            For Each c In {"cbElev", "cb3D", "cbSchedule", "cbSheet", "cbRCPs", "cbKeyPlan", "cbShapeCrop"}
-                                                PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
-                                            Next
-                                            PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = True
-                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanName").Text = "<Number>-<Name>-Plan"
-                                            PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
-                                        End Sub)
+        roomDataRun("301", "cmdViewCreate", AddressOf plansOnly)
         Dim plans = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.Id.IntegerValue > 24).ToList()
         Assert.Equal("301-Lab-Plan", plans.Single().Name)
         ' The room's box and the offset (304.8 mm) around it.
         Dim box = plans(0).CropBox
         Assert.True(plans(0).CropBoxActive)
         Assert.Equal({-1.0, -11, 11, 1}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+    End Sub
+
+    ' A view that has the name already is kept: the new plan keeps the name it was made with, and the clash is logged.
+    <Fact>
+    Public Sub RoomDataKeepsTheViewThatHasTheNameAlready()
+        Dim doc = PluginSession.Open(model({}, lab, "ViewPlan	id=40	name=301-Lab-Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan"))
+        Dim log = roomDataRun("301", "cmdViewCreate", AddressOf plansOnly)
+        Assert.Contains(log, Function(l) l.StartsWith("301 Lab|301-Lab-Plan|Name in use, kept "))
+        Assert.Equal({40}, New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Where(Function(v) v.Name = "301-Lab-Plan").Select(Function(v) v.Id.IntegerValue))
     End Sub
 
     <Fact>
