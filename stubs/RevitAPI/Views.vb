@@ -2,7 +2,7 @@
 ' PlanViewRange, ViewOrientation3D, ViewCropRegionShapeManager, ReferenceableViewUtils) and the open views of the
 ' user interface (UIView), written from the plug-in's calls.
 ' A view keeps all its settings in what the model file saves (so Save/Open and rollback keep them):
-'   parameters  VIEW_TEMPLATE, VIEWER_CROP_REGION(_VISIBLE), VIEW_DETAIL_LEVEL, VIEW_PHASE, "View Scale" ...
+'   parameters  VIEW_TEMPLATE, VIEWER_CROP_REGION(_VISIBLE), VIEW_DETAIL_LEVEL, VIEW_PHASE, "View Scale", -1005094 ...
 '   bag         viewtype (name), origin/right/up/viewdir (its frame), crop.min/crop.max (crop box in that frame),
 '               cropshape (points of a non-rectangular crop), template, filters, fvis.<id>, ovr.f|c|e.<id>
 '               (overrides), hidden, hiddencats, temp.hidden, primary (of a dependent view), viewrange ...
@@ -546,6 +546,9 @@ Namespace Autodesk.Revit.DB
 
         ' ---- helpers ----
 
+        ' A crop parameter that the plug-in names by its host number alone (Area Crop sets it with the crop box): kept as set.
+        Private Const CropByNumber As BuiltInParameter = CType(-1005094, BuiltInParameter)
+
         ' The view's properties as built-in parameters, and what the plug-in reads about where it is placed.
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
@@ -558,7 +561,7 @@ Namespace Autodesk.Revit.DB
                     Return MakeBound(bip, StorageType.String, Function() Name, Function(v) SetTo(Sub() Name = CStr(v)))
                 Case BuiltInParameter.VIEW_DETAIL_LEVEL
                     Return MakeBound(bip, StorageType.Integer, Function() CInt(DetailLevel), Function(v) SetTo(Sub() DetailLevel = CType(v, ViewDetailLevel)))
-                Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE
+                Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE, CropByNumber
                     If Not CanCrop Then Exit Select
                     Return MakeBound(bip, StorageType.Integer, Function() ParamOr(bip, 0), Function(v) SetTo(Sub() SetParameter(bip, StorageType.Integer, v)))
                 Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER

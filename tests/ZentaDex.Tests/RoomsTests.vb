@@ -368,16 +368,17 @@ Public Class RoomsTests
                                                      PluginSession.Ctl(Of ComboBox)(f, "lbAreaTemplate").Text = "<Select>"
                                                      PluginSession.Ctl(Of TextBox)(f, "tbNameTemplate").Text = "<Name>-<Number>"
                                                      For Each c In {"cbCommon", "cbOffice", "cbExterior", "cbFloor", "cbVertical", "cbStore"}
-                                                         PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbStore"
+                                                         PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbStore" OrElse c = "cbOffice"
                                                      Next
                                                      press(f, "cmdOK")
                                                  End Sub)
-        ' It stops where it sets a crop parameter that it names by a raw number only (-1005094), which the stand-in
-        ' cannot know: the view is made by then.
-        PluginSession.Run("ZentaDex.areaCrops")
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.areaCrops"))
         Dim made = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.GetPrimaryViewId().IntegerValue = 20).ToList()
-        Assert.Equal("East-A2", made.Single().Name)
-        Assert.True(made(0).CropBoxActive)
+        Assert.Equal({"West-A1", "East-A2"}, made.Select(Function(v) v.Name))
+        ' Each cropped to its area and the offset (a foot), with the crop parameter that the plug-in sets by its number (-1005094).
+        Assert.Equal({"-1 -1 21 21", "19 -1 41 21"}, made.Select(Function(v) String.Join(" ", {v.CropBox.Min.X, v.CropBox.Min.Y, v.CropBox.Max.X, v.CropBox.Max.Y}.Select(Function(x) Math.Round(x, 6)))))
+        Assert.All(made, Sub(v) Assert.Equal(1, v.Parameter(CType(-1005094, BuiltInParameter)).AsInteger()))
     End Sub
     <Fact>
     Public Sub LinesToBoundariesTurnsThePickedLinesIntoRoomSeparationLines()
