@@ -85,6 +85,7 @@ Namespace Autodesk.Revit.DB
         OST_Windows = -2100073
         OST_Viewports = -2100074
         OST_LegendComponents = -2100075
+        OST_RoomSeparationLines = -2100076
     End Enum
 
     Public Enum BuiltInParameter

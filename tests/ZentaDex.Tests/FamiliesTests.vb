@@ -14,8 +14,7 @@ Public Class FamiliesTests
     ' The sample model with more document values (x.<key>:<t>=<value>) and more element lines.
     Private Shared Function sample(docValues As String(), Optional lines As String = "") As String
         Dim text = File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FamiliesTests).Assembly.Location), "sample.model"))
-        ' (The sample's door family names a category the stand-in does not have, -2100014; its family is of doors.)
-        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))).Replace("e=-2100014", "e=-2000023") & lines
+        Return text.Replace("activeview=20", String.Join(vbTab, {"activeview=20"}.Concat(docValues))) & lines
     End Function
 
     ' A family document's model with its view (active), more document values and element lines.
@@ -348,6 +347,18 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub ObjectStylesDeletesTheSubcategoriesMarkedForDelete()
+        Dim doc = PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls") & ln("Category", "id=901", "name=Trim", "parent=OST_Walls")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Category,Sub Category,Red,Green,Blue,Projection Weight,Cut Weight,Material,Line Pattern,Delete", "Walls,Hatch,0,0,0,1,1,,,1"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True)
+        Dim log = whenGrid()
+        run("objectStyles")
+        Assert.Contains("Deleted|Walls|Hatch||", log)
+        Assert.Equal({"Trim"}, doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Cast(Of Category)().Select(Function(c) c.Name))
+    End Sub
+
+    <Fact>
     Public Sub MatImportExportAddsUpdatesAndDeletesTheMaterialsOfASheet()
         Dim doc = PluginSession.Open(withMaterials(""))
         ' Oak is new, Plaster takes a new mark and colour, Brick is deleted.
@@ -367,6 +378,31 @@ Public Class FamiliesTests
         Assert.Equal(150, mats("Oak").Color.Red)
         Assert.Equal("P9", param(mats("Plaster"), "Mark"))
         Assert.Equal(240, mats("Plaster").Color.Blue)
+    End Sub
+
+    <Fact>
+    Public Sub MatImportExportExportsTheMaterialsAndReimportsThemUnchanged()
+        Dim doc = PluginSession.Open(withMaterials("").Replace("name=Brick" & vbTab, "name=Brick" & vbTab & "x.color:c=200 80 40" & vbTab))
+        Dim mats = Function() New FilteredElementCollector(doc).OfClass(GetType(Material)).Cast(Of Material)().
+            Select(Function(m) String.Join("|", m.Name, param(m, "Mark"), param(m, "Description"), m.Color.Red, m.Color.Green, m.Color.Blue)).ToList()
+        Dim before = mats()
+        Dim xlsx = tempFile(".xlsx")
+        whenImpExp(xlsx, "cmdExport")
+        runStopsAt("MatImportExport", "openFileInDefApp")
+        Using wb As New ClosedXML.Excel.XLWorkbook(xlsx)
+            Dim sheet = wb.Worksheet(1)
+            Dim head = sheet.Row(1).CellsUsed().Select(Function(c) c.GetString()).ToList()
+            Dim red = head.IndexOf("ColorRed")
+            Assert.Equal({"ColorRed", "ColorGreen", "ColorBlue", "Glow"}, head.Skip(red).Take(4))
+            Assert.Equal({"Brick", "200", "80", "40"}, {sheet.Cell(2, 1).GetString()}.Concat(sheet.Row(2).Cells(red + 1, red + 3).Select(Function(c) c.GetString())))
+        End Using
+        whenImpExp(xlsx, "cmdAddUpd", Sub(f)
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                      End Sub)
+        whenGrid()
+        run("MatImportExport")
+        Assert.Equal(before, mats())
     End Sub
 
     <Fact>
