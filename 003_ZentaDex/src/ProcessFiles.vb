@@ -277,9 +277,9 @@ Partial Public Class ProcessFiles
                                 fdoc_shared.Close(False)
                             End If
                         Else
-                            ' The ACL is captured before saving so copyFileInfo can reapply it to
-                            ' the saved file.
-                            Dim facPre As System.Security.AccessControl.FileSecurity = fi.GetAccessControl()
+                            ' When file properties are kept, the ACL is captured before saving so
+                            ' copyFileInfo can reapply it to the saved file.
+                            Dim facPre As System.Security.AccessControl.FileSecurity = If(cbRetainfileinfo, fi.GetAccessControl(), Nothing)
                             Dim sfa As New SaveAsOptions()
                             sfa.OverwriteExistingFile = True
                             ' The file is saved in place; moving it to newname happens afterwards
@@ -302,7 +302,7 @@ Partial Public Class ProcessFiles
                         If Not (fi.FullName = newname) And (cbRename Or cbSaveSorted) And Not cbDis Then
                             Try
                                 errlogString = errlogString & errFiller & "Renaming " & Utils.wrap(fi.FullName, False, False, ",") & " to " & Utils.wrap(newname, False, False, ",") & vbCrLf
-                                Dim facPre As System.Security.AccessControl.FileSecurity = fi.GetAccessControl()
+                                Dim facPre As System.Security.AccessControl.FileSecurity = If(cbRetainfileinfo, fi.GetAccessControl(), Nothing)
                                 ' FileSystem.Rename fails when the destination exists, so an
                                 ' existing target is deleted first.
                                 If File.Exists(newname) Then

@@ -228,25 +228,28 @@ Public Class FilesTests
         Assert.Equal({0, 1}, New FilteredElementCollector(doc).OfClass(GetType(ScheduleSheetInstance)).Cast(Of ScheduleSheetInstance)().Select(Function(s) s.SegmentIndex).OrderBy(Function(n) n))
         Assert.Equal({"Processing", "Deleting last segment"}, logged.Select(Function(r) r(0)))
     End Sub
-    ' A scan of a folder of families with updating disabled: each family is opened and listed with its size in the
-    ' report families.csv of the control folder, and the log names each file processed. (Saving a processed family
-    ' reads the file's Windows access rules, which Mono does not have: with updating on, no family is saved here.)
+    ' A folder of two families, a backup copy and a project file named .rfa, processed with "List family details", the preview and
+    ' "Save to Category folders": each family is saved (its preview view set) and moved to the folder of its category,
+    ' the report families.csv of the control folder lists each with its size, the project file is logged and left.
     <Fact>
-    Public Sub ProcessFilesScansEachFamilyIntoTheReport()
+    Public Sub ProcessFilesSavesEachFamilyIntoItsCategoryFolder()
         PluginSession.Open()
-        Dim dir = tempDir(), fams = Path.Combine(dir, "fams")
+        Dim dir = tempDir(), fams = Path.Combine(dir, "fams"), sorted = Path.Combine(dir, "sorted")
         Directory.CreateDirectory(fams)
-        For Each n In {"Door A", "Door B", "Door B.0001"}
+        For Each n In {"Door A", "Window B", "Door A.0001"}
             File.WriteAllText(Path.Combine(fams, n & ".rfa"), "Document" & vbTab & "title=" & n & vbTab & "family=1" & vbLf &
-                              "Family" & vbTab & "id=1" & vbTab & "name=" & n & vbTab & "x.ownerfamily:b=1" & vbTab & "x.familycategory:e=-2000023" & vbLf)
+                              "Family" & vbTab & "id=1" & vbTab & "name=" & vbTab & "x.ownerfamily:b=1" & vbTab & "x.familycategory:e=" & If(n = "Window B", -2100073, -2000023) & vbLf &
+                              "ViewPlan" & vbTab & "id=2" & vbTab & "name=Ref. Level" & vbTab & "x.viewtype:s=FloorPlan" & vbLf)
         Next
+        File.WriteAllText(Path.Combine(fams, "NotAFamily.rfa"), sampleModel())
         Dim log As String = Nothing
         PluginSession.WhenShown("ProcessFilesForm", Sub(f)
                                                          For Each c In Descendants(f).OfType(Of CheckBox)()
-                                                             c.Checked = c.Name = "cbDisable"
+                                                             c.Checked = {"cbDet1", "cb3D", "cbSavedSort"}.Contains(c.Name)
                                                          Next
                                                          PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = fams
                                                          PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = dir
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbSavefolder").Text = sorted
                                                          press(f, "cmdAll")
                                                      End Sub)
         PluginSession.WhenShown("ErrorLogForm", Sub(f)
@@ -255,10 +258,13 @@ Public Class FilesTests
                                                  End Sub)
         PluginSession.WhenShown("ProcessFilesForm", Sub(f) press(f, "Cancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
-        Dim report = File.ReadAllLines(Path.Combine(dir, "families.csv")).Where(Function(l) l.Contains(".rfa")).Select(Function(l) Path.GetFileName(l)).OrderBy(Function(l) l)
-        Assert.Equal({"Door A.rfa,0KB,*", "Door B.rfa,0KB,*"}, report)
-        Assert.Contains("Processing 3 files.", log)
-        Assert.DoesNotContain("Door B.0001", log)
+        Assert.Equal({"Door A.0001.rfa", "NotAFamily.rfa"}, Directory.GetFiles(fams).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
+        Assert.Equal({"Doors/Door A.rfa", "Windows/Window B.rfa"}, Directory.GetFiles(sorted, "*", SearchOption.AllDirectories).Select(Function(x) x.Substring(sorted.Length + 1)).OrderBy(Function(x) x))
+        Assert.Contains("x.previewview:e=2", File.ReadAllLines(Path.Combine(sorted, "Doors", "Door A.rfa"))(0))
+        Dim report = File.ReadAllLines(Path.Combine(dir, "families.csv")).Where(Function(l) l.EndsWith(",0KB,*")).Select(Function(l) Path.GetFileName(l)).OrderBy(Function(l) l)
+        Assert.Equal({"Door A.rfa,0KB,*", "Window B.rfa,0KB,*"}, report)
+        Assert.Contains("Processing 4 files.", log)
+        Assert.Contains("NotAFamily.rfa is not a family file", log)
     End Sub
     ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
     ' already starts with the prefix is left alone.
