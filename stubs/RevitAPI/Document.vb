@@ -228,6 +228,7 @@ Namespace Autodesk.Revit.DB
 
         Public Sub Save()
             If PathNameValue = "" Then Throw New InvalidOperationException("The document has no file yet; use SaveAs.")
+            SetProp("format", Nothing)   ' the host saves a file in its own release, which a file names by no format
             ModelFile.Write(Me, PathNameValue)
             Modified = False
         End Sub

@@ -366,12 +366,12 @@ Public Class FilesTests
     End Sub
 
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
-    ' file, sets its preview to its first sheet and saves it in this version.
+    ' file (saved in 2019), sets its preview to its first sheet and saves it in this version.
     <Fact>
     Public Sub FileVersionListsModelFilesAndUpdatesTheChosenOne()
         PluginSession.Open()
         Dim dir = tempDir()
-        File.WriteAllText(Path.Combine(dir, "office.rvt"), sampleModel())
+        File.WriteAllText(Path.Combine(dir, "office.rvt"), sampleModel().Replace("activeview=20", "activeview=20" & vbTab & "x.format:s=2019"))
         File.WriteAllText(Path.Combine(dir, "door.rfa"), "Document" & vbTab & "title=door" & vbTab & "family=1" & vbLf)
         File.WriteAllText(Path.Combine(dir, "door.0001.rfa"), "x")
         File.WriteAllText(Path.Combine(dir, "notes.txt"), "x")
@@ -395,6 +395,7 @@ Public Class FilesTests
         Assert.Contains("Updated 1 files", shown)
         Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) Path.GetFileName(r(2)) & "|" & r(1)).OrderBy(Function(x) x))
         Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
+        Assert.True(BasicFileInfo.Extract(Path.Combine(dir, "office.rvt")).IsSavedInCurrentVersion)
     End Sub
     ' The review form stays open beside the model, offering the project's title blocks and text styles for the clash
     ' sheets and asking for a report when the last one is gone. (Listing a report's clashes makes each one's preview
