@@ -100,10 +100,11 @@ Partial Public Class Utils
                     new_strings_index += 1
                 End If
             Next
+            ' Lines end in CRLF, as the file is written and split everywhere else.
             If unicode = True Then
-                File.WriteAllLines(file_Name, new_strings, System.Text.Encoding.Unicode)
+                File.WriteAllText(file_Name, String.Join(vbCrLf, new_strings) & vbCrLf, System.Text.Encoding.Unicode)
             Else
-                File.WriteAllLines(file_Name, new_strings)
+                File.WriteAllText(file_Name, String.Join(vbCrLf, new_strings) & vbCrLf)
             End If
             Return True
         Catch ex As Exception

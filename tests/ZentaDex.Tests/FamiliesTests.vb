@@ -732,4 +732,22 @@ Public Class FamiliesTests
         run("myFavourites")
         Assert.Equal({"Level 1|FloorPlan|20"}, listed)
     End Sub
+    ' The three selected rooms are added as items and the office removed: the list shows the other two, one a row.
+    <Fact>
+    Public Sub MyFavouritesRemovesTheChosenEntryAndListsTheRest()
+        PluginSession.Open(sample({}).Replace("id=16" & vbTab, "id=16" & vbTab & "sel=1" & vbTab))
+        Dim listed As New List(Of String)
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddItem"))
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
+                                                           PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().First(Function(i) i.Text = "Office").Selected = True
+                                                           press(f, "cmdRemove")
+                                                       End Sub)
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
+                                                           listed.AddRange(PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().
+                                                               Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(x) x.Text))))
+                                                           press(f, "cmdCancel")
+                                                       End Sub)
+        run("myFavourites")
+        Assert.Equal({"Meeting|Rooms|15", "Store|Rooms|16"}, listed)
+    End Sub
 End Class
