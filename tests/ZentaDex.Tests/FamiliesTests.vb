@@ -718,10 +718,7 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub MyFavouritesAddsTheActiveViewToTheFavouritesItLists()
-        ' The favourites file is named after the project's file, cut from its path at the last "\": this machine's path
-        ' stays whole, so its folders are made in the temporary folder.
-        Dim doc = PluginSession.Open()
-        Directory.CreateDirectory(Path.GetTempPath() & "myfavs" & Path.GetDirectoryName(doc.PathName))
+        PluginSession.Open()
         Dim listed As New List(Of String)
         PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddCurView"))
         PluginSession.WhenShown("FavFileMultipicklist", Sub(f)

@@ -80,6 +80,8 @@ Public Class PluginSession
             Next
             Return
         End If
+        ' A form below an open message box can't be reached until the box is answered.
+        If Application.OpenForms.Cast(Of Form)().Any(Function(f) f.Visible AndAlso f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) IsNot Nothing) Then Return
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse driven.Contains(f) Then Continue For
             Dim d = drivers.FirstOrDefault(Function(x) x.Key = f.GetType().Name)
