@@ -266,7 +266,8 @@ Imports Autodesk.Revit.DB
     ''' raises DataError.
     ''' </summary>
     Public Shared Function stuffLevelsandTblocks(ByRef dg As DataGridView, allLevels As Boolean)
-        For Each r As DataGridViewRow In dg.Rows
+        ' Over a copy of the rows: Mono takes the new row out and puts it back when a combo cell is set.
+        For Each r As DataGridViewRow In dg.Rows.Cast(Of DataGridViewRow).ToList()
             Dim cell As DataGridViewComboBoxCell
             cell = r.Cells(5)
             Debug.Print(cell.Value)

@@ -561,7 +561,7 @@ Namespace Autodesk.Revit.DB
                 Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE
                     If Not CanCrop Then Exit Select
                     Return MakeBound(bip, StorageType.Integer, Function() ParamOr(bip, 0), Function(v) SetTo(Sub() SetParameter(bip, StorageType.Integer, v)))
-                Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER
+                Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER, BuiltInParameter.VIEWER_VOLUME_OF_INTEREST_CROP
                     If Not CanCrop Then Exit Select
                     Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v) SetTo(Sub() SetParameter(bip, StorageType.ElementId, v)))
                 Case BuiltInParameter.VIEW_DESCRIPTION

@@ -135,6 +135,22 @@ Public Class ViewsTests
         Assert.Equal(50, made.Scale)
     End Sub
 
+    <Fact>
+    Public Sub ZoneViewsMakesThePlanOfTheTablesRowForThePickedScopeBox()
+        Dim doc = Open("Category	id=OST_VolumeOfInterest	name=Scope Boxes",
+                       "Element	id=40	name=Zone A	cat=OST_VolumeOfInterest	x.bbmin:x=0 0 0	x.bbmax:x=20 20 10",
+                       "Element	id=41	name=Zone B	cat=OST_VolumeOfInterest	x.bbmin:x=20 0 0	x.bbmax:x=40 20 10")
+        PluginSession.WhenShown("zoneViewsForm", Sub(f)
+                                                    PickRows(f, "dgScopeBoxes", 41)
+                                                    Press(f, "cmdViewCreate")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.zoneViews"))
+        Dim made = Elements(Of ViewPlan)(doc).Single(Function(v) v.Id.IntegerValue <> 20)
+        Assert.Equal("Zone B-Level 1", made.Name)
+        Assert.Equal(41, made.Parameter(BuiltInParameter.VIEWER_VOLUME_OF_INTEREST_CROP).AsElementId().IntegerValue)
+    End Sub
+
     Private Const SecondPlan As String = "ViewPlan	id=50	name=Level 1 - Furniture	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100"
 
     <Fact>
