@@ -227,7 +227,8 @@ Public Class RenumDoorsForm
 
     Public Sub dgDoor_CellValueChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgDoor.CellValueChanged
         If e.RowIndex <> -1 Then
-            dgDoor.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            ' Only a dirty cell has anything to commit; Mono's CommitEdit would raise this event again.
+            If dgDoor.IsCurrentCellDirty Then dgDoor.CommitEdit(DataGridViewDataErrorContexts.Commit)
             If e.ColumnIndex = 1 Or e.ColumnIndex = 5 Then
                 Dim t As String = dgDoor.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
                 If t = "AlphaUpper" Then

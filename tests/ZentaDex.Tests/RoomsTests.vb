@@ -41,12 +41,9 @@ Public Class RoomsTests
         f.DialogResult = DialogResult.OK
     End Sub
 
-    ' The numbering row of the doors, windows and elevations dialog, cell by cell in its column order. Mono's CommitEdit
-    ' sets the current cell's value again, which the dialog's value-changed handler answers with another commit, without
-    ' end: a validator that refuses stops Mono's commit before it sets the value.
+    ' The numbering row of the doors, windows and elevations dialog, cell by cell in its column order.
     Private Shared Sub numberRow(f As Form, ParamArray cells() As String)
         Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgDoor")
-        AddHandler grid.CellValidating, Sub(s, e) e.Cancel = True
         Dim row = grid.Rows(0)
         For i = 0 To cells.Length - 1
             row.Cells(i).Value = cells(i)
