@@ -65,9 +65,9 @@ Public Class ImportsForm
 
         tmrDoubleClicks = New Timer()
         tmrDoubleClicks.Interval = 50
-        ' This is the system double-click time in milliseconds, or 1000 if the value is absent.
+        ' This is the system double-click time in milliseconds, or 1000 if the value or its key is absent.
         ' The 50 ms timer polls until this time has passed.
-        doubleClickInterval = Val(Registry.CurrentUser.OpenSubKey("Control Panel\Mouse").GetValue("DoubleClickSpeed", 1000))
+        doubleClickInterval = Val(If(Registry.CurrentUser.OpenSubKey("Control Panel\Mouse")?.GetValue("DoubleClickSpeed", 1000), 1000))
 
         m_listimportsHandler = handler
         m_listimportsExEvent = exEvent

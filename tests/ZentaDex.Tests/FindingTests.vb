@@ -99,8 +99,6 @@ Public Class FindingTests
     <Fact>
     Public Sub ListImportsShowsEachImportWithItsViewAndDeletesIt()
         Dim doc = PluginSession.Open(Model("Category	id=60	name=survey.dwg", "ElementType	id=50	name=survey.dwg", "ImportInstance	id=51	name=survey.dwg	cat=60	type=50	ownerview=20	x.linked:b=1"))
-        ' The double-click time that a Windows desktop keeps in its registry, which the form reads (the session's own).
-        If Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Control Panel\Mouse") Is Nothing Then Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Control Panel\Mouse").SetValue("DoubleClickSpeed", "500")
         Assert.Contains("modalListImportsForm: Succeeded", PluginSession.Run("ZentaDex.modalListImportsForm"))
         PluginSession.WhenShown("dataViewGridForm", AddressOf PickAll)
         Dim listed As String = Nothing
