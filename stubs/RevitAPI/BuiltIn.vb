@@ -180,6 +180,7 @@ Namespace Autodesk.Revit.DB
         WALL_ATTR_WIDTH_PARAM = -1100088
         WALL_BOTTOM_IS_ATTACHED = -1100089
         WALL_TOP_IS_ATTACHED = -1100090
+        STRUCTURAL_MATERIAL_PARAM = -1100091
     End Enum
 
     ' The names of the built-in parameters that the plug-in also looks up by name (the names its code uses for them);
@@ -195,7 +196,7 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.TEXT_SIZE, "Text Size"}, {BuiltInParameter.TEXT_FONT, "Text Font"},
             {BuiltInParameter.TEXT_STYLE_BOLD, "Bold"}, {BuiltInParameter.TEXT_STYLE_ITALIC, "Italic"},
             {BuiltInParameter.TEXT_STYLE_UNDERLINE, "Underline"}, {BuiltInParameter.TEXT_WIDTH_SCALE, "Width Factor"},
-            {BuiltInParameter.ROOM_LEVEL_ID, "Level"}}
+            {BuiltInParameter.ROOM_LEVEL_ID, "Level"}, {BuiltInParameter.STRUCTURAL_MATERIAL_PARAM, "Structural Material"}}
 
         Friend Function DisplayName(bip As BuiltInParameter) As String
             Dim n As String = Nothing

@@ -106,9 +106,15 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' The host's form, a GUID and the element's id in hex; where the model file gives none, the GUID is derived from
+        ' the id, so that it stays the same across saves.
         Public ReadOnly Property UniqueId As String
             Get
-                If UniqueIdValue Is Nothing Then UniqueIdValue = "uid-" & IdValue.IntegerValue.ToString()
+                If UniqueIdValue Is Nothing Then
+                    Using md5 = Security.Cryptography.MD5.Create()
+                        UniqueIdValue = New Guid(md5.ComputeHash(Text.Encoding.UTF8.GetBytes(IdValue.IntegerValue.ToString()))).ToString() & "-" & IdValue.IntegerValue.ToString("x8")
+                    End Using
+                End If
                 Return UniqueIdValue
             End Get
         End Property

@@ -116,7 +116,12 @@ Namespace Autodesk.Revit.DB
             DirectCast(LocationValue, LocationPoint).Point = newCenterPoint
         End Sub
 
-        ' VIEWPORT_ATTR_ORIENTATION_ON_SHEET.
+        ' VIEWPORT_ATTR_ORIENTATION_ON_SHEET, which every viewport has: none unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.VIEWPORT_ATTR_ORIENTATION_ON_SHEET Then Return SetParameter(bip, StorageType.Integer, 0)
+            Return MyBase.BoundParameter(bip)
+        End Function
+
         Public Property Rotation As ViewportRotation
             Get
                 Dim v = ParamValue(BuiltInParameter.VIEWPORT_ATTR_ORIENTATION_ON_SHEET)

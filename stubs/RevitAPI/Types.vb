@@ -160,6 +160,13 @@ Namespace Autodesk.Revit.DB
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
                 Case BuiltInParameter.WALL_ATTR_WIDTH_PARAM : Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+                Case BuiltInParameter.STRUCTURAL_MATERIAL_PARAM
+                    ' The material of its first core layer of structure, else none.
+                    Return MakeBound(bip, StorageType.ElementId, Function()
+                                                                     Dim cs = GetCompoundStructure()
+                                                                     Dim l = cs?.GetLayers().FirstOrDefault(Function(x) cs.IsCoreLayer(x.LayerId) AndAlso x.Function = MaterialFunctionAssignment.Structure)
+                                                                     Return If(l Is Nothing, ElementId.InvalidElementId, l.MaterialId)
+                                                                 End Function, Nothing)
                 Case BuiltInParameter.FUNCTION_PARAM : Return MakeBound(bip, StorageType.Integer, Function() CInt([Function]), Function(v)
                                                                                                                                        [Function] = CType(v, WallFunction)
                                                                                                                                        Return True
@@ -227,6 +234,28 @@ Namespace Autodesk.Revit.DB
                 SetProp("bgpattern", value)
             End Set
         End Property
+
+        ' What the host gives every filled region type: its foreground pattern, shown unless set otherwise, and type
+        ' comments, empty unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            Select Case bip
+                Case BuiltInParameter.FILLED_REGION_FOREGROUND_PATTERN_ID : Return MakeBound(bip, StorageType.ElementId, Function() ForegroundPatternId, Function(v)
+                                                                                                                                                          ForegroundPatternId = DirectCast(v, ElementId)
+                                                                                                                                                          Return True
+                                                                                                                                                      End Function)
+                Case BuiltInParameter.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE : Return SetParameter(bip, StorageType.Integer, 1)
+                Case BuiltInParameter.ALL_MODEL_TYPE_COMMENTS : Return SetParameter(bip, StorageType.String, "")
+            End Select
+            Return MyBase.BoundParameter(bip)
+        End Function
+    End Class
+
+    Partial Public Class TextNoteType
+        ' LEADER_LINE_COMPOUND_STYLE, which the host gives every text type: 0 unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.LEADER_LINE_COMPOUND_STYLE Then Return SetParameter(bip, StorageType.Integer, 0)
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     ' The settings elements each document has one of: the one in the document, else a new one added to it.

@@ -650,6 +650,12 @@ Namespace Autodesk.Revit.DB
                 Return If([Enum].TryParse(GetProp(Of String)("viewfamily", ""), f), f, ViewFamily.Invalid)
             End Get
         End Property
+
+        ' The template of the type's new views, which the host gives every view type: none unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.DEFAULT_VIEW_TEMPLATE Then Return SetParameter(bip, StorageType.ElementId, ElementId.InvalidElementId)
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     Partial Public Class ViewPlan

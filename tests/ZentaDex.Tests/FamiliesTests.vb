@@ -394,7 +394,7 @@ Public Class FamiliesTests
     Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
         ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
         Dim doc = PluginSession.Open(withMaterials("").Replace("WallType" & vbTab & "id=4" & vbTab,
-            ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "p:Structural Material:e=41", "").TrimEnd(ControlChars.Lf)))
+            ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "").TrimEnd(ControlChars.Lf)))
         Dim csv = tempFile(".csv")
         Dim layer = Function(n As Integer) String.Join(",", {"Material Name", "Function", "Thickness", "Material Code(RO)", "IsCore", "Wraps"}.Select(Function(h) "Layer" & n & h))
         File.WriteAllLines(csv, {"Name,Delete," & layer(1) & "," & layer(2), "Generic - 200mm,0,Brick,Finish1,20,,False,True,Brick,Structure,200,,True,True"})
@@ -676,8 +676,7 @@ Public Class FamiliesTests
     <Fact>
     Public Sub FixRefHidesThePickedViewsMarkInTheViewChosenFromItsReferences()
         ' A section whose mark the user clicks in the plan; the plan is on a sheet.
-        Dim doc = PluginSession.Open(sample({"x.picks:s=5 5 0"}, ln("ViewSection", "id=30", "name=Section 1", "cat=OST_Views", "loc=P 5 5 0 0", "x.viewtype:s=Section")).
-            Replace("ViewPlan" & vbTab & "id=20", "ViewPlan" & vbTab & "id=20" & vbTab & "uid=6a1f0c2e-0000-4000-8000-000000000020"))
+        Dim doc = PluginSession.Open(sample({"x.picks:s=5 5 0"}, ln("ViewSection", "id=30", "name=Section 1", "cat=OST_Views", "loc=P 5 5 0 0", "x.viewtype:s=Section")))
         Dim listed As New List(Of String)
         PluginSession.WhenShown("fixRefForm", Sub(f)
                                                  Dim lv = PluginSession.Ctl(Of ListView)(f, "lvFind")

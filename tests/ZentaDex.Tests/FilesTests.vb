@@ -76,7 +76,7 @@ Public Class FilesTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExportAnything"))
         Dim rows = sheetRows(xlsx)
         Assert.Equal({"UniqueID", "Name", "Number"}, rows(0).Take(3))
-        Assert.Equal({"uid-14", "Office", "101"}, rows(1).Take(3))
+        Assert.Equal({doc.GetElement(New ElementId(14)).UniqueId, "Office", "101"}, rows(1).Take(3))
         Assert.Equal(4, rows.Count)
         ' The sheet edited as a user would, then read back in.
         Using wb As New XLWorkbook(xlsx)
@@ -96,7 +96,7 @@ Public Class FilesTests
     ' the workbook in Excel (no desktop here), so each is one run.
     <Fact>
     Public Sub FormattedCreatesATemplateThenExportsGroupedAndTotalled()
-        PluginSession.Open()
+        Dim doc = PluginSession.Open()
         Dim xlsx = Path.Combine(tempDir(), "doors-template.xlsx")
         Dim fill = Sub(f As Form, button As String)
                        PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
@@ -125,7 +125,7 @@ Public Class FilesTests
         Using wb As New XLWorkbook(xlsx)
             Dim made = wb.Worksheets.Single(Function(w) w.Name.StartsWith("Formatted(")).RangeUsed().Rows().Select(Function(r) r.Cells().Select(Function(c) c.GetString()).ToArray()).ToList()
             Dim data = made.SkipWhile(Function(r) r(0) <> "grandtotal").Skip(1).Where(Function(r) r(0) <> "").ToList()
-            Assert.Equal({"AutoGengroupheader1", "uid-12", "uid-13", "AutoGengrouptotal1", "AutoGengrandtotal"}, data.Select(Function(r) r(0)))
+            Assert.Equal({"AutoGengroupheader1", doc.GetElement(New ElementId(12)).UniqueId, doc.GetElement(New ElementId(13)).UniqueId, "AutoGengrouptotal1", "AutoGengrandtotal"}, data.Select(Function(r) r(0)))
             Assert.Equal("Doors of 0915 x 2134mm", data(0)(1))
             Assert.Equal("101-1", data(1)(4))
             Assert.Equal({"Total for 0915 x 2134mm - Count 2", "2"}, {data(3)(1), data(3)(6)})
@@ -149,9 +149,9 @@ Public Class FilesTests
         Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
             "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
             "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p:View Scale:i=1" & vbLf &
-            "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LEADER_LINE_COMPOUND_STYLE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
+            "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
             "FillPatternElement" & vbTab & "id=32" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
-            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "p.ALL_MODEL_TYPE_COMMENTS:s=" & vbTab & "p.FILLED_REGION_FOREGROUND_PATTERN_ID:e=32" & vbTab & "p.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE:i=1" & vbLf)
+            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=32" & vbLf)
         Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
         Using wb As New XLWorkbook()
             Dim ws = wb.AddWorksheet("Doors")

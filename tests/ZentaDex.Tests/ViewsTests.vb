@@ -369,7 +369,7 @@ Public Class ViewsTests
         "FamilyInstance	id=32	name=A1	cat=OST_TitleBlocks	type=31	ownerview=21	loc=P 0 0 0 0" & vbLf &
         "View	id=95	name=Legend 1	cat=OST_Views	x.viewtype:s=Legend	p:View Scale:i=50" & vbLf &
         "DetailLine	id=94	cat=OST_Lines	ownerview=95	loc=C Line 0 0 0 10 5 0" & vbLf &
-        "Viewport	id=96	name=	cat=OST_Viewports	host=95	ownerview=21	loc=P 2.5 0.5 0 0	p.VIEWPORT_ATTR_ORIENTATION_ON_SHEET:i=0	sel=1" & vbLf &
+        "Viewport	id=96	name=	cat=OST_Viewports	host=95	ownerview=21	loc=P 2.5 0.5 0 0	sel=1" & vbLf &
         "ViewSheet	id=97	name=Second Floor Plan	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A102" & vbLf &
         "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0 0 0 0"
 
@@ -596,7 +596,7 @@ Public Class ViewsTests
     ' The south face of the south wall (10 feet high) is clicked.
     <Fact>
     Public Sub SectionFromFaceLooksAtThePickedWallFace()
-        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE", Section, "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10")
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE", Section, "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10")
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.makeSect"))
         ' A new section, opened, centred on the 40 by 10 foot face and cropped to 1.2 times it.
         Dim v = DirectCast(doc.ActiveView, ViewSection)
@@ -608,7 +608,7 @@ Public Class ViewsTests
     ' The south face of the south wall is clicked, then the pointer of an elevation that looks east from south of it.
     <Fact>
     Public Sub AlignElevationTurnsThePickedElevationToFaceThePickedWallFace()
-        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=uid-5:2:SURFACE",
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE",
                        "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10",
                        "ViewFamilyType	id=195	name=Elevation	x.viewfamily:s=Elevation",
                        "ElevationMarker	id=190	cat=OST_Elev	type=195	loc=P 20 -20 0 0	x.view2:e=192",
@@ -628,7 +628,7 @@ Public Class ViewsTests
     Public Sub SheetImportUpdatesTheSheetsOfTheFileByTheirUniqueIdsAndSkipsUnknownOnes()
         Dim doc = Open(Sheets)
         Dim list = Path.Combine(dir, "project-sheets.csv")
-        File.WriteAllText(list, "UniqueID,Sheet Name,Sheet Number" & vbCrLf & "uid-97,Second Floor Plan (Revised),A102" & vbCrLf & "uid-999,Lost,Z1" & vbCrLf)
+        File.WriteAllText(list, "UniqueID,Sheet Name,Sheet Number" & vbCrLf & doc.GetElement(New ElementId(97)).UniqueId & ",Second Floor Plan (Revised),A102" & vbCrLf & "uid-999,Lost,Z1" & vbCrLf)
         Dim log As List(Of String) = Nothing
         PluginSession.WhenShown("AddSheetsForm", Sub(f)
                                                     PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
@@ -767,7 +767,7 @@ Public Class ViewsTests
     <Fact>
     Public Sub SheetManagerMovesTheChosenSheetsContentsToAlignTheirTitleBlocksWithTheActiveOne()
         Dim doc = Open(Sheets, SecondPlan, "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0.5 0.2 0 0",
-                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0	p.VIEWPORT_ATTR_ORIENTATION_ON_SHEET:i=0")
+                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0")
         PluginSession.WhenShown("copyLegendForm", Sub(f)
                                                      Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgSheets")
                                                      g.ClearSelection()
