@@ -136,6 +136,11 @@ Namespace Autodesk.Revit.DB
             If outline IsNot Nothing Then Return BoxOf(outline.SelectMany(Function(l) l.Curves.SelectMany(Function(c) c.Tessellate())))
             Dim lp = TryCast(LocationValue, LocationPoint), lc = TryCast(LocationValue, LocationCurve)
             If lp IsNot Nothing Then Return BoxOf({lp.Point})
+            ' A wall without width (a curtain wall) still rises from its bottom to its top.
+            Dim z0, z1 As Double
+            If TypeOf Me Is Wall AndAlso lc IsNot Nothing AndAlso Heights(lc.Curve.GetEndPoint(0).Z, z0, z1) Then
+                Return BoxOf(lc.Curve.Tessellate().SelectMany(Function(p) {New XYZ(p.X, p.Y, z0), New XYZ(p.X, p.Y, z1)}))
+            End If
             Return If(lc Is Nothing, Nothing, BoxOf({lc.Curve.GetEndPoint(0), lc.Curve.GetEndPoint(1)}))
         End Function
 

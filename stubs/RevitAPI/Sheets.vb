@@ -257,6 +257,16 @@ Namespace Autodesk.Revit.DB
             v.Orient(DirectCast(LocationValue, LocationPoint).Point, XYZ.BasisZ.CrossProduct(looks.Negate()), XYZ.BasisZ, looks.Negate())
             v.Scale = GetProp(Of Integer)("scale", 100)
             v.CropBoxActive = True
+            ' Cropped as the host crops a new elevation: around the model elements in front of it, in its frame.
+            Dim toView = v.Frame.Inverse
+            Dim seen = document.Elements.Where(Function(e) Not TypeOf e Is ElementType AndAlso e.Category IsNot Nothing AndAlso e.Category.CategoryType = CategoryType.Model).
+                Select(Function(e) e.BoundingBox(Nothing)).Where(Function(b) b IsNot Nothing).
+                SelectMany(Function(b) From x In {b.Min.X, b.Max.X} From y In {b.Min.Y, b.Max.Y} From z In {b.Min.Z, b.Max.Z} Select toView.OfPoint(New XYZ(x, y, z))).
+                Where(Function(p) p.Z < 0).ToList()
+            If seen.Count > 0 Then
+                v.SetProp("crop.min", New XYZ(seen.Min(Function(p) p.X), seen.Min(Function(p) p.Y), seen.Min(Function(p) p.Z)))
+                v.SetProp("crop.max", New XYZ(seen.Max(Function(p) p.X), seen.Max(Function(p) p.Y), 0))
+            End If
             SetProp("view" & index, v.Id)
             Return v
         End Function

@@ -569,6 +569,37 @@ Public Class FamiliesTests
         Assert.Equal({"CW1", "CW2", "CW3"}, {61, 62, 63}.Select(Function(i) param(doc.GetElement(New ElementId(i)), "Mark")))
     End Sub
 
+    ' A curtain wall 10 feet long and high from x0 along y = -5: a grid line at its middle, a panel each side of it and a
+    ' mullion at each end and on the grid line.
+    Private Shared Function curtainWall(id As Integer, x0 As Integer, mark As String) As String
+        Dim lines = ln("Wall", "id=" & id, "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line " & x0 & " -5 0 " & x0 + 10 & " -5 0", "x.height:d=10", "p.ALL_MODEL_MARK@Mark:s=" & mark) &
+            ln("CurtainGridLine", "id=" & id + 1, "host=" & id, "loc=C Line " & x0 + 5 & " -5 0 " & x0 + 5 & " -5 10")
+        For i = 0 To 2
+            If i < 2 Then lines &= ln("Panel", "id=" & id + 2 + i, "name=Glazed", "cat=OST_CurtainWallPanels", "host=" & id, "level=2", "x.bbmin:x=" & x0 + 5 * i & " -5.05 0", "x.bbmax:x=" & x0 + 5 * i + 5 & " -4.95 10")
+            lines &= ln("Mullion", "id=" & id + 4 + i, "name=Rect", "cat=OST_CurtainWallMullions", "host=" & id, "level=2", "loc=C Line " & x0 + 5 * i & " -5 0 " & x0 + 5 * i & " -5 10")
+        Next
+        Return lines
+    End Function
+
+    <Fact>
+    Public Sub ARCWScheduleMakesThePlanAndElevationOfEachCurtainWall()
+        Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") & curtainWall(61, 0, "CW-1") & curtainWall(71, 12, "CW-2") &
+            ln("DimensionType", "id=80", "name=Linear - 2.5mm Arial") & ln("ViewFamilyType", "id=81", "name=Elevation", "x.viewfamily:s=Elevation") &
+            ln("View", "id=82", "name=Legend 1", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")))
+        PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = False
+                                                       press(f, "cmdOK")
+                                                   End Sub)
+        whenGrid()
+        PluginSession.WhenShown("ARCWScheduleForm", Sub(f) press(f, "cmdCancel"))
+        run("ARCWSchedule")
+        Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View).Select(Function(v) v.ViewType & " " & v.Name).ToList()
+        Assert.Contains(ViewType.FloorPlan & " CurtainWall-CW-1", views)
+        Assert.Contains(ViewType.FloorPlan & " CurtainWall-CW-2", views)
+        Assert.Contains(ViewType.Elevation & " CurtainWall-CW-1", views)
+        Assert.Contains(ViewType.Elevation & " CurtainWall-CW-2", views)
+    End Sub
+
     <Fact>
     Public Sub WallFinishesTapeTapesEachWallOfThePickedRoomWithItsFinishType()
         ' The tape families as the user loaded them, with a type for each finish mark.
