@@ -564,7 +564,7 @@ Namespace Autodesk.Revit.DB
                 Case BuiltInParameter.VIEWER_CROP_REGION, BuiltInParameter.VIEWER_CROP_REGION_VISIBLE, BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE, CropByNumber
                     If Not CanCrop Then Exit Select
                     Return MakeBound(bip, StorageType.Integer, Function() ParamOr(bip, 0), Function(v) SetTo(Sub() SetParameter(bip, StorageType.Integer, v)))
-                Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER
+                Case BuiltInParameter.VIEW_PHASE, BuiltInParameter.VIEWER_PHASE_FILTER, BuiltInParameter.VIEWER_VOLUME_OF_INTEREST_CROP
                     If Not CanCrop Then Exit Select
                     Return MakeBound(bip, StorageType.ElementId, Function() ParamOr(bip, ElementId.InvalidElementId), Function(v) SetTo(Sub() SetParameter(bip, StorageType.ElementId, v)))
                 Case BuiltInParameter.VIEW_DESCRIPTION
@@ -653,6 +653,12 @@ Namespace Autodesk.Revit.DB
                 Return If([Enum].TryParse(GetProp(Of String)("viewfamily", ""), f), f, ViewFamily.Invalid)
             End Get
         End Property
+
+        ' The template of the type's new views, which the host gives every view type: none unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.DEFAULT_VIEW_TEMPLATE Then Return SetParameter(bip, StorageType.ElementId, ElementId.InvalidElementId)
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     Partial Public Class ViewPlan
