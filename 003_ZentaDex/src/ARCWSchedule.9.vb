@@ -283,7 +283,7 @@ Partial Public Class ARCWSchedule
                                 transStart("Tag Panels")
                                 Dim cnd As Boolean = False
                                 For Each fi In fiss
-                                    cwEtag = tagView.CreateIndependentTag(fi, elevElem, elevElem.Document, False, tagView.textOrigin.TopCenter, log, Utils.tagRot.Free, 0.01, , , , False, , , , , , True, cnd)
+                                    cwEtag = tagView.CreateIndependentTag(fi, elevElem, elevElem.Document, False, tagView.textOrigin.TopCenter, log, Utils.tagRot.Free, 0.01, , , , False, New List(Of FamilyInstance), , , , , True, cnd)
                                     ' cnd is raised when no panel tag is loaded, which stops panel
                                     ' tagging after the first attempt.
                                     If cnd Then

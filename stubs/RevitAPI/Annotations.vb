@@ -223,6 +223,12 @@ Namespace Autodesk.Revit.DB
             Dim e = Doc.GetElement(TaggedId)
             Return If(e Is Nothing, New List(Of Element), New List(Of Element) From {e})
         End Function
+
+        ' TAG_ROTATION_PARAM (the orientation, 1 vertical), which the host gives every tag: 0 unless set.
+        Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
+            If bip = BuiltInParameter.TAG_ROTATION_PARAM Then Return SetParameter(bip, StorageType.Integer, 0)
+            Return MyBase.BoundParameter(bip)
+        End Function
     End Class
 
     ' A room, area or space tag: the tagged element is in the bag ("tagged", and "taggedlink" for a linked room).

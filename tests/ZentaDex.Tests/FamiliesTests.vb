@@ -601,13 +601,13 @@ Public Class FamiliesTests
         Assert.Equal({"CW1", "CW2", "CW3"}, {61, 62, 63}.Select(Function(i) param(doc.GetElement(New ElementId(i)), "Mark")))
     End Sub
 
-    ' A curtain wall 10 feet long and high from x0 along y = -5: a grid line at its middle, a panel each side of it and a
-    ' mullion at each end and on the grid line.
+    ' A curtain wall 10 feet long and high from x0 along y = -5: a grid line at its middle, a panel (of type 91) each side
+    ' of it and a mullion at each end and on the grid line.
     Private Shared Function curtainWall(id As Integer, x0 As Integer, mark As String) As String
         Dim lines = ln("Wall", "id=" & id, "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line " & x0 & " -5 0 " & x0 + 10 & " -5 0", "x.height:d=10", "p.ALL_MODEL_MARK@Mark:s=" & mark) &
             ln("CurtainGridLine", "id=" & id + 1, "host=" & id, "loc=C Line " & x0 + 5 & " -5 0 " & x0 + 5 & " -5 10")
         For i = 0 To 2
-            If i < 2 Then lines &= ln("Panel", "id=" & id + 2 + i, "name=Glazed", "cat=OST_CurtainWallPanels", "host=" & id, "level=2", "x.bbmin:x=" & x0 + 5 * i & " -5.05 0", "x.bbmax:x=" & x0 + 5 * i + 5 & " -4.95 10")
+            If i < 2 Then lines &= ln("Panel", "id=" & id + 2 + i, "name=Glazed", "cat=OST_CurtainWallPanels", "type=91", "host=" & id, "level=2", "x.bbmin:x=" & x0 + 5 * i & " -5.05 0", "x.bbmax:x=" & x0 + 5 * i + 5 & " -4.95 10")
             lines &= ln("Mullion", "id=" & id + 4 + i, "name=Rect", "cat=OST_CurtainWallMullions", "host=" & id, "level=2", "loc=C Line " & x0 + 5 * i & " -5 0 " & x0 + 5 * i & " -5 10")
         Next
         Return lines
@@ -616,10 +616,15 @@ Public Class FamiliesTests
     <Fact>
     Public Sub ARCWScheduleMakesThePlanAndElevationOfEachCurtainWall()
         Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") & curtainWall(61, 0, "CW-1") & curtainWall(71, 12, "CW-2") &
+            ln("Family", "id=90", "name=System Panel", "x.familycategory:e=-2100011") & ln("PanelType", "id=91", "name=Glazed", "cat=OST_CurtainWallPanels", "host=90") &
             ln("DimensionType", "id=80", "name=Linear - 2.5mm Arial") & ln("ViewFamilyType", "id=81", "name=Elevation", "x.viewfamily:s=Elevation") &
             ln("View", "id=82", "name=Legend 1", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")))
         PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
                                                        PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = False
+                                                       ' The legend's tags, the plug-in's families loaded (Yes).
+                                                       PluginSession.Ctl(Of ComboBox)(f, "comboTagPlan").SelectedItem = "Load ARCurtainWallTag"
+                                                       PluginSession.Ctl(Of ComboBox)(f, "comboTagElev").SelectedItem = "ARCurtainWallTag:ARCurtainWallTag"
+                                                       PluginSession.Ctl(Of ComboBox)(f, "comboTagPanel").SelectedItem = "Load ARCurtainPanelTag"
                                                        press(f, "cmdOK")
                                                    End Sub)
         whenGrid()
@@ -630,6 +635,16 @@ Public Class FamiliesTests
         Assert.Contains(ViewType.FloorPlan & " CurtainWall-CW-2", views)
         Assert.Contains(ViewType.Elevation & " CurtainWall-CW-1", views)
         Assert.Contains(ViewType.Elevation & " CurtainWall-CW-2", views)
+        ' Each wall tagged in its plan and elevation, each panel in the elevation.
+        Dim tags = New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().
+            Select(Function(t) DirectCast(doc.GetElement(t.OwnerViewId), Autodesk.Revit.DB.View).ViewType & " " & doc.GetElement(t.OwnerViewId).Name & " " &
+                       DirectCast(doc.GetElement(t.GetTypeId()), FamilySymbol).FamilyName & " " & t.GetTaggedLocalElementIds().Single().IntegerValue).OrderBy(Function(t) t).ToList()
+        Dim expected = {61, 71}.SelectMany(Function(w)
+                                               Dim v = " CurtainWall-CW-" & If(w = 61, 1, 2) & " "
+                                               Return {ViewType.FloorPlan & v & "ARCurtainWallTag " & w, ViewType.Elevation & v & "ARCurtainWallTag " & w,
+                                                       ViewType.Elevation & v & "ARCurtainPanelTag " & w + 2, ViewType.Elevation & v & "ARCurtainPanelTag " & w + 3}
+                                           End Function)
+        Assert.Equal(expected.OrderBy(Function(t) t), tags)
     End Sub
 
     <Fact>
