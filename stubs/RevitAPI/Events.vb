@@ -5,7 +5,8 @@
 ' OperationCanceledException), DocumentClosing (Document.Close), ViewActivating/ViewActivated (setting
 ' UIDocument.ActiveView to another view, and UIApplication.OpenAndActivateDocument), FailuresProcessing (a committed
 ' transaction with posted failures) and DocumentSynchronizingWithCentral/DocumentSynchronizedWithCentral
-' (Document.SynchronizeWithCentral); Idling and DialogBoxShowing have no moment here and are never raised.
+' (Document.SynchronizeWithCentral); Idling and DialogBoxShowing have no moment here and are never raised. A handler
+' that throws is reported on the console and the rest goes on, as the host does.
 ' Document events are sent by the Application, view events by a UIApplication, as the handlers cast them.
 Namespace Autodesk.Revit.ApplicationServices
     Partial Public Class Application
@@ -25,9 +26,17 @@ Namespace Autodesk.Revit.ApplicationServices
             If handlers.TryGetValue(name, d) Then handlers(name) = [Delegate].Remove(d, handler)
         End Sub
 
+        ' Each handler runs in turn; one that throws is reported, and the others and the host's own work go on.
         Friend Sub Raise(Of T As EventArgs)(name As String, sender As Object, e As T)
             Dim d As [Delegate] = Nothing
-            If handlers.TryGetValue(name, d) AndAlso d IsNot Nothing Then DirectCast(d, EventHandler(Of T))(sender, e)
+            If Not handlers.TryGetValue(name, d) OrElse d Is Nothing Then Return
+            For Each h In d.GetInvocationList()
+                Try
+                    DirectCast(h, EventHandler(Of T))(sender, e)
+                Catch ex As Exception
+                    Console.WriteLine(name & " handler " & h.Method.DeclaringType.FullName & "." & h.Method.Name & " threw " & ex.GetType().FullName & ": " & ex.Message)
+                End Try
+            Next
         End Sub
     End Class
 

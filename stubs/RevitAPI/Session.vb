@@ -23,7 +23,8 @@ Namespace Autodesk.Revit.ApplicationServices
             End Get
         End Property
 
-        ' The session's journal: the stand-in records nothing, so it is an empty file in the temporary folder.
+        ' The session's journal, a text file in the temporary folder: it grows by a line with each command that the host
+        ' program runs and each committed transaction (Record).
         Public ReadOnly Property RecordingJournalFilename As String
             Get
                 Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "CADHostStandIn-journal-" & System.Diagnostics.Process.GetCurrentProcess().Id & ".txt")
@@ -31,6 +32,10 @@ Namespace Autodesk.Revit.ApplicationServices
                 Return path
             End Get
         End Property
+
+        Friend Sub Record(what As String)
+            IO.File.AppendAllText(RecordingJournalFilename, "' " & Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & what & vbCrLf)
+        End Sub
     End Class
 
     Partial Public Class ControlledApplication

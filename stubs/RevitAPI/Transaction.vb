@@ -1,6 +1,6 @@
 ' Plain stand-in for the host API's Transaction, SubTransaction and TransactionGroup, written from the
 ' plug-in's calls. Each takes a snapshot of its document when it starts (Document.TakeSnapshot); RollBack
-' restores it, Commit/Assimilate keep the changes (a commit that leaves an error restores it too). HasStarted answers whether it is running now.
+' restores it, Commit/Assimilate keep the changes (a commit that leaves an error restores it too). HasStarted answers whether it is running now. A committed Transaction adds a line to the session's journal.
 Namespace Autodesk.Revit.DB
 
     Public Enum TransactionStatus
@@ -48,6 +48,7 @@ Namespace Autodesk.Revit.DB
             If Status <> TransactionStatus.Started Then Return Status
             Finish(TransactionStatus.Committed)
             Doc.Modified = True
+            If TypeOf Me Is Transaction AndAlso Status = TransactionStatus.Committed Then Doc.Application?.Record("Transaction committed: " & NameValue)
             Return Status
         End Function
 

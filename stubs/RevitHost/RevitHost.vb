@@ -6,19 +6,24 @@
 ' where an OnStartup stops, what stopped it. Then it opens the model file and activates its view, as the host does
 ' when the user opens it, creates each named command class (its full name, as a ribbon button names it) as the host
 ' does when the button is pressed, calls Execute over the opened model, prints the Result and message, and saves the
-' model file. OnShutdown is called at the end.
+' model file, once the forms that the add-ins left open are closed. At the end it closes the open documents and calls
+' OnShutdown.
 ' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
 ' each message box and each modal form of the add-ins is printed and answered with its default button (a form's
-' AcceptButton), as Enter would; modeless forms stay for the user.
+' AcceptButton), as Enter would, and the run ends after the commands.
 Public Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
 
     <STAThread>
     Function Main(args As String()) As Integer
-        If args.FirstOrDefault() = "-answer" Then
+        Dim answer = args.FirstOrDefault() = "-answer"
+        If answer Then
             AnswerMessageBoxes(True)
             args = args.Skip(1).ToArray()
+        Else
+            ' What an add-in's form throws is reported and the session goes on, as in the host (Mono would close every form).
+            AddHandler Windows.Forms.Application.ThreadException, Sub(s, e) Stopped("A form of the add-ins", e.Exception)
         End If
         If args.Length = 0 Then
             Console.Error.WriteLine("usage: mono Revit.exe [-answer] <model file> [command class ...]")
@@ -42,10 +47,24 @@ Public Module RevitHost
         For Each className In args.Skip(1)
             Run(className, uiapp)
         Next
+        ' The forms that the add-ins left open stay for the user, their requests running in the message loop, until the
+        ' last one closes.
+        Dim shown = Function() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Any(Function(f) f.Visible)
+        If Not answer AndAlso shown() Then
+            Dim timer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub() If Not shown() Then Windows.Forms.Application.ExitThread()
+            timer.Start()
+            Windows.Forms.Application.Run()
+            timer.Stop()
+        End If
         If args.Length > 1 Then
             doc.Save()
             Console.WriteLine("Saved " & doc.PathName)
         End If
+        ' On exit the host closes its open documents (the add-ins' DocumentClosing handlers run).
+        For Each d As Document In app.Documents
+            d.Close(False)
+        Next
 
         For Each xapp In started
             Try
@@ -154,6 +173,8 @@ Public Module RevitHost
             Return
         End If
         Dim message = ""
+        ' The host's journal records each command run.
+        File.AppendAllText(uiapp.Application.RecordingJournalFilename, "' " & Now.ToString("yyyy-MM-dd HH:mm:ss") & " Command " & t.FullName & vbCrLf)
         Try
             Dim command = DirectCast(Activator.CreateInstance(t), IExternalCommand)
             Dim result = command.Execute(New ExternalCommandData(uiapp), message, New ElementSet())

@@ -76,4 +76,23 @@ Public Class RevitHostTests
         Assert.Contains("Tab ZentaDex" & vbLf & "  Panel Find" & vbLf, output)
         Assert.Contains("Opened " & model, output)
     End Sub
+
+    <Fact>
+    Public Sub TheTimeTrackerLogsTheSessionForBelnoRioAnalyse()
+        Dim model = Path.Combine(dir, "sample.model")
+        File.Copy(Path.Combine(bin, "sample.model"), model)
+        ' The tracker's config in the plug-in's data folder: one log for the user, each journal change counted.
+        Directory.CreateDirectory(Path.Combine(dir, "data"))
+        File.WriteAllText(Path.Combine(dir, "data", "TimeTracker.config"), "singlefile{True" & vbCrLf & "journalchange{0" & vbCrLf)
+        Dim started = Now.AddSeconds(-1)
+        runHost(True, model, "ZentaDex.RemoveRevisionMarker")
+        Dim log = Path.Combine(dir, "data", Environment.UserName & "-TimeTracker.csv")
+        ' The session closes its model as it ends.
+        Assert.Contains("Document Closing", File.ReadAllText(log))
+        LorveRa.AnalyseForm.logfile = log.Replace("/", "\")
+        LorveRa.AnalyseForm.readData()
+        Dim r = LorveRa.AnalyseForm.dlis.Single()
+        Assert.Equal({Environment.UserName, "2024-001", model}, {r.User, r.Project, r.FilePath})
+        Assert.InRange(r.RecordTime, started, Now)
+    End Sub
 End Class
