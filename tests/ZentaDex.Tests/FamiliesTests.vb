@@ -813,16 +813,22 @@ Public Class FamiliesTests
 
     ' ---- favourites ----
 
-    <Fact>
-    Public Sub MyFavouritesAddsTheActiveViewToTheFavouritesItLists()
-        PluginSession.Open()
+    ' The rows that the favourites list shows when it is next shown, then closed.
+    Private Shared Function whenFavouritesListed() As List(Of String)
         Dim listed As New List(Of String)
-        PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddCurView"))
         PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
                                                            listed.AddRange(PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().
                                                                Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(x) x.Text))))
                                                            press(f, "cmdCancel")
                                                        End Sub)
+        Return listed
+    End Function
+
+    <Fact>
+    Public Sub MyFavouritesAddsTheActiveViewToTheFavouritesItLists()
+        PluginSession.Open()
+        PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddCurView"))
+        Dim listed = whenFavouritesListed()
         run("myFavourites")
         Assert.Equal({"Level 1|FloorPlan|20"}, listed)
     End Sub
@@ -830,17 +836,12 @@ Public Class FamiliesTests
     <Fact>
     Public Sub MyFavouritesRemovesTheChosenEntryAndListsTheRest()
         PluginSession.Open(sample({}).Replace("id=16" & vbTab, "id=16" & vbTab & "sel=1" & vbTab))
-        Dim listed As New List(Of String)
         PluginSession.WhenShown("FavFileMultipicklist", Sub(f) press(f, "cmdAddItem"))
         PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
                                                            PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().First(Function(i) i.Text = "Office").Selected = True
                                                            press(f, "cmdRemove")
                                                        End Sub)
-        PluginSession.WhenShown("FavFileMultipicklist", Sub(f)
-                                                           listed.AddRange(PluginSession.Ctl(Of ListView)(f, "lvFind").Items.Cast(Of ListViewItem)().
-                                                               Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(x) x.Text))))
-                                                           press(f, "cmdCancel")
-                                                       End Sub)
+        Dim listed = whenFavouritesListed()
         run("myFavourites")
         Assert.Equal({"Meeting|Rooms|15", "Store|Rooms|16"}, listed)
     End Sub
