@@ -33,7 +33,7 @@ Namespace Autodesk.Revit.ApplicationServices
             End Get
         End Property
 
-        Friend Sub Record(what As String)
+        Public Sub Record(what As String)
             IO.File.AppendAllText(RecordingJournalFilename, "' " & Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & what & vbCrLf)
         End Sub
     End Class

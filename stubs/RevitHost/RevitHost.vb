@@ -187,7 +187,7 @@ Public Module RevitHost
         End If
         Dim message = ""
         ' The host's journal records each command run.
-        File.AppendAllText(uiapp.Application.RecordingJournalFilename, "' " & Now.ToString("yyyy-MM-dd HH:mm:ss") & " Command " & t.FullName & vbCrLf)
+        uiapp.Application.Record("Command " & t.FullName)
         Try
             Dim command = DirectCast(Activator.CreateInstance(t), IExternalCommand)
             Dim result = command.Execute(New ExternalCommandData(uiapp), message, New ElementSet())
