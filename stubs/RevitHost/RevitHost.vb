@@ -10,8 +10,8 @@
 ' OnShutdown.
 ' The add-ins' forms and message boxes show as in the host. With -answer, for runs that nobody watches (under Xvfb),
 ' each message box and each modal form of the add-ins is printed and answered with its default button (a form's
-' AcceptButton, as Enter would; a form without one, with its button that closes it as OK), and the run ends after
-' the commands.
+' AcceptButton, as Enter would; a form without one, with its button that closes it as OK; a form without either, as
+' its close box would, with its CancelButton or else closed), and the run ends after the commands.
 Public Module RevitHost
 
     Private ReadOnly AddIns As New List(Of KeyValuePair(Of Assembly, AddInId))
@@ -126,7 +126,12 @@ Public Module RevitHost
                 If dialogs AndAlso boxes.Count = 0 Then boxes = shown.Where(Function(f) f.Modal).Reverse().Take(1).ToList()
                 For Each box In boxes
                     Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                    Dim accept = If(box.AcceptButton, If(text Is Nothing, OkButton(box), Nothing))
+                    Dim accept = If(box.AcceptButton, If(text Is Nothing, If(OkButton(box), box.CancelButton), Nothing))
+                    If accept Is Nothing AndAlso text Is Nothing Then
+                        ' Neither an OK nor a Cancel button: closed as its close box would, after this tick.
+                        Console.WriteLine("[" & box.Text & "] -> Close")
+                        box.BeginInvoke(New Action(AddressOf box.Close))
+                    End If
                     If accept Is Nothing Then Continue For
                     Console.WriteLine("[" & box.Text & "] " & If(text Is Nothing, "", CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " ") & "-> " &
                                       DirectCast(accept, Windows.Forms.Control).Text)

@@ -50,10 +50,13 @@ Public Class RevitHostTests
     Public Sub RemovesTheRevisionMarksOfThePickedElements()
         Dim model = Path.Combine(dir, "sample.model")
         File.Copy(Path.Combine(bin, "sample.model"), model)
-        Dim output = runHost(True, model, "ZentaDex.RemoveRevisionMarker")
+        Dim output = runHost(True, model, "ZentaDex.about", "ZentaDex.menuControl", "ZentaDex.RemoveRevisionMarker")
         ' Unlicensed, the plug-in goes on to its ribbon (until the first icon, which needs WPF).
         Assert.Contains("Tab ZentaDex" & vbLf & "  Panel Find" & vbLf, output)
-        Assert.Contains("ZentaDex.RemoveRevisionMarker: Succeeded", output)
+        ' Dialogs with no OK button are closed as their close box would: About by its CancelButton, Menu Control (no
+        ' button) closed; the run goes on.
+        Assert.Contains("[About Revit - CAD host stand-in 2023] -> &OK" & vbLf & "ZentaDex.about: Succeeded" & vbLf &
+                        "[Menu Control Form] -> Close" & vbLf & "ZentaDex.menuControl: Succeeded" & vbLf & "ZentaDex.RemoveRevisionMarker: Succeeded", output)
         ' The model file marks rooms 101 (id 14) and 102 (id 15) selected: the picks clear both marks on them; room 201
         ' (id 16), not picked, keeps its own.
         Dim doc = New Autodesk.Revit.ApplicationServices.Application().OpenDocumentFile(model)
