@@ -348,12 +348,12 @@ Public Class WallImport : Implements IExternalCommand
 
                                 'Check Core Boundaries in the template.
                                 Dim corechanged As Boolean = False
-                                If cs.GetNumberOfShellLayers(ShellLayerType.Interior) <> firstCoreLayer Then corechanged = True
-                                ' Exterior shell count is the number of layers after the last core
+                                If cs.GetNumberOfShellLayers(ShellLayerType.Exterior) <> firstCoreLayer Then corechanged = True
+                                ' Interior shell count is the number of layers after the last core
                                 ' layer. For example, with 5 layers and core flagged on layers 2
                                 ' and 4, firstCoreLayer = 1 and lastCoreLayer = 3. That gives 1
-                                ' interior and 5 - 1 - 3 = 1 exterior shell layer.
-                                If cs.GetNumberOfShellLayers(ShellLayerType.Exterior) <> lc.Count - 1 - lastCoreLayer Then corechanged = True
+                                ' exterior and 5 - 1 - 3 = 1 interior shell layer.
+                                If cs.GetNumberOfShellLayers(ShellLayerType.Interior) <> lc.Count - 1 - lastCoreLayer Then corechanged = True
                                 If corechanged Then
                                     Log += "-- Core boundary changed}"
                                 End If
@@ -363,12 +363,12 @@ Public Class WallImport : Implements IExternalCommand
                                     'transfer the layers - should be the same now except for core boundary - deal with that and do a final check for equality.
                                     cs.SetLayers(lc)
                                     ' If no layer is marked as core, the whole wall is treated as
-                                    ' core. With 4 layers this gives 0 interior and 4 - 1 - 3 = 0
-                                    ' exterior shell layers.
+                                    ' core. With 4 layers this gives 0 exterior and 4 - 1 - 3 = 0
+                                    ' interior shell layers.
                                     If firstCoreLayer = -1 Then firstCoreLayer = 0
                                     If lastCoreLayer = -1 Then lastCoreLayer = lc.Count - 1
-                                    cs.SetNumberOfShellLayers(ShellLayerType.Interior, firstCoreLayer)
-                                    cs.SetNumberOfShellLayers(ShellLayerType.Exterior, lc.Count - 1 - lastCoreLayer)
+                                    cs.SetNumberOfShellLayers(ShellLayerType.Exterior, firstCoreLayer)
+                                    cs.SetNumberOfShellLayers(ShellLayerType.Interior, lc.Count - 1 - lastCoreLayer)
 
                                     Dim errortext1 As IDictionary(Of Integer, CompoundStructureError)
                                     Dim errortext2 As IDictionary(Of Integer, Integer)

@@ -441,6 +441,9 @@ Public Class FamiliesTests
         Dim layers = DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetLayers()
         Assert.Equal({41, 41}, layers.Select(Function(l) l.MaterialId.IntegerValue))
         Assert.Equal({20.0, 200.0}, layers.Select(Function(l) Math.Round(UnitUtils.ConvertFromInternalUnits(l.Width, UnitTypeId.Millimeters), 6)))
+        ' Layers run from the exterior: the finish stays the exterior shell.
+        Assert.DoesNotContain(log, Function(l) l.Contains("Core boundary changed"))
+        Assert.Equal(1, DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetFirstCoreLayerIndex())
     End Sub
 
     <Fact>
