@@ -279,7 +279,7 @@ Public Class LinesImport
         Else
             tstr = "Nothing to do"
         End If
-        advancedErrorlogbox(tstr, "Line Pattern Log")
+        advancedErrorlogbox(tstr, "Line Pattern Log", "OK", "{", "}")
         Return changeCount
     End Function
 

@@ -664,7 +664,7 @@ Public Class FilesTests
         Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
-    ' Its import deletes the patterns that the sheet marks for delete, with Delete ticked.
+    ' Its import deletes the patterns that the sheet marks for delete, with Delete ticked; its log lists the counts.
     <Fact>
     Public Sub LinesImportDeletesThePatternsMarkedForDelete()
         Dim doc = PluginSession.Open(sampleModel() &
@@ -677,10 +677,15 @@ Public Class FilesTests
                                                               PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
                                                               press(f, "cmdAddUpd")
                                                           End Sub)
-        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        Dim logged As List(Of String()) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         logged = gridRows(f)
+                                                         press(f, "cmdOK")
+                                                     End Sub)
         PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f) press(f, "cmdCancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.LinesImport"))
         Assert.Equal({"Dash Dot"}, New FilteredElementCollector(doc).OfClass(GetType(LinePatternElement)).Select(Function(e) e.Name))
+        Assert.Contains(logged, Function(r) r(0) = "Deletion Count" AndAlso r(1) = "1")
     End Sub
     ' Save Groups lists the model and detail groups for the group tool (rvtGroups.exe, no part of this checkout), which
     ' it starts on the Groups folder that it makes in the project's folder.
