@@ -81,7 +81,7 @@ Public Class importExportSettings
 			ElseIf propInfo.GetIndexParameters.Count = 0 Then
 				logstr += pref & propInfo.Name & "{"
 				If propInfo.GetValue(obj) IsNot Nothing Then
-					Dim srttype = propInfo.GetValue(obj).ToString
+					logstr += propInfo.GetValue(obj).ToString
 				End If
 			Else
 				Dim i As Integer = 0

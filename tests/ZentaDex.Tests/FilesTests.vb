@@ -131,8 +131,8 @@ Public Class FilesTests
             Assert.Equal({"Total for 0915 x 2134mm - Count 2", "2"}, {data(3)(1), data(3)(6)})
         End Using
     End Sub
-    ' The project's settings objects, each with its properties, written to the plug-in's log (revit.log in its temp
-    ' folder), which the command starts afresh.
+    ' The project's settings objects, each with its properties and values, written to the plug-in's log (revit.log in its
+    ' temp folder), which the command starts afresh.
     <Fact>
     Public Sub ImportExportSettingsLogsTheProjectSettings()
         PluginSession.Open()
@@ -140,7 +140,7 @@ Public Class FilesTests
         Dim log = File.ReadAllLines(Path.Combine(Path.GetTempPath(), "revit.log"))
         Assert.Equal({"AreaVolumeSettings", "EnergyDataSettings", "DuctSettings", "DuctSizeSettings", "ElectricalSetting", "PipeSettings", "StructuralSettings"},
                      log.Where(Function(l) l.EndsWith("Settings") OrElse l.EndsWith("Setting")))
-        Assert.Contains("-- ComputeVolumes,", log)
+        Assert.Contains("-- ComputeVolumes,False", log)
     End Sub
     ' The sheet is drawn in the active drafting view: each cell's text as a text note in its place (columns left to
     ' right, rows downwards), the grid as detail lines, bordered edges in a line style named after the border.
