@@ -1266,8 +1266,8 @@ Public Class formUtils
       If dotLoc > 0 Then str = Left(str, dotLoc - 1)
     End If
 
-    loc = InStrRev(str, "\")
-    ' Without a backslash the whole string comes back, even when ReturnPath is True.
+    loc = Math.Max(InStrRev(str, "\"), InStrRev(str, "/"))
+    ' Without a backslash or slash the whole string comes back, even when ReturnPath is True.
     If loc = 0 Then Return str
 
     ' The folder keeps its trailing backslash: "C:\x\y.txt" gives "C:\x\".

@@ -37,7 +37,7 @@ Public Class AnalyseTests
     <Fact>
     Sub ReadsOneLogAndSeveral()
         Dim logs As String = twoLogs()
-        AnalyseForm.logfile = logs.Split("{"c)(1)
+        AnalyseForm.logfile = logs.Split("{"c)(1).Replace("\", "/") ' a '/' path, as Mono's file dialog gives
         AnalyseForm.readData()
         Dim r As myProjectTimerClass = AnalyseForm.dlis.Single
         Assert.Equal({"asmith", "1234", "600", "C:\jobs\b.rvt"}, {r.User, r.Project, CStr(r.RunTime), r.FilePath})
