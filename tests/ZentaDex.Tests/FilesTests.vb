@@ -131,8 +131,8 @@ Public Class FilesTests
             Assert.Equal({"Total for 0915 x 2134mm - Count 2", "2"}, {data(3)(1), data(3)(6)})
         End Using
     End Sub
-    ' The project's settings objects, each with its properties, written to the plug-in's log (revit.log in its temp
-    ' folder), which the command starts afresh.
+    ' The project's settings objects, each with its properties and values, written to the plug-in's log (revit.log in its
+    ' temp folder), which the command starts afresh.
     <Fact>
     Public Sub ImportExportSettingsLogsTheProjectSettings()
         PluginSession.Open()
@@ -140,7 +140,7 @@ Public Class FilesTests
         Dim log = File.ReadAllLines(Path.Combine(Path.GetTempPath(), "revit.log"))
         Assert.Equal({"AreaVolumeSettings", "EnergyDataSettings", "DuctSettings", "DuctSizeSettings", "ElectricalSetting", "PipeSettings", "StructuralSettings"},
                      log.Where(Function(l) l.EndsWith("Settings") OrElse l.EndsWith("Setting")))
-        Assert.Contains("-- ComputeVolumes,", log)
+        Assert.Contains("-- ComputeVolumes,False", log)
     End Sub
     ' The sheet is drawn in the active drafting view: each cell's text as a text note in its place (columns left to
     ' right, rows downwards), the grid as detail lines, bordered edges in a line style named after the border.
@@ -664,7 +664,7 @@ Public Class FilesTests
         Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
-    ' Its import deletes the patterns that the sheet marks for delete, with Delete ticked.
+    ' Its import deletes the patterns that the sheet marks for delete, with Delete ticked; its log lists the counts.
     <Fact>
     Public Sub LinesImportDeletesThePatternsMarkedForDelete()
         Dim doc = PluginSession.Open(sampleModel() &
@@ -677,10 +677,15 @@ Public Class FilesTests
                                                               PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
                                                               press(f, "cmdAddUpd")
                                                           End Sub)
-        PluginSession.WhenShown("dataViewGridForm", Sub(f) press(f, "cmdOK"))
+        Dim logged As List(Of String()) = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                         logged = gridRows(f)
+                                                         press(f, "cmdOK")
+                                                     End Sub)
         PluginSession.WhenShown("ImpExpMatWallLineForm", Sub(f) press(f, "cmdCancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.LinesImport"))
         Assert.Equal({"Dash Dot"}, New FilteredElementCollector(doc).OfClass(GetType(LinePatternElement)).Select(Function(e) e.Name))
+        Assert.Contains(logged, Function(r) r(0) = "Deletion Count" AndAlso r(1) = "1")
     End Sub
     ' Save Groups lists the model and detail groups for the group tool (rvtGroups.exe, no part of this checkout), which
     ' it starts on the Groups folder that it makes in the project's folder.
