@@ -222,7 +222,7 @@ Public Class formControls
 
     ''' <summary>
     ''' Example: "C:\logs\run.txt" gives "run.txt"; with ReturnPath "C:\logs\", trailing backslash
-    ''' included; with trimFileSuffix "run". A name with no backslash is returned whole.
+    ''' included; with trimFileSuffix "run". A name with no backslash or slash is returned whole.
     ''' </summary>
     Public Shared Function getFileNameOrPath(ByVal str As String, Optional ByVal ReturnPath As Boolean = False, Optional trimFileSuffix As Boolean = False) As String
         If str Is Nothing Or str = "" Then Return ""
@@ -234,7 +234,7 @@ Public Class formControls
             ' Left(str, -1) throws. The last dot is used, even one in a folder name.
             str = Left(str, ind - 1)
         End If
-        index = InStrRev(str, "\")
+        index = Math.Max(InStrRev(str, "\"), InStrRev(str, "/"))
         If index = 0 Then
             Return str
         ElseIf ReturnPath Then
