@@ -1,8 +1,8 @@
 ' Plain stand-in for the host API's categories (Category, Categories, CategoryNameMap, Settings), written
 ' from the plug-in's calls. Each document has one Category object for every BuiltInCategory value (id =
-' the enum value, name from the enum name: OST_GenericModel -> "Generic Model", unless the model file
-' names it), the host's own Reference subcategories of rooms and areas, and the subcategories that the model file or
-' NewSubcategory adds (positive ids); Document.Delete deletes a subcategory by its id.
+' the enum value, name from the enum name: OST_GenericModel -> "Generic Model", OST_VolumeOfInterest the host's
+' "Scope Boxes", unless the model file names it), the host's own Reference subcategories of rooms and areas, and the
+' subcategories that the model file or NewSubcategory adds (positive ids); Document.Delete deletes a subcategory by its id.
 ' Category data that others add goes into Bag, which the model file saves on "Category" lines.
 Namespace Autodesk.Revit.DB
 
@@ -41,6 +41,7 @@ Namespace Autodesk.Revit.DB
         End Property
 
         Friend Shared Function DefaultName(bic As BuiltInCategory) As String
+            If bic = BuiltInCategory.OST_VolumeOfInterest Then Return "Scope Boxes"
             Dim s = bic.ToString()
             If s.StartsWith("OST_") Then s = s.Substring(4)
             Return Text.RegularExpressions.Regex.Replace(s, "(?<=[a-z])(?=[A-Z])", " ")

@@ -219,12 +219,13 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public Class AnnotationSymbol
-        ' Leaders are graphics only: none are kept.
+        ' Its leaders, kept in its bag by number ("leader.<n>.end", "leader.<n>.elbow"), as many as were added.
         Public Sub addLeader()
+            SetProp("leaders", GetProp(Of Integer)("leaders", 0) + 1)
         End Sub
 
         Public Function GetLeaders() As IList(Of Leader)
-            Return New List(Of Leader)
+            Return Enumerable.Range(0, GetProp(Of Integer)("leaders", 0)).Select(Function(i) New Leader(Me, "leader." & i)).ToList()
         End Function
     End Class
 

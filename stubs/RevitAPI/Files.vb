@@ -1,7 +1,7 @@
 ' Plain stand-in for the host API's file side (ModelPath, FilePath, ServerPath, ModelPathUtils, OpenOptions, SaveOptions,
 ' SaveAsOptions, BasicFileInfo, ExternalFileReference, ExternalFileUtils, TransmissionData, RevitLinkType, ImageType,
 ' DocumentPreviewSettings, ProjectLocation and ProjectPosition), written from the plug-in's calls. Files are the
-' stand-in's model files (ModelFile.vb).
+' stand-in's model files (ModelFile.vb); BasicFileInfo also reads the release of a compound file of the host's.
 ' A user visible path with "://" in it (RSN://server/folder/file.rvt) is a server path, any other a file path.
 ' The Document line's bag tells a file's worksharing and format: workshared (b), central (b: the file is the central
 ' model), centralpath (s: a local file's central model), format (s: the host release it was saved in, else this
@@ -158,8 +158,19 @@ Namespace Autodesk.Revit.DB
             Me.header = header
         End Sub
 
+        ' A compound (OLE) file, as the host saves one, gives its release as the year after "Revit Build:" in its
+        ' BasicFileInfo stream (UTF-16 text, "label: value" lines); the stand-in's own model file, its Document line.
         Public Shared Function Extract(file As String) As BasicFileInfo
-            Return New BasicFileInfo(Document.ReadHeader(file))
+            Dim head(7) As Byte
+            Using f = IO.File.OpenRead(file)
+                f.Read(head, 0, 8)
+            End Using
+            If Not head.SequenceEqual(New Byte() {&HD0, &HCF, &H11, &HE0, &HA1, &HB1, &H1A, &HE1}) Then Return New BasicFileInfo(Document.ReadHeader(file))
+            Dim header As New Document(Nothing) With {.PathNameValue = IO.Path.GetFullPath(file)}
+            Using root = OpenMcdf.RootStorage.OpenRead(file), r As New IO.StreamReader(root.OpenStream("BasicFileInfo"), Encoding.Unicode)
+                header.SetProp("format", Text.RegularExpressions.Regex.Match(r.ReadToEnd(), "Revit Build:\D*(\d{4})").Groups(1).Value)
+            End Using
+            Return New BasicFileInfo(header)
         End Function
 
         Public ReadOnly Property IsWorkshared As Boolean

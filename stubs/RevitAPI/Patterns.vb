@@ -154,7 +154,7 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public Class LinePatternElement
-        Private Const SolidId As Integer = -2
+        Private Const SolidId As Integer = -3000010   ' the host's number, which the plug-in names
 
         Public Shared Function GetSolidPatternId() As ElementId
             Return New ElementId(SolidId)

@@ -140,6 +140,13 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
+        ' Its kind's system family, as the host names it ("Basic Wall", "Curtain Wall", "Stacked Wall").
+        Public Overrides ReadOnly Property FamilyName As String
+            Get
+                Return Kind.ToString() & " Wall"
+            End Get
+        End Property
+
         Public Property [Function] As WallFunction
             Get
                 Return CType(ParamOr(BuiltInParameter.FUNCTION_PARAM, CInt(WallFunction.Exterior)), WallFunction)
@@ -160,6 +167,7 @@ Namespace Autodesk.Revit.DB
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             Select Case bip
                 Case BuiltInParameter.WALL_ATTR_WIDTH_PARAM : Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+                Case BuiltInParameter.SYMBOL_FAMILY_NAME_PARAM : Return MakeBound(bip, StorageType.String, Function() FamilyName, Nothing)
                 Case BuiltInParameter.STRUCTURAL_MATERIAL_PARAM
                     ' The material of its first core layer of structure, else none.
                     Return MakeBound(bip, StorageType.ElementId, Function()

@@ -2,7 +2,7 @@
 ' PlanViewRange, ViewOrientation3D, ViewCropRegionShapeManager, ReferenceableViewUtils) and the open views of the
 ' user interface (UIView), written from the plug-in's calls.
 ' A view keeps all its settings in what the model file saves (so Save/Open and rollback keep them):
-'   parameters  VIEW_TEMPLATE, VIEWER_CROP_REGION(_VISIBLE), VIEW_DETAIL_LEVEL, VIEW_PHASE, "View Scale", -1005094 ...
+'   parameters  VIEW_TEMPLATE, VIEWER_CROP_REGION(_VISIBLE), VIEW_DETAIL_LEVEL, VIEW_PHASE, VIEW_SCALE, -1005094 ...
 '   bag         viewtype (name), origin/right/up/viewdir (its frame), crop.min/crop.max (crop box in that frame),
 '               cropshape (points of a non-rectangular crop), template, filters, fvis.<id>, ovr.f|c|e.<id>
 '               (overrides), hidden, hiddencats, temp.hidden, primary (of a dependent view), viewrange ...
@@ -62,12 +62,11 @@ Namespace Autodesk.Revit.DB
 
         Public Property Scale As Integer
             Get
-                Dim p = LookupParameter("View Scale")
-                Return If(p IsNot Nothing AndAlso TypeOf p.Value Is Integer, CInt(p.Value), 1)
+                Return ParamOr(BuiltInParameter.VIEW_SCALE, 1)
             End Get
             Set(value As Integer)
                 If value < 1 Then Throw New ArgumentOutOfRangeException(NameOf(value))
-                SetParameter("View Scale", StorageType.Integer, value)
+                SetParameter(BuiltInParameter.VIEW_SCALE, StorageType.Integer, value)
             End Set
         End Property
 

@@ -15,7 +15,7 @@ Public Class AnnotationTests
                                   "ViewFamilyType	id=17	name=Floor Plan	x.viewfamily:s=FloorPlan",
                                   "ViewFamilyType	id=18	name=3D View	x.viewfamily:s=ThreeDimensional",
                                   "Phase	id=1	name=New Construction",
-                                  "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.crop.min:x=-10 -10 -10	x.crop.max:x=50 30 10	x.viewrange:s=o.CutPlane=d4	p:View Scale:i=100	p.VIEW_PHASE@Phase:e=1",
+                                  "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.crop.min:x=-10 -10 -10	x.crop.max:x=50 30 10	x.viewrange:s=o.CutPlane=d4	p.VIEW_SCALE:i=100	p.VIEW_PHASE@Phase:e=1",
                                   "Element	id=24	name=Project Information	cat=OST_ProjectInformation"}.Concat(walls).Concat(lines))
     End Function
 
@@ -459,7 +459,7 @@ Public Class AnnotationTests
     <Fact>
     Public Sub GridsAndLevelsPropagatesTheViewsGridExtentsToTheOtherPlans()
         Dim doc = PluginSession.Open(model(
-            "ViewPlan	id=21	name=Level 2	cat=OST_Views	type=17	level=3	x.viewtype:s=FloorPlan	p:View Scale:i=100",
+            "ViewPlan	id=21	name=Level 2	cat=OST_Views	type=17	level=3	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100",
             "Grid	id=30	name=A	cat=OST_Grids	loc=C Line -5 -5 0 -5 25 0"))
         PluginSession.WhenShown("gridsForm", Sub(f)
                                                 check(f, "rb2DExtent", "cbGrids", "-cbLevels", "rbBubNoChange", "cbProp", "-cbMax")

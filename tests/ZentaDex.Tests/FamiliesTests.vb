@@ -259,6 +259,7 @@ Public Class FamiliesTests
         PluginSession.WhenShown("wallPaintForm", Sub(f)
                                                     PluginSession.Ctl(Of ComboBox)(f, "comboMatPar").Text = "Mark"
                                                     PluginSession.Ctl(Of ComboBox)(f, "ComboFamPar").Text = "Code"
+                                                    PluginSession.Ctl(Of RadioButton)(f, "rbOne").Checked = True
                                                     press(f, "cmdTag")
                                                 End Sub)
         PluginSession.WhenShown("wallPaintForm", Sub(f) press(f, "cmdCancel"))
@@ -267,6 +268,8 @@ Public Class FamiliesTests
         Assert.Equal("P1", param(tag, "Code"))
         Assert.Equal(20, tag.OwnerViewId.IntegerValue)
         Assert.True(DirectCast(tag.Location, LocationPoint).Point.IsAlmostEqualTo(New XYZ(12, 3, 0)))
+        ' Its straight leader ends on the face where it was picked.
+        Assert.True(DirectCast(tag, AnnotationSymbol).GetLeaders().Single().End.IsAlmostEqualTo(New XYZ(10, 0.328, 5)))
     End Sub
 
     <Fact>
@@ -331,11 +334,11 @@ Public Class FamiliesTests
         Dim xlsx = tempFile(".xlsx")
         whenImpExp(xlsx, "cmdExport")
         runStopsAt("objectStyles", "openFileInDefApp")
-        ' ... and imported into one without it, adding what is missing.
+        ' ... and imported into one without it, adding what is missing and updating nothing else (Solid stays Solid).
         Dim doc = PluginSession.Open()
         whenImpExp(xlsx, "cmdAddUpd", Sub(f)
                                           PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
-                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False
+                                          PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
                                           PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
                                       End Sub)
         Dim log = whenGrid()
@@ -618,7 +621,7 @@ Public Class FamiliesTests
         Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") & curtainWall(61, 0, "CW-1") & curtainWall(71, 12, "CW-2") &
             ln("Family", "id=90", "name=System Panel", "x.familycategory:e=-2100011") & ln("PanelType", "id=91", "name=Glazed", "cat=OST_CurtainWallPanels", "host=90") &
             ln("DimensionType", "id=80", "name=Linear - 2.5mm Arial") & ln("ViewFamilyType", "id=81", "name=Elevation", "x.viewfamily:s=Elevation") &
-            ln("View", "id=82", "name=Legend 1", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50")))
+            ln("View", "id=82", "name=Legend 1", "cat=OST_Views", "x.viewtype:s=Legend", "p.VIEW_SCALE:i=50")))
         PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
                                                        PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = False
                                                        ' The legend's tags, the plug-in's families loaded (Yes).
@@ -685,7 +688,7 @@ Public Class FamiliesTests
             ln("FamilyInstance", "id=31", "name=0810 x 2134mm", "cat=OST_Doors", "type=30", "level=2", "host=6", "loc=P 40 10 0 1.5707963267949") &
             ln("DimensionType", "id=35", "name=Linear", "p:Text Size:d=0.01") &
             ln("Category", "id=36", "name=Thin Lines", "parent=OST_Lines") & ln("GraphicsStyle", "id=37", "name=Thin Lines", "x.cat:e=36", "x.styletype:i=0") &
-            ln("View", "id=40", "name=Doors Template", "cat=OST_Views", "x.viewtype:s=Legend", "p:View Scale:i=50") &
+            ln("View", "id=40", "name=Doors Template", "cat=OST_Views", "x.viewtype:s=Legend", "p.VIEW_SCALE:i=50") &
             ln("LegendComponent", "id=41", "cat=OST_LegendComponents", "ownerview=40", "loc=P 0 0 0", "x.component:e=11", "x.view:s=Floor Plan", "x.length:d=4") &
             ln("LegendComponent", "id=42", "cat=OST_LegendComponents", "ownerview=40", "loc=P 0 2 0", "x.component:e=11", "x.view:s=Elevation: Front") &
             ln("TextNote", "id=43", "cat=OST_TextNotes", "ownerview=40", "loc=P 3 5 0", "x.text:s=Sample")).

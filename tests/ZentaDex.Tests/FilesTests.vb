@@ -148,7 +148,7 @@ Public Class FilesTests
     Public Sub DrawExcelDrawsTheSheetInTheDraftingView()
         Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
             "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
-            "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p:View Scale:i=1" & vbLf &
+            "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p.VIEW_SCALE:i=1" & vbLf &
             "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
             "FillPatternElement" & vbTab & "id=32" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
             "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=32" & vbLf)
@@ -410,16 +410,21 @@ Public Class FilesTests
     End Sub
 
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
-    ' file (saved in 2019), sets its preview to its first sheet and saves it in this version.
+    ' file (saved in 2019), sets its preview to its first sheet and saves it in this version. Scanned with version info,
+    ' it lists the host's compound files (here one saved in 2019) by the release their BasicFileInfo stream names.
     <Fact>
     Public Sub FileVersionListsModelFilesAndUpdatesTheChosenOne()
         PluginSession.Open()
         Dim dir = tempDir()
         File.WriteAllText(Path.Combine(dir, "office.rvt"), sampleModel().Replace("activeview=20", "activeview=20" & vbTab & "x.format:s=2019"))
         File.WriteAllText(Path.Combine(dir, "door.rfa"), "Document" & vbTab & "title=door" & vbTab & "family=1" & vbLf)
+        Using root = OpenMcdf.RootStorage.Create(Path.Combine(dir, "old.rvt")), info = root.CreateStream("BasicFileInfo")
+            Dim bytes = System.Text.Encoding.Unicode.GetBytes("Worksharing: Not enabled" & vbCrLf & "Revit Build: Autodesk Revit 2019 (Build: 20180806_1515(x64))" & vbCrLf)
+            info.Write(bytes, 0, bytes.Length)
+        End Using
         File.WriteAllText(Path.Combine(dir, "door.0001.rfa"), "x")
         File.WriteAllText(Path.Combine(dir, "notes.txt"), "x")
-        Dim listed As List(Of String()) = Nothing
+        Dim listed As List(Of String()) = Nothing, scanned As List(Of String()) = Nothing
         PluginSession.WhenShown("RevitFileVersionForm", Sub(f)
                                                              PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = dir
                                                              For Each c In {"cbProjects", "cbFamilies", "cbNoScan", "cbSub", "cbPreview", "cbExt"}
@@ -433,11 +438,15 @@ Public Class FilesTests
                                                                  r.Selected = CStr(r.Cells(2).Value).EndsWith("office.rvt")
                                                              Next
                                                              press(f, "cmdUpdate")
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbNoScan").Checked = False
+                                                             press(f, "cmdOK")
+                                                             scanned = gridRows(f)
                                                              press(f, "cmdCancel")
                                                          End Sub)
         Dim shown = PluginSession.Run("ZentaDex.revitFileVersion")
         Assert.Contains("Updated 1 files", shown)
-        Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked"}, listed.Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x))
+        Assert.Equal({"door.rfa|Unchecked", "office.rvt|Unchecked", "old.rvt|Unchecked"}, listed.Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x))
+        Assert.Equal({"old.rvt|Autodesk Revit 2019 (Build: 20180806_1515(x64))"}, scanned.Select(Function(r) r(0) & "|" & r(1)))
         Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
         Assert.True(BasicFileInfo.Extract(Path.Combine(dir, "office.rvt")).IsSavedInCurrentVersion)
     End Sub

@@ -57,8 +57,12 @@ Public Class FindingTests
 
     <Fact>
     Public Sub FindListsMatchesAndDeletesThePickedOne()
-        Dim doc = PluginSession.Open()
+        Dim doc = PluginSession.Open(Model("ViewFamilyType	id=61	name=3D View	x.viewfamily:s=ThreeDimensional"))
         Assert.Contains("modalFindForm: Succeeded", PluginSession.Run("ZentaDex.modalFindForm"))
+        PluginSession.WhenShown("zoomToForm", Sub(f)
+                                                  PluginSession.Ctl(Of CheckBox)(f, "cb3DIso").Checked = True
+                                                  PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                                              End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf PickAll)
         Dim listed As String = Nothing
         Work("FindForm", Sub(f)
@@ -69,16 +73,21 @@ Public Class FindingTests
                              Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgFind")
                              listed = Rows(grid)
                              grid.SelectAll()
+                             grid.ContextMenuStrip.Items("miProcess").PerformClick()
                              grid.ContextMenuStrip.Items("miDelete").PerformClick()
                          End Sub)
         Assert.Equal("Office;Room;14;", listed)
+        ' Processed with "3D Zoom Isolated": a 3D view of it, with the scope boxes hidden.
+        Dim view3d = New FilteredElementCollector(doc).OfClass(GetType(View3D)).Cast(Of View3D).Single()
+        Assert.False(doc.Settings.Categories.Item(BuiltInCategory.OST_VolumeOfInterest).Visible(view3d))
         Assert.Null(doc.GetElement(Office))
         Assert.NotNull(doc.GetElement(Meeting))
     End Sub
 
     <Fact>
     Public Sub QuickSelectSavesTheTickedGroupAsASelectionSet()
-        Dim doc = PluginSession.Open()
+        Dim doc = PluginSession.Open(File.ReadAllText("sample.model").Replace("Wall" & vbTab & "id=5", "Wall" & vbTab & "id=5" & vbTab & "sel=1"))
+        Dim walls As String() = Nothing
         Assert.Contains("modalQSForm: Succeeded", PluginSession.Run("ZentaDex.modalQSForm"))
         PluginSession.WhenShown("InputLineForm", Sub(f)
                                                      PluginSession.Ctl(Of TextBox)(f, "TextBox1").Text = "Picked rooms"
@@ -86,6 +95,9 @@ Public Class FindingTests
                                                  End Sub)
         Assert.Contains("Selected 2 items", Work("modelessQuickSelectForm", Sub(f)
                                                                                PluginSession.Ctl(Of ComboBox)(f, "comboGroup").SelectedItem = "Category"
+                                                                               Dim tv = PluginSession.Ctl(Of ListView)(f, "tv")
+                                                                               CObj(tv).Expand(CObj(tv.Items.Cast(Of ListViewItem).Single(Function(i) i.Text.Contains("Walls"))).RowObject)
+                                                                               walls = tv.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
                                                                                PluginSession.Ctl(Of ListView)(f, "tv").Items.Cast(Of ListViewItem).Single(Function(i) i.Text.Contains("Rooms")).Checked = True
                                                                                PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = False
                                                                                PluginSession.Ctl(Of CheckBox)(f, "cbSaveSet").Checked = True
@@ -94,6 +106,8 @@ Public Class FindingTests
         Dim saved = New FilteredElementCollector(doc).OfClass(GetType(SelectionFilterElement)).Cast(Of SelectionFilterElement).Single()
         Assert.Equal("Picked rooms", saved.Name)
         Assert.Equal({Office, Meeting}, saved.GetElementIds())
+        ' Walls, expanded, list their type's family.
+        Assert.Contains(walls, Function(t) t.Contains("Basic Wall"))
     End Sub
 
     <Fact>

@@ -39,7 +39,7 @@ Public Class RenumberTests
             "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=A-101	p.ROOM_NAME@Name:s=Lab	sel=1",
             "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 5 -10 0 0	x.toroom:e=30	p.ALL_MODEL_MARK@Mark:s=A-101-1",
             "FamilyInstance	id=32	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 30 20 0 0	x.toroom:e=15	p.ALL_MODEL_MARK@Mark:s=A-101-2",
-            "ViewPlan	id=33	name=Lab A-101 Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=50"})
+            "ViewPlan	id=33	name=Lab A-101 Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=50"})
         Dim doc = PluginSession.Open(String.Join(vbLf, lines))
         PluginSession.WhenShown("RenumRoomsform", Sub(f)
                                              PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "B"

@@ -359,7 +359,7 @@ Public Class RoomsTests
     Public Sub AreaCropsMakesADependentViewOfTheActivePlanForEachAreaOfTheTickedTypes()
         Dim doc = PluginSession.Open(model({},
             "AreaScheme	id=30	name=Gross Building	cat=OST_AreaSchemes",
-            "ViewPlan	id=31	name=Level 1 Areas	cat=OST_Views	level=2	x.viewtype:s=AreaPlan	x.areascheme:e=30	p:View Scale:i=100",
+            "ViewPlan	id=31	name=Level 1 Areas	cat=OST_Views	level=2	x.viewtype:s=AreaPlan	x.areascheme:e=30	p.VIEW_SCALE:i=100",
             "Area	id=32	cat=OST_Areas	level=2	loc=P 10 10 0 0	x.boundary:s=Line 0 0 0 20 0 0;Line 20 0 0 20 20 0;Line 20 20 0 0 20 0;Line 0 20 0 0 0 0	p.ROOM_NUMBER@Number:s=A1	p.ROOM_NAME@Name:s=West	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Office Area",
             "Area	id=33	cat=OST_Areas	level=2	loc=P 30 10 0 0	x.boundary:s=Line 20 0 0 40 0 0;Line 40 0 0 40 20 0;Line 40 20 0 20 20 0;Line 20 20 0 20 0 0	p.ROOM_NUMBER@Number:s=A2	p.ROOM_NAME@Name:s=East	p.AREA_SCHEME_ID:e=30	p.ROOM_OCCUPANCY@Area Type:s=Store Area"))
         PluginSession.WhenShown("areaCropsForm", Sub(f)

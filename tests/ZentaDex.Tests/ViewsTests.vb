@@ -112,7 +112,7 @@ Public Class ViewsTests
     End Sub
 
     Private Const Section As String = "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section" & vbLf &
-        "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 0	x.crop.max:x=12 12 30	p:View Scale:i=50	p:Far Clipping:i=1	p:Far Clip Offset:d=30"
+        "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 0	x.crop.max:x=12 12 30	p.VIEW_SCALE:i=50	p:Far Clipping:i=1	p:Far Clip Offset:d=30"
 
     <Fact>
     Public Sub AddViewsExportsTheSectionsAndCreatesThePickedOnesAgainFromTheFile()
@@ -137,8 +137,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub ZoneViewsMakesThePlanOfTheTablesRowForThePickedScopeBox()
-        Dim doc = Open("Category	id=OST_VolumeOfInterest	name=Scope Boxes",
-                       "Element	id=40	name=Zone A	cat=OST_VolumeOfInterest	x.bbmin:x=0 0 0	x.bbmax:x=20 20 10",
+        Dim doc = Open("Element	id=40	name=Zone A	cat=OST_VolumeOfInterest	x.bbmin:x=0 0 0	x.bbmax:x=20 20 10",
                        "Element	id=41	name=Zone B	cat=OST_VolumeOfInterest	x.bbmin:x=20 0 0	x.bbmax:x=40 20 10")
         PluginSession.WhenShown("zoneViewsForm", Sub(f)
                                                     PickRows(f, "dgScopeBoxes", 41)
@@ -151,7 +150,7 @@ Public Class ViewsTests
         Assert.Equal(41, made.Parameter(BuiltInParameter.VIEWER_VOLUME_OF_INTEREST_CROP).AsElementId().IntegerValue)
     End Sub
 
-    Private Const SecondPlan As String = "ViewPlan	id=50	name=Level 1 - Furniture	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100"
+    Private Const SecondPlan As String = "ViewPlan	id=50	name=Level 1 - Furniture	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100"
 
     <Fact>
     Public Sub DuplicateViewDetailsCopiesTheActiveViewsTextAndLinesToThePickedView()
@@ -170,7 +169,7 @@ Public Class ViewsTests
         Assert.Equal(2, Owned(doc, 20).Count)
     End Sub
 
-    Private Const CroppedPlan As String = "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=-2 -3 0	x.crop.max:x=42 23 0"
+    Private Const CroppedPlan As String = "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=-2 -3 0	x.crop.max:x=42 23 0"
 
     <Fact>
     Public Sub DuplicateCroppingGivesThePickedViewTheActiveViewsCropAndHidesItsRegion()
@@ -192,8 +191,8 @@ Public Class ViewsTests
         Assert.True(DirectCast(doc.GetElement(New ElementId(50)), ViewPlan).CropBoxActive)
     End Sub
 
-    ' The 3D view type, and scope boxes under the name that the host gives them.
-    Private Const ThreeDType As String = "ViewFamilyType	id=61	name=3D View	x.viewfamily:s=ThreeDimensional" & vbLf & "Category	id=OST_VolumeOfInterest	name=Scope Boxes"
+    ' The 3D view type.
+    Private Const ThreeDType As String = "ViewFamilyType	id=61	name=3D View	x.viewfamily:s=ThreeDimensional"
     Private Const ThreeD As String = "Document	title=sample	activeview=60" & vbLf & ThreeDType & vbLf &
         "View3D	id=60	name={3D}	cat=OST_Views	type=61	x.viewtype:s=ThreeD	x.sectionbox:b=1	x.sbox.min:x=0 0 0	x.sbox.max:x=10 20 30"
 
@@ -274,7 +273,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub ReferenceCalloutsMarkTheActivePlansPickedDependentViewsOnIt()
-        Dim doc = Open("ViewPlan	id=70	name=Level 1 - East	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.primary:e=20	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=20 0 0	x.crop.max:x=40 20 0	p:View Scale:i=100")
+        Dim doc = Open("ViewPlan	id=70	name=Level 1 - East	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	x.primary:e=20	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=20 0 0	x.crop.max:x=40 20 0	p.VIEW_SCALE:i=100")
         PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Level 1 - East"))
         PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.refcallouts"))
@@ -331,7 +330,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub GetOverriddenElementsSelectsAndIsolatesTheElementsWithOverridesInTheActiveView()
-        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.ovr.e.5:s=projlineweight=i5")
+        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.ovr.e.5:s=projlineweight=i5")
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.getOverriddenElements"))
         Assert.Equal({5}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
         Assert.Equal({5}, New FilteredElementCollector(doc, New ElementId(20)).ToElementIds().Select(Function(i) i.IntegerValue))
@@ -367,7 +366,7 @@ Public Class ViewsTests
     ' Sheet A101 active, with its title block and a legend picked on it; sheet A102 with the same title block.
     Private Const Sheets As String = "Document	title=sample	activeview=21" & vbLf & TitleBlock & vbLf &
         "FamilyInstance	id=32	name=A1	cat=OST_TitleBlocks	type=31	ownerview=21	loc=P 0 0 0 0" & vbLf &
-        "View	id=95	name=Legend 1	cat=OST_Views	x.viewtype:s=Legend	p:View Scale:i=50" & vbLf &
+        "View	id=95	name=Legend 1	cat=OST_Views	x.viewtype:s=Legend	p.VIEW_SCALE:i=50" & vbLf &
         "DetailLine	id=94	cat=OST_Lines	ownerview=95	loc=C Line 0 0 0 10 5 0" & vbLf &
         "Viewport	id=96	name=	cat=OST_Viewports	host=95	ownerview=21	loc=P 2.5 0.5 0 0	sel=1" & vbLf &
         "ViewSheet	id=97	name=Second Floor Plan	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A102" & vbLf &
@@ -394,13 +393,13 @@ Public Class ViewsTests
     <Fact>
     Public Sub ViewFilterManagerCountsEachFiltersViewsAndTemplatesAndDeletesThePickedFilters()
         Dim doc = Open("ParameterFilterElement	id=110	name=Fire Walls	x.categories:E=-2100072", "ParameterFilterElement	id=111	name=Unused	x.categories:E=-2100072",
-                       "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.filters:E=110",
+                       "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.filters:E=110",
                        "ViewPlan	id=120	name=Plan Template	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	x.filters:E=110",
                        SecondPlan & vbTab & "p.VIEW_TEMPLATE:e=120" & vbTab & "x.filters:E=110")
         Dim before As List(Of String) = Nothing, after As List(Of String) = Nothing
         PluginSession.WhenShown("viewFilterManagerForm", Sub(f)
                                                             before = Rows(f, "dgv")
-                                                            PickRows(f, "dgv", 111)
+                                                            PickRows(f, "dgv", 110)
                                                             Press(f, "cmdDelete")
                                                         End Sub)
         PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
@@ -411,14 +410,16 @@ Public Class ViewsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewFilterManager"))
         ' Id, name, templates, views under a template, views of their own, views in all.
         Assert.Equal({"110|Fire Walls|1|1|1|2", "111|Unused|0|0|0|0"}, before)
-        Assert.Equal({"110|Fire Walls|1|1|1|2"}, after)
-        Assert.Null(doc.GetElement(New ElementId(111)))
+        Assert.Equal({"111|Unused|0|0|0|0"}, after)
+        Assert.Null(doc.GetElement(New ElementId(110)))
+        ' The deleted filter has left the views and the template that applied it.
+        Assert.Empty(Elements(Of Autodesk.Revit.DB.View)(doc).SelectMany(Function(v) v.GetFilters()))
     End Sub
 
     <Fact>
     Public Sub ViewTemplateComparerListsTheSettingsThatTwoTemplatesControlDifferently()
-        Open("ViewPlan	id=120	name=Plan Coarse	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=1	p.VIEW_DESCRIPTION:s=Plans",
-             "ViewPlan	id=121	name=Plan Fine	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=3	p.VIEW_DESCRIPTION:s=Plans")
+        Open("ViewPlan	id=120	name=Plan Coarse	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=1	p.VIEW_DESCRIPTION:s=Plans	p.VIEW_SCALE:i=100",
+             "ViewPlan	id=121	name=Plan Fine	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_DETAIL_LEVEL:i=3	p.VIEW_DESCRIPTION:s=Plans	p.VIEW_SCALE:i=50")
         Dim log As List(Of String) = Nothing
         PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Plan Coarse", "Plan Fine"))
         PluginSession.WhenShown("dataViewGridForm", Sub(f)
@@ -427,8 +428,8 @@ Public Class ViewsTests
                                                    End Sub)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTemplateComparer"))
         Assert.Equal("Comparing|Plan Coarse|Plan Fine|", log(0))
-        ' The detail level differs; the description, the same in both, is not listed.
-        Assert.Equal({"View Detail Level|Differs|1|3"}, log.Where(Function(l) l.Contains("Differs")))
+        ' The detail level and scale differ; the description, the same in both, is not listed.
+        Assert.Equal({"View Detail Level|Differs|1|3", "View Scale|Differs|100|50"}, log.Where(Function(l) l.Contains("Differs")))
     End Sub
 
     <Fact>
@@ -539,7 +540,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub ParameterValueColoriserMakesAColouredFilterForEachValueOfTheViewFiltersParameter()
-        Dim doc = Open(Fill, TextType, "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.filters:E=110",
+        Dim doc = Open(Fill, TextType, "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.filters:E=110",
                        "ParameterFilterElement	id=110	name=Offices	x.categories:E=-2000160	x.filter:s=and 1 param 0 1 str FilterStringEquals -1100048 0 Office")
         PluginSession.WhenShown("parValueColForm", Sub(f)
                                                       Check(f, "-cbCreateLeg", "-cbLinked")
@@ -613,7 +614,7 @@ Public Class ViewsTests
                        "ViewFamilyType	id=195	name=Elevation	x.viewfamily:s=Elevation",
                        "ElevationMarker	id=190	cat=OST_Elev	type=195	loc=P 20 -20 0 0	x.view2:e=192",
                        "Element	id=191	name=East	cat=OST_Viewers	ownerview=20	sel=1",
-                       "ViewSection	id=192	name=East	cat=OST_Views	type=195	host=190	level=2	x.viewtype:s=Elevation	x.origin:x=20 -20 0	x.right:x=0 -1 0	x.up:x=0 0 1	x.viewdir:x=-1 0 0	x.crop.min:x=-10 0 0	x.crop.max:x=10 10 30	p.VIEWER_CROP_REGION:i=1	p.VIEWER_BOTTOM_CLIP_OFFSET:d=30	p:View Scale:i=50")
+                       "ViewSection	id=192	name=East	cat=OST_Views	type=195	host=190	level=2	x.viewtype:s=Elevation	x.origin:x=20 -20 0	x.right:x=0 -1 0	x.up:x=0 0 1	x.viewdir:x=-1 0 0	x.crop.min:x=-10 0 0	x.crop.max:x=10 10 30	p.VIEWER_CROP_REGION:i=1	p.VIEWER_BOTTOM_CLIP_OFFSET:d=30	p.VIEW_SCALE:i=50")
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.alignElev"))
         ' The marker turns a quarter, the elevation now looks north at the face, its cut plane just off it.
         Dim v = DirectCast(doc.GetElement(New ElementId(192)), ViewSection)
@@ -663,7 +664,7 @@ Public Class ViewsTests
     <Fact>
     Public Sub PlaceElevationsStartsANewSheetForViewsThatNoLongerFit()
         ' Two sections of 2 by 1.2 feet on paper; the sheet holds one.
-        Dim big = "	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-50 0 0	x.crop.max:x=50 60 30	p:View Scale:i=50"
+        Dim big = "	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-50 0 0	x.crop.max:x=50 60 30	p.VIEW_SCALE:i=50"
         Dim doc = Open(TitleBlock, "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section", "ElementType	id=80	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1",
                        "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 -5 0" & big,
                        "ViewSection	id=42	name=Section B	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=0 25 0" & big)
@@ -728,7 +729,7 @@ Public Class ViewsTests
     <Fact>
     Public Sub ViewTo3dBoxesTheActiveSectionsCropAndDepth()
         Dim doc = Open(ThreeDType, "Document	title=sample	activeview=41", "ViewFamilyType	id=40	name=Building Section	x.viewfamily:s=Section",
-                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 -30	x.crop.max:x=12 12 0	p:View Scale:i=50")
+                       "ViewSection	id=41	name=Section A	cat=OST_Views	type=40	x.viewtype:s=Section	x.origin:x=10 -5 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0	x.crop.min:x=-12 -1 -30	x.crop.max:x=12 12 0	p.VIEW_SCALE:i=50")
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.viewTo3d"))
         Dim b = DirectCast(doc.ActiveView, View3D).GetSectionBox()
         ' Across and up the crop, and from the cut plane back 30 feet to the far clip, at the section's place.
@@ -737,7 +738,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub GetOverriddenElementsRevealsAndSelectsTheHiddenOnesWhenAsked()
-        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p:View Scale:i=100	x.ovr.e.5:s=projlineweight=i5	x.hidden:E=6")
+        Dim doc = Open("ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.ovr.e.5:s=projlineweight=i5	x.hidden:E=6")
         Dim output = PluginSession.Run("ZentaDex.getOverriddenElements")
         Assert.Contains("NOTE: 1 were hidden", output)
         Assert.Equal({6}, New UIDocument(doc).Selection.GetElementIds().Select(Function(i) i.IntegerValue))
