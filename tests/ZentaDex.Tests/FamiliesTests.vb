@@ -791,8 +791,9 @@ Public Class FamiliesTests
 
     <Fact>
     Public Sub ExtraFamsGivesThePickedRoomsTheChosenGhostType()
-        ' The project has no extra families file yet: the plug-in's sample is copied beside it, into its folder.
-        Dim doc = PluginSession.Open(sample({}))
+        ' The project has no extra families file yet: the plug-in's sample is copied beside it, into its folder. The office's
+        ' door is selected too, for a new ghost type.
+        Dim doc = PluginSession.Open(sample({}).Replace("s=101-1", "s=101-1" & vbTab & "sel=1"))
         Dim dir = Directory.CreateDirectory(tempFile("")).FullName
         doc.SaveAs(Path.Combine(dir, "project.rvt"))
         PluginSession.WhenShown("extraFamsForm", Sub(f)
@@ -803,12 +804,20 @@ Public Class FamiliesTests
         ' The types again after the picks: closed; then the log.
         whenGrid(button:="cmdCancel")
         Dim log = whenGrid()
+        ' Then the picked door's type is exported to the file as a new ghost type, named and described as offered.
+        PluginSession.WhenShown("extraFamsForm", Sub(f) press(f, "cmdCreateType"))
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        PluginSession.WhenShown("InputLineForm", Sub(f) f.AcceptButton.PerformClick())
+        whenGrid()
         PluginSession.WhenShown("extraFamsForm", Sub(f) press(f, "cmdCancel"))
         run("extraFams")
         ' The picks: the office and the meeting room.
         Assert.Equal({"*Workstation", "*Workstation", ""}, {14, 15, 16}.Select(Function(n) If(param(doc.GetElement(New ElementId(n)), "Comments"), "")))
         Assert.Contains("Assigned ghost room value ""*Workstation"" to room ""Office""", log)
         Assert.Equal({Path.Combine(dir, "extrafamilies.xlsx")}, Directory.GetFiles(dir, "*.xlsx"))
+        Using wb As New ClosedXML.Excel.XLWorkbook(Path.Combine(dir, "extrafamilies.xlsx"))
+            Assert.Equal({"*Workstation", "*New Type"}, wb.Worksheet(1).Column(1).CellsUsed().Select(Function(c) c.GetString()).Take(2))
+        End Using
     End Sub
 
     ' ---- favourites ----

@@ -228,9 +228,12 @@ Public Class FilesTests
         Assert.Equal({0, 1}, New FilteredElementCollector(doc).OfClass(GetType(ScheduleSheetInstance)).Cast(Of ScheduleSheetInstance)().Select(Function(s) s.SegmentIndex).OrderBy(Function(n) n))
         Assert.Equal({"Processing", "Deleting last segment"}, logged.Select(Function(r) r(0)))
     End Sub
-    ' A folder of two families, a backup copy and a project file named .rfa, processed with "List family details", the preview and
-    ' "Save to Category folders": each family is saved (its preview view set) and moved to the folder of its category,
-    ' the report families.csv of the control folder lists each with its size, the project file is logged and left.
+    ' A folder of two families, a backup copy and a project file named .rfa, processed with "List family details", the preview,
+    ' "Save to Category folders", "Prefix file names" and, with the ANZRS shared parameter file, "Add/Rename/Replace Pars"
+    ' resolving all: each family is saved (its preview view set) and moved to the folder of its category, named with the
+    ' category as its prefix (the shipped rename map), the report families.csv of the control folder lists each with its size,
+    ' the project file is logged and left. The two Open buttons first copy the shipped rename map and text replacement
+    ' workbook into the control folder and open them (in Excel: the desktop, not here).
     <Fact>
     Public Sub ProcessFilesSavesEachFamilyIntoItsCategoryFolder()
         PluginSession.Open()
@@ -242,14 +245,19 @@ Public Class FilesTests
                               "ViewPlan" & vbTab & "id=2" & vbTab & "name=Ref. Level" & vbTab & "x.viewtype:s=FloorPlan" & vbLf)
         Next
         File.WriteAllText(Path.Combine(fams, "NotAFamily.rfa"), sampleModel())
-        Dim log As String = Nothing
+        Dim log As String = Nothing, opened As New List(Of String)
         PluginSession.WhenShown("ProcessFilesForm", Sub(f)
                                                          For Each c In Descendants(f).OfType(Of CheckBox)()
-                                                             c.Checked = {"cbDet1", "cb3D", "cbSavedSort"}.Contains(c.Name)
+                                                             c.Checked = {"cbDet1", "cb3D", "cbSavedSort", "cbRename", "cbUpdPar"}.Contains(c.Name)
                                                          Next
+                                                         PluginSession.Ctl(Of CheckBox)(f, "cbResolveNames").CheckState = CheckState.Indeterminate
                                                          PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = fams
                                                          PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = dir
                                                          PluginSession.Ctl(Of TextBox)(f, "tbSavefolder").Text = sorted
+                                                         For Each b In {"cmdOpenRename", "cmdOpenReplaceText"}
+                                                             opened.Add(Record.Exception(Sub() press(f, b))?.StackTrace)
+                                                         Next
+                                                         press(f, "cmdANZRS")
                                                          press(f, "cmdAll")
                                                      End Sub)
         PluginSession.WhenShown("ErrorLogForm", Sub(f)
@@ -259,12 +267,14 @@ Public Class FilesTests
         PluginSession.WhenShown("ProcessFilesForm", Sub(f) press(f, "Cancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
         Assert.Equal({"Door A.0001.rfa", "NotAFamily.rfa"}, Directory.GetFiles(fams).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x))
-        Assert.Equal({"Doors/Door A.rfa", "Windows/Window B.rfa"}, Directory.GetFiles(sorted, "*", SearchOption.AllDirectories).Select(Function(x) x.Substring(sorted.Length + 1)).OrderBy(Function(x) x))
-        Assert.Contains("x.previewview:e=2", File.ReadAllLines(Path.Combine(sorted, "Doors", "Door A.rfa"))(0))
+        Assert.Equal({"Doors/Doors-Door A.rfa", "Windows/Windows-Window B.rfa"}, Directory.GetFiles(sorted, "*", SearchOption.AllDirectories).Select(Function(x) x.Substring(sorted.Length + 1)).OrderBy(Function(x) x))
+        Assert.Contains("x.previewview:e=2", File.ReadAllLines(Path.Combine(sorted, "Doors", "Doors-Door A.rfa"))(0))
+        Assert.All(opened, Sub(t) Assert.Contains("openFileInDefApp", t))
         Dim report = File.ReadAllLines(Path.Combine(dir, "families.csv")).Where(Function(l) l.EndsWith(",0KB,*")).Select(Function(l) Path.GetFileName(l)).OrderBy(Function(l) l)
         Assert.Equal({"Door A.rfa,0KB,*", "Window B.rfa,0KB,*"}, report)
         Assert.Contains("Processing 4 files.", log)
         Assert.Contains("NotAFamily.rfa is not a family file", log)
+        Assert.Contains("Resolving all parameters", log)
     End Sub
     ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
     ' already starts with the prefix is left alone.
@@ -495,10 +505,12 @@ Public Class FilesTests
         Assert.Equal({"Start{ASAP", "Priority{Low", "process{export", "file{c:\temp\office.rvt", "exporttype{NWC", "export"}, job.Skip(1))
     End Sub
     ' The health check, with the settings the plug-in ships (copied in on first use), lists each measure with its
-    ' total and its issues: the unplaced room, the wall type without a type mark, the views off sheets; the families
-    ' go to a folder named after the model, in its folder. (The sample's door family is of doors here.)
+    ' total and its issues: the unplaced room, the wall type without a type mark, the views off sheets; the model's family
+    ' is saved to a folder named after the model, in its folder. (The sample's door family is of doors here.)
     <Fact>
     Public Sub HealthCheckListsEachMeasureWithItsIssues()
+        ' No settings copy left by an earlier run: the shipped ones are copied in.
+        File.Delete(Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "data", "HealthCheckSettings.xlsx"))
         Dim doc = PluginSession.Open(sampleModel().Replace("p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469", "p.WALL_ATTR_WIDTH_PARAM@Width:d=0.65616797900262469" & vbTab & "p.ALL_MODEL_TYPE_MARK:s=") &
             "Architecture.Room" & vbTab & "id=30" & vbTab & "name=" & vbTab & "cat=OST_Rooms" & vbTab & "level=3" & vbTab & "p.ROOM_NUMBER@Number:s=202" & vbTab & "p.ROOM_NAME@Name:s=Unplaced" & vbLf)
         Dim rows As Dictionary(Of String, String) = Nothing
@@ -512,7 +524,8 @@ Public Class FilesTests
         Assert.Equal("3|2", rows("Views"))
         Assert.Equal("0|0", rows("Groups"))
         Assert.True(rows.ContainsKey("No Worksets"))
-        Assert.True(Directory.Exists(Path.ChangeExtension(doc.PathName, Nothing) & "-HealthCheckFamilies"))
+        Assert.Equal("1|0", rows("Families"))
+        Assert.True(File.Exists(Path.Combine(Path.ChangeExtension(doc.PathName, Nothing) & "-HealthCheckFamilies", "Single-Flush.rfa")))
     End Sub
     ' Each model of a folder checked in turn, the measures of all written to healthchk.xlsx in that folder (the run
     ' ends where the plug-in opens the workbook in Excel, which needs a desktop).

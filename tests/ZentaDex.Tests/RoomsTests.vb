@@ -177,21 +177,6 @@ Public Class RoomsTests
     ' A room 10 feet high (the sample's rooms have no height), south of the office.
     Private Const lab As String = "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_PHASE@Phase:e=1	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"
 
-    ' A Word document of one paragraph (body), as a template of room data sheets.
-    Private Shared Sub docx(file As String, body As String)
-        Dim parts As New Dictionary(Of String, String) From {
-            {"[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>"},
-            {"_rels/.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>"},
-            {"word/document.xml", "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body><w:p>" & body & "</w:p><w:sectPr/></w:body></w:document>"}}
-        Using z As New IO.Compression.ZipArchive(IO.File.Create(file), IO.Compression.ZipArchiveMode.Create)
-            For Each kv In parts
-                Using w As New StreamWriter(z.CreateEntry(kv.Key).Open())
-                    w.Write(kv.Value)
-                End Using
-            Next
-        End Using
-    End Sub
-
     ' The Room Data dialog with the room of this number picked in its grid, a button of one of its tabs pressed as a user would (the
     ' tab shown first), the log read and closed and the dialog closed when it comes back; the log's rows are returned.
     Private Shared Function roomDataRun(number As String, button As String, fill As Action(Of Form)) As List(Of String)
@@ -251,19 +236,18 @@ Public Class RoomsTests
     Public Sub RoomDataWritesASheetOfEachChosenRoomFromTheTemplatesMergeFields()
         PluginSession.Open()
         Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "rds-" & Guid.NewGuid().ToString("N"))).FullName
-        Dim template = Path.Combine(dir, "template.docx")
-        docx(template, "<w:fldSimple w:instr="" MERGEFIELD  Number ""><w:r><w:t>N</w:t></w:r></w:fldSimple><w:r><w:t xml:space=""preserve""> is </w:t></w:r><w:fldSimple w:instr="" MERGEFIELD  Name ""><w:r><w:t>X</w:t></w:r></w:fldSimple>")
-        ' It ends opening the folder in the Windows explorer, which is not to be had here.
+        ' The template the plug-in ships, offered as the dialog opens. It ends opening the folder in the Windows explorer, which
+        ' is not to be had here.
         roomDataRun("101", "cmdRDSCreate", Sub(f)
-                                           PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = template
                                            PluginSession.Ctl(Of TextBox)(f, "tbOutFolder").Text = dir
                                            PluginSession.Ctl(Of TextBox)(f, "tbRDSName").Text = "<Number>-<Name>"
                                            PluginSession.Ctl(Of CheckBox)(f, "cbIgnoreDatalessRooms").Checked = False
                                            PluginSession.Ctl(Of CheckBox)(f, "cbMultiPage").Checked = False
                                        End Sub)
         Using z As New IO.Compression.ZipArchive(File.OpenRead(Path.Combine(dir, "101-Office.docx")))
-            Dim text = Xml.Linq.XDocument.Load(z.GetEntry("word/document.xml").Open()).Root.Value
-            Assert.Equal("101 is Office", text)
+            ' The text shown: the fields' results, not their codes.
+            Dim text = Xml.Linq.XDocument.Load(z.GetEntry("word/document.xml").Open()).Descendants(Xml.Linq.XName.Get("t", "http://schemas.openxmlformats.org/wordprocessingml/2006/main"))
+            Assert.Equal("101 Office", String.Concat(text.Select(Function(t) t.Value)))
         End Using
     End Sub
     Private Shared ReadOnly floorTypes As String() = {
