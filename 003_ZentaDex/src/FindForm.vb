@@ -198,7 +198,7 @@ Public Class FindForm
 
     Private Sub cmdCancel_Click(sender As Object, e As EventArgs) Handles cmdCancel.Click
         setvars(True)
-        findMakeRequest("Cancel")
+        findMakeRequest("Cancel{" & selectModePub)
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
