@@ -169,9 +169,13 @@ Namespace Autodesk.Revit.UI
         End Event
     End Class
 
-    ' Raise runs the handler at once, with a UIApplication over the session (the host would run it when idle).
+    ' Raise queues the request, as the host does; the host program runs what is raised (RunRaised) when its user
+    ' interface is idle, each handler once, in order, with a UIApplication over the session. A handler that throws is
+    ' reported on the console and the rest goes on.
     Partial Public Class ExternalEvent
         Implements IDisposable
+        Private Shared ReadOnly raised As New List(Of ExternalEvent)
+        Private Shared running As Boolean
         Private handler As IExternalEventHandler
 
         Private Sub New(handler As IExternalEventHandler)
@@ -183,7 +187,27 @@ Namespace Autodesk.Revit.UI
         End Function
 
         Public Sub Raise()
-            If handler IsNot Nothing Then handler.Execute(New UIApplication(ApplicationServices.Application.Current))
+            If handler IsNot Nothing AndAlso Not raised.Contains(Me) Then raised.Add(Me)
+        End Sub
+
+        ' The stand-in host's own call, made when its message loop is idle (not again from a dialog that a handler shows).
+        Public Shared Sub RunRaised()
+            If running Then Return
+            running = True
+            Try
+                Do While raised.Count > 0
+                    Dim h = raised(0).handler
+                    raised.RemoveAt(0)
+                    If h Is Nothing Then Continue Do
+                    Try
+                        h.Execute(New UIApplication(ApplicationServices.Application.Current))
+                    Catch ex As Exception
+                        Console.WriteLine("External event " & h.GetName() & " threw " & ex.GetType().FullName & ": " & ex.Message)
+                    End Try
+                Loop
+            Finally
+                running = False
+            End Try
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

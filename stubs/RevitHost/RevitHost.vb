@@ -48,10 +48,11 @@ Public Module RevitHost
         For Each className In args.Skip(1)
             Run(className, uiapp)
         Next
-        ' The forms that the add-ins left open stay for the user, their requests running in the message loop, until the
-        ' last one closes.
+        ' The forms that the add-ins left open stay for the user until the last one closes; the external events that
+        ' their buttons raise run when the message loop is idle.
         Dim shown = Function() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Any(Function(f) f.Visible)
         If Not answer AndAlso shown() Then
+            AddHandler Windows.Forms.Application.Idle, Sub() ExternalEvent.RunRaised()
             Dim timer As New Windows.Forms.Timer With {.Interval = 200}
             AddHandler timer.Tick, Sub() If Not shown() Then Windows.Forms.Application.ExitThread()
             timer.Start()
@@ -133,8 +134,15 @@ Public Module RevitHost
                     If text IsNot Nothing Then
                         accept.PerformClick()
                     Else
-                        ' Pressed after this tick, so that the timer ticks again for the message boxes that it shows.
-                        box.BeginInvoke(New Action(AddressOf accept.PerformClick))
+                        ' Pressed after this tick, so that the timer ticks again for the message boxes that it shows; what
+                        ' its handler throws is printed (Mono drops an exception of a BeginInvoke'd call).
+                        box.BeginInvoke(New Action(Sub()
+                                                       Try
+                                                           accept.PerformClick()
+                                                       Catch ex As Exception
+                                                           Stopped("A form of the add-ins", ex)
+                                                       End Try
+                                                   End Sub))
                     End If
                 Next
             End Sub

@@ -12,20 +12,29 @@ Public Class FindingTests
         Return File.ReadAllText("sample.model") & vbLf & String.Join(vbLf, lines) & vbLf
     End Function
 
-    ' The form that the command left open, worked and then closed; what the host printed meanwhile (its message boxes)
-    ' is returned.
-    Private Shared Function Work(formClass As String, use As Action(Of Form)) As String
-        Dim output As New StringWriter()
-        PluginSession.Drive(formClass, Sub(f)
-                                           Dim console = System.Console.Out
-                                           System.Console.SetOut(output)
-                                           Try
-                                               use(f)
-                                           Finally
-                                               If Not f.IsDisposed Then f.Close()
-                                               System.Console.SetOut(console)
-                                           End Try
-                                       End Sub)
+    ' The form that the command left open, worked step by step as a user works it: after each step the host is idle and
+    ' runs the requests that the form raised, which leave the form, if still open, enabled again. The last step closes
+    ' the form (a form left open is closed here). What the host printed meanwhile (its message boxes) is returned.
+    Private Shared Function Work(formClass As String, ParamArray steps As Action(Of Form)()) As String
+        Dim output As New StringWriter(), console = System.Console.Out
+        Dim shown = Function() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = formClass).ToList()
+        Dim left As List(Of Form) = Nothing
+        System.Console.SetOut(output)
+        Try
+            For Each s In steps
+                PluginSession.Drive(formClass, s)
+                Dim enabled = False
+                PluginSession.OnUi(Sub()
+                                       left = shown()
+                                       enabled = left.All(Function(f) f.Controls.Cast(Of Control)().All(Function(c) c.Enabled))
+                                   End Sub)
+                Assert.True(enabled, formClass & " stays disabled after its request")
+            Next
+        Finally
+            System.Console.SetOut(console)
+            PluginSession.OnUi(Sub() shown().ForEach(Sub(f) f.Close()))
+        End Try
+        Assert.True(left.Count = 0, formClass & " stays open after the step that closes it")
         Return output.ToString()
     End Function
 
@@ -52,7 +61,7 @@ Public Class FindingTests
         Assert.Contains("[ZentaDex] 1234 -> OK", Work("modelessIDForm", Sub(f)
                                                                           PluginSession.Ctl(Of TextBox)(f, "tbText").Text = "1234"
                                                                           PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
-                                                                      End Sub))
+                                                                      End Sub, Sub(f) f.Close()))
     End Sub
 
     <Fact>
@@ -70,7 +79,7 @@ Public Class FindingTests
                              listed = Rows(grid)
                              grid.SelectAll()
                              grid.ContextMenuStrip.Items("miDelete").PerformClick()
-                         End Sub)
+                         End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
         Assert.Equal("Office;Room;14;", listed)
         Assert.Null(doc.GetElement(Office))
         Assert.NotNull(doc.GetElement(Meeting))
@@ -90,7 +99,7 @@ Public Class FindingTests
                                                                                PluginSession.Ctl(Of CheckBox)(f, "cbIsolate").Checked = False
                                                                                PluginSession.Ctl(Of CheckBox)(f, "cbSaveSet").Checked = True
                                                                                PluginSession.Ctl(Of Button)(f, "cmdSelect").PerformClick()
-                                                                           End Sub))
+                                                                           End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()))
         Dim saved = New FilteredElementCollector(doc).OfClass(GetType(SelectionFilterElement)).Cast(Of SelectionFilterElement).Single()
         Assert.Equal("Picked rooms", saved.Name)
         Assert.Equal({Office, Meeting}, saved.GetElementIds())
@@ -107,7 +116,7 @@ Public Class FindingTests
                                 listed = Rows(grid)
                                 grid.Rows(0).Selected = True
                                 PluginSession.Ctl(Of Button)(f, "cmdDelImport").PerformClick()
-                            End Sub)
+                            End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
         Assert.StartsWith("survey.dwg;51;True;True;False;NA;20;FloorPlan:Level 1: On Sheet: ""Ground Floor Plan"": count - 1", listed)
         Assert.Null(doc.GetElement(New ElementId(51)))
         Assert.Null(doc.GetElement(New ElementId(50)))
@@ -124,7 +133,7 @@ Public Class FindingTests
         Work("desOptsForm", Sub(f)
                                 PluginSession.Ctl(Of Button)(f, "cmdOverCurrent").PerformClick()
                                 listed = Rows(PluginSession.Ctl(Of DataGridView)(f, "dgViews"))
-                            End Sub)
+                            End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
         Assert.StartsWith("Entrance;Porch;Level 1;FloorPlan;52;20;", listed)
         Assert.True(doc.ActiveView.GetElementOverrides(New ElementId(53)).ProjectionLineColor.IsValid)
         Assert.False(doc.ActiveView.GetElementOverrides(New ElementId(5)).ProjectionLineColor.IsValid)
@@ -136,11 +145,6 @@ Public Class FindingTests
     Public Sub FindFamilyCancelClosesTheFormThroughItsRequest()
         PluginSession.Open()
         Assert.Contains("modalfindfamForm: Succeeded", PluginSession.Run("ZentaDex.modalfindfamForm"))
-        Dim open = True
-        Work("findfamForm", Sub(f)
-                                PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
-                                open = Application.OpenForms.Cast(Of Form)().Contains(f)
-                            End Sub)
-        Assert.False(open)
+        Work("findfamForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
     End Sub
 End Class

@@ -143,13 +143,15 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
-    ''' Fills a form that a command left open (a modeless one) as a user would, on the host's thread; the dialogs it
-    ''' opens are handed to the drivers registered before, as in Run.
+    ''' Fills a form that a command left open (a modeless one) as a user would, on the host's thread; then the host is
+    ''' idle and runs the external events that the form raised. The dialogs these open are handed to the drivers
+    ''' registered before, as in Run.
     ''' </summary>
     Public Shared Sub Drive(formClass As String, fill As Action(Of Form))
         OnUi(Sub()
                  Try
                      fill(Application.OpenForms.Cast(Of Form)().Last(Function(f) f.GetType().Name = formClass))
+                     ExternalEvent.RunRaised()
                  Finally
                      drivers.Clear()
                      disposeClosed()
