@@ -83,6 +83,10 @@ Public Class FindingTests
                              listed = Rows(grid)
                              grid.SelectAll()
                              grid.ContextMenuStrip.Items("miProcess").PerformClick()
+                             ' The host is idle before the next press (the dialogs' drivers hold for this step only).
+                             ExternalEvent.RunRaised()
+                             Assert.True(grid.Enabled)
+                             grid.SelectAll()
                              grid.ContextMenuStrip.Items("miDelete").PerformClick()
                          End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
         Assert.Equal("Office;Room;14;", listed)
