@@ -6,14 +6,17 @@ Partial Public Class roomData
     ''' <summary>
     ''' Room Data views: for each room, the views the dialog asks for, each named from its
     ''' template (the room's &lt;parameters&gt;): a plan and a ceiling plan cropped to the room
-    ''' (grown by planOffset, to its outline with shapeCrop), elevations of the room's sides (one per
-    ''' boundary wall at least minLength long with multiElev, else the four sides of its box), one
-    ''' or two 3D views boxed to it, and copies of the ticked schedule templates (schedStrip,
-    ''' "A{B{"). Views get the scale, their crop line style and the annotation crops of annCrop,
-    ''' and are tagged with the plan and elevation tag settings. With makeSheet they go on a sheet
-    ''' per room (one for all with singleSheet), with an optional key plan, in rows viewSpace
-    ''' apart, plans first when asked. recreate replaces views of the same name, leaveOpen opens
-    ''' the plans. Returns the log rows ("room{view{result}").
+    ''' (grown by planOffset, to its outline with shapeCrop), elevations of the room's walls (each
+    ''' boundary segment at least minLength long with multiElev), one or two 3D views boxed to it,
+    ''' and copies of the ticked schedule templates (schedStrip, "A{B{"). Views get the scale,
+    ''' their crop line style (or none, "&lt;HideCrop&gt;") and the annotation crops of annCrop. An
+    ''' elevation that the sheet shows turned gets its callout, with the level-of-heights marker
+    ''' (loh), the grid type and the filled region type, and the callout takes its place. Plans
+    ''' and elevations are tagged with the plan and elevation tag settings. With makeSheet they go
+    ''' on a sheet per room, the elevations round the plan, with an optional key plan; a room
+    ''' without plan or elevations, and all rooms with singleSheet, in rows viewSpace apart,
+    ''' plans first when asked. recreate replaces views of the same name, leaveOpen opens the
+    ''' plans. Returns the log rows ("room{view{result}").
     ''' </summary>
     Public Shared Function createViews(rms As List(Of Room), makePlans As Boolean, makeElevs As Boolean, make3D As Boolean, makeSchedules As Boolean, viewScale As String,
                                        planType As String, elevType As String, threeDType As String, schedStrip As String,
@@ -36,8 +39,16 @@ Partial Public Class roomData
         Dim log As String = ""
         Dim opened As New List(Of ElementId)
         Dim sheetViews As New List(Of View)
-        Dim sheet As ViewSheet = Nothing
         transStart("Room Views", False)
+        ' What the elevations' callouts take: the level-of-heights marker, the grid type and the
+        ' filled region type that the dialog names.
+        Dim lohSym As FamilySymbol = Nothing
+        If loh AndAlso makeElevs Then lohSym = getFamilySymbols(lohFam, doc, True)?.FirstOrDefault
+        Dim gridSym As FamilySymbol = Nothing
+        If makeElevs AndAlso Not String.IsNullOrWhiteSpace(gridFamily) AndAlso gridFamily <> "<None>" Then gridSym = getFamilySymbols(gridFam, doc, True, gridFamily)?.FirstOrDefault
+        Dim fillType As FilledRegionType = Nothing
+        If gridFillRegionType <> "<None>" Then fillType = getFillRegionTypes(doc, gridFillRegionType).FirstOrDefault
+        Dim vpSym As ElementType = getViewportLabelFamily(viewportType, True, doc)
         For Each rm As Room In rms
             Dim linkTrans As Transform = Transform.Identity
             If roomRefs IsNot Nothing Then
@@ -45,60 +56,107 @@ Partial Public Class roomData
                 If rr IsNot Nothing Then linkTrans = rr.RevLinkInsTrans
             End If
             Dim lvl As Level = getRoomHostLevel(rm, doc, linkTrans)
+            ' The room's walls (each boundary segment with multiElev) and the direction of its
+            ' longest, which plans, 3D boxes and the sheet are turned to.
+            Dim walls As New List(Of myRoomLines)
+            Dim angDeg As Double = 0
+            roomData2.getRoomSize(rm, angDeg, 2, False, linkTrans, walls, minLength, multiElev)
+            Dim mwDir As XYZ = angletoVector(angDeg, True)
+            Dim ang As Double = XYZMath.vectorToAngle(mwDir, False, True, True)
+            Dim sv As New roomViews With {.Room = rm.Id}
+            Dim mscs As New List(Of mySectClass)
+            Dim plan As ViewPlan = Nothing
             Dim rmViews As New List(Of View)
             Try
-                If makePlans Then rmViews.Add(roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, planType, planName, "Plan", planOffset, shapeCrop, linkTrans, recreate, log))
-                If makeRCPs Then rmViews.Add(roomPlan(rm, doc, lvl, ViewFamily.CeilingPlan, rcpType, rcpName, "RCP", planOffset, shapeCrop, linkTrans, recreate, log))
-                Dim plans As New List(Of View)(rmViews.Where(Function(v) v IsNot Nothing))
-                If makeElevs Then rmViews.AddRange(roomElevations(rm, doc, plans.FirstOrDefault, elevType, elevName, elevOffset, elevExtend, useNos, multiElev, minLength, linkTrans, recreate, log))
+                If makePlans Then plan = roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, planType, planName, "Plan", planOffset, shapeCrop, mwDir, linkTrans, recreate, log)
+                If makeRCPs Then rmViews.Add(roomPlan(rm, doc, lvl, ViewFamily.CeilingPlan, rcpType, rcpName, "RCP", planOffset, shapeCrop, mwDir, linkTrans, recreate, log))
+                If makeElevs Then mscs = roomElevations(rm, doc, plan, walls, mwDir, elevType, elevName, elevOffset, elevExtend, useNos, linkTrans, recreate, log)
                 If make3D Then
-                    rmViews.Add(room3D(rm, doc, threeDType, threeDName, "3D", threeDOffset, threeDFloorOffset, linkTrans, recreate, log))
-                    If multiview = 2 Then rmViews.Add(room3D(rm, doc, If(multi3DSame, threeDType, threeDType2), threeDName, "3D2", threeDOffset, threeDFloorOffset, linkTrans, recreate, log))
+                    rmViews.Add(room3D(rm, doc, threeDType, threeDName, "3D", threeDOffset, threeDFloorOffset, ang, False, linkTrans, recreate, log))
+                    If multiview = 2 Then rmViews.Add(room3D(rm, doc, If(multi3DSame, threeDType, threeDType2), threeDName, "3D2", threeDOffset, threeDFloorOffset, ang, True, linkTrans, recreate, log))
                 End If
                 If makeSchedules Then rmViews.AddRange(roomSchedules(rm, doc, schedStrip, schedName, recreate, log))
             Catch ex As Exception
                 log &= rm.Number & " " & rm.Name & "{Views{FAILED: " & ex.Message & "}"
             End Try
             rmViews.RemoveAll(Function(v) v Is Nothing)
+            If plan IsNot Nothing Then rmViews.Insert(0, plan)
+            rmViews.AddRange(mscs.Select(Function(m) CType(m.ViewSect, View)))
 
             For Each v As View In rmViews
                 If IsNumeric(viewScale) AndAlso Not TypeOf v Is ViewSchedule Then v.Scale = CInt(viewScale)
                 Dim ann As Double = -1
                 Dim style As GraphicsStyle = Nothing
+                Dim hide As Boolean = False
                 Select Case True
-                    Case TypeOf v Is ViewPlan AndAlso v.ViewType = ViewType.CeilingPlan : ann = annCrop(3) : style = planLineStyle
-                    Case TypeOf v Is ViewPlan : ann = annCrop(0) : style = planLineStyle
-                    Case TypeOf v Is ViewSection : ann = annCrop(1) : style = elevLineStyle
-                    Case TypeOf v Is View3D : ann = annCrop(2) : style = threeDLineStyle
+                    Case TypeOf v Is ViewPlan AndAlso v.ViewType = ViewType.CeilingPlan : ann = annCrop(3) : style = planLineStyle : hide = planLineIsModel
+                    Case TypeOf v Is ViewPlan : ann = annCrop(0) : style = planLineStyle : hide = planLineIsModel
+                    Case TypeOf v Is ViewSection : ann = annCrop(1) : style = elevLineStyle : hide = elevLineIsModel
+                    Case TypeOf v Is View3D : ann = annCrop(2) : style = threeDLineStyle : hide = threeDLineIsModel
                 End Select
-                If style IsNot Nothing Then hideCrop(v, False, style)
+                If style IsNot Nothing OrElse hide Then hideCrop(v, hide, style)
                 If ann >= 0 Then v.mySetAnnotationCrop(ann, ann, ann, ann)
+                If leaveOpen AndAlso TypeOf v Is ViewPlan Then opened.Add(v.Id)
+            Next
+
+            ' Each elevation's callout, with the marker, grid and filled region, in the order of
+            ' the room's sides; the callout stands for its elevation on the sheet.
+            Dim sorted As List(Of mySectClass) = roomData2.sortVSectList(mscs)
+            If sorted.Count > 0 Then mscs = sorted
+            Dim newViews As New List(Of ElementId)
+            For Each m As mySectClass In mscs
+                m.CallOut = roomData2.createCallOut(m.ViewSect, rm, getviewfamilytypes(ViewFamily.Elevation, doc, elevType, True).First, newViews, annCrop, lohSym IsNot Nothing, lohFam, lohSym,
+                                                    gridSym, gridFamily, fillType, elevLineStyle, False, elevLineIsModel, recreate, log, ang, m, cSheet, projOrigin, elevExtend)
+                If m.CallOut IsNot Nothing Then sv.callOuts.Add(m)
+            Next
+            Dim onSheet As New List(Of View)
+            For Each v As View In rmViews
+                Dim m As mySectClass = mscs.FirstOrDefault(Function(x) x.ViewSect.Id = v.Id)
+                If m IsNot Nothing AndAlso m.CallOut IsNot Nothing Then v = m.CallOut
+                onSheet.Add(v)
                 If TypeOf v Is ViewPlan AndAlso tagPlanCats IsNot Nothing AndAlso tagPlanCats.Count > 0 Then
                     log &= tagRoomView(v, rm, tagPlanCats, tagOriginPlan, "False", tagRotationPlan, tagMultiCatFamPlan, tagClashDetectPlan, tagSubFamsPlan, includeLinks)
                 ElseIf TypeOf v Is ViewSection AndAlso tagElevCats IsNot Nothing AndAlso tagElevCats.Count > 0 Then
                     log &= tagRoomView(v, rm, tagElevCats, tagOriginElev, withLeaderElev, tagRotationElev, tagMultiCatFamElev, tagClashDetectElev, tagSubFamsElev, includeLinks)
                 End If
-                If leaveOpen AndAlso TypeOf v Is ViewPlan Then opened.Add(v.Id)
             Next
 
             If makeSheet Then
                 If keyPlan AndAlso lvl IsNot Nothing Then
-                    Dim kp As View = roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, keyType, planName, "Key", -1, False, linkTrans, recreate, log)
+                    Dim kp As View = roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, keyType, If(String.IsNullOrWhiteSpace(planName), "", planName & "-KeyPlan"), "KeyPlan", -1, False, mwDir, linkTrans, recreate, log)
                     If kp IsNot Nothing Then
-                        If keyLineStyle IsNot Nothing Then hideCrop(kp, False, keyLineStyle)
-                        rmViews.Add(kp)
+                        If keyLineStyle IsNot Nothing OrElse keyLineIsModel Then hideCrop(kp, keyLineIsModel, keyLineStyle)
+                        onSheet.Add(kp)
+                        sv.KeyPlan = kp.Id
                     End If
                 End If
-                If plansFirst Then rmViews = rmViews.OrderBy(Function(v) If(TypeOf v Is ViewPlan, 0, 1)).ToList
                 If singleSheet Then
-                    sheetViews.AddRange(rmViews)
+                    sheetViews.AddRange(onSheet)
                 Else
-                    log &= placeRoomSheet(rm, rmViews, sheetName, sheetNumber, tblock, viewportType, viewSpace, recreate)
+                    Dim sz As myTblockSizeClass = Nothing
+                    Dim sht As ViewSheet = roomSheet(rm, sheetName, sheetNumber, tblock, recreate, sz, log)
+                    If sht Is Nothing Then
+                    ElseIf plan IsNot Nothing AndAlso mscs.Count > 0 Then
+                        ' The plan with its elevations round it, then the ceiling plan, 3D views,
+                        ' schedules and key plan, as roomViews lists them.
+                        sv.Plan = plan.Id
+                        sv.RCP = onSheet.FirstOrDefault(Function(v) v.ViewType = ViewType.CeilingPlan)?.Id
+                        Dim threeDs As List(Of View) = onSheet.Where(Function(v) TypeOf v Is View3D).ToList
+                        If threeDs.Count > 0 Then sv.threeD1 = threeDs(0).Id
+                        If threeDs.Count > 1 Then sv.threeD2 = threeDs(1).Id
+                        sv.Schedule.AddRange(onSheet.Where(Function(v) TypeOf v Is ViewSchedule).Select(Function(v) v.Id))
+                        Dim tl As XYZ = sz.topLeftPlacementCorner
+                        roomData2.arrangeViews(mscs, mwDir, plan, sht, tl, vpSym, sv, viewSpace, sz.YBorder, tl.Add(New XYZ(sz.Width, 0, 0)), tl.Add(New XYZ(sz.Width, -sz.Height, 0)), log)
+                    Else
+                        spaceOnSheet(sht, onSheet, sz, viewSpace, vpSym, plansFirst)
+                    End If
                 End If
             End If
         Next
         If makeSheet AndAlso singleSheet AndAlso sheetViews.Count > 0 Then
-            log &= placeRoomSheet(rms.First, sheetViews, sheetName, sheetNumber, tblock, viewportType, viewSpace, recreate)
+            Dim sz As myTblockSizeClass = Nothing
+            Dim sht As ViewSheet = roomSheet(rms.First, sheetName, sheetNumber, tblock, recreate, sz, log)
+            If sht IsNot Nothing Then spaceOnSheet(sht, sheetViews, sz, viewSpace, vpSym, plansFirst)
         End If
         transStop(True, False, False)
         For Each id As ElementId In opened
@@ -133,16 +191,23 @@ Partial Public Class roomData
         log &= rm.Number & " " & rm.Name & "{" & v.Name & "{Created}"
     End Sub
 
+    ''' <summary>
+    ''' A plan of the room's level cropped to the room grown by offset (none below 0) and turned to
+    ''' its main wall, to its outline with shapeCrop.
+    ''' </summary>
     Private Shared Function roomPlan(rm As Room, doc As Document, lvl As Level, fam As ViewFamily, typeName As String, template As String, kind As String,
-                                     offset As Double, shapeCrop As Boolean, linkTrans As Transform, recreate As Boolean, ByRef log As String) As ViewPlan
+                                     offset As Double, shapeCrop As Boolean, mwDir As XYZ, linkTrans As Transform, recreate As Boolean, ByRef log As String) As ViewPlan
         If lvl Is Nothing Then
             log &= rm.Number & " " & rm.Name & "{" & kind & "{FAILED: no level}"
             Return Nothing
         End If
         Dim vp As ViewPlan = ViewPlan.Create(doc, getviewfamilytypes(fam, doc, typeName, True).First.Id, lvl.Id)
         If offset >= 0 Then
-            cropbox2d(vp, rm, offset, doc, linkTrans)
+            Dim ang As Double = 0
+            roomData2.simpleRoomCrop(vp, rm, offset, mwDir, linkTrans, log, Nothing, ang)
             vp.CropBoxActive = True
+            vp.CropBoxVisible = True
+            roomData2.rotateCroppedView(vp, ang)
             If shapeCrop Then
                 Dim outline As New List(Of Curve)
                 For Each seg As BoundarySegment In rm.GetBoundarySegments(New SpatialElementBoundaryOptions).First
@@ -160,14 +225,15 @@ Partial Public Class roomData
     End Function
 
     ''' <summary>
-    ''' Elevations looking at the room's sides from inside: the boundary walls at least minLength
-    ''' long with multiElev, else the four sides of the room's box. Each reaches elevExtend past
-    ''' the side's ends and from the floor to the room's top; its marker stands elevOffset in from
-    ''' the side.
+    ''' Elevations of the room's walls from inside, each its own marker elevOffset in from the
+    ''' wall and cropped to the wall, elevExtend past its ends, from the floor to the room's top
+    ''' (the callouts' marker and grid keep to the wall). Each comes with the wall's
+    ''' line, run so that its normal points out of the room, its sub-lines and the main wall
+    ''' direction, as callouts and sheets take them.
     ''' </summary>
-    Private Shared Function roomElevations(rm As Room, doc As Document, plan As View, typeName As String, template As String, elevOffset As Double, elevExtend As Double,
-                                           useNos As Boolean, multiElev As Boolean, minLength As Double, linkTrans As Transform, recreate As Boolean, ByRef log As String) As List(Of View)
-        Dim res As New List(Of View)
+    Private Shared Function roomElevations(rm As Room, doc As Document, plan As View, walls As List(Of myRoomLines), mwDir As XYZ, typeName As String, template As String,
+                                           elevOffset As Double, elevExtend As Double, useNos As Boolean, linkTrans As Transform, recreate As Boolean, ByRef log As String) As List(Of mySectClass)
+        Dim res As New List(Of mySectClass)
         Dim vplan As ViewPlan = TryCast(plan, ViewPlan)
         If vplan Is Nothing Then vplan = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan).FirstOrDefault(Function(p) Not p.IsTemplate)
         If vplan Is Nothing Then
@@ -176,53 +242,39 @@ Partial Public Class roomData
         End If
         Dim bb As BoundingBoxXYZ = rm.BoundingBox(Nothing)
         Dim zMin As Double = linkTrans.OfPoint(bb.Min).Z, zMax As Double = linkTrans.OfPoint(bb.Max).Z
-        Dim sides As New List(Of Line)
-        If multiElev Then
-            For Each seg As BoundarySegment In rm.GetBoundarySegments(New SpatialElementBoundaryOptions).First
-                Dim c As Curve = seg.GetCurve.CreateTransformed(linkTrans)
-                If c.Length >= Math.Max(minLength, 0.01) Then sides.Add(Line.CreateBound(c.GetEndPoint(0), c.GetEndPoint(1)))
-            Next
-        Else
-            Dim a As XYZ = linkTrans.OfPoint(bb.Min), b As XYZ = linkTrans.OfPoint(bb.Max)
-            Dim p1 As New XYZ(a.X, a.Y, zMin), p2 As New XYZ(b.X, a.Y, zMin), p3 As New XYZ(b.X, b.Y, zMin), p4 As New XYZ(a.X, b.Y, zMin)
-            sides.AddRange({Line.CreateBound(p1, p2), Line.CreateBound(p2, p3), Line.CreateBound(p3, p4), Line.CreateBound(p4, p1)})
-        End If
         Dim ctr As XYZ = linkTrans.OfPoint(XYZMath.Midpoint(bb.Min, bb.Max))
         Dim vft As ViewFamilyType = getviewfamilytypes(ViewFamily.Elevation, doc, typeName, True).First
         Dim n As Integer = 0
-        For Each side As Line In sides
+        For Each w As myRoomLines In walls
             n += 1
-            Dim s0 As XYZ = side.GetEndPoint(0), s1 As XYZ = side.GetEndPoint(1)
-            Dim along As XYZ = s1.Subtract(s0).Normalize
-            ' The side faces into the room: its normal turned towards the room's centre.
-            Dim inward As XYZ = XYZMath.vectorNormal(along)
-            Dim mid As XYZ = XYZMath.Midpoint(s0, s1)
-            If inward.DotProduct(New XYZ(ctr.X - mid.X, ctr.Y - mid.Y, 0)) < 0 Then inward = inward.Negate
-            Dim e0 As XYZ = s0.Subtract(along.Multiply(elevExtend)), e1 As XYZ = s1.Add(along.Multiply(elevExtend))
-            Dim pts As New List(Of XYZ) From {New XYZ(e0.X, e0.Y, zMin), New XYZ(e1.X, e1.Y, zMin), New XYZ(e1.X, e1.Y, zMax), New XYZ(e0.X, e0.Y, zMax)}
-            Dim markerLoc As XYZ = New XYZ(mid.X, mid.Y, zMin).Add(inward.Multiply(Math.Max(elevOffset, 0.5)))
-            Dim ev As ViewSection = zoneViews.elevFrmFacePoints(pts, markerLoc, inward, Nothing, vplan, vft, 1 / vplan.Scale, Nothing, False)
+            Dim ln As Line = w.MainLine
+            Dim mid As XYZ = XYZMath.Midpoint(ln.GetEndPoint(0), ln.GetEndPoint(1))
+            If XYZMath.Normal(ln).DotProduct(New XYZ(mid.X - ctr.X, mid.Y - ctr.Y, 0)) < 0 Then ln = Line.CreateBound(ln.GetEndPoint(1), ln.GetEndPoint(0))
+            Dim outward As XYZ = XYZMath.Normal(ln)
+            Dim s0 As XYZ = ln.GetEndPoint(0), s1 As XYZ = ln.GetEndPoint(1)
+            Dim pts As New List(Of XYZ) From {New XYZ(s0.X, s0.Y, zMin), New XYZ(s1.X, s1.Y, zMin), New XYZ(s1.X, s1.Y, zMax), New XYZ(s0.X, s0.Y, zMax)}
+            Dim markerLoc As XYZ = New XYZ(mid.X, mid.Y, zMin).Subtract(outward.Multiply(Math.Max(elevOffset, 0.5)))
+            Dim marker As ElevationMarker = Nothing
+            Dim ev As ViewSection = zoneViews.elevFrmFacePoints(pts, markerLoc, outward.Negate, Nothing, vplan, vft, 1 / vplan.Scale, marker, False)
             If ev Is Nothing Then Continue For
+            roomData2.growElevSectViewboundingBox(ev, elevExtend)
             Dim suffix As String = n.ToString
             If Not useNos Then suffix = ChrW(AscW("A"c) + (n - 1) Mod 26)
             nameRoomView(ev, rm, template & If(String.IsNullOrWhiteSpace(template), "", "-" & suffix), "Elevation-" & suffix, recreate, log)
-            res.Add(ev)
+            res.Add(New mySectClass With {.ViewSect = ev, .EleMarker = marker, .Line = ln, .SubLines = w.Sublines, .mwDir = mwDir})
         Next
         Return res
     End Function
 
     ''' <summary>
-    ''' A 3D view whose section box holds the room, grown by offset round it and floorOffset below.
+    ''' A 3D view whose section box holds the room turned to its main wall, grown by offset on
+    ''' its far sides (near sides with reverse) and floorOffset below, cropped to the room.
     ''' </summary>
     Private Shared Function room3D(rm As Room, doc As Document, typeName As String, template As String, kind As String, offset As Double, floorOffset As Double,
-                                   linkTrans As Transform, recreate As Boolean, ByRef log As String) As View3D
+                                   ang As Double, reverse As Boolean, linkTrans As Transform, recreate As Boolean, ByRef log As String) As View3D
         Dim v3 As View3D = View3D.CreateIsometric(doc, getviewfamilytypes(ViewFamily.ThreeDimensional, doc, typeName, True).First.Id)
-        Dim bb As BoundingBoxXYZ = rm.BoundingBox(Nothing)
-        Dim a As XYZ = linkTrans.OfPoint(bb.Min), b As XYZ = linkTrans.OfPoint(bb.Max)
-        Dim sb As New BoundingBoxXYZ With {
-            .Min = New XYZ(Math.Min(a.X, b.X) - offset, Math.Min(a.Y, b.Y) - offset, Math.Min(a.Z, b.Z) - floorOffset),
-            .Max = New XYZ(Math.Max(a.X, b.X) + offset, Math.Max(a.Y, b.Y) + offset, Math.Max(a.Z, b.Z))}
-        v3.SetSectionBox(sb)
+        roomData2.rotatedboundingbox(v3, rm, ang, offset, floorOffset, reverse, linkTrans)
+        roomData2.cropbox3D(v3, rm, doc, linkTrans)
         nameRoomView(v3, rm, template & If(kind = "3D2" AndAlso Not String.IsNullOrWhiteSpace(template), "2", ""), kind, recreate, log)
         Return v3
     End Function
@@ -262,15 +314,18 @@ Partial Public Class roomData
     End Function
 
     ''' <summary>
-    ''' A sheet for the views, named and numbered from the room's templates, with the views in
-    ''' rows across the title block's clear area, viewSpace apart.
+    ''' A sheet for a room's views, named and numbered from the room's templates; sz gets its
+    ''' title block's clear area.
     ''' </summary>
-    Private Shared Function placeRoomSheet(rm As Room, views As List(Of View), sheetName As String, sheetNumber As String, tblock As String, viewportType As String,
-                                           viewSpace As Double, recreate As Boolean) As String
+    Private Shared Function roomSheet(rm As Room, sheetName As String, sheetNumber As String, tblock As String, recreate As Boolean,
+                                      ByRef sz As myTblockSizeClass, ByRef log As String) As ViewSheet
         Dim shtName As String = generateParameterisedName(rm, sheetName, True)
         If String.IsNullOrWhiteSpace(shtName) Then shtName = rm.Number & "-" & rm.Name
         Dim sht As ViewSheet = CreateViewSheet(shtName, tblock, False, recreate, True)
-        If sht Is Nothing Then Return rm.Number & " " & rm.Name & "{" & shtName & "{FAILED: sheet not created}"
+        If sht Is Nothing Then
+            log &= rm.Number & " " & rm.Name & "{" & shtName & "{FAILED: sheet not created}"
+            Return Nothing
+        End If
         Dim num As String = generateParameterisedName(rm, sheetNumber, True)
         If Not String.IsNullOrWhiteSpace(num) Then
             Try
@@ -280,28 +335,40 @@ Partial Public Class roomData
         End If
         Dim how As zoneViews.SheetSizeDeterminedby
         Dim msg As String = ""
-        Dim sz As myTblockSizeClass = zoneViews.getTblockClearAreas(getTblockFamily(tblock, True), how, msg)
-        Dim corner As XYZ = sz.topLeftPlacementCorner
-        Dim x As Double = 0, y As Double = 0, rowH As Double = 0
-        Dim label As ElementType = getViewportLabelFamilies(sht.Document).FirstOrDefault(Function(et) et.Name = viewportType)
-        For Each v As View In views
-            Dim w As Double = XYZMath.boundingBoxSide(v.Outline, 0), h As Double = XYZMath.boundingBoxSide(v.Outline, 1)
-            If x > 0 AndAlso x + w > sz.Width Then
-                x = 0
-                y += rowH + viewSpace
-                rowH = 0
-            End If
-            Dim ctr As XYZ = corner.Add(New XYZ(x + w / 2, -(y + h / 2), 0))
-            If TypeOf v Is ViewSchedule Then
-                ScheduleSheetInstance.Create(sht.Document, sht.Id, v.Id, corner.Add(New XYZ(x, -y, 0)))
-            Else
-                Dim vp As Viewport = Viewport.Create(sht.Document, sht.Id, v.Id, ctr)
-                If label IsNot Nothing Then vp.ChangeTypeId(label.Id)
-            End If
-            x += w + viewSpace
-            rowH = Math.Max(rowH, h)
-        Next
-        Return rm.Number & " " & rm.Name & "{" & sht.SheetNumber & " " & sht.Name & "{Sheet created}"
+        sz = zoneViews.getTblockClearAreas(getTblockFamily(tblock, True), how, msg)
+        log &= rm.Number & " " & rm.Name & "{" & sht.SheetNumber & " " & sht.Name & "{Sheet created}"
+        Return sht
     End Function
+
+    ''' <summary>
+    ''' The views in the rows that spaceViews gives them across the title block's clear area
+    ''' (plans first when asked), viewSpace apart; schedules in a row below.
+    ''' </summary>
+    Private Shared Sub spaceOnSheet(sht As ViewSheet, views As List(Of View), sz As myTblockSizeClass, viewSpace As Double, vpSym As ElementType, plansFirst As Boolean)
+        Dim ids As List(Of ElementId) = views.Where(Function(v) Not TypeOf v Is ViewSchedule).Select(Function(v) v.Id).ToList
+        Dim corner As XYZ = sz.topLeftPlacementCorner
+        Dim y As Double = 0
+        If ids.Count > 0 Then
+            Dim spaced As List(Of myViewPortSheetSpacerDataClass) = spaceViews(ids, viewSpace, sz.Width, sht.Id, vpSym.Id)
+            If plansFirst Then spaced = roomData2.putPlansFirst(spaced)
+            For Each row In spaced.GroupBy(Function(s) s.Page * 1000 + s.Row).OrderBy(Function(g) g.Key)
+                Dim x As Double = 0, rowH As Double = 0
+                For Each s As myViewPortSheetSpacerDataClass In row
+                    Dim w As Double = XYZMath.boundingBoxSide(s.View.Outline, 0), h As Double = XYZMath.boundingBoxSide(s.View.Outline, 1)
+                    Dim vp As Viewport = Viewport.Create(sht.Document, sht.Id, s.View.Id, corner.Add(New XYZ(x + w / 2, -(y + h / 2), 0)))
+                    vp.ChangeTypeId(vpSym.Id)
+                    x += w + viewSpace
+                    rowH = Math.Max(rowH, h)
+                Next
+                y += rowH + viewSpace
+            Next
+        End If
+        Dim sx As Double = 0
+        For Each v As View In views.Where(Function(vw) TypeOf vw Is ViewSchedule)
+            Dim si As ScheduleSheetInstance = ScheduleSheetInstance.Create(sht.Document, sht.Id, v.Id, corner.Add(New XYZ(sx, -y, 0)))
+            Dim bb As BoundingBoxXYZ = si.BoundingBox(sht)
+            If bb IsNot Nothing Then sx += bb.Max.X - bb.Min.X + viewSpace
+        Next
+    End Sub
 
 End Class

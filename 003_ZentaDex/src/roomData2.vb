@@ -345,7 +345,7 @@ Public Class roomData2
                 Dim vp As Viewport = Viewport.Create(curSheet.Document, curSheet.Id, v.Id, lineMidPtToDetailViewPt)
 
                 vp.ChangeTypeId(vpSym.Id)
-                vp.Parameter(BuiltInParameter.VIEWPORT_ATTR_ORIENTATION_ON_SHEET).Set(m.shtRotationAngle)
+                vp.Parameter(BuiltInParameter.VIEWPORT_ATTR_ORIENTATION_ON_SHEET).Set(CInt(m.shtRotationAngle))
 
 
                 ' Setting the type and orientation can move the viewport box, so it is re-centred

@@ -129,11 +129,13 @@ Namespace Autodesk.Revit.DB
             End Get
         End Property
 
-        ' Box from the saved bag values "bbmin"/"bbmax", else around the geometry (Geometry.Elements.vb), else around
-        ' the outline (a flat one: regions, rooms without height), else around the location; Nothing without any.
+        ' Box from the saved bag values "bbmin"/"bbmax", else a viewport's box on its sheet, else around the geometry
+        ' (Geometry.Elements.vb), else around the outline (a flat one: regions, rooms without height), else around the
+        ' location; Nothing without any.
         Public Function BoundingBox(view As View) As BoundingBoxXYZ
             Dim mn = TryCast(GetProp("bbmin"), XYZ), mx = TryCast(GetProp("bbmax"), XYZ)
             If mn IsNot Nothing AndAlso mx IsNot Nothing Then Return New BoundingBoxXYZ() With {.Min = mn, .Max = mx}
+            If TypeOf Me Is Viewport Then Return BoxOf({DirectCast(Me, Viewport).GetBoxOutline().MinimumPoint, DirectCast(Me, Viewport).GetBoxOutline().MaximumPoint})
             Dim box = GeometryBox()
             If box IsNot Nothing Then Return box
             Dim outline = ProfileLoops

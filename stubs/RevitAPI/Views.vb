@@ -187,8 +187,11 @@ Namespace Autodesk.Revit.DB
                 Return New BoundingBoxXYZ() With {.Min = GetProp(Of XYZ)("crop.min", XYZ.Zero), .Max = GetProp(Of XYZ)("crop.max", XYZ.Zero),
                                                   .Transform = Frame, .Enabled = CropBoxActive}
             End Get
+            ' Min and Max in the view's frame; a transform with the view's axes moves its origin, one with other axes is
+            ' ignored (the host turns no view by its crop box).
             Set(value As BoundingBoxXYZ)
-                If value.Transform IsNot Nothing Then Orient(value.Transform.Origin, value.Transform.BasisX, value.Transform.BasisY, value.Transform.BasisZ)
+                Dim t = value.Transform
+                If t IsNot Nothing AndAlso t.BasisX.IsAlmostEqualTo(RightDirection) AndAlso t.BasisY.IsAlmostEqualTo(UpDirection) Then Orient(t.Origin, RightDirection, UpDirection, ViewDirection)
                 SetProp("crop.min", value.Min) : SetProp("crop.max", value.Max)
                 SetProp("cropshape", Nothing)
             End Set
@@ -743,13 +746,15 @@ Namespace Autodesk.Revit.DB
         ' A cropped section of the box: its frame is the box's transform, its far clip the box's depth.
         Private Shared Function Boxed(document As Document, vft As ViewFamilyType, box As BoundingBoxXYZ, type As ViewType) As ViewSection
             Dim v = ViewUtil.AddView(document, New ViewSection(), type, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
+            Dim t = If(box.Transform, Transform.Identity)
+            v.Orient(t.Origin, t.BasisX, t.BasisY, t.BasisZ)
             v.CropBox = box
             v.CropBoxActive = True
             v.SetParameter(BuiltInParameter.VIEWER_BOUND_OFFSET_FAR, StorageType.Double, box.Max.Z - box.Min.Z)
             Return v
         End Function
 
-        ' A callout of the parent view over the rectangle p1-p2: a view of the parent's kind and frame, hosted by it.
+        ' A callout of the parent view over the rectangle p1-p2: a view of the parent's kind, frame and scale, hosted by it.
         Public Shared Function CreateCallout(document As Document, parentViewId As ElementId, viewFamilyTypeId As ElementId, point1 As XYZ, point2 As XYZ) As View
             Dim parent = TryCast(document.GetElement(parentViewId), View)
             If parent Is Nothing OrElse Not parent.CanCrop OrElse TypeOf parent Is View3D Then Throw New ArgumentException("The parent view cannot have callouts.")
@@ -759,8 +764,9 @@ Namespace Autodesk.Revit.DB
             If TypeOf parent Is ViewPlan Then
                 v = ViewUtil.AddView(document, New ViewPlan() With {.LevelIdValue = parent.LevelIdValue}, parent.ViewType, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
             Else
-                v = ViewUtil.AddView(document, New ViewSection(), ViewType.Detail, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
+                v = ViewUtil.AddView(document, New ViewSection(), parent.ViewType, ViewUtil.FreeName(document, vft.Name, True), vft.Id)
             End If
+            v.Scale = parent.Scale
             v.HostId = parentViewId
             CalloutBox(v, parent, point1, point2)
             v.CropBoxActive = True

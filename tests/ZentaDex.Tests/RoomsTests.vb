@@ -225,17 +225,44 @@ Public Class RoomsTests
         PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
     End Sub
 
+    ' The types the views and the sheet take: elevation, 3D, a title block and a viewport's.
+    Private Const viewTypes As String = "ViewFamilyType	id=41	name=Elevation	x.viewfamily:s=Elevation" & vbLf & "ViewFamilyType	id=42	name=3D View	x.viewfamily:s=ThreeDimensional" & vbLf &
+        "Family	id=43	name=A1 Sheet	x.familycategory:e=-2100067" & vbLf & "FamilySymbol	id=44	name=A1	cat=OST_TitleBlocks	host=43	p.SHEET_WIDTH:d=2.76	p.SHEET_HEIGHT:d=1.95" & vbLf &
+        "ElementType	id=45	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1"
+
+    ' Plans, elevations (with the level-of-heights marker and the grid chosen from its list, which loads it) and 3D views on a sheet.
+    Private Shared Sub allViews(f As Form)
+        plansOnly(f)
+        For Each c In {"cbElev", "cb3D", "cbSheet", "cbLOH"}
+            PluginSession.Ctl(Of CheckBox)(f, c).Checked = True
+        Next
+        Dim grids = PluginSession.Ctl(Of ComboBox)(f, "lbGridFam")
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(grids, {EventArgs.Empty})
+        grids.SelectedItem = "Grid_ZentaDex"
+    End Sub
+
     <Fact>
-    Public Sub RoomDataMakesAPlanOfEachChosenRoomCroppedToItAndNamedFromIt()
-        Dim doc = PluginSession.Open(model({},
-            lab))
-        roomDataRun("301", "cmdViewCreate", AddressOf plansOnly)
-        Dim plans = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Where(Function(v) v.Id.IntegerValue > 24).ToList()
-        Assert.Equal("301-Lab-Plan", plans.Single().Name)
+    Public Sub RoomDataMakesThePlanElevations3DAndSheetOfEachChosenRoom()
+        Dim doc = PluginSession.Open(model({}, lab, viewTypes))
+        roomDataRun("301", "cmdViewCreate", AddressOf allViews)
+        Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        Dim plan = views("301-Lab-Plan")
         ' The room's box and the offset (304.8 mm) around it.
-        Dim box = plans(0).CropBox
-        Assert.True(plans(0).CropBoxActive)
+        Dim box = plan.CropBox
+        Assert.True(plan.CropBoxActive)
         Assert.Equal({-1.0, -11, 11, 1}, {box.Min.X, box.Min.Y, box.Max.X, box.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+        ' The south elevation goes on the sheet as its callout, with the level-of-heights marker and the grid along the wall.
+        Dim marks = New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Where(Function(e) e.OwnerViewId = views("301-Lab-Elevation-A-Callout").Id).ToList()
+        Assert.Equal({"Grid_ZentaDex", "loh_ZentaDex"}, marks.Select(Function(e) e.Name).OrderBy(Function(n) n))
+        Assert.Equal(10.0, marks.Single(Function(e) e.Name = "Grid_ZentaDex").LookupParameter("Length").AsDouble(), 6)
+        Dim sbox = DirectCast(views("301-Lab-3D"), View3D).GetSectionBox()
+        Assert.Equal({0.0, -10, 10.5, 0.5}, {sbox.Min.X, sbox.Min.Y, sbox.Max.X, sbox.Max.Y}.Select(Function(x) Math.Round(x, 6)))
+        ' On the sheet the elevations stand round the plan (north above, east and west turned beside it, south below), the 3D view under them.
+        Dim at = New FilteredElementCollector(doc, views("301-Lab").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name, Function(v) v.GetBoxCenter())
+        Dim p = at("301-Lab-Plan")
+        Assert.Equal(6, at.Count)
+        Assert.True(at("301-Lab-Elevation-C").Y > p.Y AndAlso at("301-Lab-Elevation-A-Callout").Y < p.Y AndAlso at("301-Lab-Elevation-B").X > p.X AndAlso at("301-Lab-Elevation-D").X < p.X)
+        Assert.True(at("301-Lab-3D").Y < at("301-Lab-Elevation-A-Callout").Y)
     End Sub
 
     ' A view that has the name already is kept: the new plan keeps the name it was made with, and the clash is logged.
