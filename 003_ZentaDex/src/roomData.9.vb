@@ -47,7 +47,7 @@ Partial Public Class roomData
         Dim gridSym As FamilySymbol = Nothing
         If makeElevs AndAlso Not String.IsNullOrWhiteSpace(gridFamily) AndAlso gridFamily <> "<None>" Then gridSym = getFamilySymbols(gridFam, doc, True, gridFamily)?.FirstOrDefault
         Dim fillType As FilledRegionType = Nothing
-        If gridFillRegionType <> "<None>" Then fillType = getFillRegionTypes(doc, gridFillRegionType).FirstOrDefault
+        If makeElevs AndAlso Not String.IsNullOrWhiteSpace(gridFillRegionType) AndAlso gridFillRegionType <> "<None>" Then fillType = getFillRegionTypes(doc, gridFillRegionType).FirstOrDefault
         Dim vpSym As ElementType = getViewportLabelFamily(viewportType, True, doc)
         For Each rm As Room In rms
             Dim linkTrans As Transform = Transform.Identity
@@ -63,14 +63,14 @@ Partial Public Class roomData
             roomData2.getRoomSize(rm, angDeg, 2, False, linkTrans, walls, minLength, multiElev)
             Dim mwDir As XYZ = angletoVector(angDeg, True)
             Dim ang As Double = XYZMath.vectorToAngle(mwDir, False, True, True)
-            Dim sv As New roomViews With {.Room = rm.Id}
+            Dim sv As New roomViews
             Dim mscs As New List(Of mySectClass)
             Dim plan As ViewPlan = Nothing
             Dim rmViews As New List(Of View)
             Try
-                If makePlans Then plan = roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, planType, planName, "Plan", planOffset, shapeCrop, mwDir, linkTrans, recreate, log)
+                If makePlans Then plan = roomPlan(rm, doc, lvl, ViewFamily.FloorPlan, planType, planName, "Plan", planOffset, shapeCrop, mwDir, linkTrans, recreate, log) : rmViews.Add(plan)
                 If makeRCPs Then rmViews.Add(roomPlan(rm, doc, lvl, ViewFamily.CeilingPlan, rcpType, rcpName, "RCP", planOffset, shapeCrop, mwDir, linkTrans, recreate, log))
-                If makeElevs Then mscs = roomElevations(rm, doc, plan, walls, mwDir, elevType, elevName, elevOffset, elevExtend, useNos, linkTrans, recreate, log)
+                If makeElevs Then mscs = roomElevations(rm, doc, plan, walls, mwDir, elevType, elevName, elevOffset, elevExtend, useNos, linkTrans, recreate, log) : rmViews.AddRange(mscs.Select(Function(m) m.ViewSect))
                 If make3D Then
                     rmViews.Add(room3D(rm, doc, threeDType, threeDName, "3D", threeDOffset, threeDFloorOffset, ang, False, linkTrans, recreate, log))
                     If multiview = 2 Then rmViews.Add(room3D(rm, doc, If(multi3DSame, threeDType, threeDType2), threeDName, "3D2", threeDOffset, threeDFloorOffset, ang, True, linkTrans, recreate, log))
@@ -80,8 +80,6 @@ Partial Public Class roomData
                 log &= rm.Number & " " & rm.Name & "{Views{FAILED: " & ex.Message & "}"
             End Try
             rmViews.RemoveAll(Function(v) v Is Nothing)
-            If plan IsNot Nothing Then rmViews.Insert(0, plan)
-            rmViews.AddRange(mscs.Select(Function(m) CType(m.ViewSect, View)))
 
             For Each v As View In rmViews
                 If IsNumeric(viewScale) AndAlso Not TypeOf v Is ViewSchedule Then v.Scale = CInt(viewScale)
@@ -107,7 +105,6 @@ Partial Public Class roomData
             For Each m As mySectClass In mscs
                 m.CallOut = roomData2.createCallOut(m.ViewSect, rm, getviewfamilytypes(ViewFamily.Elevation, doc, elevType, True).First, newViews, annCrop, lohSym IsNot Nothing, lohFam, lohSym,
                                                     gridSym, gridFamily, fillType, elevLineStyle, False, elevLineIsModel, recreate, log, ang, m, cSheet, projOrigin, elevExtend)
-                If m.CallOut IsNot Nothing Then sv.callOuts.Add(m)
             Next
             Dim onSheet As New List(Of View)
             For Each v As View In rmViews
@@ -135,11 +132,9 @@ Partial Public Class roomData
                 Else
                     Dim sz As myTblockSizeClass = Nothing
                     Dim sht As ViewSheet = roomSheet(rm, sheetName, sheetNumber, tblock, recreate, sz, log)
-                    If sht Is Nothing Then
-                    ElseIf plan IsNot Nothing AndAlso mscs.Count > 0 Then
+                    If sht IsNot Nothing AndAlso plan IsNot Nothing AndAlso mscs.Count > 0 Then
                         ' The plan with its elevations round it, then the ceiling plan, 3D views,
                         ' schedules and key plan, as roomViews lists them.
-                        sv.Plan = plan.Id
                         sv.RCP = onSheet.FirstOrDefault(Function(v) v.ViewType = ViewType.CeilingPlan)?.Id
                         Dim threeDs As List(Of View) = onSheet.Where(Function(v) TypeOf v Is View3D).ToList
                         If threeDs.Count > 0 Then sv.threeD1 = threeDs(0).Id
@@ -147,7 +142,7 @@ Partial Public Class roomData
                         sv.Schedule.AddRange(onSheet.Where(Function(v) TypeOf v Is ViewSchedule).Select(Function(v) v.Id))
                         Dim tl As XYZ = sz.topLeftPlacementCorner
                         roomData2.arrangeViews(mscs, mwDir, plan, sht, tl, vpSym, sv, viewSpace, sz.YBorder, tl.Add(New XYZ(sz.Width, 0, 0)), tl.Add(New XYZ(sz.Width, -sz.Height, 0)), log)
-                    Else
+                    ElseIf sht IsNot Nothing Then
                         spaceOnSheet(sht, onSheet, sz, viewSpace, vpSym, plansFirst)
                     End If
                 End If

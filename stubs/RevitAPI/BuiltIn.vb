@@ -10,7 +10,7 @@ Namespace Autodesk.Revit.DB
         INVALID = -1
         OST_AreaSchemes = -2100001
         OST_Areas = -2100002
-        OST_CLines = -2100003
+        OST_CLines = -2000530
         OST_Callouts = -2100004
         OST_Cameras = -2100005
         OST_Casework = -2100006
