@@ -258,11 +258,12 @@ Public Class RoomsTests
         Dim sbox = DirectCast(views("301-Lab-3D"), View3D).GetSectionBox()
         Assert.Equal({0.0, -10, 10.5, 0.5}, {sbox.Min.X, sbox.Min.Y, sbox.Max.X, sbox.Max.Y}.Select(Function(x) Math.Round(x, 6)))
         ' On the sheet the elevations stand round the plan (north above, east and west turned beside it, south below), the 3D view under them.
-        Dim at = New FilteredElementCollector(doc, views("301-Lab").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name, Function(v) v.GetBoxCenter())
-        Dim p = at("301-Lab-Plan")
-        Assert.Equal(6, at.Count)
-        Assert.True(at("301-Lab-Elevation-C").Y > p.Y AndAlso at("301-Lab-Elevation-A-Callout").Y < p.Y AndAlso at("301-Lab-Elevation-B").X > p.X AndAlso at("301-Lab-Elevation-D").X < p.X)
-        Assert.True(at("301-Lab-3D").Y < at("301-Lab-Elevation-A-Callout").Y)
+        Dim vps = New FilteredElementCollector(doc, views("301-Lab").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name)
+        Dim at = Function(n As String) vps("301-Lab-" & n).GetBoxCenter()
+        Assert.Equal(6, vps.Count)
+        Assert.True(at("Elevation-C").Y > at("Plan").Y AndAlso at("Elevation-A-Callout").Y < at("Plan").Y AndAlso at("Elevation-B").X > at("Plan").X AndAlso at("Elevation-D").X < at("Plan").X)
+        Assert.Equal({ViewportRotation.Clockwise, ViewportRotation.Counterclockwise}, {vps("301-Lab-Elevation-B").Rotation, vps("301-Lab-Elevation-D").Rotation})
+        Assert.True(at("3D").Y < at("Elevation-A-Callout").Y)
     End Sub
 
     ' A view that has the name already is kept: the new plan keeps the name it was made with, and the clash is logged.
