@@ -10,8 +10,9 @@ Partial Public Class roomData
     ''' boundary segment at least minLength long with multiElev), one or two 3D views boxed to it,
     ''' and copies of the ticked schedule templates (schedStrip, "A{B{"). Views get the scale,
     ''' their crop line style (or none, "&lt;HideCrop&gt;") and the annotation crops of annCrop. An
-    ''' elevation that the sheet shows turned gets its callout, with the level-of-heights marker
-    ''' (loh), the grid type and the filled region type, and the callout takes its place. Plans
+    ''' elevation that no viewport turns into place round the plan (the one below it, one at an
+    ''' angle) gets its callout, with the level-of-heights marker (loh), the grid type and the
+    ''' filled region type, and the callout takes its place. Plans
     ''' and elevations are tagged with the plan and elevation tag settings. With makeSheet they go
     ''' on a sheet per room, the elevations round the plan, with an optional key plan; a room
     ''' without plan or elevations, and all rooms with singleSheet, in rows viewSpace apart,
