@@ -130,12 +130,14 @@ Public Module RevitHost
                 For Each box In boxes
                     Dim text = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                     Dim accept = If(box.AcceptButton, If(text Is Nothing, If(OkButton(box), box.CancelButton), Nothing))
-                    If accept Is Nothing AndAlso text Is Nothing Then
-                        ' Neither an OK nor a Cancel button: closed as its close box would, after this tick.
-                        Console.WriteLine("[" & box.Text & "] -> Close")
-                        box.BeginInvoke(New Action(AddressOf box.Close))
+                    If accept Is Nothing Then
+                        ' A form with neither an OK nor a Cancel button: closed as its close box would, after this tick.
+                        If text Is Nothing Then
+                            Console.WriteLine("[" & box.Text & "] -> Close")
+                            box.BeginInvoke(New Action(AddressOf box.Close))
+                        End If
+                        Continue For
                     End If
-                    If accept Is Nothing Then Continue For
                     Console.WriteLine("[" & box.Text & "] " & If(text Is Nothing, "", CStr(text.GetValue(box)).Replace(vbCr, "").Replace(vbLf, " ") & " ") & "-> " &
                                       DirectCast(accept, Windows.Forms.Control).Text)
                     If text IsNot Nothing Then
