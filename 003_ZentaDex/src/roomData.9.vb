@@ -79,8 +79,8 @@ Partial Public Class roomData
                 If makeRCPs Then rmViews.Add(roomPlan(rm, doc, lvl, ViewFamily.CeilingPlan, rcpType, rcpName, "RCP", planOffset, shapeCrop, mwDir, linkTrans, recreate, log, dependent))
                 If makeElevs Then mscs = roomElevations(rm, doc, plan, walls, mwDir, elevType, elevName, elevOffset, elevExtend, useNos, linkTrans, recreate, log) : rmViews.AddRange(mscs.Select(Function(m) m.ViewSect))
                 If make3D Then
-                    rmViews.Add(room3D(rm, doc, threeDType, threeDName, "3D", threeDOffset, threeDFloorOffset, ang, False, linkTrans, recreate, log, threeDWallsVis, lw))
-                    If multiview = 2 Then rmViews.Add(room3D(rm, doc, If(multi3DSame, threeDType, threeDType2), threeDName, "3D2", threeDOffset, threeDFloorOffset, ang, True, linkTrans, recreate, log, threeDWallsVis, lw))
+                    rmViews.Add(room3D(rm, doc, threeDType, threeDName, "3D", threeDOffset, threeDFloorOffset, ang, False, linkTrans, recreate, log, threeDWallsVis))
+                    If multiview = 2 Then rmViews.Add(room3D(rm, doc, If(multi3DSame, threeDType, threeDType2), threeDName, "3D2", threeDOffset, threeDFloorOffset, ang, True, linkTrans, recreate, log, threeDWallsVis))
                 End If
                 If makeSchedules Then rmViews.AddRange(roomSchedules(rm, doc, schedStrip, schedName, recreate, log))
             Catch ex As Exception
@@ -297,12 +297,20 @@ Partial Public Class roomData
     ''' wallsVis, rotateSectionBox grows its near sides too, so the front walls stay in view.
     ''' </summary>
     Private Shared Function room3D(rm As Room, doc As Document, typeName As String, template As String, kind As String, offset As Double, floorOffset As Double,
-                                   ang As Double, reverse As Boolean, linkTrans As Transform, recreate As Boolean, ByRef log As String, wallsVis As Boolean, lw As String()) As View3D
+                                   ang As Double, reverse As Boolean, linkTrans As Transform, recreate As Boolean, ByRef log As String, wallsVis As Boolean) As View3D
         Dim v3 As View3D = View3D.CreateIsometric(doc, getviewfamilytypes(ViewFamily.ThreeDimensional, doc, typeName, True).First.Id)
         If wallsVis Then
+            ' rotateSectionBox sizes the box lw(1) along X by lw(0) about the room's model box centre (swapped where lw(1) is larger
+            ' and that box not wider than deep), turns it and grows it up to 45 degrees: it gets the main wall's angle within 45
+            ' degrees (X across where lw would swap) and lw twice the farthest the room's outline reaches from that centre each way.
+            Dim bb As BoundingBoxXYZ = rm.BoundingBox(Nothing), c As XYZ = 0.5 * (linkTrans.OfPoint(bb.Max) + linkTrans.OfPoint(bb.Min)), sz As XYZ = linkTrans.OfPoint(bb.Max) - linkTrans.OfPoint(bb.Min)
+            Dim pts As List(Of XYZ) = rm.GetBoundarySegments(New SpatialElementBoundaryOptions).First.SelectMany(Function(s) s.GetCurve.CreateTransformed(linkTrans).Tessellate).ToList
+            Dim ext As Func(Of Double, Double) = Function(a) 2 * pts.Max(Function(p) Math.Abs((p.X - c.X) * Math.Cos(a) + (p.Y - c.Y) * Math.Sin(a)))
+            ang -= Math.Round(ang / (Math.PI / 2)) * Math.PI / 2
+            If ext(ang) > ext(ang + Math.PI / 2) AndAlso sz.X <= sz.Y Then ang -= Math.PI / 2
             ' rotateSectionBox runs its own transaction, so the room views' one is committed first.
             transStop(True, False, False)
-            roomData2.rotateSectionBox(v3, ang, lw, rm, offset, reverse, True, linkTrans)
+            roomData2.rotateSectionBox(v3, ang, New String() {ext(ang + Math.PI / 2), ext(ang)}, rm, offset, reverse, True, linkTrans)
             transStart("Room Views", False)
         Else
             roomData2.rotatedboundingbox(v3, rm, ang, offset, floorOffset, reverse, linkTrans)

@@ -342,13 +342,24 @@ Public Class RoomsTests
     End Sub
 
     ' A room 16 by 10 feet turned 30°, on Level 2 (which has no plan yet): its plan is turned to it, its long walls running
-    ' across the plan, and cropped to it and the offset (1 foot) in that frame.
+    ' across the plan, and cropped to it and the offset (1 foot) in that frame. With walls visible the 3D box of it, as of the
+    ' north–south room, is the room grown by the offset (0.5 foot) on every side in the box's own frame (11 x 17 feet).
     <Fact>
     Public Sub RoomDataTurnsThePlanToATurnedRoom()
-        Dim doc = PluginSession.Open(model({}, lab.Replace("level=2" & vbTab & "loc=P 5 -5 0 0", "level=3" & vbTab & "loc=P 4.4 -21.7 10 0").Replace(
+        Dim doc As Document = Nothing
+        For Each rm In {northSouth, lab.Replace("level=2" & vbTab & "loc=P 5 -5 0 0", "level=3" & vbTab & "loc=P 4.4 -21.7 10 0").Replace(
             "Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0",
-            "Line 0 -30 10 13.856406461 -22 10;Line 13.856406461 -22 10 8.856406461 -13.339745962 10;Line 8.856406461 -13.339745962 10 -5 -21.339745962 10;Line -5 -21.339745962 10 0 -30 10")))
-        roomDataRun("301", "cmdViewCreate", AddressOf plansOnly)
+            "Line 0 -30 10 13.856406461 -22 10;Line 13.856406461 -22 10 8.856406461 -13.339745962 10;Line 8.856406461 -13.339745962 10 -5 -21.339745962 10;Line -5 -21.339745962 10 0 -30 10")}
+            doc = PluginSession.Open(model({}, rm, viewTypes))
+            roomDataRun("301", "cmdViewCreate", Sub(f)
+                                                    plansOnly(f)
+                                                    For Each c In {"cb3D", "cb3DWallsVis"} : PluginSession.Ctl(Of CheckBox)(f, c).Checked = True : Next
+                                                End Sub)
+            Dim sbox = New FilteredElementCollector(doc).OfClass(GetType(View3D)).Cast(Of View3D)().Single(Function(v) v.Name = "301-Lab-3D").GetSectionBox()
+            Dim pts = DirectCast(doc.GetElement(New ElementId(30)), Architecture.Room).GetBoundarySegments(New SpatialElementBoundaryOptions)(0).Select(Function(s) sbox.Transform.Inverse.OfPoint(s.GetCurve().GetEndPoint(0))).ToList()
+            Assert.Equal({pts.Min(Function(p) p.X) - 0.5, pts.Min(Function(p) p.Y) - 0.5, pts.Max(Function(p) p.X) + 0.5, pts.Max(Function(p) p.Y) + 0.5, 187}.Select(Function(x) Math.Round(x, 6)),
+                         {sbox.Min.X, sbox.Min.Y, sbox.Max.X, sbox.Max.Y, (sbox.Max.X - sbox.Min.X) * (sbox.Max.Y - sbox.Min.Y)}.Select(Function(x) Math.Round(x, 6)))
+        Next
         Dim box = New FilteredElementCollector(doc).OfClass(GetType(ViewPlan)).Cast(Of ViewPlan)().Single(Function(v) v.Name = "301-Lab-Plan").CropBox
         Assert.Equal({0.866025, 0.5}, {box.Transform.BasisX.X, box.Transform.BasisX.Y}.Select(Function(c) Math.Round(c, 6)))
         Assert.Equal({18.0, 12}, {box.Max.X - box.Min.X, box.Max.Y - box.Min.Y}.Select(Function(c) Math.Round(c, 6)))
