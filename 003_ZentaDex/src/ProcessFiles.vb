@@ -299,7 +299,7 @@ Partial Public Class ProcessFiles
                                 Utils.copyFileInfo(fi.FullName, fi, False, False, facPre)
                             End If
                         End If
-                        If Not (Replace(fi.FullName, "/", "\") = Replace(newname, "/", "\")) And (cbRename Or cbSaveSorted) And Not cbDis Then
+                        If Not (System.Text.RegularExpressions.Regex.Replace(fi.FullName, "[\\/]+", "\") = System.Text.RegularExpressions.Regex.Replace(newname, "[\\/]+", "\")) And (cbRename Or cbSaveSorted) And Not cbDis Then
                             Try
                                 errlogString = errlogString & errFiller & "Renaming " & Utils.wrap(fi.FullName, False, False, ",") & " to " & Utils.wrap(newname, False, False, ",") & vbCrLf
                                 Dim facPre As System.Security.AccessControl.FileSecurity = If(cbRetainfileinfo, fi.GetAccessControl(), Nothing)

@@ -57,7 +57,7 @@ Namespace OpenRevitOleStorage.StructuredStorage
         End Property
         Public ReadOnly Property BuildTimeStamp As String
             Get
-                Return val("buildtimestamp")
+                Return val("buildtimestamp", "build")
             End Get
         End Property
         Public ReadOnly Property CentralFilePath As String
@@ -87,7 +87,7 @@ Namespace OpenRevitOleStorage.StructuredStorage
         End Property
         Public ReadOnly Property Locale As String
             Get
-                Return val("locale")
+                Return val("localewhensaved", "locale")
             End Get
         End Property
         Public ReadOnly Property RevitLTFile As Boolean

@@ -279,15 +279,15 @@ Public Class FilesTests
         Assert.Contains("Processing 4 files.", log)
         Assert.Contains("NotAFamily.rfa is not a family file", log)
         Assert.Contains("Resolving all parameters", log)
-        ' Run again (the model opened again) over the sorted folders, the families already prefixed: each stays in place,
-        ' nothing failed.
+        ' Run again (the model opened again) over the sorted folders, the families already prefixed, the save folder ending in
+        ' "\" as the form's default does: each stays in place, nothing failed.
         PluginSession.Open()
         PluginSession.WhenShown("ProcessFilesForm", Sub(f)
                                                          For Each c In Descendants(f).OfType(Of CheckBox)()
                                                              c.Checked = {"cbSubdirectories", "cbSavedSort", "cbRename"}.Contains(c.Name)
                                                          Next
                                                          PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = sorted
-                                                         PluginSession.Ctl(Of TextBox)(f, "tbSavefolder").Text = sorted
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbSavefolder").Text = winPath(sorted) & "\"
                                                          press(f, "cmdAll")
                                                      End Sub)
         runLogged()
@@ -441,14 +441,14 @@ Public Class FilesTests
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
     ' file (saved in 2019), sets its preview to its first sheet and saves it in this version. Scanned with version info,
     ' it lists the host's compound files by the release their BasicFileInfo stream names: one saved in 2019 or later by
-    ' its Format, an older one by its Revit Build.
+    ' its Format, an older one by its Revit Build; Extended Information shows the 2019 one's build stamp and locale.
     <Fact>
     Public Sub FileVersionListsModelFilesAndUpdatesTheChosenOne()
         PluginSession.Open()
         Dim dir = tempDir()
         File.WriteAllText(Path.Combine(dir, "office.rvt"), sampleModel().Replace("activeview=20", "activeview=20" & vbTab & "x.format:s=2019"))
         File.WriteAllText(Path.Combine(dir, "door.rfa"), "Document" & vbTab & "title=door" & vbTab & "family=1" & vbLf)
-        For Each f In {"old.rvt|Revit Build: Autodesk Revit 2019 (Build: 20180806_1515(x64))", "new.rvt|Format: 2019" & vbCrLf & "Build: 20180806_1515(x64)"}
+        For Each f In {"old.rvt|Revit Build: Autodesk Revit 2019 (Build: 20180806_1515(x64))", "new.rvt|Format: 2019" & vbCrLf & "Build: 20180806_1515(x64)" & vbCrLf & "Locale when saved: ENU"}
             Using root = OpenMcdf.RootStorage.Create(Path.Combine(dir, f.Split("|"c)(0))), info = root.CreateStream("BasicFileInfo")
                 Dim bytes = System.Text.Encoding.Unicode.GetBytes("Worksharing: Not enabled" & vbCrLf & f.Split("|"c)(1) & vbCrLf)
                 info.Write(bytes, 0, bytes.Length)
@@ -471,6 +471,7 @@ Public Class FilesTests
                                                              Next
                                                              press(f, "cmdUpdate")
                                                              PluginSession.Ctl(Of CheckBox)(f, "cbNoScan").Checked = False
+                                                             PluginSession.Ctl(Of CheckBox)(f, "cbExt").Checked = True
                                                              press(f, "cmdOK")
                                                              scanned = gridRows(f)
                                                              press(f, "cmdCancel")
@@ -479,6 +480,7 @@ Public Class FilesTests
         Assert.Contains("Updated 1 files", shown)
         Assert.Equal({"door.rfa|Unchecked", "new.rvt|Unchecked", "office.rvt|Unchecked", "old.rvt|Unchecked"}, listed.Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x))
         Assert.Equal({"new.rvt|2019", "old.rvt|Autodesk Revit 2019 (Build: 20180806_1515(x64))"}, scanned.Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x))
+        Assert.Equal({"20180806_1515(x64)", "ENU"}, scanned.Where(Function(r) r(0) = "new.rvt").Select(Function(r) {r(4), r(17)}).Single())
         Assert.Contains("x.previewview:e=21", File.ReadAllLines(Path.Combine(dir, "office.rvt"))(0))
         Assert.True(BasicFileInfo.Extract(Path.Combine(dir, "office.rvt")).IsSavedInCurrentVersion)
     End Sub
