@@ -6,19 +6,22 @@ Namespace Autodesk.Revit.DB
         Friend Sub New()
         End Sub
 
-        ' The elements that belong in this view and are not hidden in it (bag "hidden": list of ids): those it owns (its crop
-        ' region while shown), and (but in a legend, a schedule or a sheet) the model elements (not types, not views, with a
-        ' category, not the project information) that it can show: a plan those of its own level and those with none;
-        ' levels show in elevations, sections and 3D views only. What it displays (View.Displays, what a collector over it
-        ' holds) leaves out more.
+        ' The elements that belong in this view and are not hidden in it (bag "hidden": list of ids; in reveal-hidden mode
+        ' those too): those it owns (its crop region while shown); in a schedule the elements of its rows; and (but in a
+        ' legend, a drafting view or a sheet) the model elements (not types, not views, with a category, not the project
+        ' information) that it can show: a plan those of its own level and those with none; levels show in elevations,
+        ' sections, detail views and 3D views only. What it displays (View.Displays, what a collector over it holds)
+        ' leaves out more.
         Friend Function Shows(e As Element) As Boolean
-            If e.OwnerViewIdValue <> ElementId.InvalidElementId Then Return e.OwnerViewIdValue = Id AndAlso Not e.IsHidden(Me) AndAlso (CropBoxVisible OrElse e.CroppedView Is Nothing)
-            If ViewType = ViewType.Legend OrElse ViewType = ViewType.Schedule OrElse ViewType = ViewType.DrawingSheet Then Return False
+            Dim seen = Not e.IsHidden(Me) OrElse IsInTemporaryViewMode(TemporaryViewMode.RevealHiddenElements)
+            If e.OwnerViewIdValue <> ElementId.InvalidElementId Then Return e.OwnerViewIdValue = Id AndAlso seen AndAlso (CropBoxVisible OrElse e.CroppedView Is Nothing)
+            If TypeOf Me Is ViewSchedule Then Return e.CategoryId = CType(Me, ViewSchedule).Definition.CategoryId AndAlso CType(Me, ViewSchedule).Definition.Rows().Contains(e)
+            If ViewType = ViewType.Legend OrElse ViewType = ViewType.DraftingView OrElse ViewType = ViewType.DrawingSheet Then Return False
             If TypeOf e Is ElementType OrElse TypeOf e Is View OrElse e.CategoryId = ElementId.InvalidElementId Then Return False
             If e.CategoryId = New ElementId(BuiltInCategory.OST_ProjectInformation) Then Return False
-            If TypeOf e Is Level AndAlso ViewType <> ViewType.Elevation AndAlso ViewType <> ViewType.Section AndAlso ViewType <> ViewType.ThreeD Then Return False
+            If TypeOf e Is Level AndAlso ViewType <> ViewType.Elevation AndAlso ViewType <> ViewType.Section AndAlso ViewType <> ViewType.Detail AndAlso ViewType <> ViewType.ThreeD Then Return False
             If TypeOf Me Is ViewPlan AndAlso e.LevelIdValue <> ElementId.InvalidElementId AndAlso e.LevelIdValue <> LevelIdValue Then Return False
-            Return Not e.IsHidden(Me)
+            Return seen
         End Function
     End Class
 

@@ -146,7 +146,9 @@ Public Class FindingTests
                                            "DesignOption	id=51	name=Canopy	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50	x.primary:b=1",
                                            "DesignOption	id=52	name=Porch	p.OPTION_SET_ID:e=50	p.OPTION_SET_ID_PARAM:e=50",
                                            "Wall	id=53	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 -5 0 10 -5 0	x.designoption:e=52",
-                                           "ViewPlan	id=30	name=Level 2	cat=OST_Views	type=17	level=3	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100"))
+                                           "Architecture.Room	id=54	name=	cat=OST_Rooms	level=2	p.ROOM_NUMBER@Number:s=103	x.designoption:e=52",
+                                           "ViewPlan	id=30	name=Level 2	cat=OST_Views	type=17	level=3	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100",
+                                           "ViewDrafting	id=31	name=Notes	cat=OST_Views	x.viewtype:s=DraftingView	p.VIEW_SCALE:i=1"))
         Assert.Contains("modaldesoptsForm: Succeeded", PluginSession.Run("ZentaDex.modaldesoptsForm"))
         Dim listed As String = Nothing
         Work("desOptsForm", Sub(f)
@@ -154,14 +156,22 @@ Public Class FindingTests
                                 PluginSession.Ctl(Of Button)(f, "cmdOverCurrent").PerformClick()
                                 listed = Rows(PluginSession.Ctl(Of DataGridView)(f, "dgViews"))
                             End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
-        ' The option wall on Level 1 is listed in Level 1's plan only: not in Level 2's plan nor in the room schedule.
-        Assert.StartsWith("Entrance;Porch;Level 1;FloorPlan;52;20;", listed)
-        Assert.DoesNotContain(" | ", listed)
+        ' The option's wall and room on Level 1 are listed in Level 1's plan, its room in the room schedule: not in Level 2's
+        ' plan nor in the drafting view.
+        Assert.Matches("^Entrance;Porch;Level 1;FloorPlan;52;20;[^|]* \| Entrance;Porch;Room Schedule;Schedule;52;22;[^|]*$", listed)
         Assert.True(doc.ActiveView.GetElementOverrides(New ElementId(53)).ProjectionLineColor.IsValid)
         Assert.False(doc.ActiveView.GetElementOverrides(New ElementId(5)).ProjectionLineColor.IsValid)
         ' Hide main model hides the plan's main model walls, not the levels nor the project information.
         Assert.True(doc.GetElement(New ElementId(5)).IsHidden(doc.ActiveView))
         Assert.False({2, 3, 24}.Any(Function(i) doc.GetElement(New ElementId(i)).IsHidden(doc.ActiveView)))
+        ' Clear Overrides for Current View, with Hide Main Model Elements, clears the option's colours and unhides the main model.
+        Assert.Contains("modaldesoptsForm: Succeeded", PluginSession.Run("ZentaDex.modaldesoptsForm"))
+        Work("desOptsForm", Sub(f)
+                                PluginSession.Ctl(Of CheckBox)(f, "cbHideMain").Checked = True
+                                PluginSession.Ctl(Of Button)(f, "cmdCurrRemOverride").PerformClick()
+                            End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.False(doc.ActiveView.GetElementOverrides(New ElementId(53)).ProjectionLineColor.IsValid)
+        Assert.False(doc.GetElement(New ElementId(5)).IsHidden(doc.ActiveView))
     End Sub
 
     ' The family finder's search draws each family's thumbnail through WPF, which Mono lacks; its Cancel button closes
