@@ -355,7 +355,7 @@ Partial Public Class roomData
                                       ByRef sz As myTblockSizeClass, ByRef log As String, views As List(Of View)) As ViewSheet
         Dim shtName As String = generateParameterisedName(rm, sheetName, True)
         If String.IsNullOrWhiteSpace(shtName) Then shtName = rm.Number & "-" & rm.Name
-        If views IsNot Nothing Then shtName &= " - " & String.Join(", ", views.Select(Function(v) v.Document.GetElement(v.GetTypeId)?.Name).Where(Function(n) n IsNot Nothing).Distinct)
+        If views IsNot Nothing AndAlso views.Count > 0 Then shtName &= " - " & String.Join(", ", views.Select(Function(v) v.Document.GetElement(v.GetTypeId)?.Name).Where(Function(n) n IsNot Nothing).Distinct)
         Dim sht As ViewSheet = CreateViewSheet(shtName, tblock, False, recreate, True)
         If sht Is Nothing Then
             log &= rm.Number & " " & rm.Name & "{" & shtName & "{FAILED: sheet not created}"

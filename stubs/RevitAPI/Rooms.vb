@@ -246,7 +246,7 @@ Namespace Autodesk.Revit.DB.Architecture
             If Not MyBase.Holds(point) Then Return False
             Dim h = Height
             If h <= 0 Then Return True
-            Return point.Z >= Bottom - XYZ.Tolerance AndAlso point.Z <= Bottom + h + XYZ.Tolerance
+            Return point.Z >= Bottom - XYZ.Tolerance AndAlso point.Z < Bottom + h - XYZ.Tolerance
         End Function
 
         ' The room's solid (its outline raised through its height), as its geometry is built; empty when unplaced.

@@ -553,7 +553,7 @@ Public Class FamiliesTests
         Dim log = whenGrid()
         PluginSession.WhenShown("FamilyReloaderForm", Sub(f) press(f, "cmdCancel"))
         run("FamilyReloader")
-        Assert.Equal({"10|Single-Flush|Doors"}, choice)
+        Assert.Equal({"76|A1 metric|Title Blocks", "10|Single-Flush|Doors"}, choice)
         ' In a folder of its category, as a family file with its type.
         Dim saved = Path.Combine(folder, "Doors", "Single-Flush.rfa")
         Assert.Equal("Saved|" & folder & "\Doors\Single-Flush.rfa|FileDoesNotExist", log.Single())

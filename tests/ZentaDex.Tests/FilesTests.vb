@@ -75,8 +75,8 @@ Public Class FilesTests
         PluginSession.WhenShown("ImportExportAnythingForm", Sub(f) press(f, "cmdCancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExportAnything"))
         Dim rows = sheetRows(xlsx)
-        Assert.Equal({"UniqueID", "Name", "Number"}, rows(0).Take(3))
-        Assert.Equal({doc.GetElement(New ElementId(14)).UniqueId, "Office", "101"}, rows(1).Take(3))
+        Assert.Equal({"UniqueID", "Name", "Limit Offset", "Number"}, rows(0).Take(4))
+        Assert.Equal({doc.GetElement(New ElementId(14)).UniqueId, "Office", "3048", "101"}, rows(1).Take(4))
         Assert.Equal(4, rows.Count)
         ' The sheet edited as a user would, then read back in.
         Using wb As New XLWorkbook(xlsx)
@@ -505,7 +505,7 @@ Public Class FilesTests
                                            styles = PluginSession.Ctl(Of ComboBox)(f, "comboTextStyle").Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToArray()
                                            press(f, "cmdCancel")
                                        End Sub)
-        Assert.Equal({"A1 Title:A1"}, sheets)
+        Assert.Equal({"A1 Title:A1", "A1 metric:A1"}, sheets)
         Assert.Equal({"2.5mm Arial"}, styles)
     End Sub
     ' A script submitted to the server's folder: the job file carries its owner, start and priority, then the script.
@@ -647,7 +647,8 @@ Public Class FilesTests
             "WallType" & vbTab & "id=25" & vbTab & "name=Unused Wall" & vbTab & "cat=OST_Walls" & vbLf &
             "FamilySymbol" & vbTab & "id=26" & vbTab & "name=Unused Door" & vbTab & "cat=OST_Doors" & vbTab & "host=10" & vbLf)
         Dim shown = PluginSession.Run("ZentaDex.autopurge")
-        Assert.Contains("Deleted 2 items.", shown)
+        ' The two and the sample's seven unused types (its view types but the plan's, title block and viewport types).
+        Assert.Contains("Deleted 9 items.", shown)
         Dim left = New FilteredElementCollector(doc).WhereElementIsElementType().Select(Function(t) t.Name).ToList()
         Assert.DoesNotContain("Unused Wall", left)
         Assert.DoesNotContain("Unused Door", left)

@@ -174,7 +174,7 @@ Public Class RoomsTests
         ' The outer walls of the sample (of an exterior type) face south, east, north and west.
         Assert.Equal({"N", "W", "S", "E", "N", "W", Nothing}, {31, 32, 5, 6, 7, 8, 34}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("WallWindowOrientation_ZentaDex")?.AsString()))
     End Sub
-    ' A room 10 feet high (the sample's rooms have no height), south of the office.
+    ' A room 10 feet high, as the sample's, south of the office.
     Private Const lab As String = "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=301	p.ROOM_NAME@Name:s=Lab	p.ROOM_PHASE@Phase:e=1	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"
 
     ' The Room Data dialog with the room of this number picked in its grid, a button of one of its tabs pressed as a user would (the
@@ -212,11 +212,6 @@ Public Class RoomsTests
         PluginSession.Ctl(Of TextBox)(f, "tbPlanOffset").Text = "304.8"
     End Sub
 
-    ' The types the views and the sheet take: elevation, 3D, a title block and a viewport's.
-    Private Const viewTypes As String = "ViewFamilyType	id=41	name=Elevation	x.viewfamily:s=Elevation" & vbLf & "ViewFamilyType	id=42	name=3D View	x.viewfamily:s=ThreeDimensional" & vbLf &
-        "Family	id=43	name=A1 Sheet	x.familycategory:e=-2100067" & vbLf & "FamilySymbol	id=44	name=A1	cat=OST_TitleBlocks	host=43	p.SHEET_WIDTH:d=2.76	p.SHEET_HEIGHT:d=1.95" & vbLf &
-        "ElementType	id=45	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1"
-
     ' Plans, elevations (with the level-of-heights marker and the grid chosen from its list, which loads it) and 3D views on a sheet
     ' named with its views.
     Private Shared Sub allViews(f As Form)
@@ -232,7 +227,7 @@ Public Class RoomsTests
 
     <Fact>
     Public Sub RoomDataMakesThePlanElevations3DAndSheetOfEachChosenRoom()
-        Dim doc = PluginSession.Open(model({}, lab, viewTypes))
+        Dim doc = PluginSession.Open(model({}, lab))
         roomDataRun("301", "cmdViewCreate", AddressOf allViews)
         Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
         Dim plan = views("301-Lab-Plan")
@@ -250,12 +245,30 @@ Public Class RoomsTests
         Assert.Equal({0.0, -10, 10.5, 0.5}, {sbox.Min.X, sbox.Min.Y, sbox.Max.X, sbox.Max.Y}.Select(Function(x) Math.Round(x, 6)))
         ' On the sheet, named with its views' types, the elevations stand round the plan (north above, east and west turned beside it,
         ' south below), the 3D view under them.
-        Dim vps = New FilteredElementCollector(doc, views("301-Lab - Floor Plan, Elevation, 3D View").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name)
+        Dim vps = New FilteredElementCollector(doc, views("301-Lab - Floor Plan, Building Elevation, 3D View").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name)
         Dim at = Function(n As String) vps("301-Lab-" & n).GetBoxCenter()
         Assert.Equal(6, vps.Count)
         Assert.True(at("Elevation-C").Y > at("Plan").Y AndAlso at("Elevation-A-Callout").Y < at("Plan").Y AndAlso at("Elevation-B").X > at("Plan").X AndAlso at("Elevation-D").X < at("Plan").X)
         Assert.Equal({ViewportRotation.Clockwise, ViewportRotation.Counterclockwise}, {vps("301-Lab-Elevation-B").Rotation, vps("301-Lab-Elevation-D").Rotation})
         Assert.True(at("3D").Y < at("Elevation-A-Callout").Y)
+        ' The dialog's defaults (as a user sees them who has not run it yet) on the sample's 101 and 102: each gets a plan cropped to
+        ' the room and the offset, a ceiling plan, elevations and a 3D view on a sheet of its own. A sheet that gets no views (201's,
+        ' no view kind ticked) keeps its plain name.
+        DeleteSetting("ZentaDex", "RoomData")
+        doc = PluginSession.Open(model({}))
+        roomDataRun("101", "cmdViewCreate", Sub(f) PluginSession.Ctl(Of DataGridView)(f, "dgv").Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = "102").Selected = True)
+        roomDataRun("201", "cmdViewCreate", Sub(f)
+                                                plansOnly(f)
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = False
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = True
+                                            End Sub)
+        views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        Assert.Equal({-1.0, -1, 21, 21, 19, -1, 41, 21}, {"101-Office", "102-Meeting"}.SelectMany(Function(r) {views(r & "-Plan").CropBox.Min, views(r & "-Plan").CropBox.Max}).SelectMany(Function(c) {Math.Round(c.X, 6), Math.Round(c.Y, 6)}))
+        For Each r In {"101-Office", "102-Meeting"}
+            Assert.Equal({"3D", "Elevation-A-Callout", "Elevation-B", "Elevation-C", "Elevation-D", "Plan", "RCP"}, New FilteredElementCollector(doc, views(r & " - Floor Plan, Ceiling Plan, Building Elevation, 3D View").Id).
+                OfClass(GetType(Viewport)).Select(Function(v) doc.GetElement(DirectCast(v, Viewport).ViewId).Name.Substring(r.Length + 1)).OrderBy(Function(n) n, StringComparer.Ordinal))
+        Next
+        Assert.Equal({"201-Store"}, views.Keys.Where(Function(n) n.StartsWith("201-")))
     End Sub
 
     ' The lab with other outlines: 10 x 16 feet, its long side north–south, and an L (30 x 24 without its north-east 15 x 12).
@@ -274,22 +287,22 @@ Public Class RoomsTests
 
     <Fact>
     Public Sub RoomDataTurnsTheSheetToANorthSouthRoomAndPutsTheMarkersOfAnLShapedRoomInIt()
-        Dim doc = PluginSession.Open(model({}, northSouth, viewTypes))
+        Dim doc = PluginSession.Open(model({}, northSouth))
         roomDataRun("301", "cmdViewCreate", AddressOf allViews)
         Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
         ' The sheet is turned to the room: the east elevation goes below the plan, the only one that takes a callout, the south
         ' and north ones beside it, turned.
         Assert.Equal({"301-Lab-Elevation-B-Callout"}, views.Keys.Where(Function(n) n.EndsWith("-Callout")))
-        Dim vps = New FilteredElementCollector(doc, views("301-Lab - Floor Plan, Elevation, 3D View").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name)
+        Dim vps = New FilteredElementCollector(doc, views("301-Lab - Floor Plan, Building Elevation, 3D View").Id).OfClass(GetType(Viewport)).Cast(Of Viewport)().ToDictionary(Function(v) doc.GetElement(v.ViewId).Name)
         Assert.Equal({ViewportRotation.Counterclockwise, ViewportRotation.Clockwise}, {vps("301-Lab-Elevation-A").Rotation, vps("301-Lab-Elevation-C").Rotation})
-        assertLaidOut(doc, views("301-Lab - Floor Plan, Elevation, 3D View"))
+        assertLaidOut(doc, views("301-Lab - Floor Plan, Building Elevation, 3D View"))
         ' The 3D view's box holds the whole room, grown on the lab's sides.
         Dim sbox = DirectCast(views("301-Lab-3D"), View3D).GetSectionBox()
         Dim corners = {sbox.Min, sbox.Max}.Select(Function(p) sbox.Transform.OfPoint(p)).ToList()
         Assert.Equal({0.0, -16, 10.5, 0.5}, {corners.Min(Function(p) p.X), corners.Min(Function(p) p.Y), corners.Max(Function(p) p.X), corners.Max(Function(p) p.Y)}.Select(Function(x) Math.Round(x, 6)))
         ' Each elevation marker of the L-shaped room stands in the room; its sheet is laid out as the lab's (the north elevation
         ' beyond the outer north wall, not over the west arm).
-        doc = PluginSession.Open(model({}, lShaped, viewTypes))
+        doc = PluginSession.Open(model({}, lShaped))
         roomDataRun("301", "cmdViewCreate", AddressOf allViews)
         Dim room = DirectCast(doc.GetElement(New ElementId(30)), Architecture.Room)
         Dim markers = New FilteredElementCollector(doc).OfClass(GetType(ElevationMarker)).Select(Function(m) DirectCast(m.Location, LocationPoint).Point).ToList()
@@ -306,7 +319,7 @@ Public Class RoomsTests
     <Fact>
     Public Sub RoomDataTakesTheViewAndSheetSettingsOfTheDialog()
         Dim kiln = "Architecture.Room	id=29	cat=OST_Rooms	level=2	loc=P 25 -5 0 0	x.boundary:s=Line 20 -10 0 30 -10 0;Line 30 -10 0 30 0 0;Line 30 0 0 20 0 0;Line 20 0 0 20 -10 0	p.ROOM_NUMBER@Number:s=302	p.ROOM_NAME@Name:s=Kiln	p.ROOM_PHASE@Phase:e=1	p.ROOM_UPPER_OFFSET@Limit Offset:d=10"
-        Dim doc = PluginSession.Open(model({}, lab, kiln, viewTypes))
+        Dim doc = PluginSession.Open(model({}, lab, kiln))
         roomDataRun("301", "cmdViewCreate", Sub(f)
                                                 allViews(f)
                                                 For Each c In {"cbDependent", "cb3DWallsVis"}
@@ -358,7 +371,7 @@ Public Class RoomsTests
     ' clash is logged.
     <Fact>
     Public Sub RoomDataKeepsTheViewThatHasTheNameAlready()
-        Dim doc = PluginSession.Open(model({}, lab, viewTypes, "ViewPlan	id=40	name=301-Lab-Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan",
+        Dim doc = PluginSession.Open(model({}, lab, "ViewPlan	id=40	name=301-Lab-Plan	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan",
                                            "ViewSheet	id=46	name=Old	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A700.00"))
         Dim log = roomDataRun("301", "cmdViewCreate", Sub(f)
                                                           plansOnly(f)
@@ -429,7 +442,7 @@ Public Class RoomsTests
         Dim office = doc.GetElement(New ElementId(14)), meeting = doc.GetElement(New ElementId(15))
         Assert.Equal({9.0, 9}, {office.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble(), office.LookupParameter("RoomHeight_ZentaDex").AsDouble()})
         ' Nothing above the meeting room: its limit stays.
-        Assert.Equal(0.0, meeting.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble())
+        Assert.Equal(10.0, meeting.get_Parameter(BuiltInParameter.ROOM_UPPER_OFFSET).AsDouble())
     End Sub
     <Fact>
     Public Sub RoomMassesPlacesAMassOfEachPickedRoomInAMaterialOfItsValue()

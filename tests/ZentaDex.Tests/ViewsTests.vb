@@ -166,7 +166,8 @@ Public Class ViewsTests
         Dim copied = Owned(doc, 50)
         Assert.Equal("North", copied.OfType(Of TextNote).Single().Text)
         Assert.Single(copied.OfType(Of DetailLine))
-        Assert.Equal(2, Owned(doc, 20).Count)
+        ' The active view keeps its text, line and crop region.
+        Assert.Equal(3, Owned(doc, 20).Count)
     End Sub
 
     Private Const CroppedPlan As String = "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	p.VIEWER_CROP_REGION:i=1	x.crop.min:x=-2 -3 0	x.crop.max:x=42 23 0"
@@ -286,7 +287,7 @@ Public Class ViewsTests
 
     <Fact>
     Public Sub PlaceElevationsPutsThePickedUnplacedViewsOnANewSheet()
-        Dim doc = Open(TitleBlock, Section, "ElementType	id=80	name=Title w Line	p.SYMBOL_LINETYPE_ELEM:e=-1")
+        Dim doc = Open(TitleBlock, Section)
         PluginSession.WhenShown("placeElevsForm", Sub(f)
                                                      PickRows(f, "dgrid", 41)
                                                      PluginSession.Ctl(Of TextBox)(f, "tbShtNamePrefix").Text = "Sections "
@@ -300,7 +301,7 @@ Public Class ViewsTests
         Dim sheet = Elements(Of ViewSheet)(doc).Single(Function(s) s.Name = "Sections 1")
         Dim vp = DirectCast(doc.GetElement(sheet.GetAllViewports().Single()), Viewport)
         Assert.Equal(41, vp.ViewId.IntegerValue)
-        Assert.Equal(80, vp.GetTypeId().IntegerValue)
+        Assert.Equal(78, vp.GetTypeId().IntegerValue)
         ' The section (24 by 13 feet at 1:50) sits at the top left of the 2.76 by 1.95 sheet, inside a border of 5% of
         ' its width, less the layout's margin.
         Dim box = vp.GetBoxOutline()
