@@ -363,7 +363,7 @@ Public Class RoomsTests
         For Each rm In {northSouth, lab.Replace("level=2" & vbTab & "loc=P 5 -5 0 0", "level=3" & vbTab & "loc=P 4.4 -21.7 10 0").Replace(
             "Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0",
             "Line 0 -30 10 13.856406461 -22 10;Line 13.856406461 -22 10 8.856406461 -13.339745962 10;Line 8.856406461 -13.339745962 10 -5 -21.339745962 10;Line -5 -21.339745962 10 0 -30 10")}
-            doc = PluginSession.Open(model({}, rm, viewTypes))
+            doc = PluginSession.Open(model({}, rm))
             roomDataRun("301", "cmdViewCreate", Sub(f)
                                                     plansOnly(f)
                                                     For Each c In {"cb3D", "cb3DWallsVis"} : PluginSession.Ctl(Of CheckBox)(f, c).Checked = True : Next
