@@ -67,7 +67,7 @@ Partial Public Class roomData
             ' longest, which plans, 3D boxes and the sheet are turned to.
             Dim walls As New List(Of myRoomLines)
             Dim angDeg As Double = 0
-            Dim lw As String() = roomData2.getRoomSize(rm, angDeg, 2, False, linkTrans, walls, minLength, multiElev)
+            roomData2.getRoomSize(rm, angDeg, 2, False, linkTrans, walls, minLength, multiElev)
             Dim mwDir As XYZ = angletoVector(angDeg, True)
             Dim ang As Double = XYZMath.vectorToAngle(mwDir, False, True, True)
             Dim sv As New roomViews
@@ -303,7 +303,7 @@ Partial Public Class roomData
             ' rotateSectionBox sizes the box lw(1) along X by lw(0) about the room's model box centre (swapped where lw(1) is larger
             ' and that box not wider than deep), turns it and grows it up to 45 degrees: it gets the main wall's angle within 45
             ' degrees (X across where lw would swap) and lw twice the farthest the room's outline reaches from that centre each way.
-            Dim bb As BoundingBoxXYZ = rm.BoundingBox(Nothing), c As XYZ = 0.5 * (linkTrans.OfPoint(bb.Max) + linkTrans.OfPoint(bb.Min)), sz As XYZ = linkTrans.OfPoint(bb.Max) - linkTrans.OfPoint(bb.Min)
+            Dim bb As BoundingBoxXYZ = rm.BoundingBox(Nothing), mn As XYZ = linkTrans.OfPoint(bb.Min), mx As XYZ = linkTrans.OfPoint(bb.Max), c As XYZ = 0.5 * (mx + mn), sz As XYZ = mx - mn
             Dim pts As List(Of XYZ) = rm.GetBoundarySegments(New SpatialElementBoundaryOptions).First.SelectMany(Function(s) s.GetCurve.CreateTransformed(linkTrans).Tessellate).ToList
             Dim ext As Func(Of Double, Double) = Function(a) 2 * pts.Max(Function(p) Math.Abs((p.X - c.X) * Math.Cos(a) + (p.Y - c.Y) * Math.Sin(a)))
             ang -= Math.Round(ang / (Math.PI / 2)) * Math.PI / 2

@@ -225,11 +225,16 @@ Public Class RoomsTests
         grids.SelectedItem = "Grid_ZentaDex"
     End Sub
 
+    ' The model's views by name.
+    Private Shared Function viewsByName(doc As Document) As Dictionary(Of String, Autodesk.Revit.DB.View)
+        Return New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+    End Function
+
     <Fact>
     Public Sub RoomDataMakesThePlanElevations3DAndSheetOfEachChosenRoom()
         Dim doc = PluginSession.Open(model({}, lab))
         roomDataRun("301", "cmdViewCreate", AddressOf allViews)
-        Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        Dim views = viewsByName(doc)
         Dim plan = views("301-Lab-Plan")
         ' The room's box and the offset (304.8 mm) around it.
         Dim box = plan.CropBox
@@ -262,7 +267,7 @@ Public Class RoomsTests
                                                 PluginSession.Ctl(Of CheckBox)(f, "cbPlans").Checked = False
                                                 PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = True
                                             End Sub)
-        views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        views = viewsByName(doc)
         Assert.Equal({-1.0, -1, 21, 21, 19, -1, 41, 21}, {"101-Office", "102-Meeting"}.SelectMany(Function(r) {views(r & "-Plan").CropBox.Min, views(r & "-Plan").CropBox.Max}).SelectMany(Function(c) {Math.Round(c.X, 6), Math.Round(c.Y, 6)}))
         For Each r In {"101-Office", "102-Meeting"}
             Assert.Equal({"3D", "Elevation-A-Callout", "Elevation-B", "Elevation-C", "Elevation-D", "Plan", "RCP"}, New FilteredElementCollector(doc, views(r & " - Floor Plan, Ceiling Plan, Building Elevation, 3D View").Id).
@@ -289,7 +294,7 @@ Public Class RoomsTests
     Public Sub RoomDataTurnsTheSheetToANorthSouthRoomAndPutsTheMarkersOfAnLShapedRoomInIt()
         Dim doc = PluginSession.Open(model({}, northSouth))
         roomDataRun("301", "cmdViewCreate", AddressOf allViews)
-        Dim views = New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        Dim views = viewsByName(doc)
         ' The sheet is turned to the room: the east elevation goes below the plan, the only one that takes a callout, the south
         ' and north ones beside it, turned.
         Assert.Equal({"301-Lab-Elevation-B-Callout"}, views.Keys.Where(Function(n) n.EndsWith("-Callout")))
@@ -328,7 +333,7 @@ Public Class RoomsTests
                                                 PluginSession.Ctl(Of CheckBox)(f, "cbShtNameInc").Checked = False
                                                 PluginSession.Ctl(Of TextBox)(f, "tbSheetName").Text = "<Number>-<Name> Template"
                                             End Sub)
-        Dim views = Function() New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Cast(Of Autodesk.Revit.DB.View)().ToDictionary(Function(v) v.Name)
+        Dim views = Function() viewsByName(doc)
         Dim sbox = DirectCast(views()("301-Lab-3D"), View3D).GetSectionBox()
         Assert.Equal({-0.5, -10.5, 10.5, 0.5}, {sbox.Min.X, sbox.Min.Y, sbox.Max.X, sbox.Max.Y}.Select(Function(x) Math.Round(x, 6)))
         Assert.Equal(20, views()("301-Lab-Plan").GetPrimaryViewId().IntegerValue)
