@@ -184,6 +184,7 @@ Namespace Autodesk.Revit.DB
         WALL_TOP_IS_ATTACHED = -1100090
         STRUCTURAL_MATERIAL_PARAM = -1100091
         VIEW_SCALE = -1100092
+        CURVE_ELEM_LENGTH = -1100093
     End Enum
 
     ' The names of the built-in parameters that the plug-in also looks up by name (the names its code uses for them);
@@ -200,7 +201,7 @@ Namespace Autodesk.Revit.DB
             {BuiltInParameter.TEXT_STYLE_BOLD, "Bold"}, {BuiltInParameter.TEXT_STYLE_ITALIC, "Italic"},
             {BuiltInParameter.TEXT_STYLE_UNDERLINE, "Underline"}, {BuiltInParameter.TEXT_WIDTH_SCALE, "Width Factor"},
             {BuiltInParameter.ROOM_LEVEL_ID, "Level"}, {BuiltInParameter.STRUCTURAL_MATERIAL_PARAM, "Structural Material"},
-            {BuiltInParameter.VIEW_SCALE, "View Scale"}}
+            {BuiltInParameter.VIEW_SCALE, "View Scale"}, {BuiltInParameter.CURVE_ELEM_LENGTH, "Length"}}
 
         Friend Function DisplayName(bip As BuiltInParameter) As String
             Dim n As String = Nothing

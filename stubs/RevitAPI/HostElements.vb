@@ -1,7 +1,7 @@
 ' Plain stand-in for the host API's host elements (Wall, Floor, RoofBase, FootPrintRoof) and curtain grids
 ' (CurtainGrid, CurtainGridLine, CurtainCell), written from the plug-in's calls.
 ' A wall's location curve is its location line; its width is its type's (WallType.Width, else its own
-' WALL_ATTR_WIDTH_PARAM); the
+' WALL_ATTR_WIDTH_PARAM), its length (CURVE_ELEM_LENGTH, "Length") its location curve's; the
 ' bag holds "height" and "offset" (above its curve, see Geometry.Elements.vb), "flipped", "curtain" (a curtain wall
 ' without grid elements yet), "sketch" (profile sketch id) and "demolished" (phase id). A curtain wall's grid lines, panels and mullions are the elements that it hosts; a grid
 ' line running level (its ends at one height) is a U line. Floors and roofs keep their outline in the bag
@@ -46,6 +46,7 @@ Namespace Autodesk.Revit.DB
 
         Friend Overrides Function BoundParameter(bip As BuiltInParameter) As Parameter
             If bip = BuiltInParameter.WALL_ATTR_WIDTH_PARAM Then Return MakeBound(bip, StorageType.Double, Function() Width, Nothing)
+            If bip = BuiltInParameter.CURVE_ELEM_LENGTH Then Return MakeBound(bip, StorageType.Double, Function() DirectCast(LocationValue, LocationCurve).Curve.Length, Nothing)
             Return MyBase.BoundParameter(bip)
         End Function
 

@@ -224,13 +224,8 @@ Public Class FamiliesTests
             Replace("Wall" & vbTab & "id=6" & vbTab, "Wall" & vbTab & "id=6" & vbTab & "x.material:e=41" & vbTab)
     End Function
 
-    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag)
-    ' (and have their lengths, which the stand-in keeps as stored parameters).
+    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag).
     Private Shared Function walls(model As String) As String
-        For Each w In {"5" & vbTab & "name=Generic - 200mm|40", "6" & vbTab & "name=Generic - 200mm|20", "7" & vbTab & "name=Generic - 200mm|40", "8" & vbTab & "name=Generic - 200mm|20", "9" & vbTab & "name=Generic - 200mm|20"}
-            Dim parts = w.Split("|"c)
-            model = model.Replace("Wall" & vbTab & "id=" & parts(0), "Wall" & vbTab & "id=" & parts(0) & vbTab & "p:Length:d=" & parts(1))
-        Next
         Return model.Replace("p:Unconnected Height:d=10", "p:Unconnected Height:d=10" & vbTab & "x.height:d=10")
     End Function
 
