@@ -642,20 +642,20 @@ Public Class FilesTests
         Assert.Equal({"Level 1", "Ground Floor Plan", "Keep Me", "Placed Plan"}, New FilteredElementCollector(doc).OfClass(GetType(Autodesk.Revit.DB.View)).Select(Function(v) v.Name))
     End Sub
     ' Auto Purge deletes the types that nothing uses (what the host's purge rule lists), pass after pass, and tells how
-    ' many went.
+    ' many went: never a system family's last type of its kind, and an unplaced family with its types.
     <Fact>
     Public Sub AutoPurgeDeletesTheUnusedTypes()
         Dim doc = PluginSession.Open(sampleModel() &
             "WallType" & vbTab & "id=25" & vbTab & "name=Unused Wall" & vbTab & "cat=OST_Walls" & vbLf &
-            "FamilySymbol" & vbTab & "id=26" & vbTab & "name=Unused Door" & vbTab & "cat=OST_Doors" & vbTab & "host=10" & vbLf)
+            "FamilySymbol" & vbTab & "id=26" & vbTab & "name=Unused Door" & vbTab & "cat=OST_Doors" & vbTab & "host=10" & vbLf &
+            "ViewFamilyType" & vbTab & "id=80" & vbTab & "name=Unused Ceiling Plan" & vbTab & "x.viewfamily:s=CeilingPlan" & vbLf)
         Dim shown = PluginSession.Run("ZentaDex.autopurge")
-        ' The two and the sample's seven unused types (its view types but the plan's, title block and viewport types).
-        Assert.Contains("Deleted 9 items.", shown)
+        ' The three and the sample's unplaced title block family A1 metric with its type; its other view types, each the last
+        ' of its kind, and its viewport type stay.
+        Assert.Contains("Deleted 5 items.", shown)
         Dim left = New FilteredElementCollector(doc).WhereElementIsElementType().Select(Function(t) t.Name).ToList()
-        Assert.DoesNotContain("Unused Wall", left)
-        Assert.DoesNotContain("Unused Door", left)
-        Assert.Contains("Generic - 200mm", left)
-        Assert.Contains("0915 x 2134mm", left)
+        Assert.Equal({"Generic - 200mm", "0915 x 2134mm", "Floor Plan", "Ceiling Plan", "Building Elevation", "Building Section", "Drafting View", "3D View", "Title w Line"}, left)
+        Assert.Equal({"Single-Flush"}, New FilteredElementCollector(doc).OfClass(GetType(Family)).Select(Function(f) f.Name))
     End Sub
     ' Group Cleanup lists the group types with their instance counts (used ones first); the chosen ones are ungrouped,
     ' their members kept, and the types deleted.
