@@ -3,7 +3,7 @@
 ' commit raises FailuresProcessing over the messages (its FailuresAccessor deletes or resolves them) and
 ' what is left becomes the document's warnings (GetWarnings, kept in memory, not in the model file), unless an
 ' error is left, which undoes the transaction as the host does; a rollback drops them. Outside a transaction a posted message becomes a warning at once.
-' The performance adviser holds no rules (the plug-in adds none), so it runs none.
+' The performance adviser holds one rule, the host's unused families and types (the plug-in adds none).
 Namespace Autodesk.Revit.ApplicationServices
     Partial Public Class ControlledApplication
         Public Shared Function GetFailureDefinitionRegistry() As DB.FailureDefinitionRegistry
