@@ -210,7 +210,9 @@ Namespace Autodesk.Revit.DB
                 ' family, view family): the lowest id where none is used. A family none of whose types is placed goes with them.
                 Dim kind As Func(Of ElementType, String) = Function(t) t.GetType().Name & "|" & t.CategoryId?.IntegerValue & "|" & t.FamilyName & "|" & t.GetProp(Of String)("viewfamily", "")
                 Dim types = document.Elements.OfType(Of ElementType)().ToList()
-                Dim ids = types.Where(Function(t) Not used.Contains(t.Id) AndAlso (TypeOf t Is FamilySymbol OrElse TypeOf t Is GroupType OrElse types.Any(Function(o) o.Id <> t.Id AndAlso kind(o) = kind(t) AndAlso (used.Contains(o.Id) OrElse o.Id.IntegerValue < t.Id.IntegerValue)))).Select(Function(t) t.Id).ToList()
+                Dim last = New HashSet(Of ElementId)(types.Where(Function(t) Not TypeOf t Is FamilySymbol AndAlso Not TypeOf t Is GroupType).GroupBy(kind).
+                    Where(Function(g) Not g.Any(Function(t) used.Contains(t.Id))).Select(Function(g) g.OrderBy(Function(t) t.Id.IntegerValue).First().Id))
+                Dim ids = types.Where(Function(t) Not used.Contains(t.Id) AndAlso Not last.Contains(t.Id)).Select(Function(t) t.Id).ToList()
                 ids.AddRange(document.Elements.OfType(Of Family)().Where(Function(f) Not f.GetFamilySymbolIds().Any(AddressOf used.Contains)).Select(Function(f) f.Id))
                 If ids.Count > 0 Then result.Add(New FailureMessage(New FailureDefinitionId(Unused.Guid)).SetFailingElements(ids))
             End If
