@@ -1,4 +1,3 @@
-Imports System.Windows
 Imports System.Windows.Controls
 
 Imports Autodesk.Revit
@@ -1390,9 +1389,7 @@ nextRoom: Next
   ''' culture and later read back with CDbl in the same culture.
   ''' </summary>
   Private Function vectorToAngle(ByVal p As XYZ) As String
-    Dim v1 As New Vector(1, 0)
-    Dim v2 As New Vector(p.X, p.Y)
-    Dim retAng As Double = Vector.AngleBetween(v1, v2)
+    Dim retAng As Double = Math.Atan2(p.Y, p.X) * (180 / Math.PI)
     If retAng < 0 Then retAng += 360
     Return retAng
   End Function

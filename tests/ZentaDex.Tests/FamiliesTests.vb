@@ -582,6 +582,24 @@ Public Class FamiliesTests
         Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
     End Sub
 
+    <Fact>
+    Public Sub WallFinishesWritesThePickedRoomsWallFinishesByCompassSide()
+        Dim doc = PluginSession.Open(finishes(""))
+        PluginSession.WhenShown("WallFinishesForm", Sub(f)
+                                                       PluginSession.Ctl(Of RadioButton)(f, "rbNorth").Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = False
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = True
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbMinLength").Text = "0"
+                                                       press(f, "cmdRoom")
+                                                   End Sub)
+        PluginSession.WhenShown("WallFinishesForm", Sub(f) press(f, "cmdCancel"))
+        run("wallFinishes")
+        ' The office's west wall (its boundary running towards -Y) is West; no wall is left for the numbered slots.
+        Dim room = doc.GetElement(New ElementId(14))
+        Assert.Equal({"Gypsum plaster", "Face brick", "Gypsum plaster", "Gypsum plaster", ""},
+                     {"_North", "_East", "_South", "_West", "1"}.Select(Function(s) If(param(room, "WallFinish" & s & "_ZentaDex"), "")))
+    End Sub
+
     ' ---- schedules ----
 
     <Fact>
