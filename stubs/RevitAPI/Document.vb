@@ -262,7 +262,7 @@ Namespace Autodesk.Revit.DB
         End Sub
 
         Public Function Close() As Boolean
-            Return Close(False)
+            Return Close(True)
         End Function
 
         ' Closes the document, saving it first when asked and it has a file and changes.

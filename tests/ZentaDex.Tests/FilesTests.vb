@@ -582,6 +582,24 @@ Public Class FilesTests
         Assert.Equal({"a.rvt", "b.rvt"}, rows.Where(Function(r) r(0) = "File").Select(Function(r) Path.GetFileName(r(1))))
         Assert.Equal({"3|0", "4|1"}, rows.Where(Function(r) r(0) = "Rooms").Select(Function(r) r(1) & "|" & r(2)))
     End Sub
+    ' With Purge ticked each model is closed keeping its purge: read again, it lacks its unused type.
+    <Fact>
+    Public Sub MultiHealthCheckKeepsEachModelsPurge()
+        PluginSession.Open()
+        Dim dir = tempDir(), model = Path.Combine(dir, "a.rvt")
+        File.WriteAllText(model, sampleModel() & "WallType" & vbTab & "id=25" & vbTab & "name=Unused Wall" & vbTab & "cat=OST_Walls" & vbLf)
+        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = winPath(dir)
+                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                                 c.Checked = c.Name = "cbPurge"
+                                                             Next
+                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
+                                                             press(f, "cmdAll")
+                                                         End Sub)
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+        Assert.DoesNotContain("Unused Wall", File.ReadAllText(model))
+        Assert.Contains("name=Generic - 200mm", File.ReadAllText(model))
+    End Sub
     ' The settings workbook is opened for editing in Excel (no desktop here: the run ends there); when it is gone the
     ' user is told which file is missing.
     <Fact>
