@@ -1,3 +1,4 @@
+Imports System.Windows
 Imports System.Windows.Controls
 
 Imports Autodesk.Revit
