@@ -565,37 +565,32 @@ Public Class FamiliesTests
             Replace("Wall" & vbTab & "id=9" & vbTab, "Wall" & vbTab & "id=9" & vbTab & "x.material:e=41" & vbTab)
     End Function
 
-    <Fact>
-    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
-        Dim doc = PluginSession.Open(finishes(ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")))
+    ' Runs Assign Room Finishes on the picked office alone in the given mode, writing Marks or else Descriptions.
+    Private Shared Function finishOffice(model As String, mode As String, mark As Boolean) As Element
+        Dim doc = PluginSession.Open(model)
         PluginSession.WhenShown("WallFinishesForm", Sub(f)
-                                                       PluginSession.Ctl(Of RadioButton)(f, "rbSeq").Checked = True
-                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = True
-                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = False
+                                                       PluginSession.Ctl(Of RadioButton)(f, mode).Checked = True
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = mark
+                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = Not mark
                                                        PluginSession.Ctl(Of TextBox)(f, "tbMinLength").Text = "0"
                                                        press(f, "cmdRoom")
                                                    End Sub)
         PluginSession.WhenShown("WallFinishesForm", Sub(f) press(f, "cmdCancel"))
         run("wallFinishes")
+        Return doc.GetElement(New ElementId(14))
+    End Function
+
+    <Fact>
+    Public Sub WallFinishesWritesThePickedRoomsWallFinishesInSequence()
+        Dim room = finishOffice(finishes(ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")), "rbSeq", True)
         ' From the north wall round: plaster, the brick east wall, plaster, plaster; the other slots emptied.
-        Dim room = doc.GetElement(New ElementId(14))
         Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
     End Sub
 
     <Fact>
     Public Sub WallFinishesWritesThePickedRoomsWallFinishesByCompassSide()
-        Dim doc = PluginSession.Open(finishes(""))
-        PluginSession.WhenShown("WallFinishesForm", Sub(f)
-                                                       PluginSession.Ctl(Of RadioButton)(f, "rbNorth").Checked = True
-                                                       PluginSession.Ctl(Of CheckBox)(f, "cbMark").Checked = False
-                                                       PluginSession.Ctl(Of CheckBox)(f, "cbDesc").Checked = True
-                                                       PluginSession.Ctl(Of TextBox)(f, "tbMinLength").Text = "0"
-                                                       press(f, "cmdRoom")
-                                                   End Sub)
-        PluginSession.WhenShown("WallFinishesForm", Sub(f) press(f, "cmdCancel"))
-        run("wallFinishes")
+        Dim room = finishOffice(finishes(""), "rbNorth", False)
         ' The office's west wall (its boundary running towards -Y) is West; no wall is left for the numbered slots.
-        Dim room = doc.GetElement(New ElementId(14))
         Assert.Equal({"Gypsum plaster", "Face brick", "Gypsum plaster", "Gypsum plaster", ""},
                      {"_North", "_East", "_South", "_West", "1"}.Select(Function(s) If(param(room, "WallFinish" & s & "_ZentaDex"), "")))
     End Sub
