@@ -218,15 +218,10 @@ Public Class FamiliesTests
 
     ' The sample model with two materials: Plaster on the walls' type, Brick on the east wall (6) itself.
     Private Shared Function withMaterials(picks As String, Optional lines As String = "") As String
-        Return walls(sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1", "p:Description:s=Gypsum plaster") &
-                                             ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2", "p:Description:s=Face brick") & lines)).
+        Return sample({"x.picks:s=" & picks}, ln("Material", "id=40", "name=Plaster", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=P1", "p:Description:s=Gypsum plaster") &
+                                       ln("Material", "id=41", "name=Brick", "cat=OST_Materials", "p.ALL_MODEL_MARK@Mark:s=B2", "p:Description:s=Face brick") & lines).
             Replace("WallType" & vbTab & "id=4" & vbTab, "WallType" & vbTab & "id=4" & vbTab & "x.material:e=40" & vbTab).
             Replace("Wall" & vbTab & "id=6" & vbTab, "Wall" & vbTab & "id=6" & vbTab & "x.material:e=41" & vbTab)
-    End Function
-
-    ' The sample model's walls stand 10 feet high (the stand-in's walls take their height from the bag).
-    Private Shared Function walls(model As String) As String
-        Return model.Replace("p:Unconnected Height:d=10", "p:Unconnected Height:d=10" & vbTab & "x.height:d=10")
     End Function
 
     <Fact>

@@ -598,7 +598,7 @@ Public Class ViewsTests
     ' The south face of the south wall (10 feet high) is clicked.
     <Fact>
     Public Sub SectionFromFaceLooksAtThePickedWallFace()
-        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE", Section, "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10")
+        Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE", Section)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.makeSect"))
         ' A new section, opened, centred on the 40 by 10 foot face and cropped to 1.2 times it.
         Dim v = DirectCast(doc.ActiveView, ViewSection)
@@ -611,7 +611,6 @@ Public Class ViewsTests
     <Fact>
     Public Sub AlignElevationTurnsThePickedElevationToFaceThePickedWallFace()
         Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE",
-                       "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	x.height:d=10",
                        "ViewFamilyType	id=195	name=Elevation	x.viewfamily:s=Elevation",
                        "ElevationMarker	id=190	cat=OST_Elev	type=195	loc=P 20 -20 0 0	x.view2:e=192",
                        "Element	id=191	name=East	cat=OST_Viewers	ownerview=20	sel=1",
