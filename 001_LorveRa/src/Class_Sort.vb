@@ -42,7 +42,9 @@ Public Class sortByUserAndProjectandWeeks
     Function Compare(ByVal x As myProjectTimerClass, ByVal y As myProjectTimerClass) As Integer Implements IComparer(Of myProjectTimerClass).Compare
         Dim mySort As Integer
         If x Is Nothing Or y Is Nothing Then
-            Return 1
+            If x Is y Then Return 0
+            If x Is Nothing Then Return 1
+            Return -1
         End If
 
         mySort = New CaseInsensitiveComparer().Compare(x.User, y.User)
