@@ -18,7 +18,7 @@ Module extensionsModule
                 result += s + sep
             End If
         Next
-        result = result.TrimEnd(sep)
+        If Not String.IsNullOrEmpty(sep) AndAlso result.EndsWith(sep, StringComparison.Ordinal) Then result = result.Substring(0, result.Length - sep.Length)
         Return result
     End Function
 
@@ -113,7 +113,7 @@ Module extensionsModule
         End If
 
 
-        If Not value(0).Equals(wrapchar) Or Not value(value.Length - 1).Equals(wrapchar) Then
+        If Not value(0).ToString().Equals(wrapchar) Or Not value(value.Length - 1).ToString().Equals(wrapchar) Then
             ' Doubles embedded quotes as CSV requires, so a"b becomes "a""b".
             If value.Contains("""") Then value = value.Replace("""", """""")
             Return wrapchar & value & wrapchar
