@@ -65,8 +65,6 @@ Public Class formControls
     Public Shared Function wrap(s1 As String, Optional addcomma As Boolean = False, Optional WrapAtCommas As Boolean = False, Optional trailChar As String = ",") As String
         If s1 Is Nothing Then s1 = ""
 
-        If WrapAtCommas Then s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
-
         If InStr(s1, Chr(34)) = 0 Then  'No quotes in field, just wrap and go
             s1 = Chr(34) & s1 & Chr(34)
 
@@ -82,6 +80,8 @@ Public Class formControls
             'wrap whole thing up in outer quotes
             s1 = Chr(34) & s1 & Chr(34)
         End If
+
+        If WrapAtCommas Then s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
 
         If addcomma Then s1 &= trailChar
 
@@ -464,7 +464,7 @@ Public Class formControls
                     str &= "{" & c.Name & "{" & c.Width & "{" & c.Height & "{" & c.Location.X & "{" & c.Location.Y
                     Select Case c.GetType
                         Case GetType(ListView)
-                            str &= "@" & lvGetColumnOrder(CType(c, ListView)) & "{"
+                            str &= "@" & lvGetColumnOrder(CType(c, ListView))
                         Case GetType(TabControl)
                             str &= "@" & CType(c, TabControl).SelectedIndex.ToString
                             For Each cc As Control In c.Controls
@@ -500,7 +500,7 @@ Public Class formControls
                 form.Location = New Point(CInt(data(2)), CInt(data(3)))
             End If
 
-            If Not IsVisibleOnAnyScreen(form.DisplayRectangle) Then
+            If Not IsVisibleOnAnyScreen(form.Bounds) Then
                 form.Location = New Point(100, 100)
             End If
 
@@ -604,7 +604,7 @@ Public Class formControls
                         Next
                         getControlValues &= "}"
                     Case GetType(DataGridView)
-                        getControlValues &= c.Name & "{" & dataGridViewtoString(CType(c, DataGridView), False, "]", "[", False, getListVals) & "{"
+                        getControlValues &= c.Name & "{" & dataGridViewtoString(CType(c, DataGridView), False, "]", "[", False, getListVals) & "}"
                 End Select
 
             Next
@@ -1012,6 +1012,7 @@ Public Class formControls
                 ' All rows go in with one AddRange; an exception outside a cell's own Try is
                 ' swallowed and no row is added.
                 dGrid.Rows.AddRange(rows.ToArray)
+                dataGridViewStuffer = True
 
             Catch ex As Exception
             End Try
@@ -1050,6 +1051,7 @@ Public Class formControls
                 dgView.Rows.AddRange(New DataGridViewRow() {tvr})
             Next
         End If
+        Return True
     End Function
 
     ''' <summary>

@@ -421,7 +421,7 @@ Public Class KeynoteFinderForm
                 dGrid.Rows.AddRange(tmpRow)
             Next
         End If
-
+        Return True
 
     End Function
     ''' <summary>

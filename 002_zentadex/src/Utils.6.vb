@@ -274,7 +274,6 @@ Partial Public Class Utils
 
 
         If s1 Is Nothing Then s1 = ""
-        If WrapAtCommas Then s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
 
         If InStr(s1, """") = 0 Then
             s1 = """" & s1 & """"
@@ -290,6 +289,7 @@ Partial Public Class Utils
 
             s1 = """" & s1 & """"
         End If
+        If WrapAtCommas Then s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
 
         If addcomma Then s1 = s1 & trailChar
 

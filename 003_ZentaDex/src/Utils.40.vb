@@ -425,9 +425,6 @@ Partial Public Class Utils
     ''' </summary>
     Public Shared Function wrap(ByVal s1 As String, Optional ByVal addTrailChar As Boolean = False, Optional WrapAtCommas As Boolean = False, Optional trailChar As String = ",") As String
         If s1 Is Nothing Then s1 = ""
-        If WrapAtCommas Then
-            s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
-        End If
         If InStr(s1, Chr(34)) = 0 Then 'no inner quotes in the string
             s1 = Chr(34) & s1 & Chr(34) 'wrap the beginning and end with a quote
         ElseIf s1.IndexOf(Chr(34)) = 0 And s1.LastIndexOf(Chr(34)) = s1.Length - 1 Then
@@ -437,6 +434,9 @@ Partial Public Class Utils
         Else
             s1 = s1.Replace(Chr(34), Chr(34) & Chr(34)) 'double up inner quotes
             s1 = Chr(34) & s1 & Chr(34)
+        End If
+        If WrapAtCommas Then
+            s1 = s1.Replace(",", Chr(34) & "," & Chr(34))
         End If
         If addTrailChar Then
             s1 = s1 & trailChar

@@ -517,7 +517,7 @@ Public Class desOptsForm
             Next
 
         End If
-
+        Return True
     End Function
 
     Public Shared Function dataGridViewStufferOverrides(ByVal impList(,) As String, ByRef dGrid As DataGridView, Optional NoClear As Boolean = False, Optional iconsize As Integer = 64) As Boolean
@@ -578,6 +578,7 @@ Public Class desOptsForm
             Next
 
         End If
+        Return True
     End Function
 
     ''' <summary>

@@ -570,9 +570,9 @@ Public Class formControls
                     Dim typ As Type = c.GetType
                     If typ = GetType(DataGridView) OrElse typ = GetType(SortedDataGridView) Then
                         ' The column order uses [ and ] as its own separators, not {.
-                        s &= "@" & dgvGetColumnOrder(CType(c, DataGridView), , "["c) & "{"
+                        s &= "@" & dgvGetColumnOrder(CType(c, DataGridView), , "["c)
                     ElseIf typ = GetType(ListView) Then
-                        s &= "@" & lvGetColumnOrder(CType(c, ListView), , "["c) & "{"
+                        s &= "@" & lvGetColumnOrder(CType(c, ListView), , "["c)
                     ElseIf typ = GetType(TabControl) Then
                         s &= "@" & CType(c, TabControl).SelectedIndex.ToString
                         ' Tab pages and group box children are written as extra five-field
@@ -615,7 +615,7 @@ Public Class formControls
             Else
                 form.Location = New Point(CInt(s(2)), CInt(s(3)))
             End If
-            If Not IsVisibleOnAnyScreen(form.DisplayRectangle) Then
+            If Not IsVisibleOnAnyScreen(form.Bounds) Then
                 form.Location = New Point(100, 100)
             End If
             ' Controls are restored only in resizeFormAndControls mode, even though
@@ -1297,7 +1297,7 @@ Public Class formControls
             Next row
 
         End If
-
+        Return True
     End Function
     ''' <summary>
     ''' Each row ends with rowSplitChar, and fields are joined by fieldSplitChar. Image columns are

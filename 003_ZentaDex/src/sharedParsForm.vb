@@ -629,7 +629,7 @@ Public Class sharedParsForm
                 dGrid.Rows.AddRange(New DataGridViewRow() {newRow})
             Next
         End If
-
+        Return True
 
     End Function
     ''' <summary>
