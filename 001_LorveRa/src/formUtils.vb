@@ -1133,9 +1133,9 @@ Public Class formUtils
       If fname.Contains(" ") And Not fname.StartsWith("""") Then fname = wrap(fname)
 
       If newFile Then
-        If MsgBox("Delete " & fname, MsgBoxStyle.YesNo) = MsgBoxResult.Yes AndAlso File.Exists(fname) Then
+        If MsgBox("Delete " & fname, MsgBoxStyle.YesNo) = MsgBoxResult.Yes AndAlso File.Exists(stripQuote(fname)) Then
           Try
-            File.Delete(fname)
+            File.Delete(stripQuote(fname))
           Catch ex As Exception
             MsgBox(ex.Message)
           End Try
@@ -1182,8 +1182,6 @@ Public Class formUtils
 
     If s1 Is Nothing Then s1 = ""
 
-    If WrapAtCommas Then s1 = s1.Replace(",", """,""")
-
     If InStr(s1, """") = 0 Then
       s1 = """" & s1 & """"
     Else
@@ -1195,6 +1193,8 @@ Public Class formUtils
       s1 = s1.Replace("""", """""")
       s1 = """" & s1 & """"
     End If
+
+    If WrapAtCommas Then s1 = s1.Replace(",", """,""")
 
     ' trailChar goes after the closing quote.
     If addcomma Then s1 &= trailChar

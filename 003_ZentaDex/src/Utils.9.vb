@@ -131,10 +131,10 @@ Partial Public Class Utils
             ' False.
             If newFile Then
                 If MsgBox("Delete " & fname, vbYesNo) = vbYes Then
-                    If System.IO.File.Exists(fname) Then
+                    If System.IO.File.Exists(stripQuote(fname)) Then
 
                         Try
-                            System.IO.File.Delete(fname)
+                            System.IO.File.Delete(stripQuote(fname))
 
 
                         Catch e As Exception
