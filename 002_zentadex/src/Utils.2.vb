@@ -155,12 +155,13 @@ Partial Public Class Utils
                 End If
 
                 'Clear and delete all the columns after the LastColumn
-                'as long as the columns are less, compared to the total number of columns (255)
-                If LastCol < 255 Then
-                    Rng = ws.Range(ws.Cells(1, LastCol + 1), ws.Cells(1, 256)).EntireColumn
+                'as long as the columns are less, compared to the total number of columns on the sheet
+                If LastCol < ws.Columns.Count Then
+                    Rng = ws.Range(ws.Cells(1, LastCol + 1), ws.Cells(1, ws.Columns.Count)).EntireColumn
                     Rng.EntireColumn.Hidden = False
                     Rng.ColumnWidth = 18
                     Rng.EntireColumn.ColumnWidth = ws.StandardWidth
+                    Err.Clear()
                     st = Rng.Dependents
                     If Err.Number = 0 Then
                         Rng.Clear()
@@ -193,10 +194,25 @@ Partial Public Class Utils
         End If
 
         Dim xlapp As New Excel.Application
-        ' Opened read-only, with UpdateLinks 0 so external links are not refreshed.
-        Dim wbook As Excel.Workbook = xlapp.Workbooks.Open(FileName, 0, True)
-        ' UsedRange.Value is a 1-based two-dimensional array.
-        Dim arr(,) As Object = DirectCast(wbook.Worksheets.Application.ActiveSheet, Excel.Worksheet).UsedRange.Value         'Get arrays of the used range.
+        Dim wbook As Excel.Workbook = Nothing
+        Dim arr(,) As Object
+        Try
+            ' Opened read-only, with UpdateLinks 0 so external links are not refreshed.
+            wbook = xlapp.Workbooks.Open(FileName, 0, True)
+            ' UsedRange.Value is a 1-based two-dimensional array, or a single value for a one-cell range.
+            Dim usedVal As Object = DirectCast(wbook.Worksheets.Application.ActiveSheet, Excel.Worksheet).UsedRange.Value         'Get arrays of the used range.
+            If TypeOf usedVal Is Object(,) Then
+                arr = DirectCast(usedVal, Object(,))
+            Else
+                ReDim arr(1, 1)
+                arr(1, 1) = usedVal
+            End If
+        Finally
+            ' The workbook is closed and Excel quit before ExcelKill releases the process.
+            If wbook IsNot Nothing Then wbook.Close()
+            xlapp.Quit()
+            ExcelKill(xlapp)
+        End Try
         Dim x, y As Integer
         Dim a, b As Integer
         Dim x1, y1 As Integer
@@ -250,11 +266,6 @@ Partial Public Class Utils
             MsgBox("Failed Excel read:  " & ex.Message & ":" & a.ToString & "," & b.ToString)
         End Try
 
-
-        ' The workbook is closed and Excel quit before ExcelKill releases the process.
-        wbook.Close()
-        xlapp.Quit()
-        ExcelKill(xlapp)
 
         ' Zero or more keeps rows whose given column contains lookForVal, ignoring case. -2 keeps
         ' rows where any column contains it. Other values return the whole grid. An empty

@@ -271,6 +271,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
             End Get
         End Property
 
+        Public ReadOnly Property Columns As Range
+            Get
+                Return Cells.Columns
+            End Get
+        End Property
+
         ''' <summary>From the first to the last cell holding something; A1 on an empty sheet.</summary>
         Public ReadOnly Property UsedRange As Range
             Get
