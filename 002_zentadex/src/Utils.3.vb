@@ -23,9 +23,15 @@ Partial Public Class Utils
         If mode = False Then
             ' read from worksheet to listview
 
-            xlwb = xlapp.Workbooks.Open(fileName, 0, True)
+            Try
+                xlwb = xlapp.Workbooks.Open(fileName, 0, True)
+            Catch ex As Exception
+                ExcelKill(xlapp)
+                Throw
+            End Try
             If xlwb Is Nothing Then
                 MsgBox("Unable to open file " & wrap(fileName, False, False, ",") & ". Aborting routine.")
+                ExcelKill(xlapp)
                 Return False
             End If
             xlwksht = xlwb.Worksheets(1)
@@ -170,6 +176,7 @@ Partial Public Class Utils
                                 Exit Try
                             Catch ex As Exception
                                 MsgBox(ex.Message)
+                                ExcelKill(xlapp)
                                 Return False
                             End Try
                         Else
@@ -185,6 +192,7 @@ Partial Public Class Utils
                             fileCreated = True
                         Catch ex As Exception
                             MsgBox(ex.Message)
+                            ExcelKill(xlapp)
                             Return False
                         End Try
                     End If
@@ -193,12 +201,14 @@ Partial Public Class Utils
                 End If
             End If
         Catch ex As Exception
-            ' Only logged here. A workbook that never opened is caught by the Nothing check below.
+            ' Only logged here. A workbook that failed to open or save is caught by the Nothing check below.
             writelog("Failed opening Excel file. " & vbCrLf & ex.StackTrace, "", False, False, False, False)
+            xlwb = Nothing
         End Try
 
         If xlwb Is Nothing Then
             MsgBox("Unable to open file " & wrap(fileName, False, False, ",") & ". Aborting routine.")
+            ExcelKill(xlapp)
             Return False
         End If
         xlwksht = xlwb.Worksheets(1)
@@ -254,6 +264,7 @@ Partial Public Class Utils
         Dim xlapp As New Excel.Application(), xlwb As Excel.Workbook
         Dim i As Int32, j As Int32
         Dim usedRangeAdd As Int32 = 1
+        Dim newFile As Boolean = (Dir(fileName) = "")
         Try
             If Dir(fileName) = "" Then
                 xlwb = xlapp.Workbooks.Add
@@ -263,15 +274,18 @@ Partial Public Class Utils
             End If
         Catch ex As Exception
             writelog("Failed to open Excel file " & wrap(fileName, False, False, ",") & vbCrLf & ex.StackTrace, "", False, False, False, False)
+            ExcelKill(xlapp)
             Return False
         End Try
 
         If xlwb Is Nothing Then
             MsgBox("Unable to open file " & wrap(fileName, False, False, ",") & ". Aborting routine.")
+            ExcelKill(xlapp)
             Return False
         End If
         Dim shtRng As Excel.Range = xlwb.Worksheets(1).UsedRange
         Dim nRows As Long = shtRng.Rows.Count
+        If newFile Then nRows = 0
         Dim nCols As Long = shtRng.Columns.Count
         Dim lvItem As ListViewItem
         ' Row 0 of vals is treated as the header. Example: with nRows = 5, row 0 goes to sheet row
