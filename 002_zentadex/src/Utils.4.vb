@@ -24,11 +24,15 @@ Partial Public Class Utils
                 xlsWB = xlsApp.Workbooks.Open(fileName)
             Catch ex As Exception
                 writelog("Failed to open Excel file " & wrap(fileName) & vbCrLf & ex.StackTrace)
+                xlsApp.Quit()
+                ExcelKill(xlsApp)
                 Return False
             End Try
         End If
         If xlsWB Is Nothing Then
             MsgBox("Unable to open file " & wrap(fileName) & ". Aborting routine.")
+            xlsApp.Quit()
+            ExcelKill(xlsApp)
             Return False
         End If
         xlsSht = xlsWB.Worksheets(1)
@@ -60,6 +64,8 @@ Partial Public Class Utils
 
         If Dir(fileName) = "" Then
             MsgBox("file " & fileName & " does not exist.")
+            xlsApp.Quit()
+            ExcelKill(xlsApp)
             Return False
         End If
 
@@ -70,6 +76,8 @@ Partial Public Class Utils
         End Try
         If xlsWB Is Nothing Then
             MsgBox("Unable to open file " & wrap(fileName) & ". Aborting routine.")
+            xlsApp.Quit()
+            ExcelKill(xlsApp)
             Return False
         End If
 
@@ -101,13 +109,19 @@ Partial Public Class Utils
         Dim xlsApp = New Excel.Application
         Dim xlsWB As Excel.Workbook
 
-        If Dir(FileName) = "" Then Return Nothing
+        If Dir(FileName) = "" Then
+            xlsApp.Quit()
+            ExcelKill(xlsApp)
+            Return Nothing
+        End If
         xlsWB = xlsApp.Workbooks.Open(FileName)
         If xlsWB Is Nothing Then
             Try
                 xlsWB = xlsApp.Workbooks.Open(FileName)
             Catch ex As Exception
                 writelog("Failed to open Excel file " & wrap(FileName) & vbCrLf & ex.StackTrace)
+                xlsApp.Quit()
+                ExcelKill(xlsApp)
                 Return Nothing
             End Try
         End If
@@ -123,6 +137,8 @@ Partial Public Class Utils
         If xlRng.Columns.Count > 2 Then
             MsgBox("Excel file can only have two columns")
             xlsWB.Close()
+            xlsApp.Quit()
+            ExcelKill(xlsApp)
             Return Nothing
         End If
         Dim myL As New SortedList
@@ -131,8 +147,8 @@ Partial Public Class Utils
             For i = 0 To (lastRow - 1)
                 ' Column 1 is the key and column 2 the value. Rows where either cell is blank are
                 ' skipped.
-                If Not String.IsNullOrWhiteSpace(xlRng(i + 1, 1).value.ToString) And
-                    Not String.IsNullOrWhiteSpace(xlRng(i + 1, 2).value.ToString) Then
+                If Not String.IsNullOrWhiteSpace(Convert.ToString(xlRng(i + 1, 1).value)) And
+                    Not String.IsNullOrWhiteSpace(Convert.ToString(xlRng(i + 1, 2).value)) Then
                     ' When a key repeats, the first row wins. SortedList then orders entries by
                     ' key, not by sheet row.
                     If Not myL.Contains(xlRng(i + 1, 1).value.ToString) Then
@@ -142,7 +158,7 @@ Partial Public Class Utils
             Next i
         Catch ex As Exception
             MsgBox(String.Concat({"Failed Excel read as sorted list:  ", ex.Message, ": Row:", i.ToString,
-                ",", xlRng(i + 1, 1).value.ToString, ",", xlRng(i + 1, 2).value.ToString}))
+                ",", Convert.ToString(xlRng(i + 1, 1).value), ",", Convert.ToString(xlRng(i + 1, 2).value)}))
         End Try
 
         xlsWB.Close()
@@ -193,10 +209,9 @@ Partial Public Class Utils
     Public Shared Function mypickList(ByVal ents As String) As String
         Dim dlg = New pickList
         Dim dvals = Split(ents, vbCrLf)
-        ' This takes the direct return only when the text splits into exactly two pieces and the
-        ' second is empty, as with one entry followed by vbCrLf. For "a" & vbCrLf, UBound is 1 and
-        ' the comparison is True, so 1 And True is nonzero.
-        If UBound(dvals) And dvals(1) = "" Then
+        ' A single entry, with or without a trailing vbCrLf, or a second piece that is empty, is
+        ' returned without showing the dialog.
+        If UBound(dvals) = 0 OrElse dvals(1) = "" Then
             Return dvals(0)
         Else
             ' The last piece is skipped, so the text is expected to end with vbCrLf. "a" & vbCrLf
@@ -245,8 +260,9 @@ Partial Public Class Utils
                             Optional overWritePrompt As Boolean = False, Optional openExistingFile As Boolean = False) As String
 
         ' With no folder and a bare file name, the dialog starts in command.arTemp.
-        If folder Is Nothing And Not filename.Contains("\") Then folder = command.arTemp
+        If folder Is Nothing AndAlso (filename Is Nothing OrElse Not filename.Contains("\")) Then folder = command.arTemp
         If filename IsNot Nothing And Not fileTypeisCSV Then filename = excelFileName(filename)
+        If filename Is Nothing Then filename = ""
 
         Dim fnm As String = filename
         Dim fld As String = folder
@@ -303,9 +319,9 @@ Partial Public Class Utils
     Public Shared Function addSlashtoFolder(ByVal folder As String) As String
         Dim folderSlash As String = folder & "\"
         ' Adds a trailing backslash unless that would produce "\\". "C:\data" becomes "C:\data\",
-        ' and "C:\data\" is returned as is. A UNC path such as "\\server\share" already contains
-        ' "\\", so it is returned without a slash.
-        If folderSlash.Contains("\\") Then
+        ' and "C:\data\" is returned as is. A UNC path such as "\\server\share" becomes
+        ' "\\server\share\".
+        If folderSlash.EndsWith("\\") Then
             Return folder
         Else
             Return folderSlash
@@ -393,6 +409,7 @@ Partial Public Class Utils
             End If
             n = n + 1
         Next c
+        If num0 = -1 Then Return "0"
         Return Mid(str, num0 + 1, num1 - num0 + 1)
     End Function
 
@@ -443,7 +460,7 @@ Partial Public Class Utils
             lView.Width = width + 50
             lView.FindForm.Width = width + 100
         End If
-
+        Return True
     End Function
 
 #End Region

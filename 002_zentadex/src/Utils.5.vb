@@ -36,7 +36,7 @@ Partial Public Class Utils
             lView.FindForm.Width = wid + 100
 
         End If
-
+        Return True
     End Function
     Public Shared Function remBlanks(ByVal vals() As String) As String()
         Dim retu(vals.GetUpperBound(0)) As String

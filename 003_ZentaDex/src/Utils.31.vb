@@ -122,7 +122,7 @@ Partial Public Class Utils
             lView.Width = totalcolwidth + 50
             lView.FindForm.Width = totalcolwidth + 100
         End If
-
+        Return True
     End Function
 
     ''' <summary>
@@ -168,7 +168,7 @@ Partial Public Class Utils
             lView.Width = totalcolwidth + 50
             lView.FindForm.Width = totalcolwidth + 100
         End If
-
+        Return True
     End Function
 
     ''' <summary>

@@ -353,7 +353,7 @@ n:
     Public Shared Function mypickList(ents As String) As String
         Dim pl As New pickList
         Dim arrStr As String() = Split(ents, vbCrLf)
-        If UBound(arrStr) And arrStr(1) = "" Then
+        If UBound(arrStr) = 0 OrElse arrStr(1) = "" Then
             mypickList = arrStr(0)
             Exit Function
         End If

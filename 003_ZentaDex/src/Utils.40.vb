@@ -226,6 +226,7 @@ Partial Public Class Utils
 
         ' When the run reaches the end of the text, le is still str.Length and Mid returns
         ' everything from ls onward.
+        If ls = -1 Then Return "0"
         Return Microsoft.VisualBasic.Mid(str, ls + 1, le - ls + 1)
 
 

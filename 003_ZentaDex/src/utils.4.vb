@@ -547,8 +547,9 @@ Partial Public Class Utils
                                               Optional ByRef cancelled As Boolean = False) As String
         ' Without a folder or a path in the name, the dialog starts in the last folder the user
         ' picked.
-        If folder Is Nothing And Not filename.Contains("\") Then folder = Command.arSaveTo
+        If folder Is Nothing AndAlso (filename Is Nothing OrElse Not filename.Contains("\")) Then folder = Command.arSaveTo
         If filename IsNot Nothing And Not fileTypeisCSV Then filename = excelFileName(filename)
+        If filename Is Nothing Then filename = ""
         Dim nw As String = filename
         Dim nwf As String = folder
         ' A full path in filename is split so the dialog gets the folder and the bare name
