@@ -927,7 +927,9 @@ Public Class formUtils
     If cancelButtonText IsNot Nothing Then errForm.cmdCancel.Text = cancelButtonText
 
     ' Any result other than OK, not only Cancel, gives False.
-    If DialogResult.OK = errForm.ShowDialog Then Return True
+    Dim res As DialogResult = errForm.ShowDialog
+    errForm.Dispose()
+    If DialogResult.OK = res Then Return True
     Return False
 
   End Function

@@ -46,7 +46,7 @@ Partial Public Class Utils
                 ' A line not ending in ">" is joined to the line two places on, with a carriage
                 ' return between them, and the line in the middle is dropped. For {"a", "x", "b>"}
                 ' the result is {"a" & Cr & "b>"}.
-                If vals(i).LastIndexOf(">") <> vals(i).Length - 1 Then 'if not ending a paragraph
+                If vals(i).LastIndexOf(">") <> vals(i).Length - 1 AndAlso i + 2 <= vals.GetUpperBound(0) Then 'if not ending a paragraph
                     retu(cn) = vals(i).Trim & ControlChars.Cr & vals(i + 2).Trim
                     ' Together with the loop's own step, this moves past both entries just used.
                     i = i + 2
@@ -233,7 +233,7 @@ Partial Public Class Utils
             ElseIf ps2 Is Nothing Then
                 Return ps1
             Else
-                ReDim str(ps1.Count + ps2.Count - 1)
+                ReDim str(ps1.Count * ps2.Count - 1)
             End If
 
             For Each i As String In ps1
@@ -402,7 +402,9 @@ Partial Public Class Utils
             eForm.Text = Title
             eForm.TextBox1.Select(0, 0)
             If prompt Then eForm.cmdOK.Text = "OK"
-            If eForm.ShowDialog = DialogResult.OK Then Return True Else Return False
+            Dim res As DialogResult = eForm.ShowDialog
+            eForm.Dispose()
+            If res = DialogResult.OK Then Return True Else Return False
         Else
             Return True
         End If
@@ -485,6 +487,13 @@ Partial Public Class Utils
         If asArray Then
             For i = 0 To heads.GetUpperBound(0)
                 eForm.dataGridView.Columns.Add(heads(i), heads(i))
+            Next
+            For r = 0 To data.GetUpperBound(0)
+                Dim row(eForm.dataGridView.Columns.Count - 1) As Object
+                For c = 0 To Math.Min(row.GetUpperBound(0), data.GetUpperBound(1))
+                    row(c) = data(r, c)
+                Next
+                eForm.dataGridView.Rows.Add(row)
             Next
         Else
             eForm.dataGridView.DataSource = arrayToDataTable(data, heads)
@@ -713,7 +722,7 @@ Partial Public Class Utils
         ' True.
         If newlen < 0 Then Return True
         Try
-            If append = False Then
+            If append = False AndAlso newlen = str.GetUpperBound(0) Then
                 If unicode Then
                     System.IO.File.WriteAllLines(file_Name, str, System.Text.Encoding.Unicode)
                 Else

@@ -161,9 +161,9 @@ Partial Public Class Utils
 
         For i = 0 To vals.GetUpperBound(0)
             If Not String.IsNullOrWhiteSpace(vals(i)) Then
-                If vals(i).LastIndexOf(">") <> vals(i).Length - 1 Then 'accounts for arrays, in many cases being slopes end in > for description, we need the two of these to be counted as 1.
+                If vals(i).LastIndexOf(">") <> vals(i).Length - 1 AndAlso i + 2 <= vals.GetUpperBound(0) Then 'accounts for arrays, in many cases being slopes end in > for description, we need the two of these to be counted as 1.
                     ' A non-blank entry not ending in ">" is joined to the entry two places on.
-                    ' The entry between them is dropped unchecked. vals(i + 2) must exist.
+                    ' The entry between them is dropped unchecked.
                     remBlanks.SetValue(vals(i).Trim() & ControlChars.Cr & vals(i + 2).Trim(), valCount)
                     i += 2
                 Else

@@ -209,7 +209,7 @@ Partial Public Class Utils
         End If
 
         Try
-            If Not append Then
+            If Not append AndAlso arrayupper = str.GetUpperBound(0) Then
                 If unicode Then
                     File.WriteAllLines(file_Name, str, System.Text.Encoding.Unicode)
                 Else
@@ -285,7 +285,7 @@ Partial Public Class Utils
         End If
 
         Try
-            If Not append Then
+            If Not append AndAlso arrayupper = strA.GetUpperBound(0) Then
                 If unicode Then
                     File.WriteAllLines(file_Name, strs, System.Text.Encoding.Unicode)
                 Else

@@ -69,7 +69,9 @@ Partial Public Class Utils
             If okButtonText IsNot Nothing Then f.cmdOK.Text = okButtonText
             If cancelButtonText IsNot Nothing Then f.cmdCancel.Text = cancelButtonText
             ' Only OK returns True. Closing the dialog any other way returns False.
-            If DialogResult.OK = f.ShowDialog() Then
+            Dim res As DialogResult = f.ShowDialog()
+            f.Dispose()
+            If DialogResult.OK = res Then
                 Return True
             Else
                 Return False
