@@ -41,6 +41,7 @@ Partial Public Class Utils
         End If
 
         If sString < 0 Then
+            System.IO.File.WriteAllText(file_Name, "")
             textFileRemoveLines = True
             Exit Function
         End If
@@ -77,9 +78,9 @@ Partial Public Class Utils
             End If
         Else
             If v1 > v2 Then
-                maxVal = v2
-            Else
                 maxVal = v1
+            Else
+                maxVal = v2
             End If
         End If
     End Function
@@ -112,8 +113,8 @@ Partial Public Class Utils
     End Function
 
     Public Shared Function Int2RGB(ByVal ICol As Integer, Optional ByVal splitChar As String = ":") As String
-        ' Example: 255 pads to 24 binary digits, so the first two groups are 0 and the last group
-        ' is 255, giving "0:0:255".
+        ' Example: 255 pads to 24 binary digits, so the two high groups are 0 and the low group
+        ' is 255, giving "255:0:0".
         Dim RGB As String = padStrNum(Convert.ToString(ICol, 2), 24)
 
         Dim R As String = Right(RGB, 8)
@@ -123,7 +124,7 @@ Partial Public Class Utils
         G = Left(Mid(RGB, 9), 8)
 
 
-        Int2RGB = BinaryToBase10(B).ToString & splitChar & BinaryToBase10(G).ToString & splitChar & BinaryToBase10(R).ToString
+        Int2RGB = BinaryToBase10(R).ToString & splitChar & BinaryToBase10(G).ToString & splitChar & BinaryToBase10(B).ToString
     End Function
 
     Public Shared Function RGB2Int(ByVal ICol As String, Optional ByVal splitChar As String = ":") As Integer
@@ -226,8 +227,8 @@ Partial Public Class Utils
 
     Public Shared Function f2m2(ByVal Value As Double) As Double
         ' 0.09290304 is 0.3048 squared, the square metres in one square foot. A value of 1 gives
-        ' about 10.7639.
-        f2m2 = Value / 0.09290304
+        ' about 0.0929.
+        f2m2 = Value * 0.09290304
     End Function
 
     Public Shared Function defProgPath(ByVal Program As String) As String
@@ -624,7 +625,7 @@ Partial Public Class Utils
                             j = 0
                             For n = ignoreValsFrom To s2.GetUpperBound(0)
                                 Try
-                                    sum(j) += CDbl(s2(n))
+                                    sum(j) += CDbl(s3(n))
                                 Catch ex As System.Exception
                                 End Try
                                 j = j + 1
@@ -651,7 +652,7 @@ Partial Public Class Utils
         Next i
         sortAndCount = ""
         For i As Integer = 0 To rep.Count - 1
-            If rep.GetKey(i) <> "" Then sortAndCount = sortAndCount + rep.GetKey(i) & "," & rep.GetByIndex(i) & rowSplitChar
+            If rep.GetKey(i) <> "" Then sortAndCount = sortAndCount + rep.GetKey(i) & fieldsplitchar & rep.GetByIndex(i) & rowSplitChar
 
         Next i
 

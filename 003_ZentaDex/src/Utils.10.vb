@@ -645,11 +645,11 @@ Partial Public Class Utils
     End Function
 
     ''' <summary>
-    ''' Divides by 0.09290304, which is 0.3048 squared. Example: 1 gives about 10.764.
+    ''' Multiplies by 0.09290304, which is 0.3048 squared. Example: 1 gives about 0.0929.
     ''' </summary>
     Public Shared Function f2m2(ByVal Value As Double) As Double
         Dim ans As Double
-        ans = Value / 0.09290304 ' m2
+        ans = Value * 0.09290304 ' m2
         Return ans
     End Function
     Public Shared Function f2mm(ByVal Value As Double) As Double

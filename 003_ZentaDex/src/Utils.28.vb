@@ -301,20 +301,20 @@ Partial Public Class Utils
         Dim BinStr As String = padStrNum(Convert.ToString(ICol, 2), 24) ' pad zeros to 24 binary positions
 
         Dim r, g, b As String
-        ' The top byte goes to g, the middle byte to r and the low byte to b, and they are
-        ' returned top byte first. For example, 1193046 (hex 123456) gives "18:52:86", and RGB
-        ' receives {18, 52, 86}.
-        b = Right(BinStr, 8)
-        g = Left(BinStr, 8)
+        ' The low byte goes to r, the middle byte to g and the top byte to b, as RGB2Int reads
+        ' them back. For example, 1193046 (hex 123456) gives "86:52:18", and RGB receives
+        ' {86, 52, 18}.
+        r = Right(BinStr, 8)
+        b = Left(BinStr, 8)
         ' Mid is 1-based, so position 9 is where the middle byte starts.
-        r = Left(Mid(BinStr, 9), 8)
+        g = Left(Mid(BinStr, 9), 8)
         Dim val As Integer() = New Integer(2) {}
-        val(0) = System.Convert.ToInt32(BinaryToBase10(g))
-        val(1) = System.Convert.ToInt32(BinaryToBase10(r))
+        val(0) = System.Convert.ToInt32(BinaryToBase10(r))
+        val(1) = System.Convert.ToInt32(BinaryToBase10(g))
         val(2) = System.Convert.ToInt32(BinaryToBase10(b))
         RGB = val
-        Dim retstring As String = BinaryToBase10(g).ToString + splitChar +
-            BinaryToBase10(r).ToString + splitChar +
+        Dim retstring As String = BinaryToBase10(r).ToString + splitChar +
+            BinaryToBase10(g).ToString + splitChar +
             BinaryToBase10(b).ToString
         Return retstring
     End Function

@@ -353,9 +353,8 @@ Partial Public Class Utils
         Dim uu As String = ""
         For i = 0 To sl.Count - 1
             If sl.GetKey(i) <> "" Then
-                ' The count is always joined with a comma, whatever fieldsplitchar is.
                 ' SortedList orders the keys as text, so 10 comes before 9.
-                uu = uu & sl.GetKey(i).ToString & "," & sl.GetByIndex(i).ToString & rowSplitChar
+                uu = uu & sl.GetKey(i).ToString & fieldsplitchar & sl.GetByIndex(i).ToString & rowSplitChar
             End If
         Next
 
