@@ -146,7 +146,7 @@ Optional ByVal fieldSplitChar As String = ",", Optional ByVal keyed As Boolean =
     'user prompted for input.
     Public Shared Function getUserInput(ByVal formtitle As String, ByVal request As String, ByVal value As String) As String
 
-        Dim f As New InputLineForm(formtitle, request)
+        Using f As New InputLineForm(formtitle, request)
         f.TextBox1.Text = value
         f.ShowDialog()
         If f.DialogResult = Windows.Forms.DialogResult.OK Then
@@ -156,6 +156,7 @@ Optional ByVal fieldSplitChar As String = ",", Optional ByVal keyed As Boolean =
             ' them apart.
             Return Nothing
         End If
+        End Using
 
     End Function
     ' checkForDuplicates
@@ -299,10 +300,9 @@ Optional ByVal fieldSplitChar As String = ",", Optional ByVal keyed As Boolean =
 
                 If findFirstNum(s(field - 1), 1) IsNot Nothing Then
                     Dim pos As Integer = s(field - 1).IndexOf(findFirstNum(s(field - 1), 1))
-                    ' Position 0 is treated as unset, so a number at the start of the field does
-                    ' not pin lowNum.
-                    If lowNum = 0 Then lowNum = pos
-                    If highNum = 0 Then highNum = pos
+                    ' The first number found sets both bounds.
+                    If lowCount = 0 Then lowNum = pos
+                    If lowCount = 0 Then highNum = pos
                     If pos < lowNum Then lowNum = pos
                     If pos > highNum Then highNum = pos
                     lowCount = lowCount + 1
@@ -494,11 +494,11 @@ Optional ByVal sortByField As Integer = 1) As String
 
         Dim ar() As String = ulist.Split(vbCr)
         Dim sl As New SortedList
-        ' The piece after the last CR is never added, so the final line is kept only when the text
-        ' ends with a line break.
-        For i = 0 To UBound(ar) - 1
+        ' The empty piece after a trailing line break is not added.
+        For i = 0 To UBound(ar)
             Try
                 ar(i) = ar(i).Trim
+                If i = UBound(ar) AndAlso ar(i) = "" Then Continue For
                 ' A repeated line makes Add throw. It is skipped, so the index of the first copy
                 ' is kept.
                 sl.Add(ar(i), i)
@@ -516,14 +516,14 @@ Optional ByVal sortByField As Integer = 1) As String
         Dim sl As New SortedList
         Dim count As Integer
 
-        Dim ar() As String = ulist.Split(splitChar)
-        ' The last piece is skipped, and pieces are compared untrimmed. For example, "b;a;b;" with
+        Dim ar() As String = ulist.Split(New String() {splitChar}, StringSplitOptions.None)
+        ' Pieces are compared untrimmed. For example, "b;a;b;" with
         ' ";" returns "a,1;b,2;".
-        For j = 0 To ar.GetUpperBound(0) - 1
+        For j = 0 To ar.GetUpperBound(0)
             Dim cur As String = ar(j)
             If cur <> "" Then
                 count = 1
-                For k = j + 1 To ar.GetUpperBound(0) - 1
+                For k = j + 1 To ar.GetUpperBound(0)
                     If cur = ar(k) Then
                         count += 1
                         ' Later copies are blanked so they are not counted again as a new value.

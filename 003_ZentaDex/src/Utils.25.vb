@@ -396,7 +396,7 @@ Partial Public Class Utils
         Optional ByRef max As Integer = 10
         ) As String
 
-        Dim form As InputLineForm = New InputLineForm(formtitle, request)
+        Using form As InputLineForm = New InputLineForm(formtitle, request)
         form.TextBox1.Text = value
         Try
             ' Text that does not convert to a decimal leaves the spinner at its default, so
@@ -434,6 +434,7 @@ Partial Public Class Utils
                 Return CStr(form.NumericUpDown1.Value)
             End If
         End If
+        End Using
     End Function
 
     Public Shared Function getUserInputYesNo(formtitle As String,

@@ -425,8 +425,8 @@ n:
             Try
                 If findFirstNum(sp(field - 1), 1) IsNot Nothing Then
                     Dim indexofFirstDigitOccurance As Integer = sp(field - 1).IndexOf(findFirstNum(sp(field - 1), 1))
-                    If lowestIndex = 0 Then lowestIndex = indexofFirstDigitOccurance
-                    If highestIndex = 0 Then highestIndex = indexofFirstDigitOccurance
+                    If loopCount = 0 Then lowestIndex = indexofFirstDigitOccurance
+                    If loopCount = 0 Then highestIndex = indexofFirstDigitOccurance
                     If indexofFirstDigitOccurance < lowestIndex Then lowestIndex = indexofFirstDigitOccurance
                     If indexofFirstDigitOccurance > highestIndex Then highestIndex = indexofFirstDigitOccurance
                     loopCount += 1

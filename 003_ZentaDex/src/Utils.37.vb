@@ -364,16 +364,14 @@ Partial Public Class Utils
     Public Shared Function sortAndCount(ByVal ulist As String, Optional ByVal splitChar As String = vbCrLf)
         Dim l As Integer
         Dim sl As New SortedList
-        Dim rows As String() = ulist.Split(splitChar)
-        ' The last split piece is skipped here too, so the list is expected to end with
-        ' splitChar.
-        For i = 0 To rows.GetUpperBound(0) - 1
+        Dim rows As String() = ulist.Split(New String() {splitChar}, StringSplitOptions.None)
+        For i = 0 To rows.GetUpperBound(0)
             Dim t As String = rows(i)
             If t <> "" Then
                 Dim times As Integer = 1
                 ' Later copies are blanked, so each distinct row is counted once. For example,
                 ' rows b, a, b give a,1 then b,2.
-                For l = i + 1 To rows.GetUpperBound(0) - 1
+                For l = i + 1 To rows.GetUpperBound(0)
                     If t = rows(l) Then
                         times += 1
                         rows(l) = ""

@@ -188,11 +188,12 @@ Optional ByVal pars() As String = Nothing, Optional ByVal vbSwap As Boolean = Tr
     Public Shared Function sortStringAsSortedList(ulist As String) As SortedList
         Dim lines() As String = ulist.Split(vbCr)
         Dim mysortedlist As New SortedList
-        ' The last segment after the final vbCr is never added. A repeated trimmed line makes Add
+        ' The empty segment after a final line break is not added. A repeated trimmed line makes Add
         ' throw, so the first index is kept. Values are the original line indexes.
-        For i As Integer = 0 To UBound(lines) - 1
+        For i As Integer = 0 To UBound(lines)
             Try
                 lines(i) = lines(i).Trim
+                If i = UBound(lines) AndAlso lines(i) = "" Then Continue For
                 mysortedlist.Add(lines(i), i)
             Catch ex As Exception
             End Try
