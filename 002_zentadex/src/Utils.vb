@@ -193,8 +193,8 @@ Partial Public Class Utils
         Return exSuffix
     End Function
     Public Shared Function excelFileName(fname As String) As String
-        Dim exSuffix As String = ".xlsx"
-        If exSuffix = "unset" Then exSuffix = initExcelFileSuffix()
+        If ExcelSuffix = "unset" Then ExcelSuffix = initExcelFileSuffix()
+        Dim exSuffix As String = ExcelSuffix
 
         ' Any .xls, .xlsx or .csv extension is cut at the last dot before the suffix is added.
         ' Example: "report.csv" becomes "report.xlsx".
@@ -361,10 +361,10 @@ Partial Public Class Utils
                 startIndex = div - i
                 Return div - i
             Else
-                If bestMatch > Math.Abs(div + i - r) Then
+                If bestMatch > Math.Abs(div - i - r) Then
                     bestDiv = div - i
                     bestStart = div - i
-                    bestMatch = Math.Abs(div + i - r)
+                    bestMatch = Math.Abs(div - i - r)
                 End If
             End If
         Next
@@ -399,9 +399,9 @@ Partial Public Class Utils
         ' A new file is only deleted, after confirmation; Excel is not started and 0 is returned.
         If newFile Then
             If MsgBox("Delete " & fname, vbYesNo) = MsgBoxResult.Yes Then
-                If System.IO.File.Exists(fname) Then
+                If System.IO.File.Exists(Utils.stripQuote(fname)) Then
                     Try
-                        System.IO.File.Delete(fname)
+                        System.IO.File.Delete(Utils.stripQuote(fname))
                     Catch ex As Exception
                         MsgBox(ex.Message)
                     End Try
@@ -465,11 +465,17 @@ Partial Public Class Utils
         End If
 
         oXL = New Excel.Application
-        ' The file opens read-only, with links not updated.
-        oWB = oXL.Workbooks.Open(FileName, 0, True)
-        ' UsedRange.Value is 1-based, and the sheet read is the one active when the file was
-        ' saved.
-        vals = oWB.Worksheets.Application.ActiveSheet.UsedRange.value
+        Try
+            ' The file opens read-only, with links not updated.
+            oWB = oXL.Workbooks.Open(FileName, 0, True)
+            ' UsedRange.Value is 1-based, and the sheet read is the one active when the file was
+            ' saved.
+            vals = oWB.Worksheets.Application.ActiveSheet.UsedRange.value
+        Catch
+            oXL.Quit()
+            ExcelKill(oXL)
+            Throw
+        End Try
         If rows = 0 Then
             rows = vals.GetUpperBound(0)
         Else
@@ -496,8 +502,8 @@ Partial Public Class Utils
         Next regi
 
         Try
-            For row = 1 To vals.GetUpperBound(0)
-                For col = 1 To vals.GetUpperBound(1)
+            For row = 1 To Math.Min(vals.GetUpperBound(0), strVals.GetUpperBound(0))
+                For col = 1 To Math.Min(vals.GetUpperBound(1), strVals.GetUpperBound(1))
                     If vals(row, col) IsNot Nothing Then
                         strVals(row, col) = vals(row, col).ToString
                     End If
