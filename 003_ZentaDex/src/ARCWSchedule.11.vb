@@ -125,7 +125,7 @@ Friend Class myCurtainWallClassSorter
         If p1 Is Nothing Or p2 Is Nothing Then
             Return 0
         Else
-            Return p1.MarkPadded < p2.MarkPadded
+            Return If(p1.MarkPadded < p2.MarkPadded, -1, If(p1.MarkPadded > p2.MarkPadded, 1, 0))
         End If
     End Function
 End Class
@@ -135,7 +135,7 @@ Friend Class myMullionDimClassRLSorter
         If p1 Is Nothing Or p2 Is Nothing Then
             Return 0
         Else
-            Return p1.RL < p2.RL
+            Return p1.RL.CompareTo(p2.RL)
         End If
     End Function
 End Class
@@ -145,7 +145,7 @@ Friend Class myMullionDimClassDistSorter
         If p1 Is Nothing Or p2 Is Nothing Then
             Return 0
         Else
-            Return p1.Dist < p2.Dist
+            Return p1.Dist.CompareTo(p2.Dist)
         End If
     End Function
 End Class
@@ -157,9 +157,9 @@ Friend Class myHorizontalFaceSorter
         Else
             ' Distance decides first, and RL is used only when two distances agree within 1e-8.
             If Not p1.Distance.nearlyequals(p2.Distance, 0.00000001) Then
-                Return p1.Distance < p2.Distance
+                Return p1.Distance.CompareTo(p2.Distance)
             Else
-                Return p1.RL <= p2.RL
+                Return p1.RL.CompareTo(p2.RL)
             End If
         End If
     End Function
