@@ -67,6 +67,7 @@ Partial Public Class ARCWSchedule
 
                     Catch ex As Exception
                         MsgBox("The view " & myWrap(v.Name, """", False, False) & " has caused a viewport creation issue. This is likely to relate to numbers in the view name being mistaken as room numbers. e.g., RDS-2-Meeting-3D2")
+                        Return Nothing
                     End Try
 
                     Try
@@ -85,6 +86,8 @@ Partial Public Class ARCWSchedule
                     Dim miny As Double = b.MinimumPoint.Y
                     Dim maxx As Double = b.MaximumPoint.X
                     Dim maxy As Double = b.MaximumPoint.Y
+                    tempvp.VPWidth = maxx - minx
+                    tempvp.VPHeight = maxy - miny
 
 
                     Try
@@ -146,7 +149,7 @@ Partial Public Class ARCWSchedule
                     transStart("VP", False)
 
 
-                    ' Fast mode uses the view's own outline, and VPLblHeight is never assigned
+                    ' Fast mode uses the view's own outline, and VPLblHeight is not measured
                     ' here.
                     Dim bound As BoundingBoxUV = v.Outline
 
@@ -187,13 +190,13 @@ Partial Public Class ARCWSchedule
 
                             myCWC.PlanVPWidth = tempvp.VPWidth
                             myCWC.PlanVPHeight = tempvp.VPHeight
-                            myCWC.PlanVPLblHeight = tempvp.VPLblHeight
+                            tempvp.VPLblHeight = myCWC.PlanVPLblHeight
                         ElseIf myCWC.hasElev AndAlso v.Id.IntegerValue = myCWC.ElevView.Id.IntegerValue Then
 
 
                             myCWC.ElevVPWidth = tempvp.VPWidth
                             myCWC.ElevVPHeight = tempvp.VPHeight
-                            myCWC.ElevVPLblHeight = tempvp.VPLblHeight
+                            tempvp.VPLblHeight = myCWC.ElevVPLblHeight
                         End If
                     End If
 
