@@ -67,6 +67,7 @@ Partial Public Class ARCWSchedule
 
             'note if not created... try for selected or exit sub
             If sht Is Nothing Then
+                Utils.transSubRollBack()
                 MsgBox("No valid title Block is available. Correct and try again.")
                 Exit Try
             End If
@@ -386,7 +387,7 @@ Partial Public Class ARCWSchedule
                             vpOri = vpOcntr.Subtract(vpcenteratOrigin)
                             'adjust the label offset to make it the same height as other viewports on the sheet
                             Dim lbloffset As XYZ = vp.LabelOffset
-                            vp.LabelOffset = New XYZ(lbloffset.X, lbloffset.Y + (cwc.PlanVPHeightFromOutline - cwc.PlanVPHeight) / 2, 0)
+                            vp.LabelOffset = New XYZ(lbloffset.X, lbloffset.Y + (cwc.ElevVPHeightFromOutline - cwc.ElevVPHeight) / 2, 0)
                         End If
                     End If
 
@@ -530,6 +531,8 @@ Partial Public Class ARCWSchedule
 
             Return Sheets
         Catch ex As Exception
+            Utils.transSubRollBack()
+            If MYactiveDoc.doc.IsModifiable Then Utils.transStop(True, False, False)
             ' Any other failure is shown with its stack trace, and the function returns
             ' Nothing.
             MsgBox(ex.Message + vbNewLine + ex.StackTrace)
