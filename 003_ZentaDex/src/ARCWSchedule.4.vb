@@ -72,6 +72,10 @@ Partial Public Class ARCWSchedule
             ' A conversion that throws on any of the three fields is reported as an invalid number
             ' and the form is rejected.
             Dim noError As Boolean = unitsProjtoNative(d.tbXGap.Text) > 0 And unitsProjtoNative(d.tbYGap.Text) > 0 And unitsProjtoNative(d.tbDimOffset.Text) > 0
+            If Not noError Then
+                MsgBox("Invalid numeric value. Check Spacing and Dimension offset values.")
+                Return False
+            End If
         Catch ex As Exception
             MsgBox("Invalid numeric value. Check Spacing and Dimension offset values.")
             Return False
@@ -96,17 +100,18 @@ Partial Public Class ARCWSchedule
             trans = True
         End If
         Dim l2 As DetailCurve = Nothing
-        ' With no view given, the line goes into the active view, which must accept detail curves.
-        If v Is Nothing Then
-            l2 = MYactiveDoc.doc.Create.NewDetailCurve(MYactiveDoc.doc.ActiveView, l)
-        Else
-            l2 = MYactiveDoc.doc.Create.NewDetailCurve(v, l)
-        End If
-
-
-        If trans = True Then
-            transStop(True, False, False)
-        End If
+        Try
+            ' With no view given, the line goes into the active view, which must accept detail curves.
+            If v Is Nothing Then
+                l2 = MYactiveDoc.doc.Create.NewDetailCurve(MYactiveDoc.doc.ActiveView, l)
+            Else
+                l2 = MYactiveDoc.doc.Create.NewDetailCurve(v, l)
+            End If
+        Finally
+            If trans = True Then
+                transStop(True, False, False)
+            End If
+        End Try
         Return l2
 
     End Function
@@ -174,6 +179,7 @@ Partial Public Class ARCWSchedule
                 If showAllPars = True Then
                     parList = getallpars(myGetElement(wallRefs.First))
                     parList.Insert(0, "UniqueID")
+                    parList.Insert(0, "CntID")
                     selectedPars = Utils.parsSelect(parList.ToArray, selectedPars, True, 1, saveSuffix)
 
                     If selectedPars Is Nothing Then Return Nothing
@@ -188,8 +194,8 @@ Partial Public Class ARCWSchedule
             headerString = ""
             For Each s As String In selectedPars
 
-                ' Duplicate names are dropped by a substring test against the header built so far.
-                If Not headerString.Contains(s) Then
+                ' Duplicate names are dropped by an exact name test against the header built so far.
+                If Not ("{" & headerString).Contains("{" & s & "{") Then
                     headerString = headerString & s & "{"
                 End If
             Next
