@@ -263,13 +263,15 @@ Partial Public Class ARCWSchedule
                     dimSpace2 += dimSpace
                 Else
                     Call Utils.deleteElement([dim])
-                    [dim] = dims.CreateDimensionElement(vs, Line.CreateBound(pal, pbl), facRefList.myRefListasArray, dimType, offsetSmallDim, minimumOffsetDimsUp, False)
-                    If [dim] IsNot Nothing Then
+                    [dim] = dims.CreateDimensionElement(vs, Line.CreateBound(pbl, pal), facRefList.myRefListasArray, dimType, offsetSmallDim, minimumOffsetDimsUp, False)
+                    If [dim] IsNot Nothing AndAlso dimensionDirectionEquals([dim], pal.Subtract(pbl)) Then
 
                         'add dimension to return
                         createdDims.Add([dim])
                         dimSpace2 += dimSpace
 
+                    ElseIf [dim] IsNot Nothing Then
+                        Call Utils.deleteElement([dim])
                     End If
                 End If
 
