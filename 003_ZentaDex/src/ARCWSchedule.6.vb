@@ -62,7 +62,7 @@ Partial Public Class ARCWSchedule
         For Each id As ElementId In cg.GetMullionIds
             Dim m As Mullion = TryCast(myGetElement(id, doc), Autodesk.Revit.DB.Mullion)
             If m.LocationCurve IsNot Nothing Then
-                Dim mline As Line = DirectCast(m.LocationCurve.CreateTransformed(linktrans), Line)
+                Dim mline As Line = TryCast(m.LocationCurve.CreateTransformed(linktrans), Line)
                 ' Only mullions whose location line has a Z direction within 1e-8 of zero are
                 ' collected.
                 If mline IsNot Nothing AndAlso nearlyequals(mline.Direction.Z, 0, 0.00000001) Then
@@ -96,6 +96,7 @@ Partial Public Class ARCWSchedule
             ' This temporary two-reference dimension is only measured, then deleted. Its Value is
             ' read as one length, which relies on a single-segment string.
             Dim dimEnds As Dimension = dims.CreateDimensionElement(vs, templine, myRefListasArray(refs), dimtype, offsetSmallDim, minimumOffsetDimsUp, False)
+            If dimEnds IsNot Nothing Then
             Dim wallends As Double? = dimEnds.Value
             ' The end references are kept when the test length is within 0.01 of
             ' WALL_ATTR_WIDTH_PARAM, or when the wall has no sketch. Otherwise they are cleared,
@@ -105,6 +106,7 @@ Partial Public Class ARCWSchedule
                 refs.Clear() ' non-rectangular wall; if system wall reset refs; otherwise leave the refs at the face refs
             End If
             myDelete(dimEnds) ' cleanup
+            End If
         End If
         Dim mullionList As List(Of ElementId) = DirectCast(cg.GetMullionIds, Generic.List(Of ElementId))
         Dim panels As List(Of ElementId) = DirectCast(cg.GetPanelIds, Generic.List(Of ElementId))
