@@ -115,7 +115,9 @@ Partial Public Class ARCWSchedule
                 ElseIf pGetype IsNot Nothing Then
                     Dim bb As BoundingBoxXYZ = pGetype.get_BoundingBox(Nothing)
                     If bb IsNot Nothing Then
-                        Dim panelLine As Line = mycreateline(bb.Min, bb.Min.Add(New XYZ(0, 0, bb.Max.Z - bb.Min.Z)))
+                        Dim bbMinTr As XYZ = tHostFromLink.OfPoint(bb.Min)
+                        Dim bbMaxTr As XYZ = tHostFromLink.OfPoint(bb.Max)
+                        Dim panelLine As Line = mycreateline(bbMinTr, bbMinTr.Add(New XYZ(0, 0, bbMaxTr.Z - bbMinTr.Z)))
                         If panelLine IsNot Nothing Then
                             If panelLine.myVerticalLineSpansRL(indexHeightOfCutPlaneAboveLevelOfView_Feet) Then idsGetypesThatSpan.Add(idGetype)
                         End If
@@ -155,9 +157,9 @@ Partial Public Class ARCWSchedule
                 For Each f As Face In faces.Values
                     Dim pF As PlanarFace = TryCast(f, PlanarFace)
                     If pF IsNot Nothing Then
-                        ' Only planar faces whose normal matches the wall direction are used, i.e.
+                        ' Only planar faces whose normal is parallel to the wall direction are used, i.e.
                         ' faces across the wall run, measured from the wall start point.
-                        If pF.FaceNormal.IsAlmostEqualTo(wDir, 0.001) Then
+                        If pF.FaceNormal.IsAlmostEqualTo(wDir, 0.001) OrElse pF.FaceNormal.IsAlmostEqualTo(wDir.Negate(), 0.001) Then
                             Dim d As Double = Math.Abs(XYZMath.SignedPointDistanceToPlane(wPt, pF))
                             If Not facesDict.myNearlyContainsKey(d, 0.001) Then facesDict.Add(d, pF)
                             If Not myMullionDimClass.myContainsDist(myMullionDimClasses_ForThisType, d) Then
@@ -167,8 +169,9 @@ Partial Public Class ARCWSchedule
                         End If
                     End If
                 Next
-                ' First and Last follow the order the faces were listed, not their distance. A
+                ' Sorted by distance, First and Last are this type's outermost faces. A
                 ' type needs two distinct distances to add anything.
+                myMullionDimClasses_ForThisType.Sort(New myMullionDimClassDistSorter)
                 If myMullionDimClasses_ForThisType.Count > 1 Then
                     If Not myMullionDimClass.myContainsDist(myMullionDimClasses, myMullionDimClasses_ForThisType.First.Dist) Then myMullionDimClasses.Add(myMullionDimClasses_ForThisType.First)
                     If Not myMullionDimClass.myContainsDist(myMullionDimClasses, myMullionDimClasses_ForThisType.Last.Dist) Then myMullionDimClasses.Add(myMullionDimClasses_ForThisType.Last)
