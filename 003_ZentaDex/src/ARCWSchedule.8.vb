@@ -90,7 +90,7 @@ Partial Public Class ARCWSchedule
             ElseIf thisPanel IsNot Nothing Then
                 Dim bb1 As BoundingBoxXYZ = thisPanel.BoundingBox(Nothing)
                 If bb1 IsNot Nothing Then
-                    Dim tline As Line = mycreateline(bb1.Min, bb1.Min.Add(New XYZ(0, 0, bb1.Max.Z - bb1.Min.Z)))
+                    Dim tline As Line = mycreateline(linkTrans.OfPoint(bb1.Min), linkTrans.OfPoint(bb1.Min.Add(New XYZ(0, 0, bb1.Max.Z - bb1.Min.Z))))
                     If tline IsNot Nothing Then
                         If tline.myVerticalLineSpansRL(viewCutElev) Then
                             VertsIn.Add(Idk)
@@ -99,9 +99,10 @@ Partial Public Class ARCWSchedule
                 End If
             End If
         Next
+        Dim mullionsFound As Boolean = listNdx.Count > 0 AndAlso VertsIn.Count > 0
         For Each Idk As ElementId In cgrd.GetPanelIds
             Dim thisPanel1 As Panel = TryCast(Idk.myGetElement(w.Document), Panel)
-            If thisPanel1 IsNot Nothing Then
+            If thisPanel1 IsNot Nothing AndAlso Not mullionsFound Then
                 Dim bb2 As BoundingBoxXYZ = thisPanel1.BoundingBox(v)
                 If bb2 IsNot Nothing Then
                     Dim maxT As XYZ = linkTrans.OfPoint(bb2.Max)
