@@ -176,7 +176,7 @@ Partial Public Class ARCWSchedule
                         End If
                         ' Arc walls have no line, so their rotator item has no view and is logged
                         ' here instead. rotlist only sizes the progress bar later.
-                        If Not croplist.view Is Nothing Then rotlist.Add(croplist) Else log &= "Crop Box Rotator item creation failed}" & mk & "}"
+                        If Not croplist.view Is Nothing Then rotlist.Add(croplist) Else log &= "Crop Box Rotator item creation failed{" & mk & "}"
                     Else
                         log &= "RETAINED Existing plan{" & mk & "}"
                         'views changing from F to D can mess this up !
@@ -384,9 +384,9 @@ Partial Public Class ARCWSchedule
                         ' 0.5) offsets. For example, 2 dimensions, a DimOffset of 0.01 and a scale
                         ' of 50 give 2.5 × 0.5 = 1.25 feet beyond the crop edge, plus one unit
                         ' along RightDirection.
-                        Dim startdim = startpoint.Add(edgeS.Direction.Multiply((cwcl.PlanDims.Count + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
+                        Dim startdim = startpoint.Add(edgeS.Direction.Multiply((If(cwcl.PlanDims Is Nothing, 0, cwcl.PlanDims.Count) + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
                         Dim endpoint = edgeE.GetEndPoint(0)
-                        Dim enddim = endpoint.Subtract(edgeE.Direction.Multiply((cwcl.PlanDims.Count + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
+                        Dim enddim = endpoint.Subtract(edgeE.Direction.Multiply((If(cwcl.PlanDims Is Nothing, 0, cwcl.PlanDims.Count) + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
                         Dim uvgpoint As XYZ = Nothing
                         If nearlyequals(endpoint.Subtract(startpoint), dupview.RightDirection, 0.001) Then
                             uvgpoint = startdim
@@ -545,14 +545,14 @@ FinishViews:
                         For Each v In vp
                             openView(v)
                         Next
-                    ElseIf vp IsNot Nothing AndAlso vp.Count > 40 Then
+                    ElseIf vp IsNot Nothing AndAlso vp.Count >= 40 Then
                         MsgBox("Too many Sheet views to open")
                     ElseIf ob IsNot Nothing AndAlso ob.Count > 0 AndAlso ob.Count < 40 Then
                         For Each v In ob
                             openView(v.Id)
                         Next
                     Else
-                        If ob.Count > 40 Then
+                        If ob.Count >= 40 Then
                             MsgBox("Too many views to open")
                         End If
 
