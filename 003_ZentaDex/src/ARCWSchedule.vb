@@ -31,7 +31,7 @@ Partial Public Class ARCWSchedule
     Utils.myDocInit(commandData)
     timedLicenseCheck.regularCheckLicense()
     ' Updater suspension and batch mode stay on for the whole of main and are cleared only after
-    ' it returns.
+    ' it ends, whether it returns or throws.
     Command.suspendUpdater = True
     Command.batchMode = True
     Utils.setSharedParameterFileToZentaDex(False, True, False)
@@ -39,11 +39,14 @@ Partial Public Class ARCWSchedule
 
     ' The shared parameter file is switched twice before main runs; the call after main, with True
     ' as its first flag, is its counterpart.
-    main()
-    Utils.setSharedParameterFileToZentaDex(True, False, False)
-    Command.suspendUpdater = False
-    Utils.transStop(True, False, False)
-    Command.batchMode = False
+    Try
+      main()
+    Finally
+      Utils.setSharedParameterFileToZentaDex(True, False, False)
+      Command.suspendUpdater = False
+      Utils.transStop(True, False, False)
+      Command.batchMode = False
+    End Try
   End Function
 
   ''' <summary>
@@ -110,6 +113,7 @@ Partial Public Class ARCWSchedule
       Select Case frm.ShowDialog
         Case Windows.Forms.DialogResult.OK
           Utils.Abort = False
+          err = False
 
           Dim idx As Integer
 
@@ -157,9 +161,8 @@ Partial Public Class ARCWSchedule
             refwl = getAllCurtainWallsAsRefs(Nothing, False, frm.cbIncLinks.Checked, True)
             Continue While
           End If
-          ' err is True once the plan names have passed or been accepted. It persists across
-          ' passes of the loop, so later passes skip both checks and reuse the uniquewalls from
-          ' the earlier check.
+          ' err is True once the plan names have passed or been accepted. It is cleared at the
+          ' start of each pass, so every pass checks the walls it has just loaded.
           If Not err Then
 
             If Not checkNamingIsUniqueRefs(refwl, frm.tbPlanNamingTemplate.Text, uniquewalls) Then
@@ -201,9 +204,10 @@ Partial Public Class ARCWSchedule
             End If
           End If
 
+          err = False
           If Not err Then
-            ' The plan check leaves err True after a pass or Ignore, so this check runs only when
-            ' the plan prompt closed with another result.
+            ' err is cleared above, so the elevation names are always checked against the walls
+            ' that remain after the plan check.
             If Not checkNamingIsUniqueRefs(refwl, frm.tbElevNamingTemplate.Text, uniquewalls) Then
               Dim prompt As String = "Your Elevation VIEW naming template " & frm.tbElevNamingTemplate.Text.myWrap("'", False, False) & " does not produce unique view names." & vbCrLf & _
                      "Please set parameter values to generate unique names or change your naming template " & vbCrLf &
@@ -296,6 +300,7 @@ Partial Public Class ARCWSchedule
       Utils.transStop(True, False, False)
       Dim tg As New TransactionGroup(mdoc.Document, "ARCWLegend")
       tg.Start()
+      Try
       Utils.transStart("Create Views", False)
       If ARCWSchedule.lvals IsNot Nothing AndAlso ARCWSchedule.lvals.Count > 0 Then
         ' Uses the legend template named in the form, or else the first stored one. With no stored
@@ -355,6 +360,10 @@ Partial Public Class ARCWSchedule
           tg.Commit()
         End If
       End If
+      Finally
+        Utils.transStop(True, False, False)
+        tg.Dispose()
+      End Try
     End While
   End Sub
 

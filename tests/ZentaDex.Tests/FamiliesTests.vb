@@ -592,15 +592,17 @@ Public Class FamiliesTests
 
     ' ---- schedules ----
 
-    <Fact>
-    Public Sub ARCWScheduleRenumbersCurtainWallsWhoseViewNamesWouldClash()
-        ' Two curtain walls share the mark CW1, a third has none.
+    <Theory, InlineData("tbPlanNamingTemplate"), InlineData("tbElevNamingTemplate")>
+    Public Sub ARCWScheduleRenumbersCurtainWallsWhoseViewNamesWouldClash(template As String)
+        ' Two curtain walls share the mark CW1, a third has none: the plan or the elevation views named by it, the others by id.
         Dim doc = PluginSession.Open(sample({}, ln("WallType", "id=60", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") &
             ln("Wall", "id=61", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 0 -5 0 10 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
             ln("Wall", "id=62", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 12 -5 0 22 -5 0", "p.ALL_MODEL_MARK@Mark:s=CW1") &
             ln("Wall", "id=63", "name=Storefront", "cat=OST_Walls", "type=60", "level=2", "loc=C Line 24 -5 0 34 -5 0")))
         PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
-                                                       PluginSession.Ctl(Of TextBox)(f, "tbPlanNamingTemplate").Text = "<Mark>"
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbPlanNamingTemplate").Text = "<Id>"
+                                                       PluginSession.Ctl(Of TextBox)(f, "tbElevNamingTemplate").Text = "<Id>"
+                                                       PluginSession.Ctl(Of TextBox)(f, template).Text = "<Mark>"
                                                        press(f, "cmdOK")
                                                    End Sub)
         PluginSession.WhenShown("ARCWinputform", Sub(f) press(f, "cmdRenumber"))
