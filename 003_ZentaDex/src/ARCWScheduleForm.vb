@@ -783,8 +783,6 @@ Public Class ARCWScheduleForm
                                     Dim j As Integer = 3
                                     Dim lastProjectDisplayUnit As Integer = projectDisplayUnit.myForgeasOldInteger
                                     Dim scval As ForgeTypeId = CInt(arr(1, unitIdx)).myIntegerAsForgeTypeId
-                                    j = 2
-                                    arr(jj, j) = UnitUtils.Convert(arr(jj, j), scval, projectDisplayUnit)
                                     j = 2 ' Gap X
                                     arr(jj, j) = UnitUtils.Convert(arr(jj, j), scval, projectDisplayUnit)
                                     j = 3 ' Gap Y
@@ -1762,7 +1760,7 @@ Public Class ARCWScheduleForm
         cbEdimCL.Enabled = enabled
         cbEDimFaces.Enabled = enabled
         cbEDimOverall.Enabled = enabled
-        lbElevTemplate.Enabled = enabled
+        lbElevTemplate.Enabled = cbElev.Checked
     End Sub
 
     Private Sub cbEDimOverall_CheckedChanged(sender As Object, e As EventArgs) Handles cbEDimOverall.Click
@@ -1788,13 +1786,21 @@ Public Class ARCWScheduleForm
     End Sub
 
     Private Sub tbViewScale_TextChanged(sender As Object, e As EventArgs) Handles tbViewScale.TextChanged
-        ARCWSchedule.currentLeg.ViewScale = CDbl(tbViewScale.Text)
+        Try
+            ARCWSchedule.currentLeg.ViewScale = CDbl(tbViewScale.Text)
+        Catch ex As Exception
+
+        End Try
 
         changed = True
     End Sub
 
     Private Sub tbViewExtension_TextChanged(sender As Object, e As EventArgs) Handles tbViewExtension.TextChanged
-        ARCWSchedule.currentLeg.ViewExtensionProjectUnits = CDbl(tbViewExtension.Text)
+        Try
+            ARCWSchedule.currentLeg.ViewExtensionProjectUnits = CDbl(tbViewExtension.Text)
+        Catch ex As Exception
+
+        End Try
 
         changed = True
     End Sub

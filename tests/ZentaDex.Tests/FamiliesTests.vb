@@ -632,6 +632,12 @@ Public Class FamiliesTests
             ln("View", "id=82", "name=Legend 1", "cat=OST_Views", "x.viewtype:s=Legend", "p.VIEW_SCALE:i=50")))
         PluginSession.WhenShown("ARCWScheduleForm", Sub(f)
                                                        PluginSession.Ctl(Of CheckBox)(f, "cbSheet").Checked = False
+                                                       ' The view scale and extension typed again, each box emptied first.
+                                                       For Each box In {"tbViewScale", "tbViewExtension"}
+                                                           Dim t = PluginSession.Ctl(Of TextBox)(f, box), typed = t.Text
+                                                           t.Text = ""
+                                                           t.Text = typed
+                                                       Next
                                                        ' The legend's tags, the plug-in's families loaded (Yes).
                                                        PluginSession.Ctl(Of ComboBox)(f, "comboTagPlan").SelectedItem = "Load ARCurtainWallTag"
                                                        PluginSession.Ctl(Of ComboBox)(f, "comboTagElev").SelectedItem = "ARCurtainWallTag:ARCurtainWallTag"
