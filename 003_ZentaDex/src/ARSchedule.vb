@@ -40,11 +40,14 @@ Public Class ARSchedule : Implements IExternalCommand
 
         Command.suspendUpdater = True
 
-        Call Utils.setSharedParameterFileToZentaDex(False, True, False)
-        Call Utils.setSharedParameterFileToZentaDex(False, False, False)
-        Call main()
-        Call Utils.setSharedParameterFileToZentaDex(True, False, False)
-        Command.suspendUpdater = False
+        Try
+            Call Utils.setSharedParameterFileToZentaDex(False, True, False)
+            Call Utils.setSharedParameterFileToZentaDex(False, False, False)
+            Call main()
+        Finally
+            Call Utils.setSharedParameterFileToZentaDex(True, False, False)
+            Command.suspendUpdater = False
+        End Try
         Call Utils.transStop(True, False, False)
         Return Result.Succeeded
 
@@ -721,6 +724,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
                 Next
             End If
+            If sortlist.Count = 0 Then MsgBox("No scheduleable types have been found." & myRepeat(vbCrLf, 2) & errStr) : Call Utils.transRollBack(True) : actTrans.Assimilate() : GoTo ReName
 
             Dim ipos3 As Integer = 0 'count items placed in a row
             Dim itemCount As Integer = 0
@@ -741,6 +745,8 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
                     End Select
                 End If
             Next
+
+            If modelObBB Is Nothing Then MsgBox("You must have a model item (door, window, ...) and a sample text item. Please place items and try again.") : Call Utils.transRollBack(True) : actTrans.Assimilate() : GoTo ReName
 
             ' Moves the whole template so that corner sits at the origin; the shifts computed by
             ' the layout are offsets from it. The commit fixes the move before the template is
@@ -823,7 +829,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
                 ParValText = sortlist.ElementAt(ipar).Value.SortName
                 progressBar3.label.Text = "Processing " & ParValText 'compare current to past and look for change
                 System.Windows.Forms.Application.DoEvents()
-                If Utils.Abort = True Then progressBar3.Hide() : Utils.transRollBack(True) : GoTo ReName
+                If Utils.Abort = True Then progressBar3.Close() : Utils.transRollBack(True) : actTrans.Assimilate() : GoTo ReName
                 ParValText = sortlist.ElementAt(ipar).Value.textValue
                 ParValID = sortlist.ElementAt(ipar).Value.ID
                 Dim itemOffsett = itemCount * yYstart
@@ -1117,7 +1123,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
                 End Try
 
-                If Utils.Abort = True Then progressBar3.Hide() : Utils.transRollBack(True) : actTrans.Assimilate() : Exit Sub
+                If Utils.Abort = True Then progressBar3.Close() : Utils.transRollBack(True) : actTrans.Assimilate() : Exit Sub
 
             Next
 
@@ -1152,7 +1158,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
                 ParValText = sortlist.ElementAt(ipar).Value.SortName
                 progressBar3.label.Text = "Processing " & ParValText
                 System.Windows.Forms.Application.DoEvents()
-                If Utils.Abort = True Then progressBar3.Hide() : Utils.transRollBack(True) : GoTo ReName
+                If Utils.Abort = True Then progressBar3.Close() : Utils.transRollBack(True) : actTrans.Assimilate() : GoTo ReName
                 ParValText = sortlist.ElementAt(ipar).Value.textValue
                 ParValID = sortlist.ElementAt(ipar).Value.ID
                 ' lpos starts at 0, so page 0 never enters this block and its items are placed in
@@ -1287,7 +1293,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
     ''' <summary>
     ''' Returns a spacing that covers most items while ignoring outliers. It is the max of all
-    ''' values, unless that max is 20% or more above the max of the values under the tuned
+    ''' values, unless that max is 20% or more above the max of the values at or under the tuned
     ''' threshold. The result is 8 when the array is Nothing, when any value in column col cannot be
     ''' read as Double, or when the list is empty.
     ''' </summary>
@@ -1326,7 +1332,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
         Next
         Dim averageOfSumOfSquaresOfDifferences As Double = sumOfSquaresOfDifferencesLCL / vlist.Count
-        Dim stdev As Double = Math.Sqrt(averageOfSumOfSquaresOfDifferences - avg * avg)
+        Dim stdev As Double = Math.Sqrt(Math.Max(0, averageOfSumOfSquaresOfDifferences - avg * avg))
         Dim iNum As Double = 1
 
         Dim iPass As Integer = 0
@@ -1349,7 +1355,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
         'Logic for evaluation: if there is a small difference 0.2...10%, then adjust, if there 
         'is a difference greater than 0.2, then assume outlier
-        Dim ls2 As List(Of Double) = vlist.FindAll(Function(a As Double) a < avg + stdev * (iNum + 0.1))
+        Dim ls2 As List(Of Double) = vlist.FindAll(Function(a As Double) a <= avg + stdev * (iNum + 0.1))
         Dim max2 As Double = 0
         Try
             max2 = vlist.Max

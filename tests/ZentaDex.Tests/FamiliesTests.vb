@@ -742,6 +742,28 @@ Public Class FamiliesTests
         Assert.Equal({2.5, 2.5, 3.0, 3.0, 7.0, 7.0}, dims.OrderBy(Function(v) v))
     End Sub
 
+    <Fact>
+    Public Sub ARScheduleOnATemplateOfTextNotesOnlyAsksForAComponentAndShowsTheFormAgain()
+        Dim doc = PluginSession.Open(sample({}, ln("DimensionType", "id=35", "name=Linear", "p:Text Size:d=0.01") &
+            ln("Category", "id=36", "name=Thin Lines", "parent=OST_Lines") & ln("GraphicsStyle", "id=37", "name=Thin Lines", "x.cat:e=36", "x.styletype:i=0") &
+            ln("View", "id=40", "name=Doors Template", "cat=OST_Views", "x.viewtype:s=Legend", "p.VIEW_SCALE:i=50") &
+            ln("TextNote", "id=43", "cat=OST_TextNotes", "ownerview=40", "loc=P 3 5 0", "x.text:s=Sample") &
+            ln("TextNote", "id=44", "cat=OST_TextNotes", "ownerview=40", "loc=P 3 8 0", "x.text:s=Note")))
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Doors Template"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegType").Text = "Doors"
+                                                     press(f, "cmdOK")
+                                                 End Sub)
+        Dim again = False
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     again = True
+                                                     press(f, "cmdCancel")
+                                                 End Sub)
+        run("ARSchedule")
+        Assert.True(again)
+        Assert.Equal(2, New FilteredElementCollector(doc, New ElementId(40)).ToElements().Count)
+    End Sub
+
     ' ---- references ----
 
     Private Shared Function descendants(c As Control) As IEnumerable(Of Control)
