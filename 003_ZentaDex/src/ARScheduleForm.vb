@@ -208,9 +208,9 @@ Imports Autodesk.Revit.DB
         Dim lStyles As New List(Of String)
         Dim lineStyles As New List(Of Element)
 
-        ' Names are compared whole and in lower case, so each entry must equal a complete style
-        ' name.
-        lStyles.Add("<area boundary")
+        ' Names are compared in lower case. An entry that starts with "<" or has no closing ">"
+        ' must equal a complete style name; the others match the end of a name that starts with "<".
+        lStyles.Add("<area boundary>")
         lStyles.Add("<room separation>")
         lStyles.Add("<sketch>")
         lStyles.Add("<space separation>")
@@ -226,7 +226,7 @@ Imports Autodesk.Revit.DB
             ' Trim also removes the line feed left after splitting on vbCr.
             Dim l As String = lStylesVals(cnt).Trim
             Try
-                If lStyles.Contains(l.ToLower) Then
+                If lStyles.Contains(l.ToLower) OrElse (l.StartsWith("<") AndAlso lStyles.Any(Function(s) s.EndsWith(">") AndAlso Not s.StartsWith("<") AndAlso l.ToLower.EndsWith(s))) Then
                 Else
                     If Not comboLStyle.Items.Contains(l) Then comboLStyle.Items.Add(l)
                 End If
@@ -240,9 +240,9 @@ Imports Autodesk.Revit.DB
 
     End Function
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click, cmdUpd.Click
-        ' cmdUpd shares this handler. Nothing is written unless changed is set, and an upgraded
-        ' file sets it in setvars.
-        If changed = True Then setvars(True)
+        ' cmdUpd shares this handler. The settings are always stored; the control file is written
+        ' only when changed or onGridUpdate is set, and an upgraded file sets them.
+        setvars(True)
     End Sub
     Private Sub cmdControlFile_Click(sender As Object, e As EventArgs, Optional ByRef retCancel As Boolean = False) Handles cmdBrowse.Click
         Dim filter As String = "File for excel import/export"
@@ -303,6 +303,7 @@ Imports Autodesk.Revit.DB
                "Please check values for Page Width & Height, Item Gaps, and X & Y Spacing")
         End If
 
+        Try
         For x As Integer = offset To arr.GetUpperBound(0)
             Dim l As New myLegendClass
             l.Name = arr(x, 0)
@@ -365,9 +366,11 @@ Imports Autodesk.Revit.DB
                 MsgBox("Duplicate legend definition ignored: " & l.Name)
             End If
         Next
+        Finally
+            If newParFormat Then parStart += 5
+        End Try
 
         If newParFormat Then
-            parStart += 5
             onGridUpdate = True
         End If
         Return myLegends
@@ -767,7 +770,8 @@ Imports Autodesk.Revit.DB
         changed = True
     End Sub
     ''' <summary>
-    ''' Returns False only when the user cancels the file browser after a failed load.
+    ''' Returns False when the user cancels the file browser after a failed load, or when the
+    ''' reload throws.
     ''' </summary>
     Private Function reloadExcel(Optional ByVal selVal As String = "") As Boolean
         Try
@@ -776,14 +780,17 @@ Imports Autodesk.Revit.DB
 
             startHandlers(True)
             Dim filecanc As Boolean = False
+            changed = False
+            onGridUpdate = False
             If Not loadExcel(tbControlFile.Text) Then
                 cmdControlFile_Click(Nothing, Nothing, filecanc)
-                If filecanc Then Return False
+                If filecanc Then
+                    startHandlers(False)
+                    Return False
+                End If
             End If
 
             startHandlers(False)
-            changed = False
-            onGridUpdate = False
             ' Clearing the text first makes TextChanged fire even when that name is already shown.
             If comboLegTemplateName.Items.Contains(selVal) Then
                 comboLegTemplateName.Text = ""
@@ -791,10 +798,12 @@ Imports Autodesk.Revit.DB
             End If
             ' If the name is not found, the previous index is restored; failing that, the first
             ' template is used.
-            If comboLegTemplateName.SelectedIndex = -1 Then comboLegTemplateName.SelectedIndex = selIdx
+            If comboLegTemplateName.SelectedIndex = -1 AndAlso selIdx < comboLegTemplateName.Items.Count Then comboLegTemplateName.SelectedIndex = selIdx
             If comboLegTemplateName.SelectedItem = "" Then comboLegTemplateName.SelectedIndex = 0
         Catch ex As Exception
-
+            writelog(ex.Message & vbCrLf & ex.StackTrace, "", False, False, False, False, False, False)
+            startHandlers(False)
+            Return False
         End Try
         Return True
     End Function
