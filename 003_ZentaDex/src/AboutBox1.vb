@@ -94,7 +94,8 @@ Public NotInheritable Class AboutBox1
     End Sub
 
     Private Sub cmdManageSetup_Click(sender As Object, e As EventArgs) Handles cmdManageSetup.Click
-        Dim setupform As New registryExpImpForm
-        setupform.ShowDialog()
+        Using setupform As New registryExpImpForm
+            setupform.ShowDialog()
+        End Using
     End Sub
 End Class
