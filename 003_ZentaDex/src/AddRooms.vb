@@ -322,9 +322,11 @@ Public Class AddRooms
         }
 
 
-        ' These parameters are dropped from the export. Number is put back as the third column.
+        ' These parameters are dropped from the export. Number is put back as the third column,
+        ' or as the last column when fewer than two remain.
+        If myparams Is Nothing Then Return False
         Dim myArr As List(Of String) = myparams.myRemoveVals(removeParams, True)
-        myArr.Insert(2, "Number")
+        myArr.Insert(Math.Min(2, myArr.Count), "Number")
 
 
         myparams = myArr.ToArray
@@ -336,7 +338,7 @@ Public Class AddRooms
 
         ExcelWrite(outFile, mydata, myparams, True, False, False, Nothing, True, False, True, Nothing, False, False, ":")
 
-        MsgBox("Exported " & mydata.GetUpperBound(0).ToString & " to " & wrap(outFile, False, False, ","))
+        MsgBox("Exported " & (mydata.GetUpperBound(0) + 1).ToString & " to " & wrap(outFile, False, False, ","))
 
 
         Return True
@@ -369,16 +371,16 @@ Public Class AddRooms
             End If
 
             If Not existingdata(row, 0) Is Nothing Then
-                Dim myroom As Element
+                Dim myroom As Element = Nothing
 
                 Try
                     myroom = mdoc.Document.GetElement(existingdata(row, 0))
                 Catch
-                    myj &= "UniqueID on line " & row + 1 & " has caused an issue.}"
+                    myi &= "UniqueID on line " & row + 1 & " has caused an issue.}"
                 End Try
 
                 If myroom Is Nothing Then
-                    myj &= "Room of UniqueID not found{" & existingdata(row, 0) & "}"
+                    myi &= "Room of UniqueID not found{" & existingdata(row, 0) & "}"
                 Else
 
                     Dim myview As Room = TryCast(myroom, Room)

@@ -624,4 +624,24 @@ Public Class RoomsTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
         Assert.Equal({"Board Room", "Meeting"}, {14, 15}.Select(Function(i) par(doc, i, "Name")))
     End Sub
+
+    <Fact>
+    Public Sub AddRoomsImportReportsARowWhoseUniqueIdIsNotFound()
+        PluginSession.Open()
+        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
+        File.WriteAllText(list, "UniqueID,Name" & vbCrLf & "nowhere,Lost" & vbCrLf)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    press(f, "cmdImport")
+                                                End Sub)
+        Dim logged As New List(Of String)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                        logged.AddRange(PluginSession.Ctl(Of DataGridView)(f, "DataGridView").Rows.Cast(Of DataGridViewRow)().
+                                                            SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).Select(Function(c) CStr(c.Value)))
+                                                        ok(f)
+                                                    End Sub)
+        PluginSession.WhenShown("AddRoomsForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Assert.Contains("nowhere", logged)
+    End Sub
 End Class
