@@ -147,7 +147,7 @@ Public Class AddSheets
                 ' Headers decide the target. "Sheet Number" or "SheetNumber" sets the number, a
                 ' "tblock:" prefix writes to the title block instance, and any other header is a
                 ' sheet parameter name.
-                For j = 2 To UBound(ArrLines, 2)
+                For j = 3 To UBound(ArrLines, 2)
                     If LCase(ArrLines(0, j)) = ("sheetnumber") Or LCase(ArrLines(0, j)) = ("sheet number") Then
 
                         ' Revit rejects a sheet number already in use. The empty catch then keeps
@@ -314,6 +314,7 @@ Public Class AddSheets
             End If
             ArrLines(ctr, 1) = tblockId
             ArrLines(ctr, 2) = tblocktype
+            ArrLines(ctr, 3) = vs.SheetNumber
 
             ' Sheet parameters start after the four fixed columns.
             Dim startCol As Integer = 4
@@ -594,7 +595,7 @@ Public Class AddSheets
                 ' GetSetParVal by their header text like any other column.
                 For j = 1 To UBound(ArrLines, 2)
                     Dim headerName As String = ArrLines(0, j)
-                    If headerName.Contains("tblock:") Then
+                    If headerName.ToLower.Contains("tblock:") Then
                         ' The title block is fetched only once per sheet, and only if a title
                         ' block column is present.
                         If tbFam Is Nothing Then tbFam = getTblockFamily(vs)

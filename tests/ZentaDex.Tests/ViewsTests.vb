@@ -647,6 +647,21 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetImportWritesTheTitleBlockColumnsThatTheExportNames()
+        Dim doc = Open(Sheets.Replace("ownerview=97" & vbTab & "loc=P 0 0 0 0", "ownerview=97" & vbTab & "loc=P 0 0 0 0" & vbTab & "p:Drawn By:s=AB"))
+        Dim list = Path.Combine(dir, "project-sheets-tblock.csv")
+        File.WriteAllText(list, "UniqueID,TBlock:Drawn By" & vbCrLf & doc.GetElement(New ElementId(97)).UniqueId & ",CD" & vbCrLf)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Assert.Equal("CD", doc.GetElement(New ElementId(98)).LookupParameter("Drawn By").AsString())
+    End Sub
+
+    <Fact>
     Public Sub SheetCreationSkipsRowsWhoseTitleBlockIsNotInTheProject()
         Dim doc = Open(TitleBlock)
         Dim list = Path.Combine(dir, "sheets-missing.csv")
