@@ -69,7 +69,7 @@ Public Class AddWorksetsForm
                     tbFile.Text = docpath & psFileName
                 End If
             Catch ex As Exception
-                MsgBox("Unable to access/create directory: " & psFileName)
+                MsgBox("Unable to access/create directory: " & docpath)
             End Try
         Else
             tbFile.Text = docpath & psFileName
@@ -89,7 +89,7 @@ Public Class AddWorksetsForm
                     tbFile.Text = centralModelPath & psFileName
                 End If
             Catch ex As Exception
-                MsgBox("Unable to access/create directory: " & psFileName)
+                MsgBox("Unable to access/create directory: " & centralModelPath)
             End Try
         Else
             tbFile.Text = centralModelPath & psFileName

@@ -180,7 +180,7 @@ Public Class ImportExportFormattedForm
                     tbFile.Text = dir & fn
                 End If
             Catch ex As Exception
-                MsgBox("Unable to access/create directory: " & fn)
+                MsgBox("Unable to access/create directory: " & dir)
             End Try
         Else
             tbFile.Text = dir & fn
@@ -200,7 +200,7 @@ Public Class ImportExportFormattedForm
                     tbFile.Text = dir & fn
                 End If
             Catch ex As Exception
-                MsgBox("Unable to access/create directory: " & fn)
+                MsgBox("Unable to access/create directory: " & dir)
             End Try
         Else
             tbFile.Text = dir & fn
