@@ -85,7 +85,7 @@ Public Class projParClass
                     End If
 
 
-                ElseIf mFoundIn.Contains("Global") Then
+                ElseIf mFoundIn IsNot Nothing AndAlso mFoundIn.Contains("Global") Then
                     mID = GlobalParametersManager.FindByName(MYactiveDoc.doc, mName)
                 End If
             End If
