@@ -112,13 +112,15 @@ Public Class Command
         Dim i2 As Integer
 
         Try
-            ' The first three dot-separated parts are compared as strings, one position at a time.
+            ' The first three dot-separated parts are compared as numbers, and the first part that
+            ' differs decides.
             ' A build with fewer than three parts throws inside the Try and start-up carries on.
             ' The warning dialog never stops loading either.
             ArBuildInts = tmpAppB1.Split(CType(".", Char))
             MinArBuildInts = "23.0.1.318".Split(CType(".", Char))
             For i2 = 0 To 2
-                If MinArBuildInts(i2) > ArBuildInts(i2) Then
+                If Val(MinArBuildInts(i2)) < Val(ArBuildInts(i2)) Then Exit For
+                If Val(MinArBuildInts(i2)) > Val(ArBuildInts(i2)) Then
 
                     Dim notMinVersion As New revitVersionform("2023", tmpAppB1.ToString())
                     ' ShowDialog is skipped if the form was already disposed while being
@@ -126,7 +128,7 @@ Public Class Command
                     If Not notMinVersion.IsDisposed Then
                         notMinVersion.ShowDialog()
                     End If
-
+                    Exit For
 
                 End If
             Next
