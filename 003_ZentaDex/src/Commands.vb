@@ -143,6 +143,9 @@ Public Class Application_Idling
             Dim fsw As New FileSystemWatcher
             fsw.Path = newDir
             fsw.IncludeSubdirectories = False
+            AddHandler fsw.Created, Sub(s As Object, a As FileSystemEventArgs)
+                                        If a.Name.ToLower.Contains("abort") Then Utils.Abort = True
+                                    End Sub
             fsw.EnableRaisingEvents = True
 
             Dim outofhoursLogfile As String = newDir & "\outOfHoursLog.txt"
@@ -164,9 +167,17 @@ Public Class Application_Idling
                     Catch ex As Exception
                         MsgBox("Failed to delete Monitoring.txt file")
                         ArExplorerSelFile(newDir & "\monitoring.txt")
+                        fsw.Dispose()
+                        batchMode = False
+                        Dim uiappStop = TryCast(sender, UIApplication)
+                        RemoveHandler uiappStop.Idling, New EventHandler(Of IdlingEventArgs)(AddressOf idling)
                         Exit Sub
                     End Try
                 Else
+                    fsw.Dispose()
+                    batchMode = False
+                    Dim uiappStop = TryCast(sender, UIApplication)
+                    RemoveHandler uiappStop.Idling, New EventHandler(Of IdlingEventArgs)(AddressOf idling)
                     Exit Sub
                 End If
             Loop
@@ -267,6 +278,7 @@ Public Class Application_Idling
                 Threading.Thread.Sleep(1000)
             Loop
 
+            fsw.Dispose()
             'removeHandler
             Dim uiapp2 = TryCast(sender, UIApplication)
             RemoveHandler uiapp2.Idling, New EventHandler(Of IdlingEventArgs)(AddressOf idling)
