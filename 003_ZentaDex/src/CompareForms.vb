@@ -6,8 +6,8 @@ Friend Class comboBoxComparer
         If x Is Nothing Or y Is Nothing Then
             Compare = 0
         Else
-            ' The Boolean converts to -1 when x sits at or left of y, otherwise 0.
-            Compare = x.Location.X <= y.Location.X
+            ' Gives a negative value when x sits left of y, zero when level, positive otherwise.
+            Compare = x.Location.X.CompareTo(y.Location.X)
         End If
     End Function
 
@@ -18,8 +18,8 @@ Friend Class myLinkedFilterComparer
 
     Public Function Compare(x As myLinkedFilter, y As myLinkedFilter) As Integer _
         Implements IComparer(Of myLinkedFilter).Compare
-        ' Gives -1 when x's column displays earlier, otherwise 0.
-        Return x.col.DisplayIndex < y.col.DisplayIndex
+        ' Gives a negative value when x's column displays earlier, zero when equal, positive otherwise.
+        Return x.col.DisplayIndex.CompareTo(y.col.DisplayIndex)
     End Function
 
 End Class
