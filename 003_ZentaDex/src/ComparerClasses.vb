@@ -76,7 +76,9 @@ Friend Class viewElevPlanViewComparer
         Dim yname As String = y.Name.myPadAllNums(16)
         ' When the padded names match ignoring case, an elevation goes ahead of the other view.
         If xname.ToLower.Equals(yname.ToLower) Then
-            If x.ViewType = ViewType.Elevation Then
+            If (x.ViewType = ViewType.Elevation) = (y.ViewType = ViewType.Elevation) Then
+                Compare = 0
+            ElseIf x.ViewType = ViewType.Elevation Then
                 Compare = -1
             Else
                 Compare = 1
@@ -184,10 +186,12 @@ Friend Class myXYZSorter
         Dim lineVect As XYZ = mLine.Direction
 
         Dim res As Double = -1
-        ' Returns -1 only when p2 lies ahead of p1 along the line's direction within 0.001; every
-        ' other case returns 0.
+        ' Returns -1 when p2 lies ahead of p1 along the line's direction within 0.001, 1 when it
+        ' lies behind; every other case returns 0.
         If nearlyequals(newvect, lineVect, 0.001, False, False, res) Then
             Return -1
+        ElseIf nearlyequals(newvect, lineVect.Negate, 0.001, False, False, res) Then
+            Return 1
         Else
             Return 0
         End If
