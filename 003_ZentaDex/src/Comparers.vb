@@ -61,9 +61,11 @@ Friend Class listOfFamilyInstanceComparerInDirection
 
         Dim dx As Double = FindDistance(vxX, pDir)
         Dim dy As Double = FindDistance(vxY, pDir)
-        If dx >= dy Then
+        If dx > dy Then
 
             Return -1
+        ElseIf dx < dy Then
+            Return 1
         Else
             Return 0
         End If
@@ -79,9 +81,11 @@ Class ListOfReferenceWithContextComparer
         Dim dx As Double = x.Proximity
         Dim dy As Double = y.Proximity
 
-        If dx <= dy Then
+        If dx < dy Then
 
             Return -1
+        ElseIf dx > dy Then
+            Return 1
         Else
             Return 0
         End If

@@ -39,11 +39,10 @@ Public Class myViewportClassRowColumnComparer
 
     Public Function Compare(x As ZentaDex.myViewportClass, y As ZentaDex.myViewportClass) As Integer Implements System.Collections.Generic.IComparer(Of ZentaDex.myViewportClass).Compare
         If x.row <> y.row Then
-            ' Returns -1 when x is in an earlier row and 0 otherwise. Column is compared only when
-            ' the rows differ not.
-            Return CInt(x.row < y.row) ' sorts in ascending row order
+            ' Column is compared only when the rows are the same.
+            Return x.row.CompareTo(y.row) ' sorts in ascending row order
         End If
-        Return CInt(x.column < y.column) ' sorts in ascending column order
+        Return x.column.CompareTo(y.column) ' sorts in ascending column order
     End Function
 End Class
 
@@ -54,9 +53,9 @@ Public Class myViewportClassMinPntComparer
         ' Rows here come from midPnt.Y, not from the row property. Both viewports need midPnt set,
         ' or this throws.
         If x.midPnt.Y <> y.midPnt.Y Then
-            Return CInt(x.midPnt.Y < y.midPnt.Y) ' sorts in ascending row order
+            Return x.midPnt.Y.CompareTo(y.midPnt.Y) ' sorts in ascending row order
         End If
-        Return CInt(x.midPnt.X < y.midPnt.X) ' sorts in ascending column order
+        Return x.midPnt.X.CompareTo(y.midPnt.X) ' sorts in ascending column order
     End Function
 End Class
 
@@ -67,7 +66,7 @@ Public Class myViewportClassRowMinPtXComparer
 
     Public Function Compare(x As ZentaDex.myViewportClass, y As ZentaDex.myViewportClass) As Integer Implements System.Collections.Generic.IComparer(Of ZentaDex.myViewportClass).Compare
         If x.row <> y.row Then
-            Return CInt(x.row < y.row) ' sorts in ascending row order
+            Return x.row.CompareTo(y.row) ' sorts in ascending row order
         End If
         ' If either midPnt is Nothing, this falls through to 0, so the pair counts as equal within
         ' the row.
@@ -76,7 +75,7 @@ Public Class myViewportClassRowMinPtXComparer
         ElseIf y.midPnt Is Nothing Then
 
         Else
-            Return CInt(x.midPnt.X < y.midPnt.X) ' sorts in ascending column order
+            Return x.midPnt.X.CompareTo(y.midPnt.X) ' sorts in ascending column order
         End If
         Return 0
     End Function
@@ -92,7 +91,7 @@ Public Class myViewportClassRoomNumberComparer
         ElseIf y.room Is Nothing Then
 
         Else
-            Return CInt(x.room.Number < y.room.Number) ' sorts in ascending room number order
+            Return String.CompareOrdinal(x.room.Number, y.room.Number) ' sorts in ascending room number order
         End If
         Return 0
     End Function
