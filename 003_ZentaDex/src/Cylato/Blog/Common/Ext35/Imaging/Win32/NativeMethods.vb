@@ -153,15 +153,17 @@ Namespace Cylato.Blog.Common.Ext35.Imaging.Win32
 <ComImport(), Guid("BB2E617C-0920-11d1-9A0B-00C04FC2D6C1"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)> _
 Interface IExtractImage
     ''' <summary>
-    ''' Without PreserveSig, a failing HRESULT is raised as a COMException. pszPathBuffer needs
+    ''' With PreserveSig, a failing HRESULT is returned as the Integer result. pszPathBuffer needs
     ''' capacity of at least cchMax characters.
     ''' </summary>
+    <PreserveSig()> _
     Function GetLocation(<Out(), MarshalAs(UnmanagedType.LPWStr)> pszPathBuffer As StringBuilder, cchMax As Integer, _
        ByRef pdwPriority As Integer, ByRef prgSize As SIZE, dwRecClrDepth As Integer, ByRef pdwFlags As IEIFLAG) As Integer
 
     ''' <summary>
     ''' The returned bitmap handle belongs to the caller, who must delete it once done.
     ''' </summary>
+    <PreserveSig()> _
     Function Extract(ByRef phBmpThumbnail As IntPtr) As Integer
 End Interface
 
