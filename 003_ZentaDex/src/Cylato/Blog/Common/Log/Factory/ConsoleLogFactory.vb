@@ -66,11 +66,13 @@ End Class
                 ' The log then switches to the default path.
                 ZentaDex.Cylato.Blog.Common.Log.Log.Entry(Me).Message(StatusType.[Error], String.Format("FIleTextLogFactory , {0}{1}", e.Message, e.StackTrace))
                 _logFilePath = GetTempPath()
-                IO.File.Create(_logFilePath).Close()
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(_logFilePath))
+                If Not IO.File.Exists(_logFilePath) Then IO.File.Create(_logFilePath).Close()
             Catch e As ArgumentException
                 ZentaDex.Cylato.Blog.Common.Log.Log.Entry(Me).Message(StatusType.[Error], String.Format("FileTextLogFactory , {0}{1}", e.Message & e.Source, e.StackTrace))
                 _logFilePath = GetTempPath()
-                IO.File.Create(_logFilePath).Close()
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(_logFilePath))
+                If Not IO.File.Exists(_logFilePath) Then IO.File.Create(_logFilePath).Close()
             End Try
         End Sub
 
@@ -105,7 +107,7 @@ End Class
                 ' Message returns. AppendText creates the file if it is missing.
                 Using streamWriter = IO.File.AppendText(_logFilePath)
                     ' One comma-separated line per message: time, type name, status, message.
-                    Dim logMesasge = String.Format("{0},{1},{2},{3}", DateTime.Now.ToString("d/M/yyyy hh:mm:ss"), _objectType, statusType, message__1)
+                    Dim logMesasge = String.Format("{0},{1},{2},{3}", DateTime.Now.ToString("d/M/yyyy HH:mm:ss"), _objectType, statusType, message__1)
                     streamWriter.WriteLine(logMesasge)
                 End Using
             End Sub
