@@ -116,6 +116,7 @@ Public Class DelDupMaterials
 						sparams = item.Parameters
 						sparam = (item.ParametersMap).Item("Material")
 						Dim mat As Material = localDoc.GetElement(sparam.AsElementId)
+						If mat Is Nothing Then Continue For
 						tmpstring += mat.Name & ":" & mlist.ContainsKey(mat.Name) & vbCrLf
 						If mlist.ContainsKey(mat.Name) Then
 							tmpstring += "3d Item" & Me.fieldsplitchar & mat.Name & Me.rowsplitchar
@@ -144,8 +145,9 @@ Public Class DelDupMaterials
 				Dim tmplist As List(Of ElementId)
 				Dim fmat As Autodesk.Revit.DB.Material
 				For Each fi In flist
-					' True includes paint materials applied to the instance faces.
-					tmplist = fi.GetMaterialIds(True)
+					' False gives the geometry materials; True adds paint materials applied to the instance faces.
+					tmplist = New List(Of ElementId)(fi.GetMaterialIds(False))
+					tmplist.AddRange(fi.GetMaterialIds(True))
 					Dim f As List(Of Autodesk.Revit.DB.Material) = Utils.IDsetAsMaterialSet2014(tmplist, Nothing)
 					For Each fmat In f
 						If mlist.ContainsKey(fmat.Name) Then

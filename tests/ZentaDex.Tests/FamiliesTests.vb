@@ -225,6 +225,17 @@ Public Class FamiliesTests
     End Function
 
     <Fact>
+    Public Sub DelDupMaterialsListsOnlyTheMaterialsThatNothingUses()
+        ' Oak is named by the doors' type (a family instance's geometry material), Steel by nothing.
+        PluginSession.Open(sample({}, ln("Material", "id=50", "name=Oak", "cat=OST_Materials") & ln("Material", "id=51", "name=Steel", "cat=OST_Materials")).
+            Replace("FamilySymbol" & vbTab & "id=11" & vbTab, "FamilySymbol" & vbTab & "id=11" & vbTab & "p:Door Material:e=50" & vbTab))
+        Dim listed = whenGrid(button:="cmdCancel")
+        PluginSession.Run("ZentaDex.DelDupMaterials")
+        Assert.Contains(listed, Function(r) r.StartsWith("Steel"))
+        Assert.DoesNotContain(listed, Function(r) r.StartsWith("Oak"))
+    End Sub
+
+    <Fact>
     Public Sub WallPaintIdentifyTellsTheMaterialOfEachPickedFace()
         ' The south wall's inner face, then the east wall's outer face.
         PluginSession.Open(withMaterials("10 0.328 5;40.328 10 5"))
