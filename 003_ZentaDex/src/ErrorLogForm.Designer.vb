@@ -34,6 +34,7 @@ Partial Class ErrorLogForm
         '
         'TextBox1
         '
+        Me.TextBox1.ContextMenuStrip = Me.CMS
         Me.TextBox1.Location = New System.Drawing.Point(13, 12)
         Me.TextBox1.Multiline = True
         Me.TextBox1.Name = "TextBox1"
