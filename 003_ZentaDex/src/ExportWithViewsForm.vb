@@ -205,7 +205,7 @@ Public Class ExportWithViewsForm
             Using optionsForm As New ExportDGNOptionsForm(DGNData)
                 optionsForm.ShowDialog()
             End Using
-        Else  'DWF export
+        ElseIf TypeOf m_exportData Is ExportDWFData Then  'DWF export
             Dim DWFData As ExportDWFData = TryCast(m_exportData, ExportDWFData)
             Using optionsForm As New ExportDWFOptionForm(DWFData)
                 optionsForm.ShowDialog()
@@ -236,7 +236,7 @@ Public Class ExportWithViewsForm
     End Sub
     Private Sub buttonSelectViews_Click(ByVal sender As Object, ByVal e As EventArgs) Handles buttonSelectViews.Click
 
-        Dim getViewsForm As New viewSheetSetForm(New ViewSheets(doc.PrintManager, doc), False)
+        Using getViewsForm As New viewSheetSetForm(New ViewSheets(doc.PrintManager, doc), False)
         Dim gridFilters As New dgAddFiltersNew(getViewsForm.dgv, Nothing, False, True, 0, False, Nothing, False)
         getViewsForm.showViewsCheckBox.Checked = False
 
@@ -252,6 +252,7 @@ Public Class ExportWithViewsForm
             lblSet.Text = pset
 
         End If
+        End Using
 
     End Sub
     ''' <summary>
@@ -285,6 +286,7 @@ Public Class ExportWithViewsForm
         Dim blnValExists As Boolean = False
         For y As Integer = 1 To 6
 
+            If String.IsNullOrWhiteSpace(par(y)) Then Exit For
             If par(y).Contains("Current Revision") Then
                 ss = ss & s & suf(y)
                 Continue For
@@ -357,7 +359,7 @@ Public Class ExportWithViewsForm
             ValidateExportFolder = False
         Else
             ' The last folder segment becomes the export file name, so "C:\Out\Job1" gives "Job1".
-            m_exportData.ExportFileName = Path.GetFileNameWithoutExtension(folderPath)
+            m_exportData.ExportFileName = Path.GetFileNameWithoutExtension(folderPath.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar))
             m_exportData.ExportFolder = folderPath
             ValidateExportFolder = True
         End If
