@@ -118,9 +118,11 @@ Partial Friend Module ExtensionsModule
         Try
             av.SketchPlane = sp
         Catch ex As Exception
-            ' The transaction started here is committed even on failure, so it is never left open.
+            ' On failure the transaction started here is rolled back, so it is never left open.
             If isinTransaction Then
-                t.Commit()
+                t.RollBack()
+            Else
+                av.Document.Delete(sp.Id)
             End If
             Return Nothing
         End Try
@@ -181,7 +183,7 @@ Partial Friend Module ExtensionsModule
 
         If viewcrM.CanHaveShape Then
             ' Only the first crop loop is used.
-            Dim cropLoop = viewcrM.GetCropShape()(0)
+            Dim cropLoop = If(viewcrM.GetCropShape().Count > 0, viewcrM.GetCropShape()(0), Nothing)
             If cropLoop IsNot Nothing Then
                 cropbb = Utils.curveListasBoundingbox(faceUtils.curveloopAscurveList(cropLoop))
                 cropBBCenter = (cropbb.Max + cropbb.Min) / 2.0
