@@ -167,10 +167,10 @@ Partial Module ExtensionsModule
         If String.IsNullOrWhiteSpace(lookfor) Then Return False
         Dim values() As String = lookfor.Split(splitChar)
         For Each str As String In values
-            ' Only val is lower-cased; each piece of lookfor is matched as given. An empty piece,
+            ' Both val and each piece of lookfor are lower-cased before matching. An empty piece,
             ' from a leading, trailing or doubled separator such as "a{{b", is contained in every
             ' string and makes this return True.
-            If val.ToLower.Contains(str) Then
+            If val.ToLower.Contains(str.ToLower) Then
                 Return True
             End If
         Next
