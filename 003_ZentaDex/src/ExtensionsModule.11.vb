@@ -160,7 +160,7 @@ Partial Module ExtensionsModule
                 Dim isdecimal As Boolean = value.Contains(".") Or value.Contains("-")
                 Dim FoundNum As String = findLastNum(value, 1, isdecimal)
                 If mustHaveBracket Then
-                    If value.Contains("(") Then
+                    If value.Contains("(") AndAlso FoundNum IsNot Nothing Then
                         ' The new number is padded back to the width of the one it replaces.
                         ' For example, "Wall(09)" becomes "Wall(10)" and "Wall(07)" becomes
                         ' "Wall(08)". A carry such as 9 to 10 widens the text.
@@ -169,8 +169,8 @@ Partial Module ExtensionsModule
                         S = myPadNum(i.ToString, FoundNum.Length)
                         Return myReplace(value, FoundNum, S, True, True)
                     Else ' we need to add bacets
-                        ' With brackets required and no "(" in the value, the existing number
-                        ' is left alone and "(1)" is appended.
+                        ' With brackets required and no "(" or no number in the value, the
+                        ' existing text is left alone and "(1)" is appended.
                         Return value & "(1)"
                     End If
                 ElseIf FoundNum IsNot Nothing Then
@@ -372,7 +372,7 @@ Partial Module ExtensionsModule
         Dim posStart As Integer = val.IndexOf(frmV)
         ' Replaces every cnt-th occurrence and restarts the count after each one. For example,
         ' "a-b-c-d" with "-" to "_" and cnt 2 gives "a-b_c-d".
-        Do Until posStart <= 0
+        Do Until posStart < 0
             ctr += 1
             If ctr = cnt Then ' found it get it out
                 'do the replace
@@ -435,8 +435,22 @@ Partial Module ExtensionsModule
             ' Each distinct run is replaced everywhere it occurs, so a repeated number is
             ' padded wherever it appears. For example, "L2-10" with padCnt 4 gives
             ' "L0002-0010".
-            str = str.Replace(kvp.Key, kvp.Value)
+            str = padWholeNum(str, kvp.Key, kvp.Value)
         Next
+        Return str
+    End Function
+
+    Private Function padWholeNum(str As String, num As String, padded As String) As String
+        Dim pos As Integer = str.IndexOf(num, StringComparison.Ordinal)
+        Do While pos >= 0
+            Dim endPos As Integer = pos + num.Length
+            If (pos = 0 OrElse Not IsNumber(str(pos - 1))) AndAlso (endPos = str.Length OrElse Not IsNumber(str(endPos))) Then
+                str = str.Substring(0, pos) & padded & str.Substring(endPos)
+                pos = str.IndexOf(num, pos + padded.Length, StringComparison.Ordinal)
+            Else
+                pos = str.IndexOf(num, pos + 1, StringComparison.Ordinal)
+            End If
+        Loop
         Return str
     End Function
 
@@ -543,14 +557,14 @@ Partial Module ExtensionsModule
     End Function
 
     <System.Runtime.CompilerServices.Extension>
-    Function myPhase(elem As Element, Optional setToPhase As Phase = Nothing, Optional updated As Boolean = False) As Phase
+    Function myPhase(elem As Element, Optional setToPhase As Phase = Nothing, Optional ByRef updated As Boolean = False) As Phase
 
         If setToPhase Is Nothing Then
             Try
                 ' Phase Created is tried first. Rooms and views fall back to their own phase
                 ' parameter, and any exception ends with Nothing.
-                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED).AsValueString
-                Dim curPh As Phase = TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase)
+                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED)?.AsValueString
+                Dim curPh As Phase = If(elem.Parameter(BuiltInParameter.PHASE_CREATED) Is Nothing, Nothing, TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase))
                 If curPh IsNot Nothing Then Return curPh
                 If TypeOf elem Is Room Then
                     Return TryCast(myGetElement(elem.Parameter(BuiltInParameter.ROOM_PHASE).AsElementId, elem.Document), Phase)
@@ -565,8 +579,8 @@ Partial Module ExtensionsModule
 
             Dim tr As New Transaction(elem.Document, "Change Phase")
             Try
-                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED).AsValueString
-                Dim curPh As Phase = TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase)
+                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED)?.AsValueString
+                Dim curPh As Phase = If(elem.Parameter(BuiltInParameter.PHASE_CREATED) Is Nothing, Nothing, TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase))
                 If curPh IsNot Nothing Then
                     If setToPhase.Id <> curPh.Id Then
                         ' A transaction is opened only when the caller has not already got one
@@ -590,12 +604,15 @@ Partial Module ExtensionsModule
                     End If
                 End If
             Catch ex As Exception
+                If tr.GetStatus = TransactionStatus.Started Then tr.RollBack()
+                updated = False
             End Try
 
 
             ' Commit only what this method started. An outer transaction stays the caller's to
             ' commit.
-            If tr.HasStarted Then tr.Commit()
+            If tr.GetStatus = TransactionStatus.Started Then tr.Commit()
+            Return myPhase(elem)
         End If
 
     End Function
@@ -625,9 +642,8 @@ Partial Module ExtensionsModule
     <System.Runtime.CompilerServices.Extension>
     Function myPtAsAxis(pt As XYZ) As Line
         If pt Is Nothing Then pt = New XYZ(0, 0, 0)
-        ' The top end sits at absolute Z 10, not pt.Z + 10. For a point above 10 the axis
-        ' points down, and at Z 10 both ends coincide.
-        Return Line.CreateBound(pt, New XYZ(pt.X, pt.Y, 10))
+        ' The top end sits at pt.Z + 10, so the axis always points up.
+        Return Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
     End Function
 
 End Module

@@ -708,7 +708,7 @@ nextpick:
 
                                     Dim xfTx = crv.ComputeDerivatives(0.5, True)
                                     Dim cl = xfTx.BasisX
-                                    Dim rotAxis As Autodesk.Revit.DB.Line = Autodesk.Revit.DB.Line.CreateBound(pt, New XYZ(pt.X, pt.Y, 10))
+                                    Dim rotAxis As Autodesk.Revit.DB.Line = Autodesk.Revit.DB.Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
                                     Dim rotAngle = (New XYZ(0, 0, 0)).AngleTo(cl)
                                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                                     GetSetParVal(pi, wallFinishesTape.famEidPar, wallIDstr, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
@@ -1000,7 +1000,7 @@ nextpick:
 
                     Dim xfTx = ucrv.ComputeDerivatives(0.5, True)
                     Dim cl = xfTx.BasisX
-                    Dim rotAxis As Line = Line.CreateBound(pt, New XYZ(pt.X, pt.Y, 10))
+                    Dim rotAxis As Line = Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
                     Dim rotAngle = (New XYZ(0, 0, 0)).AngleTo(cl)
                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                 Else

@@ -386,7 +386,7 @@ gotGs:
 
                                             dCurveElementIds.Add(fi.Id)
                                             Dim fiTrans As Transform = crv1.ComputeDerivatives(0.5, True)
-                                            Dim axis As Line = Line.CreateBound(mPoint, New XYZ(mPoint.X, mPoint.Y, 10))
+                                            Dim axis As Line = Line.CreateBound(mPoint, New XYZ(mPoint.X, mPoint.Y, mPoint.Z + 10))
                                             Dim rotAng As Double = XYZ.Zero.AngleTo(fiTrans.BasisX)
                                             ElementTransformUtils.RotateElement(doc, fi.Id, axis, rotAng)
                                             GetSetParVal(fi, famEidPar, wallVal)
