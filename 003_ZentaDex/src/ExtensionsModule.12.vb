@@ -34,9 +34,9 @@ Partial Module ExtensionsModule
         If s Is Nothing Then Return Nothing
         Dim endrow As Integer = s.GetUpperBound(0)
         For I = s.GetUpperBound(0) To 0 Step -1
-            ' Only column 0 decides whether a row is blank. If every row is blank, or the last row
+            ' Only column checkcol decides whether a row is blank. If every row is blank, or the last row
             ' is filled, the same array comes back.
-            If Not String.IsNullOrWhiteSpace(s(I, 0)) Then
+            If Not String.IsNullOrWhiteSpace(s(I, checkcol)) Then
                 endrow = I
                 Exit For
             End If
@@ -112,6 +112,7 @@ Partial Module ExtensionsModule
                 Return nd
             Catch ex As Exception
                 Debug.Print("Failed")
+                Return d
             End Try
         Else
             Return d
@@ -237,12 +238,12 @@ Partial Module ExtensionsModule
     <System.Runtime.CompilerServices.Extension>
     Public Function mySortArray(value() As String, Optional startSort As Integer = 0) As String()
         If value Is Nothing Then Return Nothing
-        ' SortedSet drops duplicates, so with repeated entries fewer items are written back and
-        ' the slots past its count keep their old values.
-        Dim sList As New SortedSet(Of String)
+        ' Entries from startSort on are gathered into a list and sorted, duplicates included.
+        Dim sList As New List(Of String)
         For I As Integer = startSort To value.GetUpperBound(0)
             sList.Add(value(I))
         Next
+        sList.Sort()
         ' The array is sorted in place from startSort on; earlier entries are left as they are.
         For I As Integer = 0 To sList.Count - 1
             value(I + startSort) = sList.ElementAt(I)
