@@ -216,7 +216,7 @@ Partial Module ExtensionsModule
         ' strictest to loosest because Contains on a room number alone can hit a substring. For
         ' example, number "1" is found in a view named "Room 10", so a room matching both name and
         ' number is preferred over one matching only its number.
-        If Not value(0).Equals(wrapchar) Or Not value(value.Length - 1).Equals(wrapchar) Then
+        If Not value(0).ToString().Equals(wrapchar) Or Not value(value.Length - 1).ToString().Equals(wrapchar) Then
             ' Embedded double quotes are doubled whatever wrapchar is. For example, a"b becomes
             ' "a""b" with the default wrapchar.
             If value.Contains("""") Then value = value.Replace("""", """""")
