@@ -200,7 +200,7 @@ Partial Module ExtensionsModule
         Dim shapeMan As ViewCropRegionShapeManager = v1.GetCropRegionShapeManager
         If Not shapeMan.CanHaveAnnotationCrop Then Exit Function
         v1.Parameter(BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE).Set(1)
-
+        Return True
     End Function
     <System.Runtime.CompilerServices.Extension()> Public Function myDisableAnnotationCrop(ByRef v1 As View) As Boolean
         If v1 Is Nothing Then Return False
@@ -208,6 +208,7 @@ Partial Module ExtensionsModule
         Dim shapeMan As ViewCropRegionShapeManager = v1.GetCropRegionShapeManager
         If Not shapeMan.CanHaveAnnotationCrop Then Exit Function
         v1.Parameter(BuiltInParameter.VIEWER_ANNOTATION_CROP_ACTIVE).Set(0)
+        Return True
     End Function
     ''' <summary>
     ''' This also switches the annotation crop on, so even reading needs an open transaction. With
@@ -241,10 +242,10 @@ Partial Module ExtensionsModule
         End If
 
         Dim defaultV As Double = 0.01042
-        If left = 0 Then left = defaultV
-        If right = 0 Then right = defaultV
-        If top = 0 Then top = defaultV
-        If bot = 0 Then bot = defaultV
+        If left = 0 AndAlso Not increment Then left = defaultV
+        If right = 0 AndAlso Not increment Then right = defaultV
+        If top = 0 AndAlso Not increment Then top = defaultV
+        If bot = 0 AndAlso Not increment Then bot = defaultV
 
         ' This is checked after the values are adjusted. When it fails, the view is left
         ' untouched.
@@ -365,6 +366,7 @@ Partial Module ExtensionsModule
             If l1 Is Nothing And l2 Is Nothing Then
                 Continue For
             End If
+            If l1 Is Nothing Or l2 Is Nothing Then Return False
             If Not nearlyequals(l1.Direction, l2.Direction, 0.001, False, False, -1) Then Return False
             Dim ratio As Double = l1.Length / l2.Length
             If ratio < 1 Then
@@ -547,7 +549,7 @@ Partial Module ExtensionsModule
                 who = tess
             End If
             For i As Double = 0 To who * t
-                Dim percent As Double = i / (tess * t)
+                Dim percent As Double = i / (who * t)
 
                 Dim p = c.ComputeDerivatives(percent, True).Origin
                 ' A point already present, as judged by XyzXYOnlyEqualityComparer, is not added
