@@ -110,7 +110,11 @@ Partial Module ExtensionsModule
 
         Dim fam As Family = TryCast(elem, Family)
         If Not fam Is Nothing Then
-            Return fam.GetType.ToString()
+            If Not newValue.Equals("NotSet") AndAlso Not fam.Name = newValue Then
+                fam.Name = newValue
+                updated = True
+            End If
+            Return fam.Name
         End If
 
         Dim et As ElementType = TryCast(elem, ElementType)
@@ -311,7 +315,6 @@ Partial Module ExtensionsModule
             viewPlaneLevels.Add(PlanViewPlane.ViewDepthPlane)
             viewPlaneLevels.Add(PlanViewPlane.BottomClipPlane)
             viewPlaneLevels.Add(PlanViewPlane.UnderlayBottom)
-            viewPlaneLevels.Add(PlanViewPlane.CutPlane)
 
             For Each viewPlaneLevel In viewPlaneLevels
                 If vr1.GetLevelId(viewPlaneLevel).IntegerValue <> vr2.GetLevelId(viewPlaneLevel).IntegerValue Then
@@ -378,11 +381,11 @@ Partial Module ExtensionsModule
         Dim pts(9) As XYZ
         ' The corners assume a box standing in a vertical view plane, like those built above, so
         ' the bottom edge runs from Min to (Max.X, Max.Y) at Min.Z and up is world Z.
-        pts(3) = New XYZ(bb.Max.X, bb.Max.Y, bb.Min.Z)
+        pts(3) = New XYZ(bb.Max.X, bb.Max.Y, bb.Min.Z) + viewRight.Multiply(padX) - New XYZ(0, 0, padZ)
         Dim midpt As XYZ = (bb.Max + bb.Min) / 2
         Dim vertDir As XYZ = New XYZ(0, 0, 1)
         ' With Min (0,0,0), Max (10,0,4), viewRight (1,0,0), padX 1 and padZ 0.5, pts(1) is
-        ' (-1,0,-0.5), pts(9) is (11,0,4.5) and pts(2) is (4.5,0,-0.25).
+        ' (-1,0,-0.5), pts(9) is (11,0,4.5) and pts(2) is (5,0,-0.5).
         pts(1) = bb.Min - viewRight.Multiply(padX) - vertDir.Multiply(padZ)
         pts(9) = bb.Max + viewRight.Multiply(padX) + vertDir.Multiply(padZ)
         pts(5) = midpt
