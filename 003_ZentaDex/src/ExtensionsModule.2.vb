@@ -397,12 +397,13 @@ Partial Module ExtensionsModule
         If e Is Nothing OrElse Not e.IsValidObject Then Return False
 
         Dim eId As ElementId = e.Id
-        Dim ts As New Transaction(e.Document, "Delete Element")
-        ' Starts a transaction only if the document is not already being modified; HasStarted then
-        ' decides the commit, so an outer transaction is left to its owner.
-        If Not e.Document.IsModifiable Then ts.Start()
-        e.Document.Delete(eId)
-        If ts.HasStarted Then ts.Commit()
+        Using ts As New Transaction(e.Document, "Delete Element")
+            ' Starts a transaction only if the document is not already being modified; HasStarted then
+            ' decides the commit, so an outer transaction is left to its owner.
+            If Not e.Document.IsModifiable Then ts.Start()
+            e.Document.Delete(eId)
+            If ts.HasStarted Then ts.Commit()
+        End Using
         Return True
 
     End Function
@@ -427,8 +428,9 @@ Partial Module ExtensionsModule
                 vsch.DeleteSegment(i - 1)
             Next
             If ts.HasStarted Then ts.Commit()
+            Return True
         End If
-        Return Nothing
+        Return False
     End Function
 
     <System.Runtime.CompilerServices.Extension()> Function mySplitCount(vsch As ViewSchedule) As Integer
