@@ -81,7 +81,7 @@ nxt:        Next
     End Function
 
     Public Function myMaxMin(val As Int32, min As Int32, max As Int32) As Int32
-        Dim cycl As Int32 = CInt(cycl = max - min + 1)
+        Dim cycl As Int32 = max - min + 1
         If cycl = 0 Then cycl = 1
         While val < min
             val += cycl
@@ -123,7 +123,8 @@ nxt:        Next
 
     <System.Runtime.CompilerServices.Extension()> Public Function myCentroid(pf As PlanarFace) As XYZ
         If pf Is Nothing Then Return Nothing
-        Return pf.ComputeDerivatives(New UV(0.5, 0.5)).Origin
+        Dim bb = pf.GetBoundingBox
+        Return pf.ComputeDerivatives(New UV((bb.Min.U + bb.Max.U) / 2, (bb.Min.V + bb.Max.V) / 2)).Origin
     End Function
 
     ''' <summary>
@@ -247,12 +248,12 @@ nxt:        Next
     End Function
 
     ''' <summary>
-    ''' Links are matched by document path, so two instances of the same file count as the same
+    ''' Links are matched by link type, so two instances of the same file count as the same
     ''' link.
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()> Public Function myContains(rlil As List(Of RevitLinkInstance), rli As RevitLinkInstance) As Boolean
         For Each rl In rlil
-            If rl.Document.PathName = rli.Document.PathName Then Return True
+            If rl.GetTypeId.IntegerValue = rli.GetTypeId.IntegerValue Then Return True
         Next
         Return False
     End Function
@@ -390,7 +391,7 @@ nxt:        Next
         Dim nfil As New List(Of FamilyInstance)
         For Each fi In fil
             If fi.Document.PathName <> MYactiveDoc.doc.PathName Then nfil.Add(fi)
-            If myContainsFamily(visFiL, fi) Then nfil.Add(fi)
+            If fi.Document.PathName = MYactiveDoc.doc.PathName AndAlso myContainsFamily(visFiL, fi) Then nfil.Add(fi)
         Next
         Return nfil
     End Function

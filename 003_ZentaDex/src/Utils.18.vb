@@ -434,7 +434,7 @@ skip:
             Dim thisRevitlinks As New List(Of RevitLinkInstance)
             For Each elem In elems
                 Dim link = CType(elem, RevitLinkInstance)
-                If matchLink Is Nothing OrElse matchLink.Document.PathName = link.Document.PathName Then
+                If matchLink Is Nothing OrElse matchLink.GetTypeId.IntegerValue = link.GetTypeId.IntegerValue Then
                     ' With ignoreMultipleInstances set, an instance is added only when myContains
                     ' does not report it, so the earlier one collected is kept.
                     If Not ignoreMultipleInstances Then
