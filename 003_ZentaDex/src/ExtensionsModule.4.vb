@@ -156,7 +156,7 @@ Partial Friend Module ExtensionsModule
         ' Each axis is sorted on its own, so the result can mix coordinates from different points
         ' and need not be one of the inputs. With 4 points the index is 2, the upper of the two
         ' middle values. An empty list fails on the index.
-        Dim medianElement As Integer = CInt(x.Count / 2)
+        Dim medianElement As Integer = x.Count \ 2
         Dim MedianX = x(medianElement)
         Dim MedianY = y(medianElement)
         Dim MedianZ = z(medianElement)
@@ -218,8 +218,8 @@ Partial Friend Module ExtensionsModule
 
                 retCats = retCats & ElementCategory.Name & "+"
             End If
-            retCats = trimEnd(retCats, "+")
         Next
+        retCats = trimEnd(retCats, "+")
         Dim myfilter As ElementFilter = pfe.GetElementFilter
         If myfilter Is Nothing Then
             Return Nothing
@@ -357,11 +357,11 @@ Partial Friend Module ExtensionsModule
                 End If
             Next
 
-            ' For symbols, units and specs, the non-user form is the type catalog string, not
-            ' fid.TypeId.
+            ' For units and specs, the non-user form is the type catalog string, not
+            ' fid.TypeId. Symbols use fid.TypeId.
             If UnitUtils.IsSymbol(fid) Then
                 Dim UserType As String = LabelUtils.GetLabelForSymbol(fid)
-                Dim testStringType As String = UnitUtils.GetTypeCatalogStringForUnit(fid)
+                Dim testStringType As String = fid.TypeId
                 If asUser Then Return UserType Else Return testStringType
 
             ElseIf UnitUtils.IsUnit(fid) Then
