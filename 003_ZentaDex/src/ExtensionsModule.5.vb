@@ -90,6 +90,7 @@ End Function
 <Extension()>
 Public Function myStringToFirstID(str As String, Optional ByRef multiID As Boolean = False) As ElementId
     If Not str.Contains("+") Then
+        If String.IsNullOrEmpty(str) Then Return ElementId.InvalidElementId
         Return New ElementId(CInt(str))
     End If
     ' multiID is set whenever a "+" is present, even if only one segment holds a number. Without a
@@ -183,6 +184,7 @@ End Function
 Public Function myGetElements(dgv As System.Windows.Forms.DataGridView) As List(Of Element)
     Dim colidx As Integer = myGetIDColumn(dgv)
     Dim rtnlst As New List(Of Element)
+    If colidx < 0 Then Return rtnlst
     For Each row As System.Windows.Forms.DataGridViewRow In dgv.Rows
         Dim vl As String = myValue(row.Cells(colidx))
         If Not String.IsNullOrWhiteSpace(vl) Then
@@ -364,6 +366,7 @@ Public Function myDuplicateView(exiView As View) As View
     If exiView Is Nothing Then Return Nothing
     Dim tx As New Transaction(exiView.Document, "DuplicateView")
     If Not exiView.Document.IsModifiable Then tx.Start()
+    Try
     Dim exiViewID As ElementId = exiView.Id
     Dim newvid As ElementId = exiView.Duplicate(ViewDuplicateOption.WithDetailing)
     Dim exivName = exiView.Name
@@ -375,6 +378,12 @@ Public Function myDuplicateView(exiView As View) As View
     newviw.Name = exivName
     If tx.HasStarted Then tx.Commit()
     Return newviw
+    Catch
+        If tx.HasStarted AndAlso Not tx.HasEnded Then tx.RollBack()
+        Throw
+    Finally
+        tx.Dispose()
+    End Try
 End Function
 <Extension()>
 Public Function myDGVRowValues(dgvRow As System.Windows.Forms.DataGridViewRow, Optional fieldSplit As String = "[", Optional rowSplit As String = "") As String
@@ -437,7 +446,9 @@ Public Function dimensionDirectionEquals(dim1 As Dimension, dir As XYZ) As Boole
     If dim1.IsValidObject = False Then Return False
     If dir Is Nothing Then Return False
     ' Only straight dimensions are handled, and the dimension's direction is compared negated.
-    Dim dimv As XYZ = TryCast(dim1.Curve, Line).Direction.Negate
+    Dim dimln As Line = TryCast(dim1.Curve, Line)
+    If dimln Is Nothing Then Return False
+    Dim dimv As XYZ = dimln.Direction.Negate
     Return nearlyequals(dimv, dir.Normalize, 0.001, False, True, -1)
 End Function
 ''' <summary>
