@@ -166,7 +166,7 @@ Partial Module ExtensionsModule
                 Return False
             End If
         End If
-        If myVisible(cat, v) Then Return True ' we already have it 
+        If Not hideCategory AndAlso myVisible(cat, v) Then Return True ' we already have it 
         Dim myt As New Transaction(v.Document, "Unhide Category")
         ' Starts a transaction only when none is open, and commits only one it started itself.
         If Not v.Document.IsModifiable Then myt.Start()
@@ -243,10 +243,10 @@ Partial Module ExtensionsModule
 
     Public Function ptf2mm(pt As XYZ, Optional processZ As Boolean = False) As XYZ
         If processZ Then
-            Return New XYZ(mm2f(pt.X), mm2f(pt.Y), mm2f(pt.Z))
+            Return New XYZ(f2mm(pt.X), f2mm(pt.Y), f2mm(pt.Z))
         Else
             ' Z is left unconverted unless processZ is set.
-            Return New XYZ(mm2f(pt.X), mm2f(pt.Y), pt.Z)
+            Return New XYZ(f2mm(pt.X), f2mm(pt.Y), pt.Z)
         End If
 
     End Function
@@ -384,7 +384,7 @@ Partial Module ExtensionsModule
     ''' </summary>
     Public Function myRemoveBoundarySegmentsAsList(ByRef bsl As IList(Of BoundarySegment)) As List(Of myRoomFloorLinesandWalls)
 
-        Dim ln = myCurveasLine(bsl.First.GetCurve)
+        Dim ln = TryCast(bsl.First.GetCurve, Line)
 
         Dim l As New List(Of myRoomFloorLinesandWalls)
 
@@ -415,7 +415,7 @@ Partial Module ExtensionsModule
             Next
             ' Reads the second segment, so a boundary whose first curve is not a line needs at
             ' least two segments.
-            ln = myCurveasLine(bsl(1).GetCurve)
+            ln = TryCast(bsl(1).GetCurve, Line)
             If ln IsNot Nothing Then
                 p1 = ln.GetEndPoint(0)
                 p2 = ln.GetEndPoint(1)
@@ -439,7 +439,7 @@ Partial Module ExtensionsModule
 
         For j = i To bsl.Count - 1
 
-            Dim segLine = myCurveasLine(bsl(j).GetCurve)
+            Dim segLine = TryCast(bsl(j).GetCurve, Line)
 
             ' if we get nothing then we have a curve
             If segLine Is Nothing Then

@@ -592,6 +592,24 @@ Public Class RoomsTests
         Assert.Equal("2.08", par(doc, 30, "Number"))
     End Sub
 
+    ' With door openings asked for, the boundary's arc (bulging to x 15) is followed in short lines, not cut by its chord.
+    <Fact>
+    Public Sub RoomFloorsWithDoorsFollowTheArcOfACurvedWall()
+        Dim curved = lab.Replace("Line 10 -10 0 10 0 0", "Arc 10 -5 0 1 0 0 0 1 0 5 -1.5707963267949 1.5707963267949")
+        Dim doc = PluginSession.Open(model({30}, floorTypes.Concat({curved}).ToArray()))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                      For Each c In {"cbDoors", "cbOffsetbyThickness", "cbUseRoomFloor", "cbRoomNum"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbDoors"
+                                                      Next
+                                                      press(f, "cmdPick")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        Assert.InRange(floors(doc).Single().get_BoundingBox(Nothing).Max.X, 14.9, 15.0001)
+    End Sub
+
     <Fact>
     Public Sub RoomFloorsTakesTheRoomsFloorFinishElseTheDefaultType()
         Dim doc = PluginSession.Open(model({}, floorTypes.Concat({lab & "	p.ROOM_FINISH_FLOOR@Floor Finish:s=Tiles 20mm"}).ToArray()))
