@@ -435,6 +435,7 @@ Partial Friend Module ExtensionsModule
             End If
         Next
 
+        Return True
     End Function
     <Runtime.CompilerServices.Extension()>
     Public Function mygetCats(doc As Document, wild As String) As List(Of Category)
@@ -443,7 +444,7 @@ Partial Friend Module ExtensionsModule
         For Each oo In System.Enum.GetValues(GetType(BuiltInCategory))
             Dim c As Category = Utils.getCatbyID(oo, Nothing)
             If c IsNot Nothing Then
-                If c.Name.ToLower.Contains(wild) Then
+                If c.Name.ToLower.Contains(wild.ToLower) Then
                     myCollectedCats.Add(c)
                 End If
             End If
@@ -499,6 +500,7 @@ Partial Friend Module ExtensionsModule
             End If
         Next
 
+        Return myCats
     End Function
     <Runtime.CompilerServices.Extension()>
     Public Function mySetViewTemplateToNothing(vs As View) As Boolean
