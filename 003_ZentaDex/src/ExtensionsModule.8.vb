@@ -84,6 +84,10 @@ Partial Module ExtensionsModule
         offset = btPT.Z - locLvl.ProjectElevation
 
         vr.GetLevelId(PlanViewPlane.BottomClipPlane)
+        vr.SetLevelId(PlanViewPlane.BottomClipPlane, locLvl.Id)
+        vr.SetLevelId(PlanViewPlane.CutPlane, locLvl.Id)
+        vr.SetLevelId(PlanViewPlane.TopClipPlane, locLvl.Id)
+        vr.SetLevelId(PlanViewPlane.ViewDepthPlane, locLvl.Id)
         cutHeight = ttPT.Z - btPT.Z
         vr.SetOffset(PlanViewPlane.BottomClipPlane, offset - clipOffsets)
         If nearlyequals(offset, 0, 0.001) Or lnkIns Is Nothing Then
@@ -729,8 +733,8 @@ Partial Module ExtensionsModule
         Dim pts As New List(Of XYZ)
         Dim p1t = tt.OfPoint(bb.Min)
         Dim p3t = tt.OfPoint(bb.Max)
-        Dim p2t = New XYZ(bb.Max.X, bb.Max.Y, bb.Min.Z)
-        Dim p4t = New XYZ(bb.Min.X, bb.Min.Y, bb.Max.Z)
+        Dim p2t = tt.OfPoint(New XYZ(bb.Max.X, bb.Max.Y, bb.Min.Z))
+        Dim p4t = tt.OfPoint(New XYZ(bb.Min.X, bb.Min.Y, bb.Max.Z))
         pts.AddRange({p1t, p2t, p3t, p4t})
         Return pts
     End Function
@@ -775,6 +779,7 @@ Partial Module ExtensionsModule
     ''' <remarks></remarks>
     <Extension> Public Function myCheckAreaType(area As Autodesk.Revit.DB.Area, Optional comm As Boolean = True, Optional office As Boolean = True, Optional exterior As Boolean = True, Optional [floor] As Boolean = True, Optional vert As Boolean = True, Optional store As Boolean = True) As Boolean
         Dim cmarea = area.get_Parameter(BuiltInParameter.ROOM_OCCUPANCY).AsString
+        If cmarea Is Nothing Then Return False
         ' The match is a case-sensitive substring test. The first enabled flag whose text is found
         ' decides the result.
         If comm And cmarea.Contains("Common") Then

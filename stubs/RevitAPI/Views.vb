@@ -731,6 +731,10 @@ Namespace Autodesk.Revit.DB
         Public Function GetLevelId(plane As PlanViewPlane) As ElementId
             Return SettingsText.Value(Values, "l." & plane.ToString(), Level)
         End Function
+
+        Public Sub SetLevelId(plane As PlanViewPlane, levelId As ElementId)
+            Values("l." & plane.ToString()) = levelId
+        End Sub
     End Class
 
     Partial Public Class ViewSection
