@@ -73,7 +73,7 @@ Partial Module ExtensionsModule
                 If exactMatch Then
                     ' Exact matching uses Equals on the cell's Value, so a cell only matches when
                     ' its value equals s as an object.
-                    If Not dcc.Value.Equals(s) Then
+                    If dcc.Value Is Nothing OrElse Not dcc.Value.Equals(s) Then
                         Continue For
                     Else
                         ' The scan stops at the first matching row, so later matches are never
@@ -450,6 +450,7 @@ Partial Module ExtensionsModule
 
             Dim f As List(Of ElementId) = v1.GetFilters
             Dim f2 As List(Of ElementId) = v2.GetFilters
+            Dim startLog As String = log
 
 
             ' When the applied filter lists differ, every filter is still checked. Filters applied
@@ -505,6 +506,7 @@ Partial Module ExtensionsModule
                 Next
 
             End If
+            myCompareViewFilters = (log = startLog)
 
         End Function
 
