@@ -165,7 +165,7 @@ Partial Module ExtensionsModule
 
         End Try
         ' Any other comparison result, Disjoint included, returns False.
-        If scr = SetComparisonResult.Overlap OrElse scr = SetComparisonResult.Subset OrElse scr = SetComparisonResult.Superset Then Return True
+        If scr = SetComparisonResult.Equal OrElse scr = SetComparisonResult.Subset OrElse scr = SetComparisonResult.Superset Then Return True
         Return False
     End Function
     <System.Runtime.CompilerServices.Extension()>
@@ -285,6 +285,7 @@ Partial Module ExtensionsModule
                 ' that index is past the end, and the Try absorbs it.
                 Try
                     l = mycreateline(el(i), el(i + 2))
+                    If l IsNot Nothing Then curveList.Add(l)
                     i += 1
                 Catch ex As Exception
                 End Try
