@@ -171,6 +171,7 @@ Public Class FamilyReloader
                         ' cannot be removed.
                         GetSetParVal(projInfoEle, parFamilyMonitor, "False", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                         tRevisionMonitor.Commit()
+                        Command.familyMonitored = False
 
                         If Not EnoughWorksets Then
                             MsgBox("Project Parameters workset is currently not editable. Current owner is " & getWSIsEditable("Project Parameters", True, Nothing))
@@ -430,10 +431,17 @@ Public Class FamilyReloader
                     'Test for a valid directory, try to create if it does not exist.
                     '==========
                     If Not Directory.Exists(categoryDirectory) Then
-                        If Directory.CreateDirectory(categoryDirectory) Is Nothing Then
+                        Dim createdDirectory As DirectoryInfo = Nothing
+                        Try
+                            createdDirectory = Directory.CreateDirectory(categoryDirectory)
+                        Catch ex As Exception
+                            createdDirectory = Nothing
+                        End Try
+                        If createdDirectory Is Nothing Then
                             MsgBox("Category Directory Creation FAILED{" & categoryDirectory & ". " &
                                    "Routine ABORTED")
                             Command.batchMode = False
+                            Command.suspendUpdater = False
                             Return False
                         End If
                     End If
@@ -480,8 +488,11 @@ Public Class FamilyReloader
                         ' setting never replaces a file that overWrite did not allow.
                         SaveAsOpt.OverwriteExistingFile = overWrite
 
-                        DocOpenFam.SaveAs(FileSavePath, SaveAsOpt)
-                        DocOpenFam.Close(False) 'dont save the Family Document.
+                        Try
+                            DocOpenFam.SaveAs(FileSavePath, SaveAsOpt)
+                        Finally
+                            DocOpenFam.Close(False) 'dont save the Family Document.
+                        End Try
                         FamFileInfoStr += "Saved{" & FileSavePath & "{" & result2.ToString & "}"
                     Catch ex As Exception
 
@@ -553,7 +564,7 @@ Public Class FamilyReloader
                 failed += onDiskStr & fieldSplitChar & ex.Message & rowSplitChar
                 Return familyFileComparison.FileUnknownIssue
             End Try
-            If filepath Is Nothing Then
+            If filepath Is Nothing OrElse Not filepath.Exists Then
                 failed += onDiskStr & fieldSplitChar & type.Name & fieldSplitChar & "File not found." & rowSplitChar
                 Return familyFileComparison.FileDoesNotExist
             End If
@@ -659,7 +670,7 @@ Public Class FamilyReloader
                     failed += onDiskStr & fieldSplitChar & ex.Message & rowSplitChar
                     Continue For
                 End Try
-                If filepath Is Nothing Then
+                If filepath Is Nothing OrElse Not filepath.Exists Then
                     failed += onDiskStr & fieldSplitChar & type.Name & fieldSplitChar & "File not found." & rowSplitChar
                     Continue For
                 End If
@@ -840,7 +851,7 @@ Public Class FamilyReloader
             '===========
 
             Dim str2 As String() = str.Split(CChar(rowSplitChar))
-            Dim f As New ProgressForm
+            Using f As New ProgressForm
             f.HelpButton = True
             f.Show()
 
@@ -918,6 +929,7 @@ Public Class FamilyReloader
             Next
 
             f.Hide()
+            End Using
         End If
         Return returnSTR
     End Function
