@@ -46,7 +46,7 @@ Public Class FileCase
         ' A new form is built on every pass. The dialog keeps reopening after each run until it is
         ' closed with anything but OK.
         Do
-            Dim ff As New filecaseForm
+            Using ff As New filecaseForm
 
             Dim rslt As System.Windows.Forms.DialogResult = ff.ShowDialog()
 
@@ -66,8 +66,11 @@ Public Class FileCase
             prefixVal = ff.tbPrefix.Text
             tbFrom = ff.tbFrom.Text
             tbTo = ff.tbTo.Text
-            ' CInt throws on empty or non-numeric text in the separator count box.
-            tbSep = CInt(ff.tbSeps.Text)
+            ' The separator count box must hold a whole number; otherwise the dialog reopens.
+            If Not Integer.TryParse(ff.tbSeps.Text, tbSep) Then
+                MsgBox("The separator count """ + ff.tbSeps.Text + """ is not a whole number.")
+                Continue Do
+            End If
             tbsepChar = ff.tbSepChar.Text
             If ff.cbReplace.Checked Then cbRepText = True Else cbRepText = False
             If ff.cbMM.Checked Then cbMM = True Else cbMM = False
@@ -82,6 +85,7 @@ Public Class FileCase
             Else
                 chCaseFiles(ff.tbdir.Text, ff.cbSub.Checked)
             End If
+            End Using
 
         Loop
 

@@ -326,6 +326,20 @@ Public Class FilesTests
         Assert.Equal({"door single.rfa|ARU-DOOR SINGLE.RFA", "Wall basic.rfa|ARU-WALL STD.RFA"}, preview.Take(2).Select(Function(r) String.Join("|", r)))
         Assert.Equal({"ARU-DOOR SINGLE.RFA", "ARU-KEEP.RFA", "ARU-WALL STD.RFA"}, Directory.GetFiles(dir).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x, StringComparer.Ordinal))
     End Sub
+    ' An empty separator count is reported and the dialog shown again.
+    <Fact>
+    Public Sub ChangeFileNamesAsksAgainForAnEmptySeparatorCount()
+        PluginSession.Open()
+        PluginSession.WhenShown("filecaseForm", Sub(f)
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbdir").Text = tempDir()
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbSeps").Text = ""
+                                                     press(f, "cmdPreview")
+                                                 End Sub)
+        PluginSession.WhenShown("filecaseForm", Sub(f) press(f, "Cancel"))
+        Dim out = PluginSession.Run("ZentaDex.FileCase")
+        Assert.Contains("is not a whole number", out)
+        Assert.Contains("Succeeded", out)
+    End Sub
     ' A central model opened with the workset set "Arch" of its control workbook: the worksets ticked in that column
     ' open, the others stay closed.
     <Fact>
