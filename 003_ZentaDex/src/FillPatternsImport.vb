@@ -141,9 +141,9 @@ Public Class FillPatternsImport : Implements IExternalCommand
                         Else
 
                             ' cannot add pattern if no angle spacing is supplied 
-                            Dim tempangle As Double
-                            Dim tempoffset As Double
-                            Dim offset As Double
+                            Dim tempangle As Double = 0
+                            Dim tempoffset As Double = 0
+                            Dim offset As Double = 0
                             ' The file holds angles in degrees and spacings in project units. Both
                             ' are converted to radians and internal units before use. An empty
                             ' angle cell leaves the value 0.
@@ -161,11 +161,11 @@ Public Class FillPatternsImport : Implements IExternalCommand
                             Select Case patternArray(X, 3)
                                 Case "Model" : target = FillPatternTarget.Model
                                 Case "Drafting" : target = FillPatternTarget.Drafting
-                                Case Else : target = CType(2, FillPatternTarget)
+                                Case Else : target = FillPatternTarget.Drafting
                             End Select
                             ' An unrecognised orientation text leaves hostorient at the enum's
                             ' default value.
-                            Dim hostorient As FillPatternHostOrientation
+                            Dim hostorient As FillPatternHostOrientation = Nothing
                             Select Case patternArray(X, 6)
                                 Case "ToView" : hostorient = FillPatternHostOrientation.ToView
                                 Case "AsText" : hostorient = FillPatternHostOrientation.AsText
@@ -200,6 +200,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
                                     status = True
                                     If cbUpd Then
                                         fullfill.Target = target
+                                        f1.SetFillPattern(fullfill)
                                         tempLogString &= "-- Target Changed" & "{" & target.ToString & "}"
                                     Else
                                         tempLogString &= "-- Target Differs" & "{" & target.ToString & "}"
@@ -209,6 +210,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
                                     status = True
                                     If cbUpd Then
                                         fullfill.HostOrientation = hostorient
+                                        f1.SetFillPattern(fullfill)
                                         tempLogString &= "-- Host Orientation Changed" & "{" & hostorient.ToString & "}"
                                     Else
                                         tempLogString &= "-- Host Orientation Differs" & "{" & hostorient.ToString & "}"
@@ -237,8 +239,7 @@ Public Class FillPatternsImport : Implements IExternalCommand
                                     fgl.Add(g1)
                                 End If
                                 ' Status is True when the target or host orientation differed. In
-                                ' that case the grid update, its count and SetFillPattern are all
-                                ' skipped for this row.
+                                ' that case the grid update and its count are skipped for this row.
                                 If Not compareFillGrids(fullfill.GetFillGrids, fgl) And (Not status) Then
                                     updgroupcount += 1
                                     ' can only add an angle that is <> 90 deg to the existing angle + PI / 2.
@@ -374,12 +375,12 @@ Public Class FillPatternsImport : Implements IExternalCommand
                     If fillgridlist.Count = 2 Then
                         Dim ang1 As FillGrid = fillgridlist.ElementAt(0)
                         Dim ang2 As FillGrid = fillgridlist.ElementAt(1)
-                        ' A pair is flagged as custom when the grids are more than 0.1 rad short
-                        ' of perpendicular. For example, 0 and 45 deg gives 0.785 - 1.571 =
-                        ' -0.785, which is custom. 0 and 90 deg gives 0, which is not. 0 and 135
-                        ' deg gives +0.785, which is also not flagged.
-                        Dim angsub As Double = Math.Abs(ang1.Angle - ang2.Angle) - Math.PI / 2
-                        If angsub < -0.1 Then
+                        ' A pair is flagged as custom when the grids are more than 0.1 rad away
+                        ' from perpendicular. For example, 0 and 45 deg gives |0.785 - 1.571| =
+                        ' 0.785, which is custom. 0 and 90 deg gives 0, which is not. 0 and 135
+                        ' deg gives 0.785, which is also custom.
+                        Dim angsub As Double = Math.Abs(Math.Abs(ang1.Angle - ang2.Angle) - Math.PI / 2)
+                        If angsub > 0.1 Then
                             fillpatternarray(iChain, i) = "Custom Hatch"
                             i = i + 1
                         End If

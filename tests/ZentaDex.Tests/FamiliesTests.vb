@@ -470,6 +470,19 @@ Public Class FamiliesTests
         Assert.Equal(3 / 304.8, grid.Offset, 6)
     End Sub
 
+    ' With Update ticked, a pattern whose row names another target is changed to it in the model.
+    <Fact>
+    Public Sub FillPatternsImportChangesThePatternsTarget()
+        Dim doc = PluginSession.Open(sample({}, ln("FillPatternElement", "id=50", "name=Old Hatch", "x.target:i=0", "x.grids:s=0 0.01")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Delete,Rename,Target,,,HostOrientation,Angle1,Spacing1,Angle2,Spacing2", "Old Hatch,0,,Model,,,ToView,0,3.048,,"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True)
+        Dim log = whenGrid()
+        run("FillPatternsImport")
+        Assert.Contains("-- Target Changed|Model", log)
+        Assert.Equal(FillPatternTarget.Model, DirectCast(doc.GetElement(New ElementId(50)), FillPatternElement).GetFillPattern().Target)
+    End Sub
+
 
     <Fact>
     Public Sub RenameSharedParSyncsAProjectParameterToItsNameInTheSharedParameterFile()
