@@ -118,6 +118,7 @@ restart:
                 Dim allMatchs As New List(Of String)
                 Dim allItems As List(Of Element) = Nothing
                 Dim overWrite As Boolean = sf.cbOverWrite.Checked
+                Dim exportWritten As Boolean = False
                 Dim allCats As New List(Of Category)
 
                 ' With a valid saved definition current, the ticked categories go straight to
@@ -198,11 +199,12 @@ restart:
                             End If
                         End If
                     Next
-                    ' Going on to Writedefinitions also reaches writeExport, which writes
-                    ' tabValues and allNames once more, here those of the last category.
+                    ' Going on to Writedefinitions saves the definition. writeExport then skips
+                    ' the table, as each category has already been written.
                     If Not sf.cbSaveExport.Checked Then
                         Continue While
                     End If
+                    exportWritten = True
                     GoTo Writedefinitions
                 End If
 
@@ -246,8 +248,9 @@ restart:
                 If Not sf.cbSaveExport.Checked Then
                     Continue While
                 End If
-                ' Reaching Writedefinitions also leads to writeExport, which writes the same table
-                ' again.
+                ' Reaching Writedefinitions also leads to writeExport, which skips the table
+                ' already written.
+                exportWritten = True
                 GoTo Writedefinitions
 validCats:
                 Call getCatFamilyTypes(allCats, True, False, True, False)
@@ -368,6 +371,7 @@ addinExportset:
                     sf.comboSavedExports.Text = setName
                 End If
 writeExport:
+                If exportWritten Then Continue While
                 If sf.cbOverWrite.Checked Then
                     ExcelWrite(outFile, tabValues, allNames, True, False, False, , False, , True)
                 Else
@@ -389,6 +393,7 @@ writeExport:
                 End If
             End If
         End While
+        sf.Dispose()
 
     End Sub
 
@@ -1337,7 +1342,10 @@ writeExport:
                              True, 1.0R, 1, 0, Nothing, False, True, Nothing,
                              True, True, True, "", False, False, Nothing, False, Nothing, False)
             ' A reply of "2" ends the call with Nothing.
-            If recTypes = "2" Then Return Nothing
+            If recTypes = "2" Then
+                formsT.Dispose()
+                Return Nothing
+            End If
             Dim a(,) As String = stringToArray(recTypes, False, "}", "{", -1, -1)
 
             Dim templist As New List(Of Element)
@@ -1543,6 +1551,7 @@ writeExport:
                     ElseIf itemTypeName.Equals("FamilySymbol") Then
                         heads = "UniqueID,Name,Family,Category,"
                     ElseIf TypeOf item Is HostObject Then
+                        heads = "UniqueID,Name,"
                         If cbType Then
                             heads = "UniqueID,Name,"
                             ' The type is resolved in item.Document, so a linked element reads the
@@ -2070,13 +2079,14 @@ firstItemExport:
                                                     If Not teditable Then Continue For
                                                     Dim changeIt As Boolean = False
                                                     Dim createdVal As String = ""
-                                                    ' Exceptions from the type write are swallowed. With
-                                                    ' changeIt False and no returned text, nothing is
-                                                    ' logged.
+                                                    ' Exceptions from the type write are logged and
+                                                    ' reported as a failed update.
                                                     Try
                                                         createdVal = GetSetParVal(fi.Symbol, paramname, temp(er1, j), , , , , , , changeIt)
                                                     Catch ex As Exception
                                                         Debug.Print("ok")
+                                                        writelog("Type update of " & paramname & " failed: " & ex.Message)
+                                                        msg &= "-- FAILED Type Update " & ex.Message & " - " & thisHead.myWrap("""") & "{" & temp(er1, j) & "}"
                                                     End Try
                                                     If changeIt Then
                                                         msg &= "-- Updated Type " & paramname.myWrap("""") & "{" & temp(er1, j) & "}"
@@ -2091,7 +2101,7 @@ firstItemExport:
                                                             hosttypedone = True
                                                             meditable = Utils.getWSIsEditable(MYactiveDoc.doc.GetElement(fi.Host.GetTypeId).WorksetId)
                                                             If Not meditable Then
-                                                                s1 &= "Host Type Item " & MYactiveDoc.doc.GetElement(fi.Host.GetTypeId).Name & " is currently not editable. Owner is " & getWSOwnerbyId(fi.Host.WorksetId)
+                                                                s1 &= "Host Type Item " & MYactiveDoc.doc.GetElement(fi.Host.GetTypeId).Name & " is currently not editable. Owner is " & getWSOwnerbyId(MYactiveDoc.doc.GetElement(fi.Host.GetTypeId).WorksetId)
                                                             End If
                                                         End If
                                                         If Not meditable Then Continue For
