@@ -41,6 +41,7 @@ Public Class ImportExportAnythingForm
         'delete the current export definition
         Dim cv As String = comboSavedExports.Text
         Dim rv As MsgBoxResult
+        If String.IsNullOrWhiteSpace(cv) OrElse cv = "<None>" OrElse definedExports Is Nothing Then Exit Sub
         rv = MsgBox("Delete " & cv & "?", MsgBoxStyle.YesNo)
         If rv = MsgBoxResult.Yes Then
             comboSavedExports.Items.Remove(cv)
@@ -496,7 +497,7 @@ Public Class ImportExportAnythingForm
     ''' NewValue is passed because the item's check state has not changed yet when this event fires.
     ''' </summary>
     Private Sub comboCat_ItemCheck(sender As Object, e As ItemCheckEventArgs) Handles comboCat.ItemCheck
-        enableItems(True, e.NewValue)    'checked (( curState + thisState) > 1 ) then single checked item - for sub-catgory export
+        enableItems(Not disableDuringExportSet, e.NewValue)    'checked (( curState + thisState) > 1 ) then single checked item - for sub-catgory export
     End Sub
     ''' <summary>
     ''' Click on any export option drops the selected definition but keeps its name in
