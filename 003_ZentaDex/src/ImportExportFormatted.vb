@@ -491,8 +491,8 @@ startAgain:
                 Dim iCols As Long = exiVals.GetUpperBound(1) + 1
                 ' Indexed by group level and template column number. A 1 in GroupTotalCounter
                 ' makes that column sum into GroupTotals for that level.
-                Dim GroupTotalCounter(4, CInt(iCols)) As Integer
-                Dim GroupTotals(4, CInt(iCols)) As Double
+                Dim GroupTotalCounter(6, CInt(iCols)) As Integer
+                Dim GroupTotals(6, CInt(iCols)) As Double
                 Dim grandTotalCounter(CInt(iCols)) As Integer
                 Dim grandTotals(CInt(iCols)) As Double
                 Dim reqFunctions As New List(Of String) 'functions that are needed
@@ -1053,7 +1053,7 @@ startAgain:
                 progress.pBar.Maximum = itemStrings.GetUpperBound(0)
                 Dim listrowsToProc As New List(Of myStringAndCount)
                 Dim posOfCount As Integer = 0
-                myContains(tempParList, "count", posOfCount)
+                Dim hasCountCol As Boolean = myContains(tempParList, "count", posOfCount)
                 For parnum As Integer = 0 To itemStrings.GetUpperBound(0)
                     progress.pBar.PerformStep()
                     progress.label.Text = "Processing item " & parnum & " of " & itemStrings.GetUpperBound(0)
@@ -1079,13 +1079,13 @@ startAgain:
                                       totStringSep
                         End If
                     Next
-                    Dim dispCount As Integer = CInt(rowPars(posOfCount))
+                    Dim dispCount As Integer = If(hasCountCol, CInt(rowPars(posOfCount)), 1)
                     ' Each data line is handed to addValue together with its count, and its
                     ' first field is passed separately.
                     myStringAndCount.addValue(outstr, dispCount, Filterstr, listrowsToProc)
                     If Utils.Abort Then
                         Utils.Abort = False
-                        progress.Hide()
+                        progress.Dispose()
                         Return False
                     End If
                 Next
@@ -1135,7 +1135,7 @@ startAgain:
 
                     If Utils.Abort Then
                         Utils.Abort = False
-                        progress.Hide()
+                        progress.Dispose()
                         Return False
                     End If
                 Next
@@ -2026,7 +2026,7 @@ nxtrep:
             segsResult(currentDepth) = smallCheck(segsResult(currentDepth), segsOp(currentDepth),
                                                   currentResult)
         End If
-        Return CInt(segsResult(0) <> 0)
+        Return If(segsResult(0) <> 0, 1, 0)
     End Function
 
     ''' <summary>
@@ -2392,10 +2392,10 @@ nxtrep:
                 If IsNumeric(ruleArray(0)) And IsNumeric(ruleArray(2)) = True Then
                     If CDbl(ruleArray(0)) <> CDbl(ruleArray(2)) Then Return 1
                     Return 0
-                ElseIf ruleArray(2).ToLower = "null" Then
+                ElseIf ruleArray(2) Is Nothing OrElse ruleArray(2).ToLower = "null" Then
                     If Not (String.IsNullOrWhiteSpace(ruleArray(0))) Then Return 1
                     Return 0
-                ElseIf ruleArray(0).ToLower = "null" Then
+                ElseIf ruleArray(0) Is Nothing OrElse ruleArray(0).ToLower = "null" Then
                     If Not (String.IsNullOrWhiteSpace(ruleArray(2))) Then Return 1
                     Return 0
                 Else

@@ -129,7 +129,14 @@ Public Class FilesTests
             Assert.Equal("Doors of 0915 x 2134mm", data(0)(1))
             Assert.Equal("101-1", data(1)(4))
             Assert.Equal({"Total for 0915 x 2134mm - Count 2", "2"}, {data(3)(1), data(3)(6)})
+            ' The template without its Count column: each door counts one.
+            wb.Worksheets.Single(Function(w) w.Name.StartsWith("Formatted(")).Delete()
+            wb.Worksheet("Formatted").Column(7).Delete()
+            wb.Save()
         End Using
+        PluginSession.WhenShown("ImportExportFormattedForm", Sub(f) fill(f, "cmdExportToExcel"))
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.ImportExportFormatted"))
+        Assert.Contains("Total for 0915 x 2134mm - Count 2", sheetRows(xlsx).Select(Function(r) r(1)))
     End Sub
     ' The project's settings objects, each with its properties and values, written to the plug-in's log (revit.log in its
     ' temp folder), which the command starts afresh.
