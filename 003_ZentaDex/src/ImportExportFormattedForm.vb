@@ -85,7 +85,7 @@ Public Class ImportExportFormattedForm
         ' nothing to do.
         If System.IO.File.Exists(Utils.stripQuote(tbFile.Text)) AndAlso MsgBox("Delete " & Utils.wrap(tbFile.Text, False, False, ",") & "?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             Try
-                System.IO.File.Delete(tbFile.Text)  'Try to delete the file to unlock
+                System.IO.File.Delete(Utils.stripQuote(tbFile.Text))  'Try to delete the file to unlock
             Catch ex As Exception
                 ' A failed delete, such as a file still open elsewhere, only reports the message;
                 ' the path in the box is left as it is.
