@@ -134,14 +134,11 @@ Public Class LinesImport
 
                     If Not cbAdd Then Continue For
 
-                    ' This pattern exists only in memory. An element is created further down, and
-                    ' only when the sheet's segments differ from those of this new pattern.
+                    ' This pattern exists only in memory. An element is created from it further
+                    ' down.
                     tlinePatternTarget = New LinePattern(items(q, 0))
 
-                    SingleResult = SingleResult & "-- Created" & "{" & items(q, 0) & "}"
-
                     isnewpattern = True
-                    newCount = newCount + 1
                 End If
             Else
                 isnewpattern = False
@@ -158,7 +155,10 @@ Public Class LinesImport
                 deleteCount = deleteCount + 1
             Else
 
-                If Not String.IsNullOrWhiteSpace(items(q, 2)) Then
+                If Not String.IsNullOrWhiteSpace(items(q, 2)) AndAlso tlinePatternSource Is Nothing Then
+                    items(q, 0) = items(q, 2)
+                    items(q, 2) = ""
+                ElseIf Not String.IsNullOrWhiteSpace(items(q, 2)) Then
                     Try
                         If Not cbUpd Then
                             ' With updating off, renames are only reported.
@@ -213,7 +213,7 @@ Public Class LinesImport
                 Next
                 Dim existingSegments = tlinePatternTarget.GetSegments
                 Dim bb As Boolean = compareLineSegmentLists(tlinePatternTarget.GetSegments, tSegments)
-                If bb Then
+                If bb And Not isnewpattern Then
                     ' A row only counts as unchanged when it has no log text. A rename with
                     ' identical segments still falls through to the log.
                     If String.IsNullOrWhiteSpace(SingleResult) Then 'nothing has changed
@@ -246,6 +246,7 @@ Public Class LinesImport
                                 tlinePatternTarget.Name = items(q, 0)
                                 tlinePatternSource = Autodesk.Revit.DB.LinePatternElement.Create(MYactiveDoc.doc, tlinePatternTarget)
                                 SingleResult = SingleResult & "-- Line pattern Creation succeeded for" & "{" & tlinePatternTarget.Name & "}"
+                                newCount = newCount + 1
                             Catch
                                 SingleResult = SingleResult & "-- Line pattern creation failed for" & "{" & items(q, 0) & "}"
                             End Try
@@ -320,7 +321,7 @@ Public Class LinesImport
         If items Is Nothing Then Exit Sub
         Dim tstring1 As String = "Name,Delete,Rename"
         Dim i As Integer
-        For i = 1 To CInt((items.GetUpperBound(1) - 1) / 2)
+        For i = 1 To (items.GetUpperBound(1) - 1) \ 2
             tstring1 = tstring1 & ",Length" & i.ToString & ",Type" & i.ToString
         Next
         Dim headerString As String() = stringToSingleArray(tstring1, ",")

@@ -747,6 +747,8 @@ Public Class FilesTests
         Assert.Contains("LinesImport stopped: System.ComponentModel.Win32Exception", PluginSession.Run("ZentaDex.LinesImport"))
         Dim rows = sheetRows(book)
         Assert.Equal({"Name", "Delete", "Rename", "Length1", "Type1"}, rows(0).Take(5))
+        ' One Length/Type pair a pair of the table's columns (grown to five pairs for the longest pattern's four).
+        Assert.Equal("Type5", rows(0).Last())
         Assert.Equal({"Center", "", "", "9.144", "Dash", "3.048", "Space"}, rows(1).Take(7))
         Assert.Equal({"Dash Dot", "", "", "6.096", "Dash", "3.048", "Space", "0", "Dot", "3.048", "Space"}, rows(2).Take(11))
     End Sub
