@@ -75,6 +75,7 @@ Public Class MatLegend
                 useHeader = frm.cbHeader.Checked
             Else
                 transStop(True, False, False)
+                frm.Dispose()
                 Exit Sub
             End If
             tNoteType = ElementId.InvalidElementId
@@ -109,16 +110,20 @@ Public Class MatLegend
                         pt0 = tnote.Coord
                     End If
 
+                Catch ex As Autodesk.Revit.Exceptions.OperationCanceledException When update
+                    Continue Do
                 Catch ex As Exception
                     MsgBox(ex.Message & ex.StackTrace)
                     Dim _restart = True ' Bool to abort transaction and restart
                     Dim _docModified As Boolean ' Bool to change Change _DocumentModified to desired status
                     transStop(_restart, _docModified, False)
+                    frm.Dispose()
                     Exit Sub
                 End Try
                 Exit Do
             End If
         Loop
+        frm.Dispose()
 
         Dim pt1 = New XYZ(1, 0, 0)
         Dim pt2 = New XYZ(0, 0, 1)

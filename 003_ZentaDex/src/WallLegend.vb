@@ -121,6 +121,8 @@ Public Class WallLegend
                         textnote = CType(doc.GetElement(reference.ElementId), TextNote)
                         loc = textnote.Coord
                     End If
+                Catch e As Autodesk.Revit.Exceptions.OperationCanceledException When updatexisting
+                    Continue While
                 Catch e As Exception
                     transStop(True, False, False)
                     Exit Sub

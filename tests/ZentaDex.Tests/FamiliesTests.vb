@@ -291,6 +291,24 @@ Public Class FamiliesTests
         Assert.True(note.Coord.IsAlmostEqualTo(New XYZ(30, 5, 0)))
     End Sub
 
+    ' Update with no note picked (the pick cancelled): the dialog shows again, as it does for a style not found.
+    <Fact>
+    Public Sub MatLegendUpdateWithThePickCancelledShowsTheDialogAgain()
+        PluginSession.Open(withMaterials("30 5 0", ln("TextNoteType", "id=45", "name=2.5mm Arial", "cat=OST_TextNotes")))
+        Dim shown = 0
+        PluginSession.WhenShown("MaterialsForm", Sub(f)
+                                                    shown += 1
+                                                    PluginSession.Ctl(Of ComboBox)(f, "lbTextNotes").Text = "2.5mm Arial"
+                                                    press(f, "cmdUpdate")
+                                                End Sub)
+        PluginSession.WhenShown("MaterialsForm", Sub(f)
+                                                    shown += 1
+                                                    press(f, "Cancel")
+                                                End Sub)
+        run("MatLegend")
+        Assert.Equal(2, shown)
+    End Sub
+
     ' ---- walls ----
 
     <Fact>
