@@ -48,10 +48,12 @@ Public Class MaterialsForm
                                                 "Description|1|Description: |My Description||False|False|0")
 
         Dim textNoteTypes As List(Of TextNoteType) = getTextNoteTypes(MYactiveDoc.doc)
-        lbTextNotes.Items.Clear()
-        For Each textNoteType As TextNoteType In textNoteTypes
-            lbTextNotes.Items.Add(textNoteType.Name)
-        Next
+        If Not mode Then
+            lbTextNotes.Items.Clear()
+            For Each textNoteType As TextNoteType In textNoteTypes
+                lbTextNotes.Items.Add(textNoteType.Name)
+            Next
+        End If
         ' The style list is filled before this call so the saved style name can be found and
         ' selected.
         getSetStrVar(secName, lbTextNotes.Text, "TextStyle", mode, "", False, lbTextNotes)
