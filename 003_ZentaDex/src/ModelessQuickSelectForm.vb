@@ -343,7 +343,8 @@ Public Class modelessQuickSelectForm
                             eles = Utils.getAllofCategoryInstances(cat, cbViewSpecific.Checked, Nothing, Nothing)
                         Else
                             For Each id As ElementId In Utils.getSelectionElementSet()
-                                eles.Add(id.myGetElement(Nothing))
+                                Dim se As Element = id.myGetElement(Nothing)
+                                If se IsNot Nothing AndAlso se.Category IsNot Nothing AndAlso se.Category.Id = cat.Id Then eles.Add(se)
                             Next
                         End If
 
@@ -633,7 +634,7 @@ Public Class modelessQuickSelectForm
                     End If
                 End If
             Next
-            selectIDs = elementIDs
+            If elementIDs IsNot Nothing Then selectIDs = elementIDs
         Else
             For Each itm As myItem In itemColl
                 If Not itm.hasCheckedSubItem Then
@@ -1443,7 +1444,7 @@ Public Class modelessQuickSelectForm
                 ' Prefix match for branch nodes. The prefix "L1|Doors" gathers the IDs of every
                 ' key below it, such as "L1|Doors|Single|A|Mark|D1" and
                 ' "L1|Doors|Single|A|Mark|D2".
-                If k.IndexOf(keyPrefix) = 0 Then
+                If k.Equals(keyPrefix) OrElse k.IndexOf(If(checkLast, keyPrefix, keyPrefix & "|")) = 0 Then
                     foundLast = True
                     For Each e As ElementId In eleLis.ElementAt(i).Value
                         If Not idS.myContainsElementId(e) Then idS.Add(e)

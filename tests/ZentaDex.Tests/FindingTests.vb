@@ -123,6 +123,21 @@ Public Class FindingTests
         Assert.Contains(walls, Function(t) t.Contains("Basic Wall"))
     End Sub
 
+    ' AND with nothing ticked selects nothing (the user's OR setting put back on close).
+    <Fact>
+    Public Sub QuickSelectAndWithNothingTickedFindsNoItems()
+        PluginSession.Open()
+        Assert.Contains("modalQSForm: Succeeded", PluginSession.Run("ZentaDex.modalQSForm"))
+        Assert.Contains("No items found", Work("modelessQuickSelectForm", Sub(f)
+                                                                              PluginSession.Ctl(Of RadioButton)(f, "rbAnd").Checked = True
+                                                                              PluginSession.Ctl(Of CheckBox)(f, "cbSaveSet").Checked = False
+                                                                              PluginSession.Ctl(Of Button)(f, "cmdSelect").PerformClick()
+                                                                          End Sub, Sub(f)
+                                                                                       PluginSession.Ctl(Of RadioButton)(f, "rbOR").Checked = True
+                                                                                       PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                                                                                   End Sub))
+    End Sub
+
     <Fact>
     Public Sub ListImportsShowsEachImportWithItsViewAndDeletesIt()
         Dim doc = PluginSession.Open(Model("Category	id=60	name=survey.dwg", "ElementType	id=50	name=survey.dwg", "ImportInstance	id=51	name=survey.dwg	cat=60	type=50	ownerview=20	x.linked:b=1"))
