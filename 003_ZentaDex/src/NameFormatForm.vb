@@ -186,7 +186,18 @@ Public Class NameFormatForm
         Try
             Dim i As Integer = comboDrop.SelectedIndex
 
-            p = ExcelRead(tbControlFile.Text)
+            Dim q As String(,) = Nothing
+            Try
+                q = ExcelRead(tbControlFile.Text)
+            Catch readEx As Exception
+                MsgBox(readEx.Message)
+                Exit Sub
+            End Try
+            If q Is Nothing Then
+                MsgBox(tbControlFile.Text + " could not be read.")
+                Exit Sub
+            End If
+            p = q
             handlers(False)
             ' The combo handler is detached too, so clearing and refilling the list cannot push
             ' the old fields into the freshly read table.
@@ -198,8 +209,9 @@ Public Class NameFormatForm
             Next
             comboDrop.Text = ""
             comboDrop.SelectedItem = selVal
-            ' arrayIndex is still the old row number; pArrayToFields resets it to 1 when the new
-            ' table is shorter.
+            ' A restored selection sets arrayIndex to its row; otherwise arrayIndex is still the old
+            ' row number, and pArrayToFields resets it to 1 when the new table is shorter.
+            If comboDrop.SelectedIndex >= 0 Then arrayIndex = comboDrop.SelectedIndex + 1
             pArrayToFields(arrayIndex, p)
             updPreview()
             handlers(True)
@@ -346,8 +358,9 @@ Public Class NameFormatForm
 
     Private Sub cmdAdd_Click(sender As Object, e As EventArgs) Handles cmdAdd.Click
         Dim ilf As New InputLineForm("Template Name", "New template name")
-        ilf.ShowDialog()
+        If ilf.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim str As String = ilf.TextBox1.Text
+        If String.IsNullOrWhiteSpace(str) Then Exit Sub
         comboDrop.Items.Add(str)
         'don't want to overwrite the selected template before adding the new one
         Dim k As Integer = p.GetUpperBound(0) + 1
