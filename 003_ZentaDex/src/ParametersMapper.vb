@@ -89,9 +89,10 @@ Public Class ParametersMapper
             If getProjParameterDefinition(xPar, False, False) Is Nothing Then
                 ' The group and starting value come from the first nested instance that has a
                 ' parameter with this name.
-                getAddSharedParametertoFamily(xPar, getParGroup(xPar), getParVal(xPar), True)
-                repText &= "Added shared Instance parameter " & wrap(xPar, False, False, ",") & vbCrLf
-                iRep += 1
+                If getAddSharedParametertoFamily(xPar, getParGroup(xPar), getParVal(xPar), True) IsNot Nothing Then
+                    repText &= "Added shared Instance parameter " & wrap(xPar, False, False, ",") & vbCrLf
+                    iRep += 1
+                End If
             End If
         Next
 
@@ -157,9 +158,10 @@ Public Class ParametersMapper
         For Each xPar As String In retNames
             If getProjParameterDefinition(xPar, False, False) Is Nothing Then
                 ' False adds the parameter as a type parameter, not an instance parameter.
-                getAddSharedParametertoFamily(xPar, getTypeParGroup(xPar), getTypeParVal(xPar), False)
-                repText &= "Added shared Type parameter " & wrap(xPar, False, False, ",") & vbCrLf
-                iRep += 1
+                If getAddSharedParametertoFamily(xPar, getTypeParGroup(xPar), getTypeParVal(xPar), False) IsNot Nothing Then
+                    repText &= "Added shared Type parameter " & wrap(xPar, False, False, ",") & vbCrLf
+                    iRep += 1
+                End If
             End If
         Next
 
