@@ -6,6 +6,7 @@ Public Class ParsSelectOrderForm
     Public Shared PreviousGroup As Integer
     Public regSaveSet As String
     Public Shared joinChar As String = "|"
+    Private formJoinChar As String
 
     Public Sub setvars(ByVal mode As Boolean)
         If String.IsNullOrWhiteSpace(regSaveSet) Then
@@ -18,9 +19,10 @@ Public Class ParsSelectOrderForm
     Public Sub New(Optional ByVal hideAndOR As Boolean = False, Optional joinC As String = "|", Optional ByVal saveSet As String = Nothing)
         InitializeComponent()
         Me.HelpProvider1.HelpNamespace = Command.arHelpFile
-        ' Shared, so the last form constructed sets the separator used by every instance's add and
-        ' remove.
+        ' Each instance keeps its own separator for add and remove; the shared field holds the
+        ' last one constructed.
         joinChar = joinC
+        formJoinChar = joinC
         regSaveSet = saveSet
         ' These must be set before setvars, because restoring a saved size fires Resize, which
         ' reads them.
@@ -37,22 +39,22 @@ Public Class ParsSelectOrderForm
     End Sub
 
     Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click, lvAll.MouseDoubleClick
-        listBoxtolistBox(lvAll, lvSelected, False, False, False, joinChar, "&")
+        listBoxtolistBox(lvAll, lvSelected, False, False, False, formJoinChar, "&")
     End Sub
 
     Private Sub cmdAddAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAddAll.Click
-        listBoxtolistBox(lvAll, lvSelected, True, False, False, joinChar, "&")
+        listBoxtolistBox(lvAll, lvSelected, True, False, False, formJoinChar, "&")
     End Sub
 
     Private Sub cmdRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles cmdRemove.Click, lvSelected.MouseDoubleClick
-        listBoxtolistBox(lvSelected, lvAll, False, False, False, joinChar, "&")
+        listBoxtolistBox(lvSelected, lvAll, False, False, False, formJoinChar, "&")
     End Sub
 
     Private Sub cmdRemoveAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles cmdRemoveAll.Click
 
-        listBoxtolistBox(lvSelected, lvAll, True, False, False, joinChar, "&")
+        listBoxtolistBox(lvSelected, lvAll, True, False, False, formJoinChar, "&")
     End Sub
 
     Private Sub cmdUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUp.Click
@@ -120,24 +122,26 @@ Public Class ParsSelectOrderForm
     End Sub
 
     Private Sub cmsSortR_Click(sender As Object, e As EventArgs) Handles cmsSortR.Click
-        ' SortedList keys must be unique, so two equal entries make Add throw ArgumentException.
-        Dim sortList As New SortedList(Of String, String)
+        ' A plain list keeps equal entries, so duplicates survive the sort.
+        Dim sortList As New List(Of String)
         For Each el As String In lvSelected.Items
-            sortList.Add(el, el)
+            sortList.Add(el)
         Next
+        sortList.Sort()
         lvSelected.Items.Clear()
-        For Each el As String In sortList.Keys
+        For Each el As String In sortList
             lvSelected.Items.Add(el)
         Next
     End Sub
 
     Private Sub cmsSortL_Click(sender As Object, e As EventArgs) Handles cmsSortL.Click
-        Dim sortList As New SortedList(Of String, String)
+        Dim sortList As New List(Of String)
         For Each el As String In lvAll.Items
-            sortList.Add(el, el)
+            sortList.Add(el)
         Next
+        sortList.Sort()
         lvAll.Items.Clear()
-        For Each el As String In sortList.Keys
+        For Each el As String In sortList
             lvAll.Items.Add(el)
         Next
     End Sub
