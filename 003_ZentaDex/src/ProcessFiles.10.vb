@@ -96,8 +96,11 @@ Partial Public Class ProcessFiles
             If yValArr IsNot Nothing AndAlso yValArr.Count > 0 Then
                 Dim xvalsl2 As New SortedList
                 For Each currYV In yValArr
-                    Dim tempindex As Integer = xValSL.IndexOfValue(currYV)
-                    xvalsl2.Add(xValSL.GetKey(tempindex), xValSL.GetKey(tempindex))
+                    For tempindex As Integer = 0 To xValSL.Count - 1
+                        If CStr(xValSL.GetByIndex(tempindex)) = currYV AndAlso Not xvalsl2.ContainsKey(xValSL.GetKey(tempindex)) Then
+                            xvalsl2.Add(xValSL.GetKey(tempindex), xValSL.GetKey(tempindex))
+                        End If
+                    Next
                 Next
                 xValSL = xvalsl2
             Else
@@ -140,9 +143,11 @@ Partial Public Class ProcessFiles
                     Dim IndX As Integer = xValSL.IndexOfKey(sData(i, 5) & "|" & sData(i, 4) & "|" & sData(i, 7)) 'index of file param value
                     If IndX <> -1 Then
                         Dim IndY As Integer = yParSL.IndexOfKey(sData(i, 0) & "|" & sData(i, 3)) 'index of family param name
-                        main(IndY, 0) = sData(i, 0)
-                        main(IndY, 1) = sData(i, 3)
-                        main(IndY, IndX + 2) = sData(i, 6) 'fill in data for this cell
+                        If IndY <> -1 Then
+                            main(IndY, 0) = sData(i, 0)
+                            main(IndY, 1) = sData(i, 3)
+                            main(IndY, IndX + 2) = sData(i, 6) 'fill in data for this cell
+                        End If
                     End If
                 Next
             Catch ex As Exception
@@ -239,6 +244,8 @@ opencsv:
                 newheadsks.Add(currK, currK)
             Next
             headks = newheadsks
+        Else
+            Return False
         End If
 
         Dim prepData As New SortedList(Of String, SortedList(Of String, String))
@@ -250,7 +257,7 @@ opencsv:
                 ' Rows are grouped by runs of the same file in column 0, so each file's rows must
                 ' be contiguous. If a file reappears later, prepData.Add throws on the repeated
                 ' key and the catch ends grouping early. A parameter name repeated within one file
-                ' also throws.
+                ' keeps its first value.
                 If currparam <> sData(i, 0) Then
                     prepData.Add(currparam, currParVals)
                     currparam = sData(i, 0)
@@ -260,7 +267,7 @@ opencsv:
                 ' 3 is matched against here.
                 If headks.Contains(sData(i, 3)) Then 'skip any that are not in kys?
                     Debug.Print(sData(i, 3))
-                    currParVals.Add(sData(i, 3), sData(i, 4))
+                    If Not currParVals.ContainsKey(sData(i, 3)) Then currParVals.Add(sData(i, 3), sData(i, 4))
                 End If
             Next
             prepData.Add(currparam, currParVals) 'final
@@ -274,10 +281,9 @@ opencsv:
         For i As Integer = 0 To prepData.Count - 1
             main(i, 0) = prepData.Keys(i)
             For q As Integer = 0 To prepData(prepData.Keys(i)).Count - 1
-                ' Values are placed by their sorted position within this file, not by header
-                ' column. They line up with headerArray only when every file has the same set of
-                ' selected parameters.
-                main(i, q + 1) = prepData(prepData.Keys(i)).Values(q)
+                ' Values are placed in the header column of their parameter name, so files with
+                ' different sets of selected parameters still line up with headerArray.
+                main(i, headks.IndexOfKey(prepData(prepData.Keys(i)).Keys(q)) + 1) = prepData(prepData.Keys(i)).Values(q)
             Next
         Next
         'convert to indexed array for writing
@@ -346,6 +352,8 @@ opencsv:
                     System.Windows.Forms.Application.DoEvents()
                     Continue For
                 Else
+                    If Not IO.File.Exists(fullPath) Then fullPath = If(IO.File.Exists(Utils.stripQuote(fullPath)), Utils.stripQuote(fullPath), Utils.wrap(fullPath, False, False, ","))
+                    fdoc_shared = Nothing
                     ' Compared case-insensitively with the active document's path so that document
                     ' is reused rather than opened a second time. It is also never closed below.
                     If fullPath.ToLower = currDoc.PathName.ToLower Then
@@ -392,7 +400,7 @@ opencsv:
             Catch ex As Exception
                 errlogString &= errFiller & "Failure in processing : " & sData(k, 0) & vbCrLf & ex.Message & ex.StackTrace & vbCrLf
                 Utils.transStop(True, False, False)
-                If Not fdoc_shared Is Nothing AndAlso Not fdoc_shared.PathName.ToLower = currDoc.PathName.ToLower Then fdoc_shared.Close(True)
+                If Not fdoc_shared Is Nothing AndAlso Not fdoc_shared.PathName.ToLower = currDoc.PathName.ToLower Then fdoc_shared.Close(False)
                 Continue For
             End Try
             ' Abort is checked only after a file is fully handled, so the current file is saved

@@ -222,7 +222,7 @@ Partial Public Class ProcessFiles
             Catch ex As Exception
                 errlogString = errlogString & errFiller & "Failure in processing : " & exceltable(j, 0) & vbCrLf & ex.Message & ex.StackTrace & vbCrLf
                 transStop(True, False)
-                If fdoc_shared IsNot Nothing AndAlso fdoc_shared.PathName.ToLower <> localDoc.PathName.ToLower Then fdoc_shared.Close(True)
+                If fdoc_shared IsNot Nothing AndAlso fdoc_shared.PathName.ToLower <> localDoc.PathName.ToLower Then fdoc_shared.Close(False)
                 Continue For
             End Try
             ' Abort is checked after each file. The caller's document and transaction state are

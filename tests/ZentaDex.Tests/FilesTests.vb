@@ -302,6 +302,29 @@ Public Class FilesTests
         Assert.Contains("Processing 2 files.", log)
         Assert.DoesNotContain("FAILED", log)
     End Sub
+    ' Family Specific Par Values from a scan whose families carry different parameters, one of them listed twice (two
+    ' types): each family is a row of the control workbook, each value under its own parameter's column.
+    <Fact>
+    Public Sub ProcessFilesFamilyParValuesPutsEachValueUnderItsParameter()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        File.WriteAllText(Path.Combine(dir, "families.csv"), String.Join(vbCrLf, {"""Door.rfa"",Doors,Parameters,Height,2100",
+            """Door.rfa"",Doors,Parameters,Width,900", """Door.rfa"",Doors,Parameters,Width,900", """Window.rfa"",Windows,Parameters,Width,1200", ""}))
+        PluginSession.WhenShown("ParsSelectOrderForm", Sub(f)
+                                                          press(f, "cmdAddAll")
+                                                          press(f, "cmdOK")
+                                                      End Sub)
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = dir
+                                                         ' Pressed once this driver is done, so that the picker it shows is driven too.
+                                                         f.BeginInvoke(Sub()
+                                                                           Record.Exception(Sub() press(f, "cmdUsedFamPars"))
+                                                                           press(f, "Cancel")
+                                                                       End Sub)
+                                                     End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
+        Assert.Equal({"File|Height|Width", "Door.rfa|2100|900", "Window.rfa|NA|1200"}, sheetRows(Directory.GetFiles(dir, "exiFamParVals*").Single()).Select(Function(r) String.Join("|", r)))
+    End Sub
     ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
     ' already starts with the prefix is left alone.
     <Fact>
