@@ -407,7 +407,7 @@ opencsv:
             ' before stopping. The active document, UI document and transaction state are then
             ' restored as on normal completion.
             If Utils.Abort Then
-                pf.Hide()
+                pf.Close()
                 ' Assigning to the function name sets the return value before Exit Function.
                 parValFamUpdate = False
                 errlogString &= errFiller & "Aborted" & vbCrLf
@@ -418,7 +418,7 @@ opencsv:
                 Exit Function
             End If
         Next
-        pf.Hide()
+        pf.Close()
         Utils.errorLog(failedlogString & vbCrLf & errlogString, "Processing Log", True, False, 0, Nothing, Nothing)
         parValFamUpdate = True
         MYactiveDoc.doc = currDoc

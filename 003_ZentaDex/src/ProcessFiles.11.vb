@@ -70,12 +70,16 @@ Partial Public Class ProcessFiles
                     System.Windows.Forms.Application.DoEvents()
                     Continue For
                 End If
+                If Not File.Exists(filename) Then
+                    If File.Exists(stripQuote(filename)) Then filename = stripQuote(filename) Else filename = wrap(filename)
+                End If
 
                 ' A row naming the document already open is edited in place and is never closed by
                 ' this loop. Other files are opened here and closed after saving or on failure.
                 If filename.ToLower = localDoc.PathName.ToLower Then
                     fdoc_shared = localDoc
                 Else
+                    fdoc_shared = Nothing
                     fdoc_shared = app.OpenDocumentFile(filename)
                 End If
                 ' The active-document globals must point at this file before initTrans, so the
@@ -228,7 +232,7 @@ Partial Public Class ProcessFiles
             ' Abort is checked after each file. The caller's document and transaction state are
             ' restored before leaving.
             If ZentaDex.Utils.Abort Then
-                pform.Hide()
+                pform.Close()
                 parValUpdate = False
                 errlogString = errlogString & errFiller & "Aborted" & vbCrLf
 
@@ -241,7 +245,7 @@ Partial Public Class ProcessFiles
                 Exit Function
             End If
         Next
-        pform.Hide()
+        pform.Close()
         ZentaDex.Utils.errorLog(failedlogString & vbCrLf & errlogString, "Processing Log")
 
         parValUpdate = True
