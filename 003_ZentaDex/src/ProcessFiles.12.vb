@@ -18,11 +18,14 @@ Partial Public Class ProcessFiles
             localDoc = MYactiveDoc.doc
         End If
         If (typename Is Nothing Or typename = "") Then
-            Return False
+            Return Nothing
         End If
 
         Dim collector = New FilteredElementCollector(localDoc)
         Dim mytype As Type = Utils.getTypebyName(typename)
+        If mytype Is Nothing Then
+            Return Nothing
+        End If
         Dim col4 As List(Of Element)
         Dim ennonhosted As IEnumerable(Of Element) = Nothing
 
@@ -77,7 +80,7 @@ Partial Public Class ProcessFiles
 
             retval = retval & prefix & "," & elem.Name & "," & itempar
 
-            ennonhosted = New FilteredElementCollector(localDoc).OfClass(mytype).Where(Function(x) x.Name + " *" + x.Category.Name Is elem.Name + " *" + elem.Category.Name)
+            ennonhosted = New FilteredElementCollector(localDoc).OfClass(mytype).Where(Function(x) x.Category IsNot Nothing AndAlso elem.Category IsNot Nothing AndAlso x.Name + " *" + x.Category.Name = elem.Name + " *" + elem.Category.Name)
             Dim ccollect2 = ennonhosted.Select(Function(element) element).ToList
 
             If ccollect2.Count > 0 Then
@@ -279,7 +282,7 @@ Partial Public Class ProcessFiles
                 ' The last level in collector order is used. The document needs at least one
                 ' level.
                 theLevel = CurLevel
-                MsgBox(CurLevel.Name)
+                System.Diagnostics.Debug.WriteLine(CurLevel.Name)
             End If
         Next
 
@@ -312,7 +315,7 @@ Partial Public Class ProcessFiles
             If CurLevel IsNot Nothing Then
                 levels.Add(CurLevel.Elevation, CurLevel)
                 theLevel = CurLevel
-                MsgBox(CurLevel.Name)
+                System.Diagnostics.Debug.WriteLine(CurLevel.Name)
             End If
         Next
 
@@ -322,8 +325,6 @@ Partial Public Class ProcessFiles
         Dim p2 As XYZ = New XYZ(10000.0, 3000.0, 0)
 
         Dim line As Line = Line.CreateBound(p1, p2)
-
-        Wall.Create(document, line, theLevel.Id, True)
 
         Dim level As Level
 
