@@ -107,12 +107,15 @@ Partial Public Class ProcessFiles
 						If vType.Equals(ViewType.ThreeD) Then
 							viewInt = view2
 						Else
-							Return hideCatsinIcon(view2)
+							hideCatsinIcon(view2)
+							transStop()
+							Return view2
 
 						End If
 					End If
 
 				Else
+					transStop()
 					setCreate2dView("Ref. Level", localDoc)
 					Exit Function
 				End If
@@ -248,7 +251,7 @@ viewFound:
 				End If
 			End If
 		Next
-		If doc.OwnerFamily.FamilyCategory.Id.IntegerValue = -2003000 Then
+		If doc.IsFamilyDocument AndAlso doc.OwnerFamily.FamilyCategory.Id.IntegerValue = -2003000 Then
 			thisCat = doc.Settings.Categories(BuiltInCategory.OST_TextNotes)
 			If thisCat IsNot Nothing Then thisCat.Visible(vint) = False
 		End If
@@ -283,6 +286,7 @@ viewFound:
 		'Start to read the file
 		fStream = New FileStream(filename, FileMode.Open, FileAccess.Read)
 		sReader = New StreamReader(fStream)
+		Try
 		Dim line As String = String.Empty
 		Dim lineno As Integer = 0
 		'Read data here by the IsInstance value in family 
@@ -295,7 +299,7 @@ viewFound:
 			If mc.Success Then Continue While
 
 			'skip the commented line
-			mc = Regex.Match(line, "\s*['#''*'].*")
+			mc = Regex.Match(line, "^\s*['#''*'].*")
 			If mc.Success Then Continue While
 
 			'The parameter data line follows the format as:
@@ -360,10 +364,14 @@ viewFound:
 				End If
 
 			Catch ex As Exception
-
+				errlogString = errlogString & errFiller & "Parameters Adding Failed for " & paramName & ". " & ex.Message & vbCrLf
+				Return False
 			End Try
 
 		End While
+		Finally
+			sReader.Close()
+		End Try
 		Return True
 
 	End Function
