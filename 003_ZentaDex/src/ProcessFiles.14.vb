@@ -27,6 +27,7 @@ Partial Public Class ProcessFiles
     ''' </summary>
     Private Function changeParameterGroup(parName As String, BuiltInGroup As String, Optional ByRef failedResolve As Boolean = False) As Boolean
         Dim bQuiet As Boolean = False
+        Dim tTmp1 As Transaction = Nothing
         If String.IsNullOrWhiteSpace(BuiltInGroup) Then bQuiet = True
         Try
             If m_manager Is Nothing Then m_manager = fdoc_shared.FamilyManager
@@ -122,7 +123,7 @@ Partial Public Class ProcessFiles
                 ' The open transaction is closed so a dedicated one can be committed repeatedly
                 ' below; the shared one is restarted once the swap is done.
                 Utils.transStop(True, False, False)
-                Dim tTmp1 As New Transaction(fdoc_shared, "Trans")
+                tTmp1 = New Transaction(fdoc_shared, "Trans")
                 tTmp1.Start()
                 Dim fptemp As FamilyParameter = m_manager.Parameter(TempParName)
                 ' Any temporary parameter left over under that name is removed first so the
@@ -133,7 +134,6 @@ Partial Public Class ProcessFiles
                 ' for parName be deleted before the shared definition is attached again.
                 Dim fp_tmp As FamilyParameter = m_manager.ReplaceParameter(par_orig, TempParName, paraOrig_group, par_orig.IsInstance)
                 Dim d = fdoc_shared.PathName & ":" & fdoc_shared.IsModifiable
-                m_manager.RemoveParameter(par_orig)
                 Dim param_shared_familyFile As List(Of SharedParameterElement) = Utils.getallSharedparameterelements(parName, Nothing)
                 Dim tTmp As New SubTransaction(fdoc_shared)
 
@@ -165,11 +165,17 @@ Partial Public Class ProcessFiles
             End If
 
         Catch ex As Exception
-            ' Exceptions are only logged; execution continues to the final Return True.
+            ' Exceptions are logged and the function returns False; a dedicated transaction still
+            ' open is rolled back and the shared one is restarted.
+            If tTmp1 IsNot Nothing AndAlso tTmp1.GetStatus() = TransactionStatus.Started Then
+                tTmp1.RollBack()
+                Utils.transStart("ZentaDex", False)
+            End If
             If Not bQuiet Then errlogString += errFiller & "Error: " & ex.Message & vbCrLf
             If Command.debugAr Then
                 MsgBox(ex.Message & vbCrLf & ex.StackTrace)
             End If
+            Return False
 
         End Try
         Return True
@@ -272,9 +278,8 @@ Partial Public Class ProcessFiles
                                         Return True
                                     End If
                                 Next
-                                ' The search ends at the first type that has a placed instance,
-                                ' without examining the remaining types or families.
-                                Return False
+                                ' The search moves on to the remaining types and families.
+                                Continue For
                             End If
                         Next
                     End If
@@ -390,16 +395,15 @@ Partial Public Class ProcessFiles
                         End If
                         m_manager.AddParameter(d, paramGroup, asInstance)
                         errlogString += errFiller & "added Shared Parameter: " + d.Name & ", type: " & d.GetDataType.myGetForgeName(True) & ", to group: " & LabelUtils.GetLabelFor(paramGroup) & vbCrLf
-                        ' The function returns after the first definition added, so with "All" a
-                        ' single call adds at most one parameter.
-                        Return True
+                        ' With "All" the search continues so every missing definition is added.
+                        If parName <> "All" Then Return True
 
                     Catch ex2 As Exception
                         ' The parameter is retried in the INVALID group, and only the first
                         ' failure's message is logged.
                         Try
                             m_manager.AddParameter(d, BuiltInParameterGroup.INVALID, asInstance)
-                            Return True
+                            If parName <> "All" Then Return True
                         Catch ex3 As Exception
                             errlogString += ex2.Message & ex2.StackTrace & vbCrLf
                             Return False
