@@ -334,6 +334,7 @@ Partial Public Class ProcessFiles
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
 
         Utils.transStart("addSharedParameters", False)
+        Try
         m_familyFilePath = localDoc.PathName
         For Each dg As DefinitionGroup In m_sharedFile.Groups
             For Each definition As Definition In dg.Definitions
@@ -413,7 +414,9 @@ Partial Public Class ProcessFiles
                 End If
             Next
         Next
+        Finally
         Utils.transStop(False, False, False)
+        End Try
 
         Return True
     End Function

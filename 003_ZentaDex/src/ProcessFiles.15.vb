@@ -25,6 +25,7 @@ Partial Public Class ProcessFiles
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
 
         Utils.transStart("addSharedParameters", False)
+        Dim result As Boolean = True
 
         '7a: set shared parameters from the shared parameter text file
         m_familyFilePath = localDoc.PathName
@@ -38,11 +39,10 @@ Partial Public Class ProcessFiles
                     If m_manager Is Nothing Then m_manager = localDoc.FamilyManager
 
                     ' Definitions already present in the family are skipped without a log line.
-                    ' Every path below returns, so at most one parameter is added per call, even
-                    ' with "All".
+                    ' Each matching definition that is missing is added, also with "All".
                     If m_manager.Parameter(definition.Name) Is Nothing Then
-                        ' pgroup is what AddParameter receives. pgrp only serves to check a
-                        ' user-chosen group name.
+                        ' pgroup is what AddParameter receives. pgrp checks a user-chosen group
+                        ' name, and when it matches, pgroup is taken from it.
                         Dim pgrp As BuiltInParameterGroup = BuiltInParameterGroup.INVALID
                         Dim pgroup As ForgeTypeId = GroupTypeId.Data
                         Try
@@ -54,6 +54,8 @@ Partial Public Class ProcessFiles
                                 If (pgrp.ToString.ToUpper <> BuiltInGroup.ToUpper) And _
                                     (LabelUtils.GetLabelFor(pgrp).ToUpper <> BuiltInGroup.ToUpper) Then
                                     MsgBox("No such parameter group " + BuiltInGroup.ToUpper)
+                                Else
+                                    pgroup = ParameterUtils.GetParameterGroupTypeId(pgrp)
                                 End If
 
                             Else
@@ -117,24 +119,25 @@ Partial Public Class ProcessFiles
                             Dim paramTypeString As String = LabelUtils.GetLabelForGroup(pgroup)
 
                             ' True when the spec is a category, i.e. a Family Type parameter. A
-                            ' failure here is logged and returns False without the Data-group
-                            ' retry in the outer Catch.
+                            ' failure here is logged and makes the result False without the
+                            ' Data-group retry in the outer Catch.
                             If Category.IsBuiltInCategory(defDataType) Then
                                 Utils.getCatbyID(Category.GetBuiltInCategory(defDataType), Nothing)
                                 Try
                                     m_manager.AddParameter(definition, pgroup, asInstance)
                                     errlogString += (errFiller + "added Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
-                                    Return True
+                                    Continue For
                                 Catch ex As Exception
                                     errlogString += (errFiller + "FAILED adding 'Family Type' Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
                                     errlogString += (errFiller + "FAILED - Make sure to have some nested families of the correct type" + Chr(13) + Chr(10))
-                                    Return False
+                                    result = False
+                                    Continue For
                                 End Try
                             End If
                             ' If this throws, the outer Catch retries the add in GroupTypeId.Data.
                             m_manager.AddParameter(definition, pgroup, asInstance)
                             errlogString += (errFiller + "added Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
-                            Return True
+                            Continue For
                         Catch ex As Exception
                             ' Locals declared in the Try are out of scope in the Catch, so the
                             ' labels are read again.
@@ -144,10 +147,10 @@ Partial Public Class ProcessFiles
                             Try
                                 m_manager.AddParameter(definition, GroupTypeId.Data, asInstance)
                                 errlogString += (errFiller + "added Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
-                                Return True
+                                Continue For
                             Catch ex1 As Exception
                                 errlogString += (errFiller + "FAILED adding Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString)
-                                Return False
+                                result = False
                             End Try
 
                         End Try
@@ -159,11 +162,12 @@ Partial Public Class ProcessFiles
         Next
 
         Utils.transStop(False, False, Nothing)
-        Return (True)
+        Return (result)
     End Function
 
     ''' <summary>
-    ''' Replaces pOld with the shared definition named pNew, or with each definition for "All".
+    ''' Replaces pOld with the shared definition named pNew, or with the first definition not yet
+    ''' in the family for "All".
     ''' BuiltInGroup picks the group; Nothing picks it from data type and name. Returns False on the
     ''' first failure, and True otherwise, including when nothing matched.
     ''' </summary>
@@ -244,6 +248,7 @@ Partial Public Class ProcessFiles
                                 ' ReplaceParameter to change the document.
                                 m_manager.ReplaceParameter(pOld, definition, pgrp, pOld.IsInstance)
                                 errlogString += errLStr
+                                Return True
                             Else
                                 errlogString += (errFiller + "Unable to replace BuiltInParameter " + pOld.Definition.Name + Chr(13) + Chr(10))
 
@@ -284,9 +289,8 @@ Partial Public Class ProcessFiles
             End If
         End If
 
-        ' In VB, Nothing compares equal to "", so both return Nothing here. That becomes the
-        ' enum's zero value, not INVALID.
-        If name = "" Then Return Nothing
+        ' In VB, Nothing compares equal to "", so both return INVALID here.
+        If name = "" Then Return BuiltInParameterGroup.INVALID
         If name.Contains("Finish") Then Return BuiltInParameterGroup.PG_MATERIALS
         If name.Contains("OperationalSpace") Then Return BuiltInParameterGroup.PG_CONSTRAINTS
         If name.Contains("SafetyZone") Then Return BuiltInParameterGroup.PG_CONSTRAINTS

@@ -325,6 +325,46 @@ Public Class FilesTests
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
         Assert.Equal({"File|Height|Width", "Door.rfa|2100|900", "Window.rfa|NA|1200"}, sheetRows(Directory.GetFiles(dir, "exiFamParVals*").Single()).Select(Function(r) String.Join("|", r)))
     End Sub
+    ' "Add/Rename/Replace Pars" with a fixpars sheet (a header row, then a row adding the user's shared parameter to the
+    ' group that the sheet names and one adding a Yes/No project parameter to the "Automatic" group): the family gets each
+    ' parameter, the first in that group, the second in no group (Other).
+    <Fact>
+    Public Sub ProcessFilesAddsTheSheetsSharedParameterToItsGroup()
+        PluginSession.Open()
+        Dim dir = tempDir(), fams = Path.Combine(dir, "fams"), spf = Path.Combine(dir, "shared.txt")
+        Directory.CreateDirectory(fams)
+        File.WriteAllText(Path.Combine(fams, "Door A.rfa"), ("Document|title=Door A|family=1\nFamily|id=1|name=|x.ownerfamily:b=1|x.familycategory:e=-2000023\n" &
+                          "ViewPlan|id=2|name=Ref. Level|x.viewtype:s=FloorPlan\n").Replace("|", vbTab).Replace("\n", vbLf))
+        File.WriteAllText(spf, ("*META|VERSION|MINVERSION\nMETA|2|1\n*GROUP|ID|NAME\nGROUP|1|Doors\n*PARAM|GUID|NAME|DATATYPE|DATACATEGORY|GROUP|VISIBLE|DESCRIPTION|USERMODIFIABLE\n" &
+                          "PARAM|1b2c3d4e-0000-4000-8000-000000000009|Hardware Set|TEXT||1|1||1\n").Replace("|", vbTab).Replace("\n", vbCrLf))
+        Using wb As New XLWorkbook()
+            Dim ws = wb.AddWorksheet("fixpars")
+            For c = 1 To 15
+                ws.Cell(1, c).Value = "Column " & c
+            Next
+            For Each kv In {"2:1:Add", "2:2:all", "2:9:Hardware Set", "2:11:Text", "2:12:Identity Data", "2:13:Yes",
+                            "3:1:Add", "3:2:all", "3:5:YesNo", "3:9:Fire Exit", "3:11:Project Parameter", "3:12:Automatic", "3:13:Yes"}
+                ws.Cell(CInt(kv.Split(":"c)(0)), CInt(kv.Split(":"c)(1))).Value = kv.Split(":"c)(2)
+            Next
+            wb.SaveAs(Path.Combine(dir, "fixpars.xlsx"))
+        End Using
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f)
+                                                         For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                             c.Checked = c.Name = "cbUpdPar"
+                                                         Next
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = fams
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = winPath(dir) & "\"
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbsharedParFile").Text = spf
+                                                         press(f, "cmdAll")
+                                                     End Sub)
+        PluginSession.WhenShown("ErrorLogForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f) press(f, "Cancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
+        Dim saved = File.ReadAllLines(Path.Combine(fams, "Door A.rfa"))(0)
+        Assert.Contains("name:s=Hardware Set", saved)
+        Assert.Contains("group:s=autodesk.group:identityData", saved)
+        Assert.Matches("Fire Exit\tx\.fp\.\d+\.group:s=\t", saved)
+    End Sub
     ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
     ' already starts with the prefix is left alone.
     <Fact>
