@@ -86,7 +86,7 @@ Partial Public Class ProcessFiles
                     Return False
                 End Try
             End If
-        ElseIf newFile And Not File.Exists(newFile) Then
+        ElseIf newFile And Not File.Exists(fname) Then
             Return True
         ElseIf File.Exists(fname) Then
             openCSV = Utils.openFileInDefApp(fname, waitForClose, False)
@@ -168,7 +168,7 @@ Partial Public Class ProcessFiles
         target = value
         Return value
     End Function
-    Private Function GetFamilyParamGuid(fp As FamilyParameter, guid As String) As Boolean
+    Private Function GetFamilyParamGuid(fp As FamilyParameter, ByRef guid As String) As Boolean
         guid = String.Empty
         Dim exists As Boolean = False
         ' The private instance field needs NonPublic and Instance flags. If the field is not
