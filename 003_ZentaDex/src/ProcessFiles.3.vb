@@ -104,16 +104,18 @@ Partial Public Class ProcessFiles
                         If viewitem.Name.Contains("NewIcon") Then
                             'duplicate to create a new icon view.
                             imgView = duplicateFamilyViews(viewitem, doc, ViewDuplicateOption.Duplicate, "NewIcon")
-                            setPreviewIcon(imgView)
-                            errlogString += errFiller & "Created new Icon view '" & imgView.Name & "'" & vbNewLine
+                            If imgView IsNot Nothing Then
+                                setPreviewIcon(imgView)
+                                errlogString += errFiller & "Created new Icon view '" & imgView.Name & "'" & vbNewLine
+                            End If
                         ElseIf viewitem.Name.Contains("NewTypeImageFamily") Then
                             ' "_PIX400_" & "_DPI150_" gives "_PIX400__DPI150_", and collapsing the
                             ' double underscore names the view
                             ' "NewTypeImageFamily_PIX400_DPI150_".
                             imgView = duplicateFamilyViews(viewitem, doc, ViewDuplicateOption.Duplicate, "NewTypeImageFamily" & (levPix & levDpi).Replace("__", "_"))
 
-                            errlogString += errFiller & "Created new single TypeImage view for all family types '" & imgView.Name & "'" & vbNewLine
                             If imgView IsNot Nothing Then
+                                errlogString += errFiller & "Created new single TypeImage view for all family types '" & imgView.Name & "'" & vbNewLine
                                 Dim fp As FamilyParameter = imgView.Document.FamilyManager.Parameter(CType(-1152384, BuiltInParameter))
                                 Dim types As FamilyTypeSet = imgView.Document.FamilyManager.Types
 
@@ -126,14 +128,14 @@ Partial Public Class ProcessFiles
                                 fsi.Reset()
                                 While fsi.MoveNext
                                     imgView.Document.FamilyManager.CurrentType = fsi.Current
-                                    imgView.Document.FamilyManager.Set(fp, al.Id)
+                                    If al IsNot Nothing Then imgView.Document.FamilyManager.Set(fp, al.Id)
                                 End While
                             End If
                         ElseIf viewitem.Name.Contains("NewTypeImageMulti") Then
                             imgView = duplicateFamilyViews(viewitem, doc, ViewDuplicateOption.Duplicate, "NewTypeImageMulti" & (levPix & levDpi).Replace("__", "_"))
 
-                            errlogString += errFiller & "Created new images for all types in family using '" & imgView.Name & "'" & vbNewLine
                             If imgView IsNot Nothing Then
+                                errlogString += errFiller & "Created new images for all types in family using '" & imgView.Name & "'" & vbNewLine
                                 Dim fp As FamilyParameter = imgView.Document.FamilyManager.Parameter(CType(-1152384, BuiltInParameter))
                                 Dim fsi As FamilyTypeSetIterator = imgView.Document.FamilyManager.Types.ForwardIterator
                                 fsi.Reset()
@@ -170,7 +172,9 @@ Partial Public Class ProcessFiles
                         Else
                             'duplicate to create a new pic view
                             imgView = duplicateFamilyViews(viewitem, doc, ViewDuplicateOption.Duplicate, "New")
-                            errlogString += errFiller & "Created new view for family '" & imgView.Name & "'" & vbNewLine
+                            If imgView IsNot Nothing Then
+                                errlogString += errFiller & "Created new view for family '" & imgView.Name & "'" & vbNewLine
+                            End If
                         End If
                     Next
 
