@@ -260,7 +260,11 @@ Partial Public Class ProcessFiles
             cats.Insert(DNL)
         End If
 
-        For Each caty As Category In cats
+        Dim catSnapshot As New List(Of Category)
+        For Each c As Category In cats
+            catSnapshot.Add(c)
+        Next
+        For Each caty As Category In catSnapshot
             If caty.Parent IsNot Nothing Then
                 If Not cats.Contains(caty.Parent) Then
                     cats.Insert(caty.Parent)
