@@ -39,15 +39,15 @@ Partial Public Class ProcessFiles
 
                         Try
                             ' This checks the types of the parent document, not of famE. If the
-                            ' parent has no types, or reading them throws, every nested family is
-                            ' skipped.
+                            ' parent has no types, or reading them throws, only the family name is
+                            ' logged.
                             If localDoc.FamilyManager.Types.Size > 0 Then
                                 writelog(localDoc.FamilyManager.CurrentType.Name & ":" & famE.Name)
                             Else
-                                Continue For
+                                writelog(famE.Name)
                             End If
                         Catch ex As Exception
-                            Continue For
+                            writelog(famE.Name)
                         End Try
 
 
@@ -139,13 +139,15 @@ Partial Public Class ProcessFiles
                     ' Section Marks families are still opened and closed, but their information is
                     ' not merged. valueAdd is False, so keys that are already present keep their
                     ' first entry.
+                    Try
                     If famE.Name <> "" And famE.FamilyCategory.Name <> "Section Marks" Then
                         nestedElementInfo = combineSortedListsOfCats(nestedElementInfo, listCategoryInformation(famDoc), False)
                     End If
-
+                    Finally
                     If famDoc IsNot Nothing Then
                         famDoc.Close(False)
                     End If
+                    End Try
                 End If
             Next
         End If
@@ -418,7 +420,7 @@ Partial Public Class ProcessFiles
                     categoryname = cat.Name & ":" & cat.Name
                 End If
 
-                If Not allCatInfo.Contains(categoryname & "|" & subInofo) Then
+                If Not allCatInfo.Contains(categoryname) Then
 
                     ' The fields are separated by "|" in a fixed order: kind, name, RGB
                     ' red/green/blue, projection weight, cut weight, line pattern, material, item

@@ -365,6 +365,30 @@ Public Class FilesTests
         Assert.Contains("group:s=autodesk.group:identityData", saved)
         Assert.Matches("Fire Exit\tx\.fp\.\d+\.group:s=\t", saved)
     End Sub
+    ' "List family details" in detail for a door family with a subcategory named Doors too (its key "Doors:Doors" the same as
+    ' the category's): the report lists the family's subcategories and goes on to the visibility levels.
+    <Fact>
+    Public Sub ProcessFilesReportsTheDetailsOfAFamilyWithASubcategoryNamedAsItsCategory()
+        PluginSession.Open()
+        Dim dir = tempDir(), fams = Path.Combine(dir, "fams")
+        Directory.CreateDirectory(fams)
+        File.WriteAllText(Path.Combine(fams, "Door A.rfa"), ("Document|title=Door A|family=1\nFamily|id=1|name=|x.ownerfamily:b=1|x.familycategory:e=-2000023\n" &
+                          "ViewPlan|id=2|name=Ref. Level|x.viewtype:s=FloorPlan\nCategory|id=900|name=Doors|parent=OST_Doors\n").Replace("|", vbTab).Replace("\n", vbLf))
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f)
+                                                         For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                             c.Checked = {"cbDet1", "cbDet2"}.Contains(c.Name)
+                                                         Next
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = fams
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDirControl").Text = dir
+                                                         press(f, "cmdAll")
+                                                     End Sub)
+        PluginSession.WhenShown("ErrorLogForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.WhenShown("ProcessFilesForm", Sub(f) press(f, "Cancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ProcessFiles"))
+        Dim report = File.ReadAllText(Path.Combine(dir, "families.csv"))
+        Assert.Contains(",Doors,Subcategory:BuiltIn,Doors:Doors,RGB,", report)
+        Assert.Contains(",Doors,Visibility Levels,", report)
+    End Sub
     ' Upper case, the prefix and a replaced word, previewed and applied: each file is renamed once, a name that
     ' already starts with the prefix is left alone.
     <Fact>
