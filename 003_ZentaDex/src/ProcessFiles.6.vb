@@ -137,16 +137,16 @@ cleanup:
         If Not File.Exists(cntrlDirectory & excelFileName("fixmats")) AndAlso matDoc Is Nothing Then
             Return False
         End If
-        ' The spreadsheet import runs between transStart and transStop. Seed copying runs after
-        ' transStop.
+        ' The spreadsheet import and seed copying both run between transStart and transStop.
         Utils.transStart("Material", False)
         Dim rowsupd As Integer = 0
         getAllMats(localDoc)
         errlogString += MatImportExport.setMatVals(matVals, True, True, rowsupd, localDoc, errFiller, True, True)
-        Utils.transStop(False, False, False)
         If matDoc IsNot Nothing Then
             errlogString += copySeedMats()
         End If
+        Utils.transStop(False, False, False)
+        Return True
     End Function
 
     ''' <summary>
@@ -203,6 +203,7 @@ cleanup:
         If unsetNames Then
             errlogString += errFiller & "FAILED: Name Resolve: " & fdoc_shared.Title & vbCrLf & "Open family from Manual Edit, Reload All families, Try Resolve again using 'Process Current'." & vbCrLf
         End If
+        Return Not unsetNames
     End Function
 
     ''' <summary>
@@ -231,14 +232,14 @@ cleanup:
             If Not fam.IsEditable Then Continue For
             If getFamilySymbols(fam).Count = 0 Then Continue For
             Dim doc As Document = Nothing
-            ' A family named like the document itself reuses localdoc instead of opening an edit
-            ' copy.
-            If fam.Name.ToLower = localdoc.Title.ToLower.trimEnd(".rfa") Then
+            ' A family named like the document itself refers to localdoc, which is not opened,
+            ' searched again or closed.
+            If fam.Name.ToLower = If(localdoc.Title.ToLower.EndsWith(".rfa"), localdoc.Title.ToLower.Substring(0, localdoc.Title.Length - 4), localdoc.Title.ToLower) Then
                 doc = localdoc
             Else
                 doc = localdoc.EditFamily(fam)
             End If
-            If doc Is Nothing Then Continue For
+            If doc Is Nothing OrElse doc Is localdoc Then Continue For
             ' The search only descends into families that carry shared parameters.
             If doc.myHasSharedParameterElements Then
                 'add to list
