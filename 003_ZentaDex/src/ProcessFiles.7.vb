@@ -153,6 +153,7 @@ Partial Public Class ProcessFiles
                             If Not addWhereNeeded = 1 Then Continue For
                         Else
                             errlogString &= errFiller & "replaced family parameter with shared parameter: " & oldField & ", to: " & newField & Chr(13) & Chr(10)
+                            oldField = newField
                         End If
                     End If
                 End If
@@ -247,7 +248,7 @@ skipDelete:
                 ' becomes the new parameter order.
                 If Not sortPars = myParameterSort.None Then
                     Dim sortPar As FamilyParameter = getFamilyParameter(oldField, fdoc_shared.FamilyManager.Parameters, False)
-                    If sortPar IsNot Nothing Then
+                    If sortPar IsNot Nothing AndAlso Not parsToBesorted.myContains(sortPar) Then
                         parsToBesorted.Add(sortPar)
                     End If
                 End If
@@ -266,12 +267,13 @@ skipDelete:
         If Not sortPars.Equals(myParameterSort.None) Then
             'order the parameters here
             Dim orglist As List(Of FamilyParameter) = doc.FamilyManager.GetParameters()
-            ' This list is read before any sort. Under "Both", the parameters missing from the
-            ' sheet therefore keep their pre-sort order, not the alphabetical one.
+            ' This list is read before any sort. Under "Both", it is read again after the
+            ' alphabetical sort, so the parameters missing from the sheet keep that order.
             Dim parOrderLog As String = "Existing Parameter Order" & vbCrLf & showParOrder(orglist)
 
             If sortPars.Equals(myParameterSort.Ascending) Or sortPars.Equals(myParameterSort.Both) Then
                 doc.FamilyManager.SortParameters(ParametersOrder.Ascending)
+                orglist = doc.FamilyManager.GetParameters()
                 errlogString &= errFiller & "Parameters Ordered Alphabetically" & Chr(13) & Chr(10)
             End If
             If sortPars.Equals(myParameterSort.ByList) OrElse sortPars.Equals(myParameterSort.Both) Then
@@ -377,6 +379,7 @@ skipDelete:
                 Exit For
             End If
             Dim tagEndPos As Integer = pars.IndexOf(tagend, tagStartPos + 1)
+            If tagEndPos = -1 Then Exit For
             sourceArray(found) = pars.Substring(tagStartPos + 1, tagEndPos - tagStartPos - 1).Trim()
             Dim tagStartPos2 As Integer = pars.IndexOf(tagstart, tagEndPos + 1)
             ' When the next tag follows straight on, destArray stays Nothing and adds nothing.
