@@ -407,6 +407,9 @@ finishedCheck:
             If sourceArray(i) Is Nothing Then
                 'done
             ElseIf sourceArray(i) = "None" Then
+            ElseIf getFamilyParameter(sourceArray(i), fm.Parameters, False) Is Nothing Then
+                ' A tag that names no parameter of the family is kept as written.
+                outparvalue = outparvalue & tagstart & sourceArray(i) & tagend & destArray(i)
             Else
                 outparvalue = outparvalue & getFamilyTypeParameterValue(ft, getFamilyParameter(sourceArray(i), fm.Parameters, False), False) & destArray(i)
             End If

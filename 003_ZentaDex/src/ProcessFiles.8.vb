@@ -215,10 +215,10 @@ Partial Public Class ProcessFiles
                                 If LCase(newFamParVal) = "yes" Then newFamParVal = 1
                                 Try
                                     ' CInt rounds a tie to the nearest even integer, so "2.5"
-                                    ' stores 2. A value CInt cannot convert is dropped without a
-                                    ' log entry.
+                                    ' stores 2. A value CInt cannot convert is logged as invalid.
                                     pfam_Manager.Set(curFamPar, CInt(newFamParVal))
                                 Catch ex As Exception
+                                    errlogString = errlogString & errFiller & "Failed setting integer parameter " & famParName & ". Invalid value " & newFamParVal & vbCrLf
                                 End Try
                             End If
                         Case StorageType.ElementId
@@ -243,6 +243,7 @@ Partial Public Class ProcessFiles
                                     pfam_Manager.Set(curFamPar, newFamParValID)
                                     currentPar = fdoc_local.GetElement(famParValID).Name
                                 Catch ex As Exception
+                                    errlogString = errlogString & errFiller & "Failed setting element parameter " & famParName & " to " & newFamParVal & vbCrLf & ex.Message & vbCrLf
 
                                 End Try
                             End If
@@ -326,6 +327,7 @@ Partial Public Class ProcessFiles
                 End If
             Next
             If Not iscomplex Then
+                If fampar Is Nothing Then Return generateParameterisedValue(fm, ft, withGreatandLess, False)
                 Return getFamilyTypeParameterValue(ft, fampar)
             End If
 
@@ -480,9 +482,9 @@ Partial Public Class ProcessFiles
             ' decimal separator follows the machine settings.
             Return numcalc(0).ToString()
         Catch ex As Exception
-            ' After the message the function returns Nothing, as no value is returned on this
-            ' path.
+            ' After the message the function returns the original text.
             MsgBox(ex.Message & ex.StackTrace)
+            Return withGreatandLess
         End Try
     End Function
 
