@@ -178,6 +178,7 @@ Partial Public Class ProcessFiles
                     transStop(False, False, False)
                     errFiller = hold
                 End If
+                famDoc.Close(False)
             End If
         Next
         ' The host transaction is reopened so the caller finds it in the state it was in on entry.
@@ -302,7 +303,7 @@ Partial Public Class ProcessFiles
                     Continue For
                 End If
                 cat = res(0)
-                subCat2 = res(1)
+                subCat2 = res(1).Trim
             End If
 
             ' "all" and "multiplecategories" rows apply to any family category.
@@ -455,9 +456,11 @@ Partial Public Class ProcessFiles
         If openParOption = 2 Then
             Dim f As sharedParsForm
             f = New sharedParsForm(controlFile, tbSharedParFile)
+            Dim dr As System.Windows.Forms.DialogResult = f.ShowDialog()
+            f.Dispose()
 
             ' Only OK in the dialog counts as success.
-            If System.Windows.Forms.DialogResult.OK = f.ShowDialog() Then
+            If System.Windows.Forms.DialogResult.OK = dr Then
                 Return True
             Else
                 Return False
