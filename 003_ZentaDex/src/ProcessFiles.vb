@@ -204,6 +204,7 @@ Partial Public Class ProcessFiles
                     ' literally.
                     myform.label.Text = fi.FullName.Replace("&", "&&")
 
+                    fdoc_shared = Nothing
                     Try
                         ' The active document is reused rather than reopened. It is never closed
                         ' below, because every close checks that the path differs from doc.
@@ -267,7 +268,10 @@ Partial Public Class ProcessFiles
                             ZentaDex.Utils.writelog(fPath & ",WARNING: family file size is greater then 500KBytes. Check and purge file.", scanOutputFile, False, False, True, False, False, False)
                         End If
                         If Not processes(Nothing, False, False) Then
-                            fdoc_shared.Close(False)
+                            Utils.transStop(True, False, False)
+                            If fdoc_shared.PathName <> doc.PathName Then
+                                fdoc_shared.Close(False)
+                            End If
                             Continue For
                         End If
                         ' The transaction has to be closed before SaveAs.
@@ -370,6 +374,8 @@ Partial Public Class ProcessFiles
                                     ' On this error path the document is closed with saving.
                                     fdoc_shared.Close(True)
                                 Catch ex2 As Exception
+                                    recoverfiles.Add(fdoc_shared)
+                                    errlogString = errlogString & errFiller & "ERROR: " & fi.FullName & " could not be closed: " & ex2.Message & vbCrLf
 
                                 End Try
 
@@ -493,6 +499,7 @@ checkRecovery:
             Application.DoEvents()
         Catch ex As Exception
             MsgBox(ex.Message & ex.StackTrace)
+            Utils.transStop(True, False, False)
         End Try
         Utils.errorLog(failedlogString & vbCrLf & errlogString, "Processing Log", True, False, 0, Nothing, Nothing)
         Return True
