@@ -291,6 +291,10 @@ openNest:
             End If
         Next
         Dim allfields As String
+        If catInfoList.Count = 0 Then
+            MsgBox("No subcategory information found. Try running a new scan with higher detail levels.")
+            Return False
+        End If
 #End If
 
         'now add it to hash table with groupid
@@ -475,7 +479,7 @@ opencat:
             Dim prevAmount As Integer = CInt(myHT.GetByIndex(0))
             Dim rootArr() As String
             Dim rootCat As String
-            Dim prevRoot As String
+            Dim prevRoot As String = myHT.GetKey(0).split(oldDel)(0)
             ' Keys are grouped by their first field only. Within a group the highest count is
             ' kept, and the counts of the other keys are not added.
             For i As Integer = 1 To myHT.Count - 1
