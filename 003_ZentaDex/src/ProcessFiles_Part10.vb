@@ -310,6 +310,7 @@ Partial Public Class ProcessFiles
         ' When no item yielded a box, the failure is appended to errlogString.
         If minPt Is Nothing Or maxPt Is Nothing Then
             errlogString = errlogString & errFiller & "Unable to determine bounding box" & vbCrLf
+            Return view
         Else
             Utils.growBox(minPt, maxPt, 0.05, True, True, 10, 1)
         End If
@@ -387,6 +388,7 @@ Partial Public Class ProcessFiles
         Next
         If minPt Is Nothing Or maxPt Is Nothing Then
             errlogString = errlogString & errFiller & "Unable to determine bounding box" & vbCrLf
+            Return v3d
         Else
             Utils.growBox(minPt, maxPt, borderVal, percentBorder, True, 10, 1)
         End If
@@ -473,7 +475,7 @@ Partial Public Class ProcessFiles
                             errlogString &= errFiller & "Family renaming failed: From " & nested.Family.Name & " to " + newnest & vbCrLf
                             Continue For
                         End Try
-                    Else
+                    ElseIf tname = nested.Name Then
                         Try
                             nested.Family.Name = newnest
                             errlogString &= errFiller & "Family renamed: From " + nname + " to " + newnest & vbCrLf
