@@ -206,6 +206,8 @@ Public Class QSRequestHandler
                                         End If
                                     End If
                                 Catch ex As Exception
+                                    Utils.writelog(ex.Message & vbCrLf & ex.StackTrace, "", False, False, False, False, True, False)
+                                    MsgBox("Phase of view could not be changed: " & ex.Message)
                                 End Try
                             Case modelessQuickSelectForm.selModes.Workset.ToString
                                 If Not AnyView3D Is Nothing AndAlso Not AnyView3D.IsWorksetVisible(myGetElement(no3DitemsNEW.First, Nothing).WorksetId) Then
@@ -221,6 +223,8 @@ Public Class QSRequestHandler
                                         AnyView3D.SetWorksetVisibility(myGetElement(no3DitemsNEW.First, Nothing).WorksetId, WorksetVisibility.Visible)
                                         MsgBox("Visibility of Workset " & wsname & " changed. Other changes to workset visibility may be required to reveal all selected elements.")
                                     Catch ex As Exception
+                                        Utils.writelog(ex.Message & vbCrLf & ex.StackTrace, "", False, False, False, False, True, False)
+                                        MsgBox("Visibility of Workset could not be changed: " & ex.Message)
                                     End Try
                                     If t.HasStarted Then t.Commit()
                                 End If
