@@ -51,14 +51,13 @@ Public Class RenumDoorsForm
             ElseIf formType = "Elevations" Then
                 If Not c1 Is Nothing Then getSetStrVar(formType, c1.Value, "Prefix", mode, "", False, Nothing)
                 Me.Text = "Renumber Elevations Form"
-                If Not c5 Is Nothing Then getSetStrVar(formType, c5.Value, "Break2", mode, " - Elevation ", False, Nothing)
                 cmdAllDoors.Visible = False
                 Label18.Visible = False
                 cmdFilterSet.Visible = False
                 tbFilter.Visible = False
             End If
             If Not c2 Is Nothing Then getSetStrVar(formType, c2.Value, "RmNo", mode, "G.01", False, Nothing)
-            If Not c3 Is Nothing Then getSetStrVar(formType, c3.Value, "Break2", mode, ".", False, Nothing)
+            If Not c3 Is Nothing Then getSetStrVar(formType, c3.Value, "Break2", mode, If(formType = "Elevations", " - Elevation ", "."), False, Nothing)
             If Not c4 Is Nothing Then getSetStrVar(formType, c4.Value, "No2", mode, "Numeric", False, Nothing)  '4
             If Not c5 Is Nothing Then getSetStrVar(formType, c5.Value, "Suffix", mode, "", False, Nothing)
 
