@@ -61,9 +61,11 @@ Public Class RenumRoomsBatch
             Next
 
         Else
+            fr.Dispose()
             Return Nothing
         End If
 
+        fr.Dispose()
         Return Nothing
 
     End Function

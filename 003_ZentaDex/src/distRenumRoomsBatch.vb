@@ -278,6 +278,7 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
             End If
 
         End If
+        rmform.Dispose()
 
     End Sub
 
