@@ -107,12 +107,17 @@ Public Class RenumRoomsform
         InitializeComponent()
         ' This comes after InitializeComponent, which sets HelpNamespace to an empty string.
         HelpProvider1.HelpNamespace = Command.arHelpFile
-        ' Called with False here; the Cancel click calls it with True.
+        ' Called with False here; the Cancel click stores only the form size.
         setvars(False)
     End Sub
 
     Private Sub cbCancel_Click(sender As Object, e As EventArgs) Handles cmdCancel.Click
-        setvars(True)
+        getsetForm(Me, True, setFormLocationType.resizeFormOnly, True, False, False, "", False, Nothing)
+    End Sub
+
+    Private Sub RenumRoomsform_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Each button that closes the dialog with OK stores the settings.
+        If DialogResult = DialogResult.OK Then setvars(True)
     End Sub
 
     Private Sub tbStart_TextChanged(sender As Object, e As EventArgs) Handles tbStart.TextChanged

@@ -58,4 +58,27 @@ Public Class RenumberTests
         Assert.Equal({"B01", "B01-1", "A-101-2", "101-1"}, {"Number", "Mark", "Mark", "Mark"}.Zip({30, 31, 32, 12}, Function(n, i) doc.GetElement(New ElementId(i)).LookupParameter(n).AsString()))
         Assert.Equal("Lab B01 Plan", doc.GetElement(New ElementId(33)).Name)
     End Sub
+
+    ' The prefix of a run is kept for the next one; one typed and then cancelled is not.
+    <Fact>
+    Public Sub RenumberRoomsKeepsTheSettingsOfARunButNotOfACancel()
+        PluginSession.Open()
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "K"
+                                             PluginSession.Ctl(Of Button)(f, "cmdModify").PerformClick()
+                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick())
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "Z"
+                                             PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                                         End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRooms"))
+        Dim prefix As String = Nothing
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             prefix = PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text
+                                             PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                                         End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRooms"))
+        Assert.Equal("K", prefix)
+    End Sub
 End Class
