@@ -417,7 +417,7 @@ Partial Public Class RoomDataForm
       getSetStrVar(cat, tbPlanName.Text, "PlanName", mode, useIfNullorEmpty(getPlanNameString(), "<Number>-<Name>-Plan"), False, Nothing)
       getSetStrVar(cat, tbElevShtName.Text, "ElevShtName", mode, useIfNullorEmpty(getElevOnSheetNameString(), "<Name>-Elevation"), False, Nothing)
       getSetStrVar(cat, tbPlanShtName.Text, "PlanShtName", mode, useIfNullorEmpty(getPlanOnSheetNameString(), "<Name>-Plan"), False, Nothing)
-      getSetStrVar(cat, tbRCPShtName.Text, "RCPShtName", mode, useIfNullorEmpty(getPlanOnSheetNameString(), "<Name>-RCP"), False, Nothing)
+      getSetStrVar(cat, tbRCPShtName.Text, "RCPShtName", mode, "<Name>-RCP", False, Nothing)
       getSetStrVar(cat, tbRDSName.Text, "RDSName", mode, useIfNullorEmpty(getRDSNameString(), "<Number>-<Name>"), False, Nothing)
       getSetStrVar(cat, tbSheetName.Text, "ShtName", mode, useIfNullorEmpty(getSheetNameString(), "<Number>-<Name>"), False, Nothing)
       getSetStrVar(cat, tb3DName.Text, "ThreeDName", mode, useIfNullorEmpty(getSheetNameString(), "<Number>-<Name>-3D"), False, Nothing)
