@@ -1611,7 +1611,7 @@ Public Class ARCWScheduleForm
             getSetStrVar(varGrpName, retval, "Index", False, "0", False, Nothing)
             arr = Utils.stringToArray(parStr, False, "}", "{", -1, -1)
             getTemplate = ""
-            If arr.GetUpperBound(0) > retval Then
+            If retval > arr.GetUpperBound(0) Then
                 retval = arr.GetUpperBound(0)
             End If
             Try

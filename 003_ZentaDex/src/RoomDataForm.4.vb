@@ -278,10 +278,9 @@ Partial Public Class RoomDataForm
         'get the current setting array
         arr = stringToArray(myPar)
         Dim listName As String = ""
-        ' A stored index lower than the last row is raised to it, so the last row is read unless
-        ' the stored index is at least that high. An index past the end throws inside the Try, is
-        ' logged, and an empty name is returned.
-        If arr.GetUpperBound(0) > setindex Then setindex = arr.GetUpperBound(0)
+        ' A stored index past the last row is lowered to it, so the last row is read in that case.
+        ' A negative index throws inside the Try, is logged, and an empty name is returned.
+        If setindex > arr.GetUpperBound(0) Then setindex = arr.GetUpperBound(0)
         Try
             For i As Integer = 0 To arr.GetUpperBound(1)
                 If Not String.IsNullOrWhiteSpace(arr(setindex, i)) Then listName = listName & arr(setindex, i)
