@@ -23,8 +23,8 @@ Partial Public Class RoomDataForm
     Public Shared Function getScheduleTemplates(Optional localDoc As Document = Nothing) As List(Of ViewSchedule)
         ' Nothing means the active document.
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
-        Dim eleprms = New FilteredElementCollector(localDoc).OfClass(GetType(View)).ToElements.ToList.Where(Function(sc) CType(sc, View).IsTemplate = True).ToList
-        ' A document with no view templates gives an empty list.
+        Dim eleprms = New FilteredElementCollector(localDoc).OfClass(GetType(View)).ToElements.ToList.Where(Function(sc) TypeOf sc Is ViewSchedule AndAlso CType(sc, View).IsTemplate = True).ToList
+        ' A document with no schedule templates gives an empty list.
         If eleprms.Count = 0 Then
             Return New List(Of ViewSchedule)
         Else
@@ -135,7 +135,7 @@ Partial Public Class RoomDataForm
         For Each row As DataGridViewRow In dgv.SelectedRows
             row.Selected = False
         Next
-        dgv.PerformLayout()
+        dgv.ResumeLayout()
     End Sub
 
     Private Sub DumpViewsWild_Click(sender As Object, e As EventArgs) Handles DumpViewsWild.Click
@@ -159,6 +159,7 @@ Partial Public Class RoomDataForm
                 ' Layout starts at the middle of the sheet's bounding box.
                 Dim vpOffset As XYZ = (sheetView.BoundingBox(Nothing).myMidPoint)
                 For Each unplacedView As View In allViews
+                    If Not Viewport.CanAddViewToSheet(unplacedView.Document, sheetView.Id, unplacedView.Id) Then Continue For
                     ' Determine the width of outline box of current viewport on the given sheet
                     Dim offset As Double = Viewport.Create(unplacedView.Document, sheetView.Id, unplacedView.Id, vpOffset). _
                         GetBoxOutline().myOutLineWidth
@@ -380,6 +381,7 @@ Partial Public Class RoomDataForm
                 Dim id As String = CStr(drow.Cells(0).Value)
                 Dim rm As Room = MYactiveDoc.doc.GetElement(id)
                 ' Only the host document is searched here, unlike OpenViews.
+                If rm Is Nothing Then Continue For
                 Dim testlist As List(Of ElementId) = rm.Id.myIDtoIDList
                 Utils.zoomToElementsNew(testlist)
             End If

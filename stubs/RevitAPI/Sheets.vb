@@ -74,12 +74,14 @@ Namespace Autodesk.Revit.DB
 
     Partial Public Class Viewport
         ' A view goes on one sheet only (a legend on any number); sheets, schedules and templates go on none.
-        Public Shared Function Create(document As Document, viewSheetId As ElementId, viewId As ElementId, point As XYZ) As Viewport
+        Public Shared Function CanAddViewToSheet(document As Document, viewSheetId As ElementId, viewId As ElementId) As Boolean
             Dim sheet = TryCast(document.GetElement(viewSheetId), ViewSheet), view = TryCast(document.GetElement(viewId), View)
-            If sheet Is Nothing OrElse view Is Nothing OrElse TypeOf view Is ViewSheet OrElse TypeOf view Is TableView OrElse view.IsTemplate OrElse
-               (view.ViewType <> ViewType.Legend AndAlso document.Elements.OfType(Of Viewport)().Any(Function(v) v.ViewId = viewId)) Then
-                Throw New ArgumentException("The view cannot be placed on the sheet.")
-            End If
+            Return Not (sheet Is Nothing OrElse view Is Nothing OrElse TypeOf view Is ViewSheet OrElse TypeOf view Is TableView OrElse view.IsTemplate OrElse
+               (view.ViewType <> ViewType.Legend AndAlso document.Elements.OfType(Of Viewport)().Any(Function(v) v.ViewId = viewId)))
+        End Function
+
+        Public Shared Function Create(document As Document, viewSheetId As ElementId, viewId As ElementId, point As XYZ) As Viewport
+            If Not CanAddViewToSheet(document, viewSheetId, viewId) Then Throw New ArgumentException("The view cannot be placed on the sheet.")
             Dim vp = document.AddElement(New Viewport() With {.OwnerViewIdValue = viewSheetId, .HostId = viewId, .LocationValue = New LocationPoint(point, 0),
                                          .CategoryId = New ElementId(BuiltInCategory.OST_Viewports)})
             Dim numbers = document.Elements.OfType(Of Viewport)().Where(Function(v) v.OwnerViewIdValue = viewSheetId).Select(Function(v) v.ParamValue(BuiltInParameter.VIEWPORT_DETAIL_NUMBER)).ToList()

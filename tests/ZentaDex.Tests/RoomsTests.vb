@@ -290,6 +290,20 @@ Public Class RoomsTests
                                                                   Math.Min(a.MaximumPoint.Y, b.MaximumPoint.Y) - Math.Max(a.MinimumPoint.Y, b.MinimumPoint.Y) > 0.000001))
     End Sub
 
+    ' Beside a schedule template, a plan template, as most models hold: the dialog opens and offers the schedule template alone.
+    <Fact>
+    Public Sub RoomDataOffersTheScheduleTemplatesOnly()
+        PluginSession.Open(model({}, "ViewPlan	id=30	name=Plan Template	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1",
+                                 "ViewSchedule	id=31	name=Room Schedule Template	cat=OST_Views	x.viewtype:s=Schedule	x.category:s=OST_Rooms	x.template:b=1"))
+        Dim offered As String() = Nothing
+        PluginSession.WhenShown("RoomDataForm", Sub(f)
+                                                    offered = PluginSession.Ctl(Of CheckedListBox)(f, "clbSchedTemplate").Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()
+                                                    f.Close()
+                                                End Sub)
+        PluginSession.Run("ZentaDex.roomData")
+        Assert.Equal({"Room Schedule Template"}, offered)
+    End Sub
+
     <Fact>
     Public Sub RoomDataTurnsTheSheetToANorthSouthRoomAndPutsTheMarkersOfAnLShapedRoomInIt()
         Dim doc = PluginSession.Open(model({}, northSouth))
