@@ -17,13 +17,13 @@ Public Class Sendmail
         End If
 
         If Subject <> "" Then
-            strMailTo &= "?subject=" & Subject
+            strMailTo &= "?subject=" & System.Uri.EscapeDataString(Subject)
         End If
 
         If Body <> "" Then
             strMailTo &= IIf(Subject = "", "?", "&").ToString
-            ' Only & is escaped, so "a&b" becomes body=a%26b.
-            strMailTo &= "body=" & Body.Replace("&", "%26")
+            ' The body is percent-encoded, so "a&b" becomes body=a%26b.
+            strMailTo &= "body=" & System.Uri.EscapeDataString(Body)
         End If
 
         Try
