@@ -81,10 +81,15 @@ Module extensions
         Dim checklist1 As New List(Of String)
 
         For Each labelName As ForgeTypeId In LabelNames
-            Dim s As String = LabelUtils.GetLabelForSpec(labelName)
-            ' When no label matches, the function ends without a Return and so yields Nothing.
+            Dim s As String = ""
+            Try
+                s = UnitUtils.GetTypeCatalogStringForSpec(labelName)
+            Catch ex As Exception
+                s = ""
+            End Try
+            ' When no catalog string matches, the function ends without a Return and so yields Nothing.
             If s.Equals(name) Then
-                Return UnitUtils.GetTypeCatalogStringForSpec(labelName)
+                Return LabelUtils.GetLabelForSpec(labelName)
             End If
         Next
     End Function
