@@ -49,6 +49,7 @@ Partial Public Class tagView
             End If
             mytransGroup = New TransactionGroup(doc, "Tagging Families")
             mytransGroup.Start()
+            Try
             Select Case tagForm.ActiveControl.Name
                 Case tagForm.cmdOK.Name
                     If tagForm.cbDelExi.Checked Then
@@ -84,6 +85,12 @@ Partial Public Class tagView
             End Select
             ' Assimilating merges every transaction of this pass into one undo entry.
             mytransGroup.Assimilate()
+            Finally
+                If mytransGroup.GetStatus() = TransactionStatus.Started Then
+                    mytransGroup.RollBack()
+                End If
+                mytransGroup.Dispose()
+            End Try
             ' Log entries use "{" between levels, as in "Room{Created Tag{name}", matching the
             ' three header levels.
             Utils.advancedErrorlogbox(tagLog, "Tag Log", "OK", "{", "}", "Inf1{Inf2{Inf3", False, "TAG VIEW", False, 1, 0, 0,
@@ -313,6 +320,7 @@ Partial Public Class tagView
                             If v.ViewDirection.nearlyequals(XYZ.BasisZ, 0.001, False, True, -1) Then
                                 Dim newTg As RoomTag = v.Document.Create.NewRoomTag(elId, New UV(loc.X, loc.Y), v.Id)
                                 If newTg IsNot Nothing Then
+                                    tagList.Add(newTg)
                                     newTg.myRotateTag(tagRotation)
                                     tagLog += "Room{Created Tag{" & currRoom.Name & "}"
                                 Else
