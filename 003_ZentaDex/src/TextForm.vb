@@ -1,8 +1,8 @@
 Public Class TextForm
 
     ''' <summary>
-    ''' Each setting is stored under the "TextCase" group. The constructor calls this with False,
-    ''' and both OK and Cancel call it with True, so closing with Cancel runs the same path as OK.
+    ''' Each setting is stored under the "TextCase" group. The constructor and Cancel call this with
+    ''' False to load the stored values, and only OK calls it with True to store them.
     ''' </summary>
     Sub setvars(ByVal mode As Boolean)
         getsetForm(Me, mode, formControls.setFormLocationType.resizeFormOnly, True, False, False, "", False, Nothing)
@@ -44,7 +44,7 @@ Public Class TextForm
     End Sub
 
     Private Sub Cancel_Click(sender As Object, e As EventArgs) Handles Cancel.Click
-        setvars(True)
+        setvars(False)
     End Sub
 
     Private Sub OK_Click(sender As Object, e As EventArgs) Handles OK.Click
