@@ -5,8 +5,7 @@ Public Class ParsSelectOrderForm
 
     Public Shared PreviousGroup As Integer
     Public regSaveSet As String
-    Public Shared joinChar As String = "|"
-    Private formJoinChar As String
+    Public joinChar As String = "|"
 
     Public Sub setvars(ByVal mode As Boolean)
         If String.IsNullOrWhiteSpace(regSaveSet) Then
@@ -19,10 +18,8 @@ Public Class ParsSelectOrderForm
     Public Sub New(Optional ByVal hideAndOR As Boolean = False, Optional joinC As String = "|", Optional ByVal saveSet As String = Nothing)
         InitializeComponent()
         Me.HelpProvider1.HelpNamespace = Command.arHelpFile
-        ' Each instance keeps its own separator for add and remove; the shared field holds the
-        ' last one constructed.
+        ' Each instance keeps its own separator for add and remove.
         joinChar = joinC
-        formJoinChar = joinC
         regSaveSet = saveSet
         ' These must be set before setvars, because restoring a saved size fires Resize, which
         ' reads them.
@@ -39,22 +36,22 @@ Public Class ParsSelectOrderForm
     End Sub
 
     Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click, lvAll.MouseDoubleClick
-        listBoxtolistBox(lvAll, lvSelected, False, False, False, formJoinChar, "&")
+        listBoxtolistBox(lvAll, lvSelected, False, False, False, joinChar, "&")
     End Sub
 
     Private Sub cmdAddAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAddAll.Click
-        listBoxtolistBox(lvAll, lvSelected, True, False, False, formJoinChar, "&")
+        listBoxtolistBox(lvAll, lvSelected, True, False, False, joinChar, "&")
     End Sub
 
     Private Sub cmdRemove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles cmdRemove.Click, lvSelected.MouseDoubleClick
-        listBoxtolistBox(lvSelected, lvAll, False, False, False, formJoinChar, "&")
+        listBoxtolistBox(lvSelected, lvAll, False, False, False, joinChar, "&")
     End Sub
 
     Private Sub cmdRemoveAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles cmdRemoveAll.Click
 
-        listBoxtolistBox(lvSelected, lvAll, True, False, False, formJoinChar, "&")
+        listBoxtolistBox(lvSelected, lvAll, True, False, False, joinChar, "&")
     End Sub
 
     Private Sub cmdUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUp.Click
