@@ -57,9 +57,9 @@ Partial Public Class Utils
         typeName = typeName.ToLower
         Dim l As List(Of Element)
         If typeName = "" Then
-            l = (From element As Element In collector Where element.Name = famName Select element).ToList
+            l = (From element As Element In collector Where element.Name.ToLower = famName Select element).ToList
         Else
-            l = (From element As Element In collector Where element.Name = typeName Select element).ToList
+            l = (From element As Element In collector Where element.Name.ToLower = typeName Select element).ToList
         End If
 
         Dim instances As New List(Of Element)
@@ -212,9 +212,13 @@ Partial Public Class Utils
                 If getFileNameOrPath(y.ToString, False, False) = find Then
                     If Not subKeyReq Is Nothing Then
                         ' A name match lacking subKeyReq is skipped and the search goes on.
-                        If y.OpenSubKey(subKeyReq) Is Nothing Then Continue For
+                        Dim req As RegistryKey = y.OpenSubKey(subKeyReq)
+                        If req Is Nothing Then Continue For
+                        req.Close()
+                        closeRegistryKeys(rs, y)
                         Return y
                     Else
+                        closeRegistryKeys(rs, y)
                         Return y
                     End If
                 End If
@@ -224,11 +228,18 @@ Partial Public Class Utils
                 For Each yy As RegistryKey In getRegistrySubKeys(y)
                     rs2.Add(yy)
                 Next
+                y.Close()
             Next
             rs = rs2
         End While
         Return Nothing
     End Function
+
+    Private Shared Sub closeRegistryKeys(ByVal keys As IList(Of RegistryKey), ByVal keep As RegistryKey)
+        For Each k As RegistryKey In keys
+            If k IsNot keep Then k.Close()
+        Next
+    End Sub
 
     Public Shared Function generateParameterisedName(ByVal ee As Element, ByVal pars As String, Optional ByVal canbeblank As Boolean = False, Optional ByRef blankParValsFound As Boolean = False) As String
         If String.IsNullOrWhiteSpace(pars) Then
@@ -339,6 +350,7 @@ Partial Public Class Utils
             End If
             Dim fv As Integer = pars.IndexOf(startDel)
             Dim indx As Integer = 0
+            If fv = -1 Then Return If(asFileName, myValidFileName(pars), pars)
             Dim Prefix As String = pars.Substring(0, fv)
             For i As Integer = 0 To pars.Length
                 Dim si As Integer = pars.IndexOf(startDel, i)
