@@ -376,7 +376,7 @@ Partial Public Class Utils
 
             If Not vName Is Nothing Then
                 If startsWith Then
-                    If (LCase(v.Name).IndexOf(vName) >= 0) Then
+                    If (LCase(v.Name).IndexOf(vName) = 0) Then
                         If viewType = 0 Then
                             retviews.Add(v)
                             Continue For
