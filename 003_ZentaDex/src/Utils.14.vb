@@ -113,15 +113,22 @@ Partial Public Class Utils
         Dim bms As BitmapSource = getBitMapSourceFromFile(fName, 64)
         Dim outFileName As String = Command.artemp & "tmpico.jpg"
         Dim stream As New FileStream(outFileName, FileMode.Create)
-        Dim BE As New JpegBitmapEncoder() With {
-            .QualityLevel = 100
-        }
-        BE.Frames.Add(BitmapFrame.Create(bms))
-        BE.Save(stream)
-        Dim bm As Bitmap = Image.FromStream(stream)
-        stream.Close()
-        stream.Dispose()
-        Return bm
+        Try
+            Dim BE As New JpegBitmapEncoder() With {
+                .QualityLevel = 100
+            }
+            BE.Frames.Add(BitmapFrame.Create(bms))
+            BE.Save(stream)
+            stream.Position = 0
+            Dim bm As Bitmap
+            Using img As Image = Image.FromStream(stream)
+                bm = New Bitmap(img)
+            End Using
+            Return bm
+        Finally
+            stream.Close()
+            stream.Dispose()
+        End Try
     End Function
 
     ''' <summary>
@@ -181,7 +188,7 @@ Partial Public Class Utils
         Try
             If intValue > 0 Then
                 Dim el As Element = myGetElement(New ElementId(intValue), Nothing)
-                Return el.Name
+                Return -1
             Else
                 Dim bia() As BuiltInParameter = System.Enum.GetValues(GetType(BuiltInParameter))
                 For y As Integer = 0 To bia.GetUpperBound(0)
@@ -288,7 +295,7 @@ Partial Public Class Utils
         Catch ex As Exception
             'Try localdoc
             Dim ec As IEnumerable(Of Element) = (From el As Element In (New FilteredElementCollector(localDoc).WhereElementIsNotElementType().WhereElementIsViewIndependent())
-                                               Where (el.Category.Name = catName))
+                                               Where (el.Category IsNot Nothing AndAlso el.Category.Name = catName))
             If ec.Count > 0 Then Return ec.First.Category
         End Try
 lowCost:
@@ -450,10 +457,11 @@ lowCost:
     ''' </summary>
     Public Shared Function getdefaultfileopenRegistry(suffix As String) As String
         If suffix.Contains(".") = False Then suffix = "." & suffix
-        Dim openCommand As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(suffix.ToLower)
-        If openCommand Is Nothing Then Return Nothing
-        Dim subKeys As List(Of String) = openCommand.GetValueNames().ToList
-        Return openCommand.GetValue("")
+        Using openCommand As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(suffix.ToLower)
+            If openCommand Is Nothing Then Return Nothing
+            Dim subKeys As List(Of String) = openCommand.GetValueNames().ToList
+            Return openCommand.GetValue("")
+        End Using
     End Function
     ''' <summary>
     ''' Keys are "set name" &amp; fieldSplitChar &amp; "option name", so the list sorts by set and
