@@ -31,8 +31,8 @@ Partial Public Class Utils
             ret.Add(d)
         Next
         ' If no style name contains the text, the first style of the requested kind is returned,
-        ' so the list holds at least that one entry.
-        If ret.Count = 0 Then ret.Add(res.First)
+        ' so the list holds that one entry whenever a style of that kind exists.
+        If ret.Count = 0 AndAlso res.Any Then ret.Add(res.First)
         Return ret
     End Function
     Public Shared Function getDWGExportNames(doc As Document) As List(Of String)
@@ -122,7 +122,7 @@ Partial Public Class Utils
                             End If
                         End If
                     Case Else
-                        Dim elementType As ElementType = passedElement
+                        Dim elementType As ElementType = TryCast(passedElement, ElementType)
                         If Not passedElement.Category Is Nothing Then
                             If passedElement.Category.Name = element.Category.Name And passedElement.Name = element.Name Then
                                 ' The cast fails for elements that are not FamilyInstances. The
