@@ -8,8 +8,8 @@ Partial Public Class Utils
     ''' <summary>
     ''' Matches the family name without case. A blank fType returns the family's first symbol
     ''' without activating it. Otherwise symbols are tried in order, and the first exact or, with
-    ''' beginsWith, prefix match is activated and returned. Nothing comes back when no family or
-    ''' symbol matches.
+    ''' beginsWith, prefix match is returned, activated when activate is True. Nothing comes back
+    ''' when no family or symbol matches.
     ''' </summary>
     Public Shared Function getFamilybyNameandType(ByVal fName As String, Optional fType As String = Nothing, Optional ByVal beginsWith As Boolean = False,
                                                   Optional ByVal activate As Boolean = True) As FamilySymbol
@@ -31,12 +31,12 @@ Partial Public Class Utils
                             Return symbol
                         Else
                             If symbol.Name.ToLower = fType Then
-                                symbol.myActivate()
+                                If activate Then symbol.myActivate()
                                 Return symbol
                             Else
                                 If beginsWith = True Then
                                     If symbol.Name.ToLower.IndexOf(fType) = 0 Then
-                                        symbol.myActivate
+                                        If activate Then symbol.myActivate()
                                         Return symbol
                                     End If
                                 End If
@@ -45,7 +45,7 @@ Partial Public Class Utils
                     Catch ex As Exception
                         ' A symbol that fails here is reported and the loop moves on to the next
                         ' one.
-                        MsgBox("Unhandled type : " & symbol.GetType.ToString)
+                        MsgBox("Unhandled ID : " & chkID.IntegerValue.ToString)
                     End Try
                 Next
             End If
@@ -172,7 +172,9 @@ Partial Public Class Utils
             iterator.Reset()
             While iterator.MoveNext
                 Dim famtype As FamilyType = iterator.Current
-                Dim bic As Category = TryCast(famtype.AsElementId(fP).myGetElement(famdoc), FamilySymbol).Family _
+                Dim nestedSym As FamilySymbol = TryCast(famtype.AsElementId(fP).myGetElement(famdoc), FamilySymbol)
+                If nestedSym Is Nothing Then Continue While
+                Dim bic As Category = nestedSym.Family _
                     .FamilyCategory
                 ' Each category is added once, however many types or parameters refer to it.
                 If Not rval.myContains(bic) Then rval.Add(bic)
@@ -425,14 +427,21 @@ Partial Public Class Utils
         Dim filepath As String = Command.artemp & _
             "tmpico.jpg"
         Dim fs As New FileStream(filepath, FileMode.Create)
-        Dim jpgEncoder As New JpegBitmapEncoder()
-        jpgEncoder.QualityLevel = 100
+        Dim bitM As System.Drawing.Bitmap
+        Try
+            Dim jpgEncoder As New JpegBitmapEncoder()
+            jpgEncoder.QualityLevel = 100
 
-        jpgEncoder.Frames.Add(BitmapFrame.Create(bms))
-        jpgEncoder.Save(fs)
-        Dim bitM = System.Drawing.Image.FromStream(fs)
-        fs.Close()
-        fs.Dispose()
+            jpgEncoder.Frames.Add(BitmapFrame.Create(bms))
+            jpgEncoder.Save(fs)
+            fs.Position = 0
+            Using img = System.Drawing.Image.FromStream(fs)
+                bitM = New System.Drawing.Bitmap(img)
+            End Using
+        Finally
+            fs.Close()
+            fs.Dispose()
+        End Try
         Return bitM
 
     End Function
@@ -456,7 +465,11 @@ Partial Public Class Utils
         jpgEncoder.Rotation = Rotation.Rotate0
 
         jpgEncoder.Save(fs)
-        Dim bitM = System.Drawing.Image.FromStream(fs)
+        fs.Position = 0
+        Dim bitM As System.Drawing.Bitmap
+        Using img = System.Drawing.Image.FromStream(fs)
+            bitM = New System.Drawing.Bitmap(img)
+        End Using
 
         fs.Close()
         fs.Dispose()
