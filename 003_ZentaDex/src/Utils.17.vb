@@ -292,7 +292,7 @@ parsStart:
         If Not additionalPars Is Nothing Then
             parList = combineArrays(parList, additionalPars, True)
         End If
-        Dim parsForm = New parsFormatForm(parList, currentPars, e)
+        Using parsForm As New parsFormatForm(parList, currentPars, e)
         dialogR = parsForm.ShowDialog()
         If dialogR = DialogResult.OK Then
             ' OK pressed with cmdSetSource active means "pick another parameter source", not
@@ -321,8 +321,10 @@ parsStart:
                     preview = parsForm.tbPreview.Text
                     ' retArr is shared on the form class, so it holds the last dialog's result.
                     Return parsFormatForm.retArr
+                Else
+                    e = famHost
                 End If
-                ' A non-family type restarts the dialog with e unchanged.
+                ' A non-family type restarts the dialog with that type as the source.
                 GoTo parsStart
             Else
                 preview = parsForm.tbPreview.Text
@@ -334,6 +336,7 @@ parsStart:
             preview = parsForm.tbPreview.Text
             Return currentPars
         End If
+        End Using
     End Function
 
 
