@@ -134,9 +134,12 @@ Partial Public Class Utils
                 Return localDoc.GetElement(id).Name
             Catch ex As Exception
                 transStart("GetMaterial", False)
-                Dim res As String = localDoc.GetElement(id).Name
-                transStop(False, False, False)
-                Return res
+                Try
+                    Dim res As String = localDoc.GetElement(id).Name
+                    Return res
+                Finally
+                    transStop(False, False, False)
+                End Try
             End Try
         End If
 
@@ -252,7 +255,8 @@ Partial Public Class Utils
         Return res
     End Function
     Public Shared Function getMultiCatTagFamilies(Optional localdoc As Document = Nothing) As List(Of FamilySymbol)
-        Dim types As List(Of Element) = (New FilteredElementCollector(MYactiveDoc.doc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
+        If localdoc Is Nothing Then localdoc = MYactiveDoc.doc
+        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
         Dim cTypes As New List(Of FamilySymbol)
         For Each t As ElementType In types
             cTypes.Add(t)
@@ -260,7 +264,8 @@ Partial Public Class Utils
         Return cTypes
     End Function
     Public Shared Function getMultiCatTagFamily(mcName As String, Optional localdoc As Document = Nothing) As FamilySymbol
-        Dim types As List(Of Element) = (New FilteredElementCollector(MYactiveDoc.doc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
+        If localdoc Is Nothing Then localdoc = MYactiveDoc.doc
+        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
         Dim cTypes As New List(Of FamilySymbol)
         For Each t As FamilySymbol In types
             ' Exact, case-sensitive match. The first tag type found wins.
@@ -302,11 +307,15 @@ Partial Public Class Utils
         ' Nested components (SuperComponent set) get no host or type lists, and in-place families
         ' get no type list.
         If fi IsNot Nothing AndAlso (fi.Host IsNot Nothing And fi.SuperComponent Is Nothing) Then
-            myAddList(res, getNumberPars(fi, prefix))
+            Dim hostType As Element = fi.Host.Document.GetElement(fi.Host.GetTypeId)
+            If hostType IsNot Nothing Then
+                myAddList(res, getNumberPars(hostType, prefix))
+            End If
         End If
         prefix = "type:"
         If fi IsNot Nothing AndAlso (fi.Symbol IsNot Nothing And fi.SuperComponent Is Nothing And Not fi.Symbol.Family.IsInPlace) Then
-            myAddList(res, getNumberPars(fi, prefix))
+            Dim sym As Element = fi.Symbol
+            myAddList(res, getNumberPars(sym, prefix))
         End If
         prefix = "host:"
         If fi IsNot Nothing AndAlso (fi.Host IsNot Nothing And fi.SuperComponent Is Nothing) Then
@@ -333,16 +342,17 @@ Partial Public Class Utils
     ''' Resutls are 2-Regen -1 - Open Main views-, 1 -Launch Excel-, [Cancel]
     ''' </summary>
     Public Shared Function getOpenRegenResponse(Optional includeRegenCmd As Boolean = True, Optional includeExcelOpenCmd As Boolean = False) As Integer
-        Dim form As New openRegenForm
-        If includeExcelOpenCmd = False Then
-            form.cmdExcel.Visible = False
-        End If
-        If includeRegenCmd = False Then
-            form.cmdRegen.Visible = False
-        End If
-        ' The choice is read from the form's shared result after the modal dialog closes. Hidden
-        ' buttons cannot be chosen.
-        form.ShowDialog()
+        Using form As New openRegenForm
+            If includeExcelOpenCmd = False Then
+                form.cmdExcel.Visible = False
+            End If
+            If includeRegenCmd = False Then
+                form.cmdRegen.Visible = False
+            End If
+            ' The choice is read from the form's shared result after the modal dialog closes. Hidden
+            ' buttons cannot be chosen.
+            form.ShowDialog()
+        End Using
         Return openRegenForm.result
     End Function
 
@@ -391,7 +401,9 @@ Partial Public Class Utils
 
         ' And binds tighter than Or. An empty gname therefore searches every group, and a given
         ' gname limits the search to the group with that name, ignoring case.
-        For Each group As DefinitionGroup In MYactiveUIDoc.uidoc.Document.Application.OpenSharedParameterFile.Groups
+        Dim spFile As DefinitionFile = MYactiveUIDoc.uidoc.Document.Application.OpenSharedParameterFile
+        If spFile Is Nothing Then Return Nothing
+        For Each group As DefinitionGroup In spFile.Groups
             If gname <> "" And LCase(group.Name) = LCase(gname) Or gname = "" Then
                 For Each def As ExternalDefinition In group.Definitions
                     If def.Name.ToLower = pName.ToLower Then
