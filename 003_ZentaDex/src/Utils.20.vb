@@ -320,7 +320,7 @@ Partial Public Class Utils
         ' Links are matched by the path of their linked document, and only the first matching
         ' instance is returned.
         For Each e As RevitLinkInstance In rvt_links
-            If e.GetLinkDocument.PathName = ele.Document.PathName Then
+            If e.GetLinkDocument IsNot Nothing AndAlso e.GetLinkDocument.PathName = ele.Document.PathName Then
                 Return e
             End If
         Next
@@ -335,7 +335,7 @@ Partial Public Class Utils
         ' Every placed instance of the same linked file is returned, in collector order. The list
         ' is empty when none match.
         For Each e As RevitLinkInstance In rvt_links
-            If e.GetLinkDocument.PathName = ele.Document.PathName Then
+            If e.GetLinkDocument IsNot Nothing AndAlso e.GetLinkDocument.PathName = ele.Document.PathName Then
                 rl.Add(e)
             End If
         Next
@@ -423,9 +423,9 @@ Partial Public Class Utils
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
         Dim viewsl As List(Of Element) = (New FilteredElementCollector(localDoc)).OfClass(GetType(View)).ToElements()
         Dim schedules As List(Of Element)
-        ' The name filter runs over all views, not only schedules. The match is case-sensitive.
+        ' The name filter runs over schedules only. The match is case-sensitive.
         If mustContain IsNot Nothing Then
-            schedules = viewsl.Where(Function(x) x.Name.Contains(mustContain)).ToList
+            schedules = viewsl.Where(Function(x) TypeOf x Is ViewSchedule AndAlso x.Name.Contains(mustContain)).ToList
         Else
             schedules = viewsl.Where(Function(x) TypeOf x Is ViewSchedule).ToList
         End If
