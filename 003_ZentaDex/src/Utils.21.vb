@@ -98,7 +98,7 @@ Partial Public Class Utils
         name = stripQuote(name)
         Select Case eType
             Case "FillPattern"
-                getsetElementIdbyTypeandName = getsetFillPat(name, doc).Id
+                getsetElementIdbyTypeandName = getsetFillPat(name, doc)?.Id
             Case "Material", "MaterialOther"
                 Dim matId As ElementId = setMatIDbyName(name)
                 If matId Is Nothing And createMat Then
@@ -241,7 +241,7 @@ Partial Public Class Utils
         If levelAbove Then
             For index = 0 To sortedLevels.Count - 1
                 Dim item As Level = sortedLevels.Values(index)
-                If item.Name.ToLower = lname Then
+                If item.Name.ToLower = LCase(lname) Then
                     ' The topmost level returns itself.
                     If index = sortedLevels.Count - 1 Then 'top level
                         Return item
@@ -265,13 +265,13 @@ Partial Public Class Utils
                     Exit For
                 Else
                     If top Then
-                        If lev.Elevation > curElv Then
+                        If lev.Elevation >= curElv Then
                             getSetLevel = lev
                             curElv = lev.Elevation
                         End If
                     End If
                     If bottom Then
-                        If lev.Elevation < curElv Then
+                        If lev.Elevation <= curElv Then
                             getSetLevel = lev
                             curElv = lev.Elevation
                         End If
@@ -298,7 +298,7 @@ Partial Public Class Utils
         Next
         ' For a document that is not linked, the level found by exact, case-sensitive name is
         ' returned as is.
-        If isL = False Then Return localLev
+        If isL = False OrElse localLev Is Nothing Then Return localLev
         Dim linkinst As RevitLinkInstance
         Dim linkTransform As Transform = Transform.Identity
         If isL Then
