@@ -67,7 +67,8 @@ Partial Public Class Utils
                                 End If
                                 retUpdated = True
                             Catch ex As Exception
-
+                                GetSetParVal = "Failed"
+                                Exit Function
                             End Try
                         End If
                         'force native value copied to field cleanly.
