@@ -218,7 +218,8 @@ Partial Public Class Utils
                         If eType <> ElementId.InvalidElementId Then
                             elemtp = CType(elem.Document.GetElement(eType), ElementType)
                             If elemtp IsNot Nothing Then
-                                answer = myParameter(elemtp, "Type Mark").AsString()
+                                Dim txp As Parameter = myParameter(elemtp, "Type Mark")
+                                If txp IsNot Nothing Then answer = txp.AsString() Else answer = ""
                             Else
                                 answer = "Not found"
                             End If
@@ -792,6 +793,7 @@ Partial Public Class Utils
                                             'this way is the proper way to do it.
                                             If Not param.SetValueString(newValue.Replace(",", "")) Then
                                                 writelog("Failed to setvaluestring for Double parameter using: " & newValue, "", False, False, False, False, False, False)
+                                                Exit Try
                                             End If
 
                                         End If
@@ -864,7 +866,7 @@ Partial Public Class Utils
                         Catch exy As Exception
                             writelog(exy.Message & exy.StackTrace, "", False, False, False, False, False, False)
                         End Try
-                        If newValue <> "NotSet" And Not param.IsReadOnly And strValue <> newValue Then
+                        If newValue <> "NotSet" And Not param.IsReadOnly And strValue <> newValue And secondaryField Is Nothing Then
                             ' "-1" or a blank value clears the reference.
                             If newValue = "-1" OrElse String.IsNullOrWhiteSpace(newValue) Then
                                 'Remove the reference.
@@ -974,6 +976,7 @@ Partial Public Class Utils
                                     End Try
                                 Else
                                     Debug.Print("Failed attempt to set integer to:" & newValue)
+                                    newAndOriginalMeanTheSame = True
                                 End If
                             End If
                             ' Read back from the parameter so the answer is the stored integer.
