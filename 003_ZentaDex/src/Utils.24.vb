@@ -64,7 +64,7 @@ Partial Public Class Utils
             Dim famInst = TryCast(e, FamilyInstance)
             If famInst Is Nothing Then
                 val = ""
-            ElseIf famInst.Host IsNot Nothing And famInst.SuperComponent Is Nothing Then
+            ElseIf TypeOf famInst.Host Is HostObject And famInst.SuperComponent Is Nothing Then
                 Dim Hostobj = CType(famInst.Host, HostObject)
                 Dim HostT = MYactiveDoc.doc.GetElement(Hostobj.GetTypeId)
                 val = getSetParVal(HostT, param(1), newValue, NoOverwrite, doc, NativeVal, yn, reportNotFound, decimalplaces, retUpdated, asNumber, marksFilter, False, withUnits)
@@ -151,6 +151,8 @@ Partial Public Class Utils
             Dim mat As Material = getMatbyName(getSetParVal(e, param(0), "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False), doc)
             If Not mat Is Nothing Then
                 val = getSetParVal(mat, param(1), newValue, NoOverwrite, doc, NativeVal, yn, reportNotFound, decimalplaces, retUpdated, asNumber, marksFilter, False, withUnits)
+            Else
+                val = ""
             End If
         Else
             val = getSetParVal(e, curPar, newValue, NoOverwrite, doc, NativeVal, yn, reportNotFound, decimalplaces, retUpdated, asNumber, marksFilter, False, withUnits)
@@ -187,6 +189,7 @@ Partial Public Class Utils
 
 
                 Case Else
+                    val = ""
                     Debug.Print("Missing Par: " & myWrap(par, """", False, False))
             End Select
         End If
@@ -202,7 +205,7 @@ Partial Public Class Utils
                 Return True
             Case "feet"
                 Dim U = MYactiveDoc.doc.GetUnits()
-                Dim formatOptions1 = New FormatOptions(UnitTypeId.FeetFractionalInches, SymbolTypeId.Ft)
+                Dim formatOptions1 = New FormatOptions(UnitTypeId.FeetFractionalInches)
                 U.SetFormatOptions(SpecTypeId.Length, formatOptions1)
                 MYactiveDoc.doc.SetUnits(U)
                 Return True
@@ -305,6 +308,7 @@ Partial Public Class Utils
                 End If
             Next
         End If
+        Return pl
     End Function
 
     Public Shared Function getSharedParametersInProject(localDoc As Document, Optional ByRef sharedParameters As List(Of Parameter) = Nothing, Optional name As String = Nothing) As List(Of Parameter)
@@ -362,8 +366,10 @@ Partial Public Class Utils
                                     Next
 
                                 End If
-                                bad &= "Failed Parameter Definition{" & definition.Name & "{" & myGetForgeName(definition.GetDataType, True) & "}"
-                                Continue Do
+                                If p Is Nothing Then
+                                    bad &= "Failed Parameter Definition{" & definition.Name & "{" & myGetForgeName(definition.GetDataType, True) & "}"
+                                    Continue Do
+                                End If
                             End If
                             If p.IsShared Then
                                 If Not myContainsSharedPar(sharedParameters, p) Then

@@ -256,7 +256,7 @@ Namespace Autodesk.Revit.DB
             UseDefault = True
         End Sub
 
-        Friend Sub New(unitTypeId As ForgeTypeId)
+        Public Sub New(unitTypeId As ForgeTypeId)
             UnitValue = unitTypeId
         End Sub
 
