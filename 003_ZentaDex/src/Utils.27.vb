@@ -31,25 +31,30 @@ Partial Public Class Utils
             ' case-sensitive name only.
             namedviews = From elem In viewList Let vftype As View = TryCast(elem, View) Where vftype.IsTemplate And vftype.Name.Equals(templateName) Select vftype
         Else
-            namedviews = From elem In viewList Let vftype As View = TryCast(elem, View) Where vftype.ViewType = vft Where vftype.IsTemplate And vftype.Name.Equals(templateName) Select vftype
+            namedviews = From elem In viewList Let vftype As View = TryCast(elem, View) Where getViewFamily(vftype) = vft Where vftype.IsTemplate And vftype.Name.Equals(templateName) Select vftype
         End If
         If namedviews.Count > 0 Then
             Return namedviews.First
         Else
-            ' Fallback when no name matches: with no family filter this returns the first view
-            ' of any kind, template or not; with a filter, the first template of that type.
+            ' Fallback when no name matches: with no family filter this returns the first template
+            ' of any kind; with a filter, the first template of that family.
             ' returnFirst is not read.
             If viewList.Count > 0 Then
                 If vft = ViewFamily.Invalid Then
-                    Return viewList.First
+                    Return viewList.Cast(Of View).FirstOrDefault(Function(tv) tv.IsTemplate)
                 Else
                     For Each v As View In viewList
-                        If v.ViewType = vft And v.IsTemplate = True Then Return v
+                        If getViewFamily(v) = vft And v.IsTemplate = True Then Return v
                     Next
                 End If
             End If
             Return Nothing
         End If
+    End Function
+    Private Shared Function getViewFamily(ByVal v As View) As ViewFamily
+        Dim fam As ViewFamilyType = TryCast(v.Document.GetElement(v.GetTypeId), ViewFamilyType)
+        If fam Is Nothing Then Return ViewFamily.Invalid
+        Return fam.ViewFamily
     End Function
     Public Shared Function getViewTypeAndName(v As View) As String
         If v.GetType.Equals(GetType(ViewSheet)) Then
@@ -61,7 +66,7 @@ Partial Public Class Utils
     End Function
     Public Shared Function getwallThickness(ByVal eDef As Element) As Double
         Dim Wall As Wall = eDef
-        Dim CrWIds As ElementSet
+        Dim CrWIds As ICollection(Of ElementId)
         Dim maxThick As Double
         ' A wall without a curtain grid fails here, and the result is 0.
         Try
@@ -71,9 +76,9 @@ Partial Public Class Utils
         End Try
         ' The result is the largest mullion-type Thickness; it starts at 0, so zero or
         ' negative values never win. A mullion that fails is logged and skipped, not fatal.
-        For Each wid As Autodesk.Revit.DB.Element In CrWIds
+        For Each wid As ElementId In CrWIds
             Try
-                With CType(wid, Autodesk.Revit.DB.Mullion)
+                With CType(Wall.Document.GetElement(wid), Autodesk.Revit.DB.Mullion)
                     Dim curTypeW As Element = .MullionType
                     Dim curThickCrW As Double = GetSetParVal(curTypeW, "Thickness")
                     .MullionType = curTypeW
@@ -391,12 +396,12 @@ Partial Public Class Utils
                 (dAscW + increment >= 97 And dAscW + increment <= 122 And (dAscW >= 97 And dAscW <= 122)) Then
                 Return sPre + Chr(dAscW + increment)
             ElseIf dAscW < 65 OrElse dAscW > 90 And dAscW < 97 OrElse dAscW > 122 Then
-                Return s + "A"
+                Return sAftereOrig + "A"
             ElseIf increment > 0 Then
-                ' Stepping past the end doubles the letter and drops the prefix: "Z" with 1
+                ' Stepping past the end doubles the letter after the prefix: "Z" with 1
                 ' gives 90-26+1=65, so "AA".
                 Dim needed = dAscW - 26 + increment
-                Return Chr(needed) & Chr(needed)
+                Return sPre & Chr(needed) & Chr(needed)
             ElseIf increment < 0 Then
                 ' Stepping below the start: "A" with -1 gives 65+26-1=90, so "ZZ".
                 Dim needed = dAscW + 26 + increment
@@ -425,8 +430,9 @@ Partial Public Class Utils
         Dim n As Integer = CInt(Int(exinum))
         n = n + Int(inc)
         Dim padded = padNum(n.ToString, Len(exinum))
-        ' Replace changes every occurrence of exinum in the text, not just the one that was
-        ' found. exinum also goes back to the caller by reference.
-        Return number.Replace(exinum, padded)
+        ' Only the occurrence of exinum that was found is changed. exinum also goes back to
+        ' the caller by reference.
+        Dim pos As Integer = If(lastNum, number.LastIndexOf(exinum), number.IndexOf(exinum))
+        Return number.Remove(pos, exinum.Length).Insert(pos, padded)
     End Function
 End Class
