@@ -348,7 +348,7 @@ Partial Public Class Utils
                 If l > 1 And charUpdateType = 2 Then
                     Dim rtn As String = ""
                     For i As Integer = 0 To l - 1
-                        rtn = rtn & Chr(AscW(sOld(i)) + 1)
+                        rtn = rtn & Chr(AscW(sOld(i)) + If(sOld(i) = "Z"c Or sOld(i) = "z"c, -25, 1))
                     Next
                     Return rtn
                 Else
@@ -388,7 +388,7 @@ Partial Public Class Utils
                         If l > 1 Then
                             Dim rtn As String = ""
                             For i As Integer = 0 To l - 1
-                                rtn = rtn & Chr(AscW(sOld(i)) - 25)
+                                rtn = rtn & Chr(AscW(sOld(i)) + If(sOld(i) = "Z"c Or sOld(i) = "z"c, -25, 1))
                             Next
                             rtn = rtn & Chr(c)
                             Return rtn

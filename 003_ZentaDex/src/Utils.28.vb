@@ -45,7 +45,7 @@ Partial Public Class Utils
                 If strlen > 1 And charUpdateType = 2 Then
                     Dim incStr As String = ""
                     For i = 0 To strlen - 1
-                        incStr = incStr + Chr(AscW(origStr(i)) + 1)
+                        incStr = incStr + Chr(AscW(origStr(i)) + If(origStr(i) = "Z"c Or origStr(i) = "z"c, -25, 1))
                     Next
                     Return incStr
                 Else
@@ -73,7 +73,7 @@ Partial Public Class Utils
                         If strlen > 1 Then
                             Dim incStr As String = ""
                             For i = 0 To strlen - 1
-                                incStr = incStr + Chr(AscW(origStr(i)) - 25)
+                                incStr = incStr + Chr(AscW(origStr(i)) + If(origStr(i) = "Z"c Or origStr(i) = "z"c, -25, 1))
                             Next
                             incStr = incStr + Chr(AscW(s) - 25)
                             Return incStr
@@ -330,7 +330,7 @@ Partial Public Class Utils
         For Each el As Element In ss
             lis.Add(el.Id)
         Next
-        Dim mylist As IList(Of Element) = collector.WhereElementIsNotElementType().Excluding(lis).ToElements()
+        Dim mylist As IList(Of Element) = If(lis.Count > 0, collector.WhereElementIsNotElementType().Excluding(lis), collector.WhereElementIsNotElementType()).ToElements()
         Dim es As ElementSet = New ElementSet
         For Each el As Element In mylist
             ' Only elements whose runtime type is a subclass are kept. Elements exposed as the
@@ -349,7 +349,7 @@ Partial Public Class Utils
         For Each el As ElementId In ss
             lis.Add(el)
         Next
-        Dim mylist As IList(Of Element) = collector.WhereElementIsNotElementType().Excluding(lis).ToElements()
+        Dim mylist As IList(Of Element) = If(lis.Count > 0, collector.WhereElementIsNotElementType().Excluding(lis), collector.WhereElementIsNotElementType()).ToElements()
         Dim es As ElementSet = New ElementSet
         For Each el As Element In mylist
             If el.GetType <> GetType(Element) Then
@@ -493,7 +493,7 @@ Partial Public Class Utils
         If es.Count = 1 Then ' this removes rooms from the internal list
             For Each elid As ElementId In es
                 Dim el As Element = MYactiveDoc.doc.GetElement(elid)
-                If v.GetType = GetType(View3D) And el.GetType = GetType(Room) Then
+                If el Is Nothing OrElse (v.GetType = GetType(View3D) AndAlso el.GetType = GetType(Room)) Then
 
                 Else
                     v.IsolateElementsTemporary(itemIDs)

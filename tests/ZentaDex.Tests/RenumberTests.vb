@@ -59,6 +59,24 @@ Public Class RenumberTests
         Assert.Equal("Lab B01 Plan", doc.GetElement(New ElementId(33)).Name)
     End Sub
 
+    ' Three places step every letter of a lettered number, a Z to A.
+    <Fact>
+    Public Sub RenumberRoomsInThreePlacesStepsEveryLetter()
+        Dim doc = PluginSession.Open()
+        Dim office = room(doc, "101").Id, meeting = room(doc, "102").Id
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = ""
+                                             PluginSession.Ctl(Of TextBox)(f, "tbStart").Text = "AZB"
+                                             PluginSession.Ctl(Of TextBox)(f, "tbSuf").Text = ""
+                                             PluginSession.Ctl(Of RadioButton)(f, "rbSig3").Checked = True
+                                             PluginSession.Ctl(Of Button)(f, "cmdModify").PerformClick()
+                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick())
+        PluginSession.WhenShown("RenumRoomsform", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRooms"))
+        Assert.Equal({"AZB", "BAC"}, {office, meeting}.Select(Function(i) doc.GetElement(i).LookupParameter("Number").AsString()))
+    End Sub
+
     ' The prefix of a run is kept for the next one; one typed and then cancelled is not.
     <Fact>
     Public Sub RenumberRoomsKeepsTheSettingsOfARunButNotOfACancel()
