@@ -91,7 +91,7 @@ Partial Public Class Utils
     Shared Function listAllMats(ByRef localDoc As Autodesk.Revit.DB.Document) As SortedList(Of String, Material)
 
 
-        Dim allMats As List(Of Material) = getAllMats(Nothing)
+        Dim allMats As List(Of Material) = getAllMats(localDoc)
         Dim sl As New SortedList(Of String, Material)
 
         If allMats Is Nothing Then Return sl
@@ -117,7 +117,7 @@ Partial Public Class Utils
     ''' <remarks>Here because it's a utility called from anypart of Revit</remarks>
     Shared Function listAllMatsSorted(ByRef localDoc As Autodesk.Revit.DB.Document) As SortedList
 
-        Dim allMats As List(Of Material) = getAllMats(Nothing)
+        Dim allMats As List(Of Material) = getAllMats(localDoc)
         Dim sl As New SortedList
 
         If allMats Is Nothing Then Return sl
@@ -368,7 +368,7 @@ Partial Public Class Utils
 
                     res += """" & myc.Name & """"
 
-                    res += """" & myc.IsReadOnly() & """"
+                    res += ",""" & myc.IsReadOnly() & """"
 
                     res += vbCrLf
 
@@ -831,9 +831,9 @@ Partial Public Class Utils
                     res += prefix & wrap(ft.Name, False, False, ",") & vbCrLf
 
                     If Detailed Then
-                        ' listFamilyPars gets Nothing for the document, so element names
-                        ' resolve against MYactiveFam.famDoc rather than familydoc.
-                        res += listFamilyPars(famman.Parameters, ft, prefix & wrap(ft.Name, True, False, ","), RepNull, Nothing) & vbCrLf
+                        ' listFamilyPars gets familydoc, so element names resolve against
+                        ' the family being listed.
+                        res += listFamilyPars(famman.Parameters, ft, prefix & wrap(ft.Name, True, False, ","), RepNull, familydoc) & vbCrLf
 
                     End If
 
