@@ -56,6 +56,7 @@ Partial Public Class Utils
                 End If
             End If
         Next
+        Return True
     End Function
     Public Shared Function padNum(i As Long, sPlaces As Integer) As String
         ' PadLeft never truncates; e.g. 7 with 3 places gives "007", 1234 stays "1234".
@@ -120,8 +121,8 @@ Partial Public Class Utils
         Dim pbind As BindingMap = localdoc.ParameterBindings
         If toInstance Then
             Dim instanceBinding As InstanceBinding = localdoc.Application.Create.NewInstanceBinding(defCats)
+            Dim t As New Transaction(localdoc, "AddPar")
             Try
-                Dim t As New Transaction(localdoc, "AddPar")
                 ' The transaction is only started when none is open, so this also runs inside a
                 ' caller's transaction; it commits only what it started.
                 If (Not localdoc.IsModifiable) Then t.Start()
@@ -139,11 +140,13 @@ Partial Public Class Utils
                 ' A failure is only printed to debug output and the method falls through to return
                 ' False.
                 Debug.Print(ex.Message & ex.StackTrace)
+                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
+                t.Dispose()
             End Try
         Else
             Dim typeBinding As TypeBinding = localdoc.Application.Create.NewTypeBinding(defCats)
+            Dim t As New Transaction(localdoc, "AddPar")
             Try
-                Dim t As New Transaction(localdoc, "AddPar")
                 If (Not localdoc.IsModifiable) Then t.Start()
                 Dim ret As Boolean
                 If Not pbind.Item(pDef) Is Nothing Then
@@ -155,6 +158,8 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
+                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
+                t.Dispose()
             End Try
         End If
         Return False
@@ -175,8 +180,8 @@ Partial Public Class Utils
         Dim pbind As BindingMap = localdoc.ParameterBindings
         If toInstance Then
             Dim instanceBinding As InstanceBinding = localdoc.Application.Create.NewInstanceBinding(defCats)
+            Dim t As New Transaction(localdoc, "AddPar")
             Try
-                Dim t As New Transaction(localdoc, "AddPar")
                 ' Same transaction rule as above: start only if the document is not already
                 ' modifiable, commit only what was started here.
                 If (Not localdoc.IsModifiable) Then t.Start()
@@ -190,11 +195,13 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
+                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
+                t.Dispose()
             End Try
         Else
             Dim typeBinding As TypeBinding = localdoc.Application.Create.NewTypeBinding(defCats)
+            Dim t As New Transaction(localdoc, "AddPar")
             Try
-                Dim t As New Transaction(localdoc, "AddPar")
                 If (Not localdoc.IsModifiable) Then t.Start()
                 Dim ret As Boolean
                 If Not pbind.Item(pDef) Is Nothing Then
@@ -206,6 +213,8 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
+                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
+                t.Dispose()
             End Try
         End If
         Return False
@@ -218,8 +227,8 @@ Partial Public Class Utils
                             Optional ParGroup As BuiltInParameterGroup = BuiltInParameterGroup.INVALID) As Boolean
 
         ' A definition that is Nothing is not checked here before binding.
-        If Not getWSIsEditable("Project Parameters", False, Nothing) Then
-            MsgBox("Project Parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, Nothing))
+        If Not getWSIsEditable("Project Parameters", False, localdoc) Then
+            MsgBox("Project Parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, localdoc))
             Return False
         End If
         If localdoc Is Nothing Then
@@ -240,19 +249,31 @@ Partial Public Class Utils
         ' Bind the categories to the parameter 
         If toInstance Then
             Dim t1 As New Transaction(localdoc, "AddPar")
-            If (Not localdoc.IsModifiable) Then t1.Start()
-            Dim instanceBinding As InstanceBinding = localdoc.Application.Create.NewInstanceBinding(categories)
-            ' Only Insert is used here; ReInsert is never tried for an already bound definition.
-            Dim ret = pbind.Insert(pDef, instanceBinding, ParGroup)
-            If (t1.HasStarted()) Then t1.Commit()
-            Return ret
+            Try
+                If (Not localdoc.IsModifiable) Then t1.Start()
+                Dim instanceBinding As InstanceBinding = localdoc.Application.Create.NewInstanceBinding(categories)
+                ' Only Insert is used here; ReInsert is never tried for an already bound definition.
+                Dim ret = pbind.Insert(pDef, instanceBinding, ParGroup)
+                If (t1.HasStarted()) Then t1.Commit()
+                Return ret
+            Catch
+                If t1.GetStatus() = TransactionStatus.Started Then t1.RollBack()
+                t1.Dispose()
+                Throw
+            End Try
         Else
             Dim t2 As New Transaction(localdoc, "AddPar")
-            If (Not localdoc.IsModifiable) Then t2.Start()
-            Dim typeBinding As TypeBinding = localdoc.Application.Create.NewTypeBinding(categories)
-            Dim ret = pbind.Insert(pDef, typeBinding, ParGroup)
-            If (t2.HasStarted()) Then t2.Commit()
-            Return ret
+            Try
+                If (Not localdoc.IsModifiable) Then t2.Start()
+                Dim typeBinding As TypeBinding = localdoc.Application.Create.NewTypeBinding(categories)
+                Dim ret = pbind.Insert(pDef, typeBinding, ParGroup)
+                If (t2.HasStarted()) Then t2.Commit()
+                Return ret
+            Catch
+                If t2.GetStatus() = TransactionStatus.Started Then t2.RollBack()
+                t2.Dispose()
+                Throw
+            End Try
         End If
     End Function
 
@@ -456,7 +477,7 @@ app:
         Dim sdgs As DefinitionGroup
         Dim sdf As DefinitionFile = MYactiveUIDoc.uidoc.Document.Application.OpenSharedParameterFile
         ' The application's shared parameter file is switched only when it differs from
-        ' sharedParFile; the original is restored on both return paths.
+        ' sharedParFile; the original is restored on every return path.
         If sdf Is Nothing OrElse sdf.Filename <> sharedParFile Then
             If Not sdf Is Nothing Then
                 originalSharedParFile = sdf.Filename
@@ -465,6 +486,10 @@ app:
             sdf = MYactiveApp.app.OpenSharedParameterFile
         End If
         If sdf Is Nothing Then
+            If Not originalSharedParFile Is Nothing Then
+                'reset original file
+                MYactiveApp.app.SharedParametersFilename = originalSharedParFile
+            End If
             Return Nothing
         End If
 
@@ -492,6 +517,9 @@ app:
     Public Shared Function ParameterListSharedParams() As String
         Dim listOfItems As New System.Text.StringBuilder(500)
         Dim sdf As DefinitionFile = MYactiveUIDoc.uidoc.Document.Application.OpenSharedParameterFile
+        If sdf Is Nothing Then
+            Return listOfItems.ToString
+        End If
         ' One line per file, group and definition, in file order, e.g. "Group Name: x" followed by
         ' its "Definition Name: y" lines.
         listOfItems.AppendLine("File Name: " & Convert.ToString(sdf.Filename))
