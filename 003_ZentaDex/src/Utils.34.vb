@@ -77,8 +77,8 @@ Partial Public Class Utils
                     Else
                         'check if the selection exists first:
                         If pOrder.lvAll.Items.IndexOf(selectedPar) > -1 Then
-                            ' remove the pre-selection from the selected items
-                            pOrder.lvSelected.Items.RemoveAt(pOrder.lvAll.Items.IndexOf(selectedPar))
+                            ' remove the pre-selection from the available items
+                            pOrder.lvAll.Items.RemoveAt(pOrder.lvAll.Items.IndexOf(selectedPar))
                             Exit For
                         Else
                             lvsOrphans.Add(lvsplitparName)
