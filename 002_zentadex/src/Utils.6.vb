@@ -423,12 +423,12 @@ Partial Public Class Utils
             Exit Function
         End If
 
-        ' Starting at index 1 keeps i - 1 valid, so an MM at the very start of the text is never
-        ' changed. The replacement keeps the same length, so the loop bounds stay valid after each
+        ' Before the start of the text the neighbour counts as a space, so a leading MM is changed
+        ' too. The replacement keeps the same length, so the loop bounds stay valid after each
         ' change.
-        For i As Integer = 1 To oString.Length - 2
+        For i As Integer = 0 To oString.Length - 2
             If oString.Substring(i, 2) = "MM" Then
-                Dim begC As String = oString.Substring(i - 1, 1)
+                Dim begC As String = If(i > 0, oString.Substring(i - 1, 1), " ")
                 Dim endC As String
                 If i + 2 < oString.Length Then
                     endC = oString.Substring(i + 2, 1)

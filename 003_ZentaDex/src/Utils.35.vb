@@ -60,8 +60,8 @@ Partial Public Class Utils
                 Next
                 ReadAssetProperty = ReadAssetProperty & trimEnd(tempstr, ",") & ")"
             Case AssetPropertyType.Double44
-                Dim ptdblar4d As AssetPropertyDoubleArray4d = TryCast(prop, AssetPropertyDoubleArray4d)
-                Dim doubAr As DoubleArray = ptdblar4d.GetValueAsDoubles
+                Dim ptdblar4d As AssetPropertyDoubleMatrix44 = TryCast(prop, AssetPropertyDoubleMatrix44)
+                Dim doubAr As DoubleArray = ptdblar4d.Value
                 ReadAssetProperty = ReadAssetProperty & ptdblar4d.Name
                 For Each dbl As Double In doubAr
                     ReadAssetProperty = ReadAssetProperty & fieldSep & FormatNumber(dbl, 3)
@@ -126,12 +126,14 @@ Partial Public Class Utils
         End Select
 
 
-        ' Every property ends with rowSep. Its connected properties follow, each prefixed with
-        ' this property's name only, not the full path.
+        ' Every property ends with rowSep. Unless it is a reference, which writes them above, its
+        ' connected properties follow, each prefixed with this property's name only, not the full path.
         ReadAssetProperty = ReadAssetProperty & rowSep
-        For Each ap As AssetProperty In prop.GetAllConnectedProperties
-            ReadAssetProperty = ReadAssetProperty & ReadAssetProperty(ap, rowSep, fieldSep, prop.Name & "\")
-        Next
+        If prop.Type <> AssetPropertyType.Reference Then
+            For Each ap As AssetProperty In prop.GetAllConnectedProperties
+                ReadAssetProperty = ReadAssetProperty & ReadAssetProperty(ap, rowSep, fieldSep, prop.Name & "\")
+            Next
+        End If
     End Function
 
     ''' <summary>
@@ -249,6 +251,7 @@ Partial Public Class Utils
         ' only non-built-in subcategories can be renamed.
         If cat.Id.IntegerValue < BuiltInCategory.INVALID Then Return False
         Dim newcat As Category = Nothing
+        Dim tempTrans As Transaction = Nothing
         Try
             If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
 
@@ -260,7 +263,7 @@ Partial Public Class Utils
             ' The rename is tried only when the lookup for newName returns Nothing. Otherwise the
             ' method returns False without changing anything.
             If newcat Is Nothing Then
-                Dim tempTrans As New Transaction(localDoc, "Rename Category")
+                tempTrans = New Transaction(localDoc, "Rename Category")
                 ' A transaction is started only when the caller has none open. It is committed
                 ' only if it was started here, so a caller's open transaction is left for the
                 ' caller to commit.
@@ -274,6 +277,8 @@ Partial Public Class Utils
             End If
         Catch ex As Exception
             ' Any failure, including inside the transaction, is reported as False, not thrown.
+            If tempTrans IsNot Nothing AndAlso tempTrans.GetStatus() = TransactionStatus.Started Then tempTrans.RollBack()
+            If tempTrans IsNot Nothing Then tempTrans.Dispose()
             Return False
         End Try
 
@@ -387,11 +392,11 @@ Partial Public Class Utils
     Public Shared Function repStringMM(ByVal oString As String) As String
         If InStr(oString, "MM") = 0 Then Return oString
         'Need to limit here to manage mm, so to ensurethat the M is not part of metres, or metres squared
-        For i As Integer = 1 To oString.Length - 2
+        For i As Integer = 0 To oString.Length - 2
             ' "MM" becomes "mm" only where neither neighbour counts as a letter, so "MM" inside a
-            ' word is kept. Past the end, the neighbour is taken as a space.
+            ' word is kept. Past either end, the neighbour is taken as a space.
             If oString.Substring(i, 2) = "MM" Then
-                Dim preChar As String = oString.Substring(i - 1, 1)
+                Dim preChar As String = If(i > 0, oString.Substring(i - 1, 1), " ")
                 Dim postChar As String
                 If i + 2 < oString.Length Then
                     postChar = oString.Substring(i + 2, 1)
@@ -450,9 +455,8 @@ line1:
             ' Location must be a LocationPoint.
             Dim moveXYZ = pt.Subtract(loc)
             ElementTransformUtils.MoveElement(mypan.Document, mypan.Id, moveXYZ)
-            ' The recursive call checks the level again after the move and keeps moving until Z is
-            ' within 1e-8 of pt.Z.
-            If Not resolveRL(mypan, pt) Then
+            ' The level is checked again after the move, and Z must then be within 1e-8 of pt.Z.
+            If Not nearlyequals(TryCast(mypan.Location, LocationPoint).Point.Z, pt.Z, 0.00000001) Then
                 MsgBox("Failed resolution of RL of panel. Gave it my best shot. Sorry.")
                 Return False
             End If
@@ -512,7 +516,7 @@ line1:
         If (dg Is Nothing Or vals Is Nothing) Then Return False
         ' vals must have exactly one column per grid cell, since its upper bound is compared with
         ' the cell count minus one.
-        If dg.Rows(0).Cells.Count - 1 <> vals.GetUpperBound(1) Then Return False
+        If dg.Rows.Count = 0 OrElse dg.Rows(0).Cells.Count - 1 <> vals.GetUpperBound(1) Then Return False
         For i As Integer = 0 To vals.GetUpperBound(0)
             For Each k As WF.DataGridViewRow In dg.Rows
                 If myValue(k.Cells(0)) = vals(i, 0) Then

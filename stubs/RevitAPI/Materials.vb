@@ -564,6 +564,15 @@ Namespace Autodesk.Revit.DB.Visual
         End Function
     End Class
 
+    Public Class AssetPropertyDoubleMatrix44 : Inherits AssetProperty
+        Public ReadOnly Property Value As DoubleArray
+
+        Friend Sub New(name As String, value As DoubleArray)
+            MyBase.New(name, AssetPropertyType.Double44)
+            Me.Value = value
+        End Sub
+    End Class
+
     Public Class AssetPropertyEnum : Inherits AssetProperty
         Public ReadOnly Property Value As Integer
 
