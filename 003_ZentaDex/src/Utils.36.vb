@@ -179,9 +179,7 @@ getViews:
         End If
         sPars = ""
         For Each s In selectedPars
-            If Not sPars.Contains(s) Then
-                sPars &= s & "{"
-            End If
+            sPars &= s & "{"
         Next
         sPars = trimEnd(sPars, "{")
         Dim picklist() As String = {"FALSE", "TRUE"}
@@ -323,10 +321,8 @@ getViews:
         End If
         sPars = ""
         For Each s In selectedPars
-            ' Blank names are dropped from the header so that it has no empty columns.
-            If Not String.IsNullOrWhiteSpace(s) AndAlso Not sPars.Contains(s) Then
-                sPars &= s & "{"
-            End If
+            ' Every name gets a header column, so the header matches the row values.
+            sPars &= s & "{"
         Next
         sPars = trimEnd(sPars, "{")
         For Each v As Autodesk.Revit.DB.View In vl
@@ -447,7 +443,7 @@ getViews:
 
             End If
         Else
-            If create Then Return localdoc.FamilyManager.NewType(fType)
+            If create AndAlso localdoc.FamilyManager IsNot Nothing Then Return localdoc.FamilyManager.NewType(fType)
 
 
         End If
