@@ -609,12 +609,12 @@ Partial Public Class Utils
                 Next n
                 'now check against all lower items and count
                 For s = i + 1 To s1.GetUpperBound(0) - 1
-                    ' Every row after i, blank ones included, must hold at least ignoreValsFrom
-                    ' fields, or s3(ss) throws.
+                    ' A row after i with fewer than ignoreValsFrom fields, a blank one included,
+                    ' does not match.
                     s3 = s1(s).Split(fieldsplitchar)
                     saveSum = True
                     For ss = 0 To ignoreValsFrom - 1
-                        If s2(ss) <> s3(ss) Then saveSum = False
+                        If ss > s3.GetUpperBound(0) OrElse s2(ss) <> s3(ss) Then saveSum = False
                     Next
                     If saveSum Then
                         'pysical match completed

@@ -43,6 +43,7 @@ Partial Public Class Utils
         Try
             Dim vin As String = trimStringtoNumber(valin)
             If String.IsNullOrWhiteSpace(vin) Then
+                familyMan.SetValueString(Par, val)
                 Return val
             End If
             Dim valout As Double = CDbl(vin)
@@ -253,6 +254,7 @@ Partial Public Class Utils
         Return ret
     End Function
     Public Shared Function showElementCategory(ByVal v As View, ByVal es As ElementSet) As Boolean
+        showElementCategory = True
         For Each e As Element In es
             If e Is Nothing Then
             Else
@@ -265,6 +267,7 @@ Partial Public Class Utils
                     End If
                 Catch ex As Exception
                     ' A failure is reported, and the loop goes on with the next element.
+                    showElementCategory = False
                     MsgBox("Failed setting category " & e.Name.myWrap("""", False, False) & " to visible in view " & v.Name.myWrap("""", False, False))
                 End Try
             End If
@@ -309,7 +312,7 @@ Partial Public Class Utils
                     Dim match As Boolean = True
                     ' Rows match when their first ignoreValsFrom fields are equal as text.
                     For j = 0 To ignoreValsFrom - 1
-                        If vals(j) <> matchrows(j) Then
+                        If j > matchrows.GetUpperBound(0) OrElse vals(j) <> matchrows(j) Then
                             match = False
                         End If
                     Next
