@@ -13,6 +13,7 @@ Partial Public Class Utils
     Public Shared Function writelogold(mess As String, Optional logfile As String = "", Optional NewFile As Boolean = False, Optional ExistPrompt As Boolean = False, Optional noMaxFileSize As Boolean = False) As Boolean
         If logfile = "" Then logfile = Command.arLogfolder & "revit.log"
         Dim returnGo = True
+        Dim myFile As Object = Nothing
         Try
             ' Length is read only in the branch where the file already exists, because
             ' FileInfo.Length throws on a missing file.
@@ -20,7 +21,6 @@ Partial Public Class Utils
 
 
             Dim fs = CreateObject("Scripting.FileSystemObject")
-            Dim myFile
             'create a file if it doesn't exist
             If Dir(logfile) = "" Then
                 myFile = fs.createtextfile(logfile, True)
@@ -61,6 +61,12 @@ Partial Public Class Utils
             myFile.writeline(mess)
             myFile.close()
         Catch ex As Exception
+            If myFile IsNot Nothing Then
+                Try
+                    myFile.close()
+                Catch
+                End Try
+            End If
             MsgBox("Failed writing " & logfile & " because : " & ex.Message & vbCrLf & "Close the Excel file if you have it open.")
             returnGo = False
         End Try
@@ -365,6 +371,8 @@ skip:
                 lang = "PLK"
             Case LanguageType.Dutch
                 lang = "NLD"
+            Case Else
+                lang = "eng"
         End Select
         Dim localFileName = strCommon & revitYear & "\" & matlib & "-" & lang & ".xlf"
 
@@ -379,6 +387,7 @@ skip:
         Dim source_target As New SortedList(Of String, String)
         Dim target_source As New SortedList(Of String, String)
         Dim byId = False
+        Try
         While xreader.Read()
             Select Case xreader.NodeType
                 Case System.Xml.XmlNodeType.Element
@@ -434,6 +443,9 @@ skip:
             End Select
 labelSkip:
         End While
+        Finally
+            xreader.Close()
+        End Try
 
         libraryAssetMap = source_target
     End Sub
