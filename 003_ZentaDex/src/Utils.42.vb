@@ -78,7 +78,7 @@ Public Class MYactiveUIDoc
             Return uidoc
         End Get
         Set(value As UIDocument)
-
+            uidoc = value
         End Set
     End Property
 End Class
@@ -95,7 +95,7 @@ Public Class MYactiveFam
             Return famDoc
         End Get
         Set(value As Document)
-
+            famDoc = value
         End Set
     End Property
 End Class
@@ -112,6 +112,7 @@ Public Class MYactiveDoc
             Return doc
         End Get
         Set(value As Document)
+            doc = value
             initTrans(True)
         End Set
     End Property
