@@ -265,9 +265,9 @@ Partial Public Class Utils
 
         ' The "Project Parameters" workset is checked before any change. The second call only
         ' fetches the owner name for the message.
-        If getWSIsEditable("Project Parameters", False, Nothing) = False Then
+        If getWSIsEditable("Project Parameters", False, localdoc) = False Then
 
-            MsgBox("Project parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, Nothing))
+            MsgBox("Project parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, localdoc))
             Return False
 
         End If
@@ -317,12 +317,11 @@ Partial Public Class Utils
 
                     Dim epdOptions As New ExternalDefinitionCreationOptions(parName, parType)
                     pardef = New Definitions().Create(epdOptions)
-                    ' This branch always passes True as the instance flag, whatever asInstance
-                    ' holds.
+                    ' This branch passes asInstance as the instance flag.
                     If associateToCats IsNot Nothing Then
-                        ParameterAssociateToCategoriesForge(pardef, associateToCats, True, localdoc, catgrp)
+                        ParameterAssociateToCategoriesForge(pardef, associateToCats, asInstance, localdoc, catgrp)
                     Else
-                        ParameterAssociateToCategoriesForge(pardef, acatSet, True, localdoc, catgrp)
+                        ParameterAssociateToCategoriesForge(pardef, acatSet, asInstance, localdoc, catgrp)
                     End If
 
                     If wasopen Then
@@ -433,9 +432,9 @@ Partial Public Class Utils
         If localdoc Is Nothing Then localdoc = MYactiveDoc.doc ' default to active doc
 
         ' check if project parameters are editable
-        If getWSIsEditable("Project Parameters", False, Nothing) = False Then
+        If getWSIsEditable("Project Parameters", False, localdoc) = False Then
 
-            MsgBox("Project parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, Nothing))
+            MsgBox("Project parameters are not editable. Currently owned by " & getWSIsEditable("Project Parameters", True, localdoc))
             res = "Unable to modify project parameters"
             Return False
 
@@ -443,8 +442,7 @@ Partial Public Class Utils
 
         If parType Is Nothing Then parType = SpecTypeId.Length  ' default to length
 
-        ' Existence is checked in localdoc, but the workset check above always uses the
-        ' default document.
+        ' Existence is checked in localdoc, as is the workset check above.
         If chkDeleteProjParameter(parName, False, localdoc) = False Then ' par does not exist in current doc
 
             If create Then
@@ -495,6 +493,8 @@ Partial Public Class Utils
                     ' used here.
                     localdoc.FamilyManager.AddParameter(pardef, parGroup, asInstance)
 
+                    If useZentadexSharedParFile Then setSharedParameterFileToZentaDex(True, False, False)
+
                     transStop(False, False, False)
                 Else 'not a family document
 
@@ -534,8 +534,7 @@ Partial Public Class Utils
                         ParameterAssociateToCategories(pardef, acatSet, asInstance, localdoc, parGroup) ' asinstance=true, so instance parameter else type
                     End If
 
-                    ' Only the project branch switches back from the ZentaDex shared parameter
-                    ' file.
+                    ' Switch back from the ZentaDex shared parameter file.
                     If useZentadexSharedParFile Then setSharedParameterFileToZentaDex(True, False, False)
 
                     transStop(False, False, False)
@@ -637,6 +636,7 @@ Partial Public Class Utils
                         Return False
                     Else
                         ParPrams.Remove(parKey) 'parameter exists  so deleting
+                        Return False
                     End If
                 Else ' not to delete so just reporting
                     Return True
