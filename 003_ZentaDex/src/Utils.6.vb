@@ -81,6 +81,7 @@ Partial Public Class Utils
                     ' Only the four characters from the first "2" are compared, so "Autodesk Revit
                     ' 2023" yields "2023". A file and host of the same year count as matching even
                     ' when IsSavedInCurrentVersion is false.
+                    If infover.IndexOf("2") < 0 Then Return infover
                     Dim revitdocver = infover.Substring(infover.IndexOf("2"), 4)
                     Dim revitver = ver.Substring(ver.IndexOf("2"), 4)
                     If revitdocver = revitver Then
@@ -359,6 +360,10 @@ Partial Public Class Utils
             End If
             For Each p1 As Parameter In ps1
                 If p1.IsReadOnly And writeableOnly Then Continue For
+                If ps2 Is Nothing Then
+                    ss.Add(p1)
+                    Continue For
+                End If
                 For Each p2 As Parameter In ps2
                     ' Matches on the integer Id and keeps ps1's Parameter; writeableOnly filters
                     ' only ps1 in this mode.
