@@ -199,6 +199,7 @@ Partial Public Class Utils
         Dim frmdef As ScheduleDefinition = frm.Definition
         Dim schfields As IList(Of SchedulableField) = frmdef.GetSchedulableFields
 
+        Try
         For i As Integer = 0 To frmdef.GetFieldCount - 1
             Dim sf As ScheduleField = frmdef.GetField(i)
             Dim schfield As SchedulableField = sf.GetSchedulableField
@@ -213,6 +214,12 @@ Partial Public Class Utils
             t.Commit()
 
         End If
+        Catch
+            If IsDocMod AndAlso t.GetStatus() = TransactionStatus.Started Then t.RollBack()
+            Throw
+        Finally
+            t.Dispose()
+        End Try
 
         Return True
     End Function
@@ -266,7 +273,10 @@ Partial Public Class Utils
             Else
                 ' This record is closed with "}" once the final value is known.
                 retstr &= "Copying parameter value for{" & paramName & "{value{" & toParVal & "{"
-                If toParVal Is Nothing Then Continue For
+                If toParVal Is Nothing Then
+                    retstr &= "}"
+                    Continue For
+                End If
                 ' For the sheet name, the single view's name on the source is swapped for the
                 ' single view's name on the target. In that case findStr/newStr are not applied.
                 If vonfrmSheet IsNot Nothing AndAlso par.Id.IntegerValue = BuiltInParameter.SHEET_NAME AndAlso vontoSheet IsNot Nothing Then
@@ -355,7 +365,7 @@ Partial Public Class Utils
         Next
         Dim fillpatt As FillPatternElement = getFillPatternElementByName("Solid fill", MYactiveDoc.doc, False, CType(2, FillPatternTarget), False, False)
         If fillpatt Is Nothing Then
-            fillpatt = MYactiveDoc.doc.GetElement(New ElementId(3))
+            fillpatt = TryCast(MYactiveDoc.doc.GetElement(New ElementId(3)), FillPatternElement)
         End If
 
         ' The result is ordered set by set, so the entry for set s and sub-item k is at index
