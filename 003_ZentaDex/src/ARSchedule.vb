@@ -2606,7 +2606,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
 
     Public Shared Function delFromList(ByRef lv1 As System.Windows.Forms.ListView, ByRef lv2 As System.Windows.Forms.ListView)
         For i2 As Integer = 0 To lv2.Items.Count - 1
-            For i1 As Integer = 0 To lv1.Items.Count - 1
+            For i1 As Integer = lv1.Items.Count - 1 To 0 Step -1
                 Try
                     If lv1.Items(i1).Text = lv2.Items(i2).Text Then lv1.Items(i1).Remove()
                 Catch ex As Exception
@@ -2630,7 +2630,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
             lv2.Items.Add(lv1.SelectedItems(i2).Text)
         Next
         For i2 As Integer = 0 To lv2.Items.Count - 1
-            For i1 As Integer = 0 To lv1.Items.Count - 1
+            For i1 As Integer = lv1.Items.Count - 1 To 0 Step -1
                 Try
                     If lv1.Items(i1).Text = lv2.Items(i2).Text Then lv1.Items(i1).Remove()
                 Catch ex As Exception

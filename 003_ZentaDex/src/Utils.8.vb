@@ -36,8 +36,6 @@ Partial Public Class Utils
         deg2rad = Value * Math.PI / 180
     End Function
     Shared Function deleteCategory(ByVal catName As String, ByVal subCat As String, ByVal localDoc As Autodesk.Revit.DB.Document) As Boolean
-        catName = "Specialty Equipment"
-        subCat = "QF_Clearances"
 
         Dim settings As Autodesk.Revit.DB.Settings = localDoc.Settings
         Dim oCat As Autodesk.Revit.DB.Category
@@ -65,6 +63,7 @@ Partial Public Class Utils
             deleteCatList.Add(oCat.Id)
 
             localDoc.Delete(deleteCatList)
+            deleteCategory = True
             MsgBox("Delete successful")
 
         Catch ex As Exception
@@ -274,9 +273,9 @@ Partial Public Class Utils
         'Return value: none
 
         For ii As Integer = 0 To lv2.Items.Count - 1
-            For jj As Integer = 0 To lv1.Items.Count - 1
-                ' Removing items shortens lv1 while the loop bound stays fixed, so failures from
-                ' indexing are swallowed to keep the scan going.
+            For jj As Integer = lv1.Items.Count - 1 To 0 Step -1
+                ' The scan runs from the end, so a removal never shifts an unchecked item. Failures
+                ' from indexing are swallowed to keep the scan going.
                 Try
                     If lv1.Items(jj).Text = lv2.Items(ii).Text Then
                         lv1.Items(jj).Remove()
@@ -313,7 +312,7 @@ Partial Public Class Utils
                     Dim cat2 As Category = If(clist.Parent Is Nothing, getCat(clist.Name, "", v2.Document), getCat(clist.Parent.Name, clist.Name, v2.Document))
                     If cat2 IsNot Nothing Then
                         If cat2.AllowsVisibilityControl(v2) Then
-                            clist.Visible(v2) = vis1
+                            cat2.Visible(v2) = vis1
                         End If
                     End If
                 End If
@@ -340,9 +339,9 @@ Partial Public Class Utils
             vName = myReplace(frmView.Name, trimFromSourceViewName, "", True)
         End If
 
-        ' Views are treated as being in the same document when no target is given or both
-        ' documents have the same path. A plain Duplicate is then enough.
-        If toDocument Is Nothing OrElse frmView.Document.PathName = toDocument.PathName Then
+        ' Views are treated as being in the same document when no target is given or the
+        ' target is the source document. A plain Duplicate is then enough.
+        If toDocument Is Nothing OrElse frmView.Document.Equals(toDocument) Then
 
             Dim newID As ElementId = frmView.Duplicate(vdo)
 
@@ -402,10 +401,10 @@ Partial Public Class Utils
                             End If
 
                             Try
-                                fev_R2Copy = myGetElement(orientMatch.Duplicate(ViewDuplicateOption.WithDetailing), Nothing)
+                                fev_R2Copy = myGetElement(orientMatch.Duplicate(ViewDuplicateOption.WithDetailing), toDocument)
                                 fev_R2Copy.Name = vName
                             Catch ex As Exception
-
+                                If fev_R2Copy Is Nothing Then Throw
                             End Try
                         Else
                             ' Reached only when the old same-named view is still valid because its
@@ -477,8 +476,9 @@ Partial Public Class Utils
                                 'Do nothing
                             End Try
                         Catch ex As Exception
-                            ' If deleting the old view or creating the new one fails, the existing
-                            ' same-named view is returned instead.
+                            ' If deleting the old view fails, the existing same-named view is
+                            ' returned instead. A creation failure after the delete is passed on.
+                            If Not v.IsValidObject Then Throw
                             fev3dcopy = v
                         End Try
                     Else
