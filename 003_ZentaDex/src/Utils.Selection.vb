@@ -23,7 +23,7 @@ Partial Public Class Utils
       .Where(Function(a) a.vftype.ViewFamily = Autodesk.Revit.DB.ViewFamily.Section) _
       .Select(Function(a) a.vftype)
     Dim v As ViewSection
-    v = ViewSection.CreateDetail(doc, vftList.First().Id, viewSectBoundingBox)
+    v = ViewSection.CreateSection(doc, vftList.First().Id, viewSectBoundingBox)
     Return v
   End Function
   Public Shared Function CreateView3d(vName As String, uiDoc As Autodesk.Revit.UI.UIDocument, Optional pt1 As XYZ = Nothing, Optional pt2 As XYZ = Nothing, Optional activate As Boolean = True, Optional scale As Double = 0, Optional exBB As BoundingBoxXYZ = Nothing, Optional leaveTransRunning As Boolean = False) As View3D
@@ -43,6 +43,7 @@ Partial Public Class Utils
       wastransrunning = True
     End If
     If chkViewExists_Delete(vName, True) Then
+      If wastransrunning Then t1.RollBack()
       Return Nothing
     End If
     Dim view3d As View3D
@@ -136,7 +137,7 @@ Partial Public Class Utils
       Else
         tname = MYactiveTrans.trans.GetName()
       End If
-      If chkViewExists_Delete(vName, True) Then
+      If Not chkViewExists_Delete(vName, True) Then
         view3d.Name = vName
         transStop()
         If leaveTransRunning = True Then transStart(tname)
@@ -146,6 +147,7 @@ Partial Public Class Utils
   End Function
   Public Shared Function CreateViewPlan(vName As String, bb As BoundingBoxXYZ, Optional elements As ElementSet = Nothing, Optional scale As Double = 0, Optional leaveTransRunning As Boolean = False) As ViewPlan
     Dim doc = MYactiveUIDoc.uidoc.Document()
+    If elements Is Nothing Then elements = New ElementSet()
     transStart("CreatePlanView", False) '-----------------------------------------------------------Trans:Start-----------
     If chkViewExists_Delete(vName, True, Nothing, ViewType.Undefined, Nothing, False, Nothing, Nothing, Nothing) Then
       MsgBox("Unable to delete " & vName)
@@ -192,9 +194,14 @@ Partial Public Class Utils
       Try
         vp = ViewPlan.Create(doc, vdID, levelID)
       Catch ex As Exception
+        If leaveTransRunning = False Then transStop(False, False, False)
         Return Nothing
       End Try
 
+    End If
+    If vp Is Nothing Then
+      If leaveTransRunning = False Then transStop(False, False, False)
+      Return Nothing
     End If
     vp.Name = vName
     hideScopeBoxes(vp)
@@ -272,6 +279,7 @@ Partial Public Class Utils
     If deleteExisting Then
       If chkViewExists_Delete(vName, deleteExisting, Nothing, ViewType.Undefined, Nothing, False, Nothing, Nothing, Nothing) Then
         MsgBox("Unable to delete " & vName)
+        If Not isModifiable Then transStop(False, False, False)
         Return Nothing
       End If
     Else
@@ -404,7 +412,7 @@ Partial Public Class Utils
     maxy = maxy + margin
     ' With no points or a zero-width extent, the original crop box is returned unchanged.
     If maxx - minx > 0 And maxy - miny > 0 Then
-      bb.Max = New XYZ(maxx, maxy, bb.Min.Z)
+      bb.Max = New XYZ(maxx, maxy, bb.Max.Z)
       bb.Min = New XYZ(minx, miny, bb.Min.Z)
     End If
     Return bb

@@ -603,6 +603,7 @@ Public Class ViewsTests
         ' A new section, opened, centred on the 40 by 10 foot face and cropped to 1.2 times it.
         Dim v = DirectCast(doc.ActiveView, ViewSection)
         Assert.StartsWith("tmpSect-", v.Name)
+        Assert.Equal(ViewType.Section, v.ViewType)
         Assert.True(v.Origin.IsAlmostEqualTo(New XYZ(20, -0.328083989501312, 5)))
         Assert.Equal({-24.0, -6, 24, 6}, {v.CropBox.Min.X, v.CropBox.Min.Y, v.CropBox.Max.X, v.CropBox.Max.Y})
     End Sub
