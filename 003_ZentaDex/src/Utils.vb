@@ -74,10 +74,11 @@ Partial Public Class Utils
             End If
         Next
         growBox(MinPt, MaxPt, 0.05, True, True, 10, 1)
-        Dim t As New Transaction(localDoc, "SetCrop")
-        If localDoc.IsModifiable = False Then t.Start()
-        ives.CropBox = New BoundingBoxXYZ With {.Min = MinPt, .Max = MaxPt}
-        If t.HasStarted Then t.Commit()
+        Using t As New Transaction(localDoc, "SetCrop")
+            If localDoc.IsModifiable = False Then t.Start()
+            ives.CropBox = New BoundingBoxXYZ With {.Min = MinPt, .Max = MaxPt}
+            If t.HasStarted Then t.Commit()
+        End Using
     End Function
 
     Public Shared Function getAllWallFacesOfDirection(ByVal e As Element, ByVal normal As XYZ, ByVal opt As Options,
@@ -147,6 +148,10 @@ Partial Public Class Utils
         Dim refs As New List(Of Reference)
         Dim doAreas As Boolean = False
         docs.Insert(0, docIn)
+        If thisGetType.Equals(GetType(Area)) Then
+            thisGetType = GetType(SpatialElement)
+            doAreas = True
+        End If
         If incLinks Then 'Then do the links
             Dim lis As List(Of RevitLinkInstance) = GetLinkedInstances(docIn, v, Nothing, False)
             For Each ri As RevitLinkInstance In lis
@@ -157,11 +162,13 @@ Partial Public Class Utils
                         fec = New FilteredElementCollector(d)
                     ElseIf v.Document.PathName <> d.PathName Then
                         fec = New FilteredElementCollector(d)
-                        Dim lev As Level = myGetElement(myViewplanLevelID(v), Nothing)
-                        Dim lH As Double = lev.ProjectElevation
-                        Dim vr As PlanViewRange = (TryCast(v, ViewPlan)).GetViewRange
-                        Dim topoff As Double = vr.GetOffset(PlanViewPlane.TopClipPlane)
-                        Dim cutoff As Double = vr.GetOffset(PlanViewPlane.BottomClipPlane)
+                        If TypeOf v Is ViewPlan Then
+                            Dim lev As Level = myGetElement(myViewplanLevelID(v), Nothing)
+                            Dim lH As Double = lev.ProjectElevation
+                            Dim vr As PlanViewRange = (TryCast(v, ViewPlan)).GetViewRange
+                            Dim topoff As Double = vr.GetOffset(PlanViewPlane.TopClipPlane)
+                            Dim cutoff As Double = vr.GetOffset(PlanViewPlane.BottomClipPlane)
+                        End If
                     Else
                         fec = New FilteredElementCollector(d, v.Id)
 
@@ -405,7 +412,7 @@ Partial Public Class Utils
     End Function
 
     Public Shared Function getallinplaceFamilies(doc As Document) As List(Of FamilyInstance)
-        Dim fecin As List(Of FamilyInstance) = getAllFamilyInstances(setActiveView(Nothing, Nothing).Document, Nothing, Nothing, Nothing)
+        Dim fecin As List(Of FamilyInstance) = getAllFamilyInstances(If(doc, setActiveView(Nothing, Nothing).Document), Nothing, Nothing, Nothing)
         Dim fips As New List(Of FamilyInstance)
         For Each fi As FamilyInstance In fecin
             If fi.Symbol.Family.IsInPlace Then fips.Add(fi)
@@ -442,10 +449,11 @@ Partial Public Class Utils
             e.Document.Delete(e.Id)
             Return True
         End If
-        Dim t As New Transaction(e.Document, "Delete Element")
-        t.Start()
-        e.Document.Delete(e.Id)
-        t.Commit()
+        Using t As New Transaction(e.Document, "Delete Element")
+            t.Start()
+            e.Document.Delete(e.Id)
+            t.Commit()
+        End Using
         Return True
     End Function
     Public Shared Function createSharedParameterDefinitionHeader(Optional ByVal group As String = "Exported") As String()
