@@ -111,11 +111,13 @@ reloadFilters:
             ' Any result other than OK ends the dialog loop. Actions that return to the top of
             ' this loop show the same grid again without recounting.
             While frm.ShowDialog = Windows.Forms.DialogResult.OK
+                Dim cmsResult As String = cms.Result
+                cms.Result = Nothing
                 'opening views
-                If IsNothing(cms.Result) = False Then
+                If IsNothing(cmsResult) = False Then
                     ' These menu entries only change the grid, so the dialog is reopened without
                     ' running an action.
-                    Select Case cms.Result
+                    Select Case cmsResult
                         Case "SelectAll"
                             Continue While
                         Case "SelectNone"
@@ -145,13 +147,13 @@ reloadFilters:
                 ' True takes the first case that matches.
                 Dim actionName As String = frm.ActiveControl.Name
                 Select Case True
-                    Case actionName = frm.cmdOpenViews.Name Or cms.Result = "OV"
+                    Case actionName = frm.cmdOpenViews.Name Or cmsResult = "OV"
                         For Each sf1 As elementIDCounter In selfilters
                             For Each ei As ElementId In sf1.ViewsWithoutTemplate
                                 openView(ei, Nothing, sb, False)
                             Next
                         Next
-                    Case actionName = frm.cmdOpenTemplateViews.Name Or cms.Result = "OTV"
+                    Case actionName = frm.cmdOpenTemplateViews.Name Or cmsResult = "OTV"
                         For Each sf As elementIDCounter In selfilters
                             For Each ei As ElementId In sf.ViewsWithTemplate
                                 openView(ei, Nothing, sb, False)
@@ -159,7 +161,7 @@ reloadFilters:
                         Next
                     ' Views whose own settings carry the filter are opened first, then views
                     ' controlled by a template.
-                    Case actionName = frm.cmdOpenAllViews.Name Or cms.Result = "OAV"
+                    Case actionName = frm.cmdOpenAllViews.Name Or cmsResult = "OAV"
                         For Each sff As elementIDCounter In selfilters
                             For Each ei As ElementId In sff.ViewsWithoutTemplate
                                 openView(ei, Nothing, sb, False)
@@ -172,7 +174,7 @@ reloadFilters:
                         Next
                     ' After the list is shown, Exit While leaves the dialog loop and the command
                     ' ends; the results log below is skipped.
-                    Case actionName = frm.cmdListTemplates.Name Or cms.Result = "LTV" 'list template
+                    Case actionName = frm.cmdListTemplates.Name Or cmsResult = "LTV" 'list template
                         s = ""
                         For Each sf2 As elementIDCounter In selfilters
                             For Each eid1 As ElementId In sf2.TemplateViews
@@ -183,7 +185,7 @@ reloadFilters:
                         Exit While
                     ' Template-controlled views are left out because their template, which is
                     ' included, holds their filter settings.
-                    Case actionName = frm.cmdCompareSettings.Name Or cms.Result = "SS"
+                    Case actionName = frm.cmdCompareSettings.Name Or cmsResult = "SS"
                         Dim elements As List(Of Element) = New List(Of Element)
                         For Each e1 As elementIDCounter In selfilters
                             For Each ei As ElementId In e1.ViewsWithoutTemplate
@@ -195,7 +197,7 @@ reloadFilters:
                         Next
                         viewFilters.viewExport(elements, selectedElementIds)
                         Continue While
-                    Case actionName = frm.cmdDelete.Name Or cms.Result = "DF"
+                    Case actionName = frm.cmdDelete.Name Or cmsResult = "DF"
                         ' All deletions share one transaction. Each filter has its own Try, so one
                         ' failure does not stop the rest.
                         transStart("Delete Filters", False)
@@ -212,12 +214,14 @@ reloadFilters:
                         Next
                         transStop(True, False, False)
                         advancedErrorlogbox(s, "Deletion Log", "OK", "{", "}", "Process{Filter Name", False, "VIEW FILTER MANAGER", False, 1.0, 0, 0, "Nothing Deleted", False, True, Nothing, True, True, True, "", False, True, Nothing, False, Nothing, False)
+                        frm.Dispose()
                         GoTo reloadFilters
                 End Select
                 ' sb is filled by openView during the open actions, and the log is shown before
                 ' the dialog reopens.
                 advancedErrorlogbox(sb, "Results", "OK", "{", "}", "Action{View Name{View Type Name", False, Nothing, False, 1.0, 0, 0, Nothing, False, True, Nothing, True, True, True, "vfpLog", False, True, Nothing, False, Nothing, False)
             End While
+            frm.Dispose()
             Exit While
         End While
     End Function

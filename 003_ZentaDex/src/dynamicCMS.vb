@@ -133,10 +133,13 @@ Public Class dynamicCMS
         Next
     End Sub
     Dim mResult As String = Nothing
-    Public ReadOnly Property Result As String
+    Public Property Result As String
         Get
             Return mResult
         End Get
+        Set(value As String)
+            mResult = value
+        End Set
     End Property
     Private Sub fit_columns(sender As Object, e As EventArgs)
         dgv.myFitColumns
