@@ -38,8 +38,9 @@ Public Class ViewPrinter
             myRevPrintManager.SelectNewPrintDriver(PrintMgrForm.mySelectedPrinter)
             myRevPrintManager.Apply()
             myRevPrintManager = myDocument.PrintManager
-            Command.batchMode = True
+            Command.batchMode = False
         Catch ex As Exception
+            Command.batchMode = False
         End Try
 
         Try
@@ -69,6 +70,7 @@ Public Class ViewPrinter
             Using printerManager As New PrintMgr(commandData, Nothing)
                 If printerManager.InstalledPrinterNames Is Nothing Then
                     PrintMgr.MyMessageBox("No installed printer, the external command can't work.")
+                    Utils.transRollBack(True)
                     Command.batchMode = False
                     Return Result.Cancelled
                 End If

@@ -578,13 +578,15 @@ Public Class ViewsTests
         Assert.All(draped, Sub(l) Assert.Equal(301, l.LineStyle.Id.IntegerValue))
     End Sub
 
-    ' Printing needs an installed printer, which this machine has none of: the command says so and stops.
+    ' Printing needs an installed printer, which this machine has none of: the command says so and stops, its
+    ' transaction closed.
     <Fact>
     Public Sub ViewPrinterStopsWhereNoPrinterIsInstalled()
-        Open()
+        Dim doc = Open()
         Dim output = PluginSession.Run("ZentaDex.ViewPrinter")
         Assert.Contains("No installed printer", output)
         Assert.Contains("ZentaDex.ViewPrinter: Cancelled", output)
+        Assert.False(doc.IsModifiable)
     End Sub
 
     ' "Par View Name" works out the parameterised name of the sheet "Sheet1" and keeps it to itself.
