@@ -46,6 +46,7 @@ Public Class Visibility
         Dim modal = 1
         ' ShowDialog blocks until the form closes.
         viswin.ShowDialog()
+        viswin.Dispose()
 
 
     End Function
