@@ -272,7 +272,8 @@ Public Class visibilityForm
                                         ByVal e As System.Windows.Forms.TreeViewEventArgs) _
                                         Handles tvSelected.AfterSelect
         'Slect the relevant tvAll Node
-        getAddDeleteNode(tvAll, e.Node.FullPath, False).EnsureVisible()
+        Dim TNA As TreeNode = getAddDeleteNode(tvAll, e.Node.FullPath, False)
+        If TNA IsNot Nothing Then TNA.EnsureVisible()
     End Sub
 
     Private Sub tvSelected_AfterCheck(ByVal sender As Object _
@@ -288,7 +289,8 @@ Public Class visibilityForm
 
         Try
             If Not e.Node.Checked Then
-                getAddDeleteNode(tvAll, e.Node.FullPath, False).Checked = False
+                Dim TNU As TreeNode = getAddDeleteNode(tvAll, e.Node.FullPath, False)
+                If TNU IsNot Nothing Then TNU.Checked = False
                 Dim PN As TreeNode = e.Node.Parent
                 'If the node has no children remove it.
                 If e.Node.Nodes.Count = 0 Then getAddDeleteNode(tvSelected, e.Node.FullPath, delete:=True)
@@ -626,10 +628,12 @@ Public Class visibilityForm
                             cat = getCat(tempS.Trim, "", Nothing, BuiltInCategory.INVALID)
                         End If
 
-                        itemIDs.Add(cat.Id)
-                        ' Each category is made visible before isolating, because isolating a
-                        ' category that is hidden in the view would leave it hidden.
-                        cat.Visible(Visibility.mdoc.ActiveView) = True
+                        If cat IsNot Nothing Then
+                            itemIDs.Add(cat.Id)
+                            ' Each category is made visible before isolating, because isolating a
+                            ' category that is hidden in the view would leave it hidden.
+                            cat.Visible(Visibility.mdoc.ActiveView) = True
+                        End If
                     End If
                 Next
 
@@ -711,7 +715,7 @@ Public Class visibilityForm
         For Each TN As TreeNode In tvSel.Nodes
             seenNode = getAddDeleteNode(tvAll, TN.FullPath)
             If TN.Checked Then
-                seenNode.Checked = True
+                If seenNode IsNot Nothing Then seenNode.Checked = True
             ElseIf TN.Nodes.Count = 0 Then
                 TN.Remove()
                 Continue For
