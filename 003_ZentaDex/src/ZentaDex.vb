@@ -238,7 +238,8 @@ Public Class myViewportCatVis
                 If View.Document.IsModifiable = False Then t.Start()
                 Dim index As Integer = 0
                 For Each cat As Category In DefaultCategories
-                    If cat.AllowsVisibilityControl(View) Then cat.Visible(View) = mCatVisInView(index) : index += 1
+                    If cat.AllowsVisibilityControl(View) Then cat.Visible(View) = mCatVisInView(index)
+                    index += 1
                 Next
                 View.ViewTemplateId = SavedTemplateId
                 If t.HasStarted Then t.Commit()
