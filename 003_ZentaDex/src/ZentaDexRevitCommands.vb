@@ -15,7 +15,7 @@ Public Class RemoveRevisionMarker
     Public Function Execute(commandData As ExternalCommandData, ByRef message As String, elements As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
         myDocInit(commandData)
         timedLicenseCheck.regularCheckLicense()
-        revClearElements()
+        Return revClearElements()
     End Function
     Private Function revClearElements()
         Dim picked As IList(Of Reference) = Nothing

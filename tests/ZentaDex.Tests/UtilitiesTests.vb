@@ -117,6 +117,13 @@ Public Class UtilitiesTests
         Assert.True(String.IsNullOrEmpty(Param(untouched, "Revised_ZentaDex")))
     End Sub
 
+    ' Nothing picked (Esc): Clear Revisions tells the host it was cancelled, not done.
+    <Fact>
+    Public Sub ClearRevisionsWithThePickCancelledIsCancelled()
+        PluginSession.Open(File.ReadAllText("sample.model").Replace(vbTab & "sel=1", ""))
+        Assert.Contains("RemoveRevisionMarker: Cancelled", PluginSession.Run("ZentaDex.RemoveRevisionMarker"))
+    End Sub
+
     ' The start-up handlers: opening a model whose project information switches monitoring on sets it going.
     <Fact>
     Public Sub OpeningAProtectedModelGuardsItsProtectedElements()
