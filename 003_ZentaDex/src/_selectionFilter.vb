@@ -599,6 +599,7 @@ Public Class FamilyInstanceandTagSelectionFilter : Implements ISelectionFilter
         Dim tag As IndependentTag = TryCast(element, IndependentTag)
 
         If fi Is Nothing AndAlso tag Is Nothing Then Return False
+        If fi Is Nothing Then Return True
 
         ' A Nothing, empty or whitespace name (Nothing is the constructor default) disables the
         ' family-name test.
@@ -730,15 +731,15 @@ Public Class elementParameterValueSelectionFilter : Implements ISelectionFilter
     Public Function AllowElement(element As Element) As Boolean Implements ISelectionFilter.AllowElement
         If element.GetParameters(mParName).Count > 0 Then
             ' The Parameter is taken from the first element that has one named mParName and is
-            ' kept for the life of the filter. Later elements are read through that parameter's
-            ' definition.
+            ' kept for the life of the filter. Each element is read through its own first
+            ' parameter of that name.
             If mPar Is Nothing Then
                 Dim lPars = element.GetParameters(mParName)
                 If lPars.Count >= 0 Then mPar = lPars.First
             End If
 
             ' Only the integer value is compared with mParValue.
-            If element.Parameter(mPar.Definition).AsInteger = mParValue Then
+            If element.GetParameters(mParName).First.AsInteger = mParValue Then
                 Return True
             Else
                 Return False
