@@ -51,8 +51,9 @@ Public Class alignElev
             End If
 
             Dim el = MYactiveDoc.doc.GetElement(pickRef)
-            ' Throws if the picked face is not planar.
-            Dim doginal = DirectCast(el.GetGeometryObjectFromReference(pickRef), PlanarFace)
+            ' A face that is not planar is skipped and the face pick is repeated.
+            Dim doginal = TryCast(el.GetGeometryObjectFromReference(pickRef), PlanarFace)
+            If doginal Is Nothing Then Continue While
 
             Dim emk = pickAnElement("Select the elevation marker", New elevationPointerSelectionFilter)
             If emk Is Nothing Then
