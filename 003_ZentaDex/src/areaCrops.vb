@@ -105,7 +105,7 @@ Public Class areaCrops
                 areaPlans.Clear()
                 If filterAreatype Then
                     Dim apViews As List(Of View) = getViewsByName(Nothing, Nothing, ViewType.AreaPlan, True)
-                    Dim flrLvlId As ElementId = activeView.GenLevel.Id
+                    Dim flrLvlId As ElementId = fl.GenLevel.Id
                     Dim flrAP As New List(Of View)
                     For Each apView As View In apViews
                         Dim ap As ViewPlan = TryCast(apView, ViewPlan)
@@ -146,6 +146,7 @@ Public Class areaCrops
                     'skip this one
                     MsgBox("There are no Area Plans associated to this Plan. Skipped - " & fl.Name)
                     myStr &= "There are no Area Plans associated to " & fl.Name & "{Skipped}"
+                    transStop(True, False, False)
                     Continue For
                 ElseIf areaPlans.Count = 1 Then
                     Dim ap As ViewPlan = areaPlans.Item(0)
