@@ -94,6 +94,7 @@ Public Class areaCropsForm
     End Sub
     Private Sub cmdNameStr_Click(sender As Object, e As EventArgs) Handles cmdNameStr.Click
         Dim anArea As Element = getAnArea()
+        If anArea Is Nothing Then Exit Sub
 
         Dim areaPars As String = CStr(ListPars(anArea.Parameters, "", False, True, False, Nothing, ",", False, vbCrLf, False, Nothing, False))
         ' "None" comes first so the naming dialog can offer no parameter, and quotes are stripped
@@ -123,6 +124,7 @@ Public Class areaCropsForm
             getSetStrVar(varGrp, printNameTemplate, "comboDrop", True, "", False, Nothing)
             bldName()
         End If
+        sForm.Dispose()
 
     End Sub
 
@@ -133,7 +135,7 @@ Public Class areaCropsForm
         Dim areas As List(Of Element) = areaCrops.getAreas(MYactiveDoc.doc, Nothing, True, True, True, True, True, True)
 
         If areas IsNot Nothing Then
-            getAnArea = areas.First
+            getAnArea = areas.FirstOrDefault
         Else
             getAnArea = Nothing
         End If

@@ -546,6 +546,16 @@ Public Class RoomsTests
         Assert.Equal({"-1 -1 21 21", "19 -1 41 21"}, made.Select(Function(v) String.Join(" ", {v.CropBox.Min.X, v.CropBox.Min.Y, v.CropBox.Max.X, v.CropBox.Max.Y}.Select(Function(x) Math.Round(x, 6)))))
         Assert.All(made, Sub(v) Assert.Equal(1, v.Parameter(CType(-1005094, BuiltInParameter)).AsInteger()))
     End Sub
+    ' Naming Template in a model without areas leaves the dialog as it was.
+    <Fact>
+    Public Sub AreaCropsNamingTemplateWithoutAreasKeepsTheDialog()
+        PluginSession.Open()
+        PluginSession.WhenShown("areaCropsForm", Sub(f)
+                                                     press(f, "cmdNameStr")
+                                                     press(f, "cmdCancel")
+                                                 End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.areaCrops"))
+    End Sub
     <Fact>
     Public Sub LinesToBoundariesTurnsThePickedLinesIntoRoomSeparationLines()
         Dim doc = PluginSession.Open(model({30, 31},
