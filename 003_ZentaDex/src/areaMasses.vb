@@ -125,6 +125,7 @@ Pick:
                 areas2Mass = getAreas(doc, areaScheme, IncludeLinks)
                 If areas2Mass.Count = 0 Then
                     MsgBox("No areas found for area type " & areaScheme.Name)
+                    transgroup.RollBack()
                     GoTo ShowForm
                 Else
                     alltogo = False
@@ -163,6 +164,7 @@ Pick:
                     Call roomMasses.removeFamilyFromProj(famPrefix & floorPar, True, False, True)
                 Else
                     MsgBox("Routine aborted.")
+                    transgroup.RollBack()
                     GoTo ShowForm
                 End If
             ElseIf myAreaMassesForm.ActiveControl.Name = myAreaMassesForm.cmdDelete.Name Then
@@ -182,7 +184,7 @@ Pick:
                 ' Colouring continues from the number of materials that already carry this
                 ' prefix. A second run therefore does not restart at the first colour. The
                 ' index is wrapped into the palette range.
-                matIndex = getMatsbyName(matPrefix & floorPar, Nothing).Count
+                matIndex = getMatsbyName("AreaMat_" & floorPar, Nothing).Count
                 If matIndex > ogsList.Count - 1 Then matIndex = 0
 
                 Dim famTempPath As String = rvtApp.FamilyTemplatePath
@@ -433,6 +435,8 @@ Pick:
                             If Not fileDelete(fam, False) Then
                                 MsgBox("Unable to create temporary mass file. Routine Aborted.")
                                 ArExplorerSelFile(fam, 0)
+                                massFamDoc.Close(False)
+                                transgroup.Assimilate()
                                 GoTo exitRoutine
                             End If
                             massFamDoc.SaveAs(fam)
@@ -445,10 +449,13 @@ Pick:
                             Try
                                 If Not doc.LoadFamily(fam, New ArFamilyLoadOptionsOverwritePars, myfam) Then
                                     Debug.Print("Family Load failed.")
+                                    flTrans1.RollBack()
                                     Continue For
                                 End If
                             Catch ex As Exception
                                 Debug.Print("Family Load failed.")
+                                flTrans1.RollBack()
+                                Continue For
                             End Try
 
                             If Not String.IsNullOrWhiteSpace(catName) Then

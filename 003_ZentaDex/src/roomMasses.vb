@@ -179,6 +179,7 @@ repick:
                     removeFamilyFromProj(ArfamPrefix & colourBy, True, False, True)
                 Else
                     MsgBox("Routine aborted.")
+                    tg.RollBack()
                     GoTo reset
                 End If
             ElseIf myform.ActiveControl.Name = myform.cmdDelete.Name Then
@@ -338,6 +339,8 @@ repick:
                         If Not fileDelete(newfile31, False) Then
                             MsgBox("Unable to create temporary mass file. Routine Aborted.")
                             ArExplorerSelFile(newfile31, 0)
+                            famDoccc.Close(False)
+                            tg.Assimilate()
                             GoTo routineexit
                         End If
 
@@ -356,11 +359,14 @@ repick:
                             ' updates existing masses. A False result skips this room.
                             If Not doc.LoadFamily(newfile31, New ArFamilyLoadOptionsOverwritePars, fam) Then
                                 Debug.Print("Family Load failed.")
+                                newFittingTrans.RollBack()
                                 Continue For
                             End If
 
                         Catch ex As Exception
                             Debug.Print("Family Load failed.")
+                            newFittingTrans.RollBack()
+                            Continue For
                         End Try
 
 
