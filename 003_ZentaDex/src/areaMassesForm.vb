@@ -22,7 +22,7 @@ Public Class areaMassesForm
 
         ' Must run before the parameter list is built, because that list depends on whether links
         ' are included.
-        getSetStrVar("roomMasses", cbLinks.Checked, "links", mode, False)
+        getSetStrVar("areaMasses", cbLinks.Checked, "links", mode, False)
 
         If mode = False Then
             If mode = False Then
