@@ -198,7 +198,7 @@ Public Class automationUtils
             rtn = UAgetWindowNameOrIDbyPartname(partName)
             tryagain = tryagain + 1
             System.Threading.Thread.Sleep(1000)
-            If tryagain > retries Then
+            If rtn Is Nothing AndAlso tryagain > retries Then
                 Return Nothing
             End If
         Loop
@@ -267,13 +267,17 @@ Public Class automationUtils
             ae = AutomationElement.RootElement.FindFirst(TreeScope.Children, cond3)
             i = i + 1
         Loop While (ae Is Nothing) And i < 50
-        ae1 = UAfindAutoElementbyName(UAfindAutoElementbyName(ae, ControlType.Pane, "RibbonHostWindow", True), ControlType.Custom, "zentadex")
+        If ae Is Nothing Then Return False
+        Dim ribbonPane = UAfindAutoElementbyName(ae, ControlType.Pane, "RibbonHostWindow", True)
+        If ribbonPane Is Nothing Then Return False
+        ae1 = UAfindAutoElementbyName(ribbonPane, ControlType.Custom, "zentadex")
+        If ae1 Is Nothing Then Return False
         Dim cond4 = New PropertyCondition(AutomationElement.NameProperty, buttonName)
         i = 0
         Do
             aes = ae1.FindAll(TreeScope.Subtree, cond4)
             i = i + 1
-            If Not ((aes Is Nothing) And i < 50) Then Exit Do
+            If Not ((aes.Count = 0) And i < 50) Then Exit Do
             System.Threading.Thread.Sleep(1000)
         Loop
         If Not aes Is Nothing Then
