@@ -171,6 +171,9 @@ Public Class catalogFile
             End Try
 
         Next
+        Dim finalS As List(Of String) = createSharedParameterDefinitionHeader("Exported").ToList
+        myAddList(finalS, ls)
+        Call textFileWrite(fname, finalS.ToArray, False, False, False, False)
         For Each s In missinglist
             writelog(s, "", False, False, False, False, False, False)
         Next
@@ -184,10 +187,10 @@ Public Class catalogFile
                                          , Optional usedParsOnly As Boolean = False _
                                          , Optional interactive As Boolean = True _
                                          ) As Boolean
+        If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
         If Not chkCatalogFile(localDoc, overWrite) Then
             Return False
         End If
-        If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
 
         If localDoc.IsFamilyDocument Then
 
