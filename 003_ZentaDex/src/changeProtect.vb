@@ -334,8 +334,7 @@ Public Class changeProtect
 		Try
 			Dim splitstring As String() = idString.Split(","c)
 			For i As Integer = 0 To UBound(splitstring)
-				Dim elRef As Reference = Reference.ParseFromStableRepresentation(doc, splitstring(i))
-				changeProtectedIds.Add(elRef.ElementId)
+				changeProtectedIds.Add(New ElementId(Integer.Parse(splitstring(i))))
 			Next
 		Catch ex As Exception
 		End Try
