@@ -72,8 +72,8 @@ Public Class checkperformance
 
 					If GetProblemElements(ruleID, doc, ids, probIDS) Then
 
-						' ids holds every failing element of the rule; probIDS holds only the
-						' failures that named exactly two elements.
+						' ids holds every failing element of the rule; probIDS holds every
+						' non-empty failure when any failure of the rule named exactly two elements.
 						If ids.count > 0 Then
 							If probIDS.Count = 0 Then
 								Dim pr As Integer = 0
@@ -117,8 +117,8 @@ Public Class checkperformance
 							Else ' >1 Elements
 								Dim pr As Integer = 0
 								Dim elemstr = ""
-								' Each two-element failure becomes one row named after its first
-								' element, with both ids in the id field.
+								' Each failure becomes one row named after its first
+								' element, with all its ids in the id field.
 								For Each elemIds As List(Of ElementId) In probIDS
 									Dim eidstring = myIDListToString$(elemIds)
 									Dim elem = myGetElement(elemIds(0), Nothing)
@@ -181,14 +181,18 @@ Public Class checkperformance
 			Dim oneFailureMsgs As IList(Of FailureMessage)
 			oneFailureMsgs = PerformanceAdviser.GetPerformanceAdviser().ExecuteRules(doc, ruleIds)
 			Dim pids As List(Of ElementId) = New List(Of ElementId)
+			Dim groups As New List(Of ICollection(Of ElementId))
+			Dim hasPair As Boolean = False
 			If oneFailureMsgs.Count > 0 Then
 				For i As Integer = 0 To oneFailureMsgs.Count - 1
 					pids = oneFailureMsgs(i).GetFailingElements()
 					problemIDs = myConcat(problemIDs.ToList, pids)
-					' Only failures naming exactly two elements are kept as groups.
-					If pids.Count = 2 Then probIDS.Add(pids)
+					' Failures are kept as groups when any failure names exactly two elements.
+					If pids.Count > 0 Then groups.Add(pids)
+					If pids.Count = 2 Then hasPair = True
 				Next
 			End If
+			If hasPair Then probIDS.AddRange(groups)
 
 			Dim ct = 0
 			For Each aa In probIDS
