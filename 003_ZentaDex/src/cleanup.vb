@@ -84,7 +84,7 @@ Public Class cleanup : Implements IExternalCommand
         Dim ccList As List(Of Element) = New FilteredElementCollector(MYactiveDoc.doc).
          OfClass(GetType(RevisionCloud)).ToElements()
         If ccList.Count() = 0 Then
-            Return False
+            GoTo showLog
         End If
         Dim delview As String
         For Each elm As Element In ccList
@@ -106,6 +106,7 @@ Public Class cleanup : Implements IExternalCommand
             End If
 
         Next
+showLog:
         Dim s = "Deleted " & delcnt & "  Revision Items" & vbCrLf
 
         If fcnt > 0 Then s += "Failed to delete " & fcnt & " Revision Items" & vbCrLf
@@ -191,7 +192,7 @@ Public Class cleanup : Implements IExternalCommand
     Shared Sub gt(Optional uidoc As Autodesk.Revit.UI.UIDocument = Nothing, Optional selectAll As Boolean = False)
         ' An mdoc already set by Execute takes priority over the uidoc argument.
         If mdoc Is Nothing Then mdoc = uidoc
-        Dim cForm As New CleanupForm
+        Using cForm As New CleanupForm
 
         Dim vCount = 0
         Dim hasdep As Boolean = False
@@ -291,6 +292,7 @@ Public Class cleanup : Implements IExternalCommand
                                         delit = True
                                         GoTo dview
                                     Else
+                                        hasdep = True
                                         msg = msg & dv.Name & " has dependent views or callouts. Not deleted" & vbCrLf
                                     End If
 
@@ -347,6 +349,7 @@ nextDview:
 
                 Dim vcsel = Utils.selectViews(viewsToDelete, "Select Views for Deletion", "Delete", False, "VIEW CLEANUP", , , "DelViews", selectAll)
                 If vcsel IsNot Nothing AndAlso vcsel.Count > 0 Then
+                    vResult = msg
                     msg = ""
                     Utils.transStart("Delete Views")
                     For Each dv In vcsel
@@ -362,7 +365,6 @@ nextDview:
 
                                 If dv.IsValidObject Then
                                     s = "Deletion FAILED{" & dv.Name & "{" & dv.ViewType.ToString & "{" & ex.Message
-                                    vResult = vResult & s & vbCrLf
                                 End If
                             End Try
                             msg = msg & s & vbCrLf
@@ -377,7 +379,7 @@ nextDview:
                     End If
 
                 Else
-                    MsgBox("Nothing to do")
+                    MsgBox("Nothing to do" & vbCrLf & msg)
                 End If
                 If hasdep And Not cForm.cbViewsAll.Checked Then
                     MsgBox("Dependent views found. You may need to run this command again for complete processing if dependent views were not on sheets.")
@@ -385,6 +387,7 @@ nextDview:
                 End If
             End If
         End If
+        End Using
     End Sub
 
 End Class
@@ -420,7 +423,7 @@ Public Class cleanupBadText : Implements IExternalCommand
         ' Only Yes proceeds. No and Cancel both do nothing.
         If MsgBoxResult.Yes = MsgBox("List all text notes in project?", vbYesNoCancel) Then
             Dim notes As ICollection(Of Element) = New FilteredElementCollector(MYactiveDoc.doc).
- OfCategory(BuiltInCategory.OST_TextNotes).ToElements
+ OfCategory(BuiltInCategory.OST_TextNotes).WhereElementIsNotElementType().ToElements
             ' VB array bounds are upper bounds, so this allocates notes.Count + 1 rows. The last
             ' row stays empty.
             Dim ns(notes.Count, 1) As String

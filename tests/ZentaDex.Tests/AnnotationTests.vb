@@ -267,8 +267,9 @@ Public Class AnnotationTests
     <Fact>
     Public Sub CleanupBadTextListsTheTextNotesInAWorkbook()
         PluginSession.Open(model(
-            "TextNote	id=30	name=	cat=OST_TextNotes	ownerview=20	loc=P 5 5 0 0	x.text:s=FIRE EXIT",
-            "TextNote	id=31	name=	cat=OST_TextNotes	ownerview=20	loc=P 25 5 0 0	x.text:s=Riser & duct"))
+            "TextNoteType	id=29	name=2.5mm Arial	cat=OST_TextNotes",
+            "TextNote	id=30	name=	cat=OST_TextNotes	type=29	ownerview=20	loc=P 5 5 0 0	x.text:s=FIRE EXIT",
+            "TextNote	id=31	name=	cat=OST_TextNotes	type=29	ownerview=20	loc=P 25 5 0 0	x.text:s=Riser & duct"))
         ' The plug-in's save folder (its SaveTo setting, read at start and changed by any file dialog since): a folder of
         ' this test's own.
         Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "zentadex-text-" & Guid.NewGuid().ToString("N"))).FullName & "/"
