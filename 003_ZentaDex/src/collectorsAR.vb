@@ -36,9 +36,9 @@ Public Class collectorsAR
                 Return coll.OfCategory(BuiltinCat).WhereElementIsNotElementType.ToElements
             Case itemTypes.Types
                 Return coll.OfCategory(BuiltinCat).WhereElementIsElementType.ToElements
-            ' Both, and any other value, return instances only, the same as Elements.
+            ' Both returns element types and instances; any other value returns instances only, the same as Elements.
             Case itemTypes.Both
-                Return coll.OfCategory(BuiltinCat).WhereElementIsNotElementType.ToElements
+                Return coll.OfCategory(BuiltinCat).ToElements
             Case Else
                 Return coll.OfCategory(BuiltinCat).WhereElementIsNotElementType.ToElements
         End Select
