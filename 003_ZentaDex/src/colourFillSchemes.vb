@@ -214,7 +214,7 @@ Public Class colourFillSchemes
             usesDefault = False
         Else
             ' Project-controlled units are read from the project's format options for the data
-            ' type of the parameter on the first instance of the category. catID holds the
+            ' type of the parameter on an instance of the category. catID holds the
             ' parameter definition id and paramID the category id.
             usesDefault = True
             Dim catID = cfs.ParameterDefinition
@@ -222,11 +222,17 @@ Public Class colourFillSchemes
             Dim catLst = Utils.getAllofCategoryInstances(Utils.getCatbyID(CType(paramID.IntegerValue, BuiltInCategory), Nothing), False, Nothing, Nothing)
             If Not catLst Is Nothing AndAlso catLst.Count > 0 Then
                 Dim firstInstance = Utils.getAllofCategoryInstances(Utils.getCatbyID(CType(paramID.IntegerValue, BuiltInCategory), Nothing), False, Nothing, Nothing).First
-                ' The id is cast to BuiltInParameter, so this lookup reads the parameter by its
-                ' built-in id.
+                ' Built-in ids read the parameter by its built-in id. Other ids read it through
+                ' the parameter element's definition. The first instance that has it is used.
                 Dim myPar = firstInstance.Parameter(CType(catID.IntegerValue, BuiltInParameter))
+                Dim parEl As ParameterElement = Nothing
+                If catID.IntegerValue > 0 Then parEl = TryCast(myGetElement(catID, Nothing), ParameterElement)
+                For Each inst In catLst
+                    If Not myPar Is Nothing Then Exit For
+                    If parEl Is Nothing Then myPar = inst.Parameter(CType(catID.IntegerValue, BuiltInParameter)) Else myPar = inst.Parameter(parEl.GetDefinition)
+                Next
                 retPar = myPar
-                Dim myForge = myPar.Definition.GetDataType
+                Dim myForge = If(myPar Is Nothing, parEl.GetDefinition.GetDataType, myPar.Definition.GetDataType)
 
                 myForge.myForgeasOldString
 
@@ -282,8 +288,8 @@ Public Class colourFillSchemes
             ' written. Other schemes leave this column blank.
             If cfs.StorageType.Equals(StorageType.Double) Then
                 ' Values at the extremes of Double are written unconverted rather than scaled by
-                ' the unit factor. On import, an unparseable or overflowing value is written back
-                ' as Double.MinValue.
+                ' the unit factor. On import, an overflowing value is written back as the extreme
+                ' of its sign, and an unparseable one as Double.MinValue.
                 If nearlyequals(CFSE.GetDoubleValue, Double.MinValue, 0.00000001) Or nearlyequals(CFSE.GetDoubleValue, Double.MaxValue, 0.00000001) Then
                     myDVAL = CFSE.GetDoubleValue.ToString
                 Else
@@ -347,6 +353,10 @@ Public Class colourFillSchemes
                     End If
                     ' Appends "Temporary" until the name is accepted, so "Area" is tried next as
                     ' "AreaTemporary". Each rename is logged.
+                    If Not String.IsNullOrWhiteSpace(thisSName) AndAlso Not NamingUtils.IsValidName(thisSName) Then
+                        myRStr &= "FAILED: " & thisSName & "{Invalid name for Color Fill Scheme}"
+                        Exit For
+                    End If
                     While Not FoundFPs.First.IsValidSchemeName(thisSName)
                         thisSName &= "Temporary"
                         myRStr &= "Invalid name for Color Fill Scheme. New Name{" & thisSName & "}"
@@ -466,11 +476,12 @@ Public Class colourFillSchemes
                                     ' internal units with the unit id from the scheme row.
                                     .SetDoubleValue(UnitUtils.ConvertToInternalUnits(MYVal, myForge))
                                 Catch oe As OverflowException
-                                    MYVal = Double.MinValue
+                                    MYVal = If(entV7.Trim.StartsWith("-"), Double.MinValue, Double.MaxValue)
                                     .SetDoubleValue(MYVal)
                                 Catch ex As Exception
                                     MYVal = Double.MinValue
                                     .SetDoubleValue(MYVal)
+                                    myRStr &= "-- WARNING: Invalid value{" & entV7 & "}"
                                 End Try
                             Case StorageType.Integer : .SetIntegerValue(CInt(entV9))
                             ' ElementId values are applied as written. The element name column
