@@ -59,8 +59,7 @@ Public Class copyLegendForm
 
         For Each vSheet As ViewSheet In allSheets
             If vSheet.Id.IntegerValue <> activesheet.Id.IntegerValue Then
-                ' Scoped to the active sheet, so every row gets the active sheet's first title
-                ' block.
+                ' Scoped to the active sheet, only to check that it has a title block.
                 titleBlocks = New FilteredElementCollector(MYactiveDoc.doc, activesheet.Id).OfCategory(BuiltInCategory.OST_TitleBlocks).WhereElementIsNotElementType.ToElements
                 If titleBlocks.Count = 0 Then
                     gbCopyLeg.Enabled = False
@@ -72,12 +71,13 @@ Public Class copyLegendForm
                     ' Leaves the grid unfilled when the active view has no title block.
                     Exit Function
                 Else
-                    thisInst = TryCast(titleBlocks.Item(0), FamilyInstance)
+                    ' Every sheet is listed with its own first title block, blank when it has none.
+                    thisInst = TryCast(New FilteredElementCollector(MYactiveDoc.doc, vSheet.Id).OfCategory(BuiltInCategory.OST_TitleBlocks).WhereElementIsNotElementType.FirstElement, FamilyInstance)
                     sheetitems(count, 0) = vSheet.Name()
                     sheetitems(count, 1) = vSheet.SheetNumber
                     sheetitems(count, 2) = GetSetParVal(vSheet, "Scale", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                     sheetitems(count, 3) = vSheet.Id.ToString
-                    sheetitems(count, 4) = thisInst.Symbol.Family.Name & " : " & thisInst.Name
+                    sheetitems(count, 4) = If(thisInst Is Nothing, "", thisInst.Symbol.Family.Name & " : " & thisInst.Name)
                     count = count + 1
                 End If
             End If

@@ -786,9 +786,15 @@ Public Class ViewsTests
     <Fact>
     Public Sub SheetManagerMovesTheChosenSheetsContentsToAlignTheirTitleBlocksWithTheActiveOne()
         Dim doc = Open(Sheets, SecondPlan, "FamilyInstance	id=98	name=A1	cat=OST_TitleBlocks	type=31	ownerview=97	loc=P 0.5 0.2 0 0",
-                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0")
+                       "Viewport	id=99	name=	cat=OST_Viewports	host=50	ownerview=97	loc=P 1.5 1.2 0 0",
+                       "FamilySymbol	id=33	name=A3	cat=OST_TitleBlocks	host=30	p.SHEET_WIDTH:d=1.38	p.SHEET_HEIGHT:d=0.97",
+                       "ViewSheet	id=133	name=Site Plan	cat=OST_Sheets	x.viewtype:s=DrawingSheet	p.SHEET_NUMBER@Sheet Number:s=A103",
+                       "FamilyInstance	id=134	name=A3	cat=OST_TitleBlocks	type=33	ownerview=133	loc=P 0 0 0 0")
+        Dim listed As List(Of String) = Nothing
         PluginSession.WhenShown("copyLegendForm", Sub(f)
                                                      Dim g = PluginSession.Ctl(Of DataGridView)(f, "dgSheets")
+                                                     ' Each other sheet is listed with its own title block.
+                                                     listed = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) CStr(r.Cells(1).Value) <> "").Select(Function(r) CStr(r.Cells(1).Value) & " " & CStr(r.Cells(4).Value)).OrderBy(Function(x) x).ToList()
                                                      g.ClearSelection()
                                                      g.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(1).Value) = "A102").Selected = True
                                                      Check(f, "-cbZero")
@@ -800,6 +806,7 @@ Public Class ViewsTests
                                                        Press(f, "cmdOK")
                                                    End Sub)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+        Assert.Equal({"A102 A1 Sheet : A1", "A103 A1 Sheet : A3"}, listed)
         Assert.Equal({"A102|Second Floor Plan|Moved"}, log)
         Assert.True(DirectCast(doc.GetElement(New ElementId(98)).Location, LocationPoint).Point.IsAlmostEqualTo(XYZ.Zero))
         Assert.True(DirectCast(doc.GetElement(New ElementId(99)), Viewport).GetBoxCenter().IsAlmostEqualTo(New XYZ(1, 1, 0)))
