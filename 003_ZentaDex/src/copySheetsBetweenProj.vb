@@ -151,6 +151,7 @@ Public Class copySheetsBetweenProj
                 tg.Assimilate()
             Catch ex As Exception
                 Debug.Print(ex.Message & vbCrLf & ex.StackTrace)
+                log = log & "Sheet duplication failed{" & ex.Message & "}"
                 tg.Assimilate()
             End Try
         End Using
@@ -180,6 +181,7 @@ Public Class copySheetsBetweenProj
         End If
         If tblockInstance Is Nothing AndAlso tblockfam Is Nothing Then
             MsgBox("Unable to duplicate sheet with no title block. Aborted!")
+            Command.skipViewRename = Command.viewRenameEnabled
             Return Nothing
         End If
         ' With no override, the title block is matched in the target by "Family:Type". If no match
@@ -194,6 +196,7 @@ Public Class copySheetsBetweenProj
         Dim sheetName = copyLegend.bldName(sht.Name, dialog)
         Dim trans As New Transaction(toProj, "Duplicate Sheet: " & sheetName)
         trans.Start()
+        Try
         Dim tblockId As ElementId = ElementId.InvalidElementId
         If Not tblockfam Is Nothing Then tblockId = tblockfam.Id
         If recreateViews Then
@@ -204,6 +207,7 @@ Public Class copySheetsBetweenProj
                 log &= "Sheet exists. Unable to delete{" & sheetName & "}"
                 msg = log
                 If Not trans.HasEnded Then trans.Commit()
+                Command.skipViewRename = Command.viewRenameEnabled
                 Return Nothing
             End If
             ' The deletion is committed before ViewSheet.Create, so the freed name and number can
@@ -217,6 +221,7 @@ Public Class copySheetsBetweenProj
                 log &= "Sheet Exists. Not recreating{" & sheetName & "}"
                 msg = log
                 If Not trans.HasEnded Then trans.Commit()
+                Command.skipViewRename = Command.viewRenameEnabled
                 Return Nothing
             End If
         End If
@@ -237,9 +242,10 @@ Public Class copySheetsBetweenProj
         ' correspond.
         Dim tblockTo As FamilyInstance = getTblockFamily(sht, False)
         Dim tblockFrom As FamilyInstance = getTblockFamily(n, False)
-        Dim TGV = XYZMath.FindOriPoint(tblockTo.BoundingBox(sht), 7).Add(New XYZ(0.1, -0.1, 0))
-        Dim FGV = XYZMath.FindOriPoint(tblockFrom.BoundingBox(n), 7).Add(New XYZ(0.1, -0.1, 0))
-        Dim ts = tblockTo.Symbol
+        ' A source sheet without a title block (allowed with an override) is measured from its origin.
+        Dim TGV = If(tblockTo Is Nothing, XYZ.Zero, XYZMath.FindOriPoint(tblockTo.BoundingBox(sht), 7).Add(New XYZ(0.1, -0.1, 0)))
+        Dim FGV = If(tblockFrom Is Nothing, TGV, XYZMath.FindOriPoint(tblockFrom.BoundingBox(n), 7).Add(New XYZ(0.1, -0.1, 0)))
+        Dim ts = If(tblockTo Is Nothing, Nothing, tblockTo.Symbol)
         ' 0.06 is kept as the border when the title block's clear areas cannot be read.
         Dim xt As Double = 0.06
         Dim yt As Double = 0.06
@@ -249,7 +255,7 @@ Public Class copySheetsBetweenProj
                 yt = .YBorder
             End With
         End If
-        Dim VpTs = tblockFrom.Symbol
+        Dim VpTs = If(tblockFrom Is Nothing, ts, tblockFrom.Symbol)
         Dim xv As Double = 0.06
         Dim yv As Double = 0.06
         If Not VpTs Is Nothing Then
@@ -354,6 +360,12 @@ Public Class copySheetsBetweenProj
         msg = log
         openView(n.Id, New UIDocument(n.Document), "", False)
         Return n
+        Catch ex As Exception
+            ' A failure rolls back the sheet's open transaction before it reaches the caller.
+            If trans.HasStarted Then trans.RollBack()
+            Command.skipViewRename = Command.viewRenameEnabled
+            Throw
+        End Try
     End Function
     ''' <summary>
     ''' Creates or reuses, in toproj, the view matching v, and returns Nothing when nothing usable
@@ -409,7 +421,7 @@ Public Class copySheetsBetweenProj
                 End If
 
             Case ViewType.FloorPlan
-                If chkViewExists_Delete(v.Name, recreateviews, Nothing, ViewType.FloorPlan, toproj, False, Nothing, t, Nothing) = True Then
+                If chkViewExists_Delete(newvn, recreateviews, Nothing, ViewType.FloorPlan, toproj, False, Nothing, t, Nothing) = True Then
                     log &= "Floor Plan exists. Not overwritten{" & newvn & "}"
                     Exit Select
                 End If
@@ -509,7 +521,7 @@ Public Class copySheetsBetweenProj
                 n.Name = "Junk" & n.Name
                 t.Commit()
                 t.Start()
-                Dim n1 As ViewSection = myGetElement(n.Duplicate(ViewDuplicateOption.AsDependent), toproj)
+                Dim n1 As ViewSection = myGetElement(n.Duplicate(ViewDuplicateOption.Duplicate), toproj)
                 toproj.Delete(n.Id)
                 n1.Name = newvn
                 vare = n1
@@ -619,7 +631,7 @@ Public Class copySheetsBetweenProj
         Dim vdm As ViewDisplayModel = v.GetViewDisplayModel()
         Try
             Dim lst As ElementId = getLineStyles(Nothing, toproj, False, True, CategoryType.AnalyticalModel).First.Id
-            If vdm.SilhouetteEdgesGStyleId.IntegerValue = -1 Then
+            If vdm.SilhouetteEdgesGStyleId.IntegerValue <> -1 Then
                 vdm.SilhouetteEdgesGStyleId = lst
             End If
 
@@ -887,7 +899,7 @@ Public Class copySheetsBetweenProj
                 Dim farclipOS = GetSetParVal(v1, "Far Clip Offset", "NotSet", False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
                 Dim frofs = GetSetParVal(v1, "Far Clip Offset", 0.2, False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
                 If frofs <> "0.2" Then
-                    t.RollBack()
+                    If state Then t.RollBack()
                     Return Nothing
                 End If
                 ds = v1.CropBox
@@ -971,7 +983,7 @@ Public Class copySheetsBetweenProj
                 ' target.
                 v1.ChangeTypeId(getViewTypebyName("Building Section", toproj).Id)
             Catch ex1 As Exception
-                MsgBox("Unable to change view type of " & wrap(v1.Name, False, False, ",") & " to " & stx1.Name & ". Need to change it manually.")
+                MsgBox("Unable to change view type of " & wrap(v1.Name, False, False, ",") & " to " & myGetElement(vExi.GetTypeId, vExi.Document).Name & ". Need to change it manually.")
             End Try
         End Try
         Return v1
