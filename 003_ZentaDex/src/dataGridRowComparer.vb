@@ -18,8 +18,8 @@ Class dataGridRowComparer
         Dim DataGridRow1 As System.Windows.Forms.DataGridViewRow = CType(x, System.Windows.Forms.DataGridViewRow)
         Dim DataGridRow2 As System.Windows.Forms.DataGridViewRow = CType(y, System.Windows.Forms.DataGridViewRow)
 
-        ' A row with no value compares equal to any other row.
-        If DataGridRow1.Cells(0).Value Is Nothing OrElse DataGridRow2.Cells(0).Value Is Nothing Then Return 0
+        ' A row with no value sorts before rows with a value; two rows with no value compare equal.
+        If DataGridRow1.Cells(0).Value Is Nothing OrElse DataGridRow2.Cells(0).Value Is Nothing Then Return (If(DataGridRow1.Cells(0).Value Is Nothing, 0, 1) - If(DataGridRow2.Cells(0).Value Is Nothing, 0, 1)) * sortOrderModifier
 
         ' Rows are compared on the column 0 text after myPadAllNums; Descending flips the sign.
         Return String.Compare(myPadAllNums(myValue(DataGridRow1.Cells(0))), myPadAllNums(myValue(DataGridRow2.Cells(0)))) * sortOrderModifier
