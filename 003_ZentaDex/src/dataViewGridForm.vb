@@ -46,9 +46,9 @@ Public Class dataViewGridForm
         If mode = False Then
             Try
                 Dim thisCursor As New Cursor(Cursor.Current.Handle)
-                ' Integer Point rounds halves to even. OK at (369,361), size 98x27, gives (418,
-                ' 374).
-                Cursor.Position = New Point(cmdOK.Location.X + cmdOK.Width / 2, cmdOK.Location.Y + cmdOK.Height / 2)
+                ' Integer Point rounds halves to even. OK of size 98x27 gives (49, 14) within the
+                ' button, converted to screen coordinates.
+                Cursor.Position = cmdOK.PointToScreen(New Point(cmdOK.Width / 2, cmdOK.Height / 2))
             Catch icmd As Exception
                 ' A failed cursor move is reported only in debug mode.
                 If debugAr Then
