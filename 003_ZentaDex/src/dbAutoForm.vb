@@ -46,13 +46,13 @@ Public Class dbAutoForm
         ' The format is "export{<tab>{<database>", so ODBC and "Proj" give "export{ODBC{Proj". The
         ' constructor restores it only when splitting on "{" gives three parts, so a database
         ' string containing "{" is not read back.
-        tbExportPreview.Text = "export{" & comboExport.SelectedItem.ToString & "{" & tbExportDB.Text
+        tbExportPreview.Text = "export{" & Convert.ToString(comboExport.SelectedItem) & "{" & tbExportDB.Text
 
     End Sub
 
     Private Sub tbImportDB_TextChanged(sender As System.Object, e As System.EventArgs) Handles comboImport.TextChanged, tbImportDB.TextChanged
 
-        tbImportPreview.Text = "import{" & comboImport.SelectedItem.ToString & "{" & tbImportDB.Text
+        tbImportPreview.Text = "import{" & Convert.ToString(comboImport.SelectedItem) & "{" & tbImportDB.Text
 
     End Sub
 
@@ -81,8 +81,7 @@ Public Class dbAutoForm
                     comboExport.SelectedItem = results(1)
 
                 Else
-                    ' A malformed export value also skips reading the import value.
-                    Exit Sub
+                    ' A malformed export value is left unread; the import value is still read.
                 End If
             End If
 
