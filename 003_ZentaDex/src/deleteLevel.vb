@@ -103,6 +103,7 @@ Public Class deleteLevel
                 transStop(True, False)
             Else
                 MsgBox("Routine Aborted.")
+                If _tgLvlDelete.HasStarted Then _tgLvlDelete.RollBack()
                 Exit Sub
             End If
         End If
@@ -661,6 +662,7 @@ nextLoop2:
 
                             ' This shows the elements the deletion would remove.
                             Isolate3d.boxItemsin3d(_skipColl, True, Nothing, True)
+                            GoTo ending2
                         End If
 
                     End If
@@ -681,7 +683,7 @@ nextLoop2:
                                             False, 1.0, 0, 0, "LEVEL DELETED}No items existed on Level", False, True, , True, True, True, "", False, True)
 
                 transStop(False, False)
-                _tgLvlDelete.Commit()
+                If _tgLvlDelete.HasStarted Then _tgLvlDelete.Commit()
             End If
 nextloop3:
         Next
