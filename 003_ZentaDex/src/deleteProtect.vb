@@ -129,7 +129,7 @@ Public Class deleteProtect
         End If
         Command.deletionMonitored = False
       Else
-        Command.deletionMonitored = True
+        Command.deletionMonitored = deleteProtectedIds.Count > 0
       End If
     End If
   End Function
@@ -392,8 +392,7 @@ Public Class deleteProtect
       Dim rols As String() = IDs.Split(",")
         For i As Integer = 0 To UBound(rols)
 
-          Dim r As Reference = Reference.ParseFromStableRepresentation(doc, rols(i))
-          deleteProtectedIds.Add(r.ElementId)
+          deleteProtectedIds.Add(New ElementId(CInt(rols(i))))
         Next
     Catch ex As Exception
 
