@@ -338,7 +338,7 @@ Public Class desOptsForm
         For i = 0 To index.Count - 1
             dgViews.Rows(index(i)).Selected = True
         Next
-        If Not dgViews.Rows(index(0)).Displayed Then dgViews.FirstDisplayedScrollingRowIndex = index(0)
+        If index.Count > 0 AndAlso Not dgViews.Rows(index(0)).Displayed Then dgViews.FirstDisplayedScrollingRowIndex = index(0)
 
         ' Same format as in cmdOK_Click, with override fixed to True and current view to False.
         ' Only the selected view rows are sent.
@@ -761,7 +761,7 @@ Public Class desOptsForm
             newOgs.SetProjectionLinePatternId(New ElementId(CInt(vals(i, j)))) : j += 1
             newOgs.SetProjectionLineWeight(CInt(vals(i, j))) : j += 1
 
-            newOgs.SetDetailLevel(CInt(vals(i, j))) : j += 1
+            newOgs.SetDetailLevel(CType([Enum].Parse(GetType(ViewDetailLevel), vals(i, j)), ViewDetailLevel)) : j += 1
             newOgs.SetHalftone(CBool((vals(i, j)))) : j += 1
             ' The last field is applied as surface transparency.
             newOgs.SetSurfaceTransparency(CInt(vals(i, j))) : j += 1
