@@ -76,6 +76,7 @@ Public Class dgAddFilters
             If Not dgv.Parent Is Nothing AndAlso dgv.Parent.Name <> dgform.Name Then
                 filts.Clear()
                 Dim ctrlFound As Boolean = False
+                handlerControl(False)
                 dgv = dg
                 For j = 0 To System.Math.Min(vals.GetUpperBound(1), (dgv.ColumnCount - 1))
                     Dim s As String = j.ToString
@@ -122,9 +123,22 @@ Public Class dgAddFilters
                 End If
             Next
             If Not boxMissing Then
+                If handlersEnabled Then handlerControl(False)
+                dgv = dg
+                filts.Clear()
+                For j = 0 To System.Math.Min(vals.GetUpperBound(1), (dgv.ColumnCount - 1))
+                    Dim s As String = j.ToString
+                    If j < 10 Then s = "0" & j
+                    Dim box As ComboBox = dgform.Controls("cbFil" & s)
+                    box.ContextMenuStrip = cmsPub
+                    RemoveHandler box.TextChanged, AddressOf combobox_textchanged
+                    AddHandler box.TextChanged, AddressOf combobox_textchanged
+                    filts.Add(box)
+                Next
                 handlerControl(True)
                 getSetFilters(False)
                 update = True
+                Exit Sub
             End If
         End If
 
@@ -230,7 +244,7 @@ Public Class dgAddFilters
         If filts Is Nothing OrElse filts.Count = 0 Then
             ' The key is the calling type name, a dash and the parent control name, so each form
             ' keeps its own saved filters.
-            Utils.getSetStrVar("DGFilters", saveStr, callingRoutine & "-" & filts(0).Parent.Name, mode, "", False, Nothing)
+            Utils.getSetStrVar("DGFilters", saveStr, callingRoutine & "-" & dgform.Name, mode, "", False, Nothing)
             Exit Function
         End If
 
@@ -256,7 +270,7 @@ Public Class dgAddFilters
         Dim filtFound As Boolean = False
         For j = 0 To System.Math.Min(filts.Count - 1, sList.GetUpperBound(0))
             Dim val As String()
-            val = sList(j).Split("|")
+            val = sList(j).Split(New Char() {"|"c}, 2)
             If val.GetUpperBound(0) = 0 Then
                 filts(j).Text = sList(j)
                 If String.IsNullOrWhiteSpace(sList(j)) Then
