@@ -38,7 +38,7 @@ Public Class dgAddFiltersNew
         dgv.AllowUserToOrderColumns = True
         allowCMSParameterPick = CMSselectPars
         setDGForm(dg)
-        AddHandler dgMainForm.FormClosing, formClosing()
+        If dgMainForm IsNot Nothing Then AddHandler dgMainForm.FormClosing, AddressOf formClosing
         createCMS()
         createCMSTyp()
         ' With useParPickerCMS, any existing grid context menu is replaced. The other constructor
@@ -119,7 +119,7 @@ Public Class dgAddFiltersNew
                 End Try
             Next
         ElseIf mode = dgAddFiltersNew.setSaveAutosize.Restore Then
-            For i As Integer = 0 To sizemodes.Count - 1
+            For i As Integer = 0 To Math.Min(sizemodes.Count, dgv.Columns.Count) - 1
                 If dgv.Columns(i).AutoSizeMode = sizemodes(i) Then
                     Continue For
                 End If
@@ -153,7 +153,7 @@ Public Class dgAddFiltersNew
         setSizeModes(setSaveAutosize.SaveAndClear)
         allowCMSParameterPick = CMSselectPars
         setDGForm(dg)
-        AddHandler dgMainForm.FormClosing, formClosing()
+        If dgMainForm IsNot Nothing Then AddHandler dgMainForm.FormClosing, AddressOf formClosing
         createCMS()
         createCMSTyp()
         If dg.ContextMenuStrip Is Nothing Then
@@ -325,6 +325,7 @@ Public Class dgAddFiltersNew
                 ind = "0" & i
             End If
             Dim cbName As String = "cbFil" & ind
+            RemoveHandler dgParent.Controls.Item(cbName).TextChanged, AddressOf combobox_textchanged
             AddHandler dgParent.Controls.Item(cbName).TextChanged, AddressOf combobox_textchanged
         Next i
         update = True
@@ -498,12 +499,16 @@ Public Class dgAddFiltersNew
                     Dim l As myLinkedFilter = LinkedFilts.Item(i)
                     'Assume string in correct place is likely.
                     If l.col.HeaderText <> setstr(0) Then
+                        l = Nothing
                         For Each lx As myLinkedFilter In LinkedFilts
                             If lx.col.HeaderText = setstr(0) Then
                                 l = lx
                                 Exit For
                             End If
                         Next
+                        If l Is Nothing Then
+                            Continue For
+                        End If
                         l.cb.Items.Clear()
                         l.cb.Text = ""
                     End If
@@ -1048,6 +1053,7 @@ ende:
         ' Handlers are detached before the grid is restuffed, because RowsAdded would otherwise
         ' call refillValues again from inside this call.
         Dim newVals(,) As String = ImportExportAnything.tableParVals(tmplist, False, True, False, usedPars.ToArray, False, Nothing, False, False, ":", True, Nothing, False, mUsedEles, Nothing, False, False, False, False)
+        Dim wasEnabled As Boolean = handlersEnabled
         If handlersEnabled Then handlerControl(False)
         Dim goodData = dataGridViewStuffer(newVals, dgv, False, 64, True, usedPars.ToArray, True, False, False, False, Nothing, True)
         If goodData = True Then
@@ -1065,6 +1071,8 @@ ende:
                     Next
                 End If
             Next
+        ElseIf wasEnabled Then
+            handlerControl(True)
         End If
 
     End Sub
@@ -1131,14 +1139,17 @@ ende:
             If usedPars Is Nothing Then
                 Exit Do
             End If
-            For i As Integer = 0 To usedPars.Count - 1
+            Dim placed As New List(Of DataGridViewColumn)
+            For i As Integer = 0 To Math.Min(usedPars.Count, dgv.ColumnCount) - 1
                 Dim param As String = usedPars(i)
                 For Each nCol As DataGridViewColumn In dgv.Columns
-                    If nCol.HeaderText = param Then
+                    If nCol.HeaderText = param AndAlso Not placed.Contains(nCol) Then
+                        placed.Add(nCol)
                         If nCol.DisplayIndex <> i Then
                             nCol.DisplayIndex = i
                             movedColumns = True
                         End If
+                        Exit For
                     End If
                 Next
             Next
