@@ -60,8 +60,8 @@ Public Class dimTextFit : Implements IExternalCommand
 
             Dim pPoint = projectPointtoLine(tp, myLine)
 
-            ' Only text lying on the dimension line, within 0.001, goes on to the direction test.
-            If Not nearlyequals(tp, pPoint, 0.001, False, False, -1) Then Continue For
+            ' Text lying on the dimension line, within 0.001, is skipped; only offset text goes on to the direction test.
+            If nearlyequals(tp, pPoint, 0.001, False, False, -1) Then Continue For
 
             Dim mline2 As Line = Nothing
             Try
@@ -123,6 +123,7 @@ Public Class dimTextFit : Implements IExternalCommand
             stl = True
             transStart("Move Dim Text", False)
         End If
+        Try
 
         Dim revDim As Boolean = False
 
@@ -431,9 +432,11 @@ Public Class dimTextFit : Implements IExternalCommand
         Next
 
 
-        If stl Then
-            transStop(True, False, False)
-        End If
+        Finally
+            If stl Then
+                transStop(True, False, False)
+            End If
+        End Try
 
         Return moveCount
 
@@ -478,9 +481,9 @@ Public Class dimTextFit : Implements IExternalCommand
 
         Dim cx = textstr.Length - 1
         Dim myc = textstr(i)
-        Dim tpress As New dimDummyForm
+        Using tpress As New dimDummyForm
 
-        Dim g As System.Drawing.Graphics = tpress.cmdOK.CreateGraphics
+        Using g As System.Drawing.Graphics = tpress.cmdOK.CreateGraphics
 
         If String.IsNullOrWhiteSpace(textstr) Then Return Nothing
 
@@ -493,6 +496,8 @@ Public Class dimTextFit : Implements IExternalCommand
 
         textHeight = height * (viewScale / 100)
         Return mylengthF * (viewScale / 100)
+        End Using
+        End Using
 
     End Function
 
