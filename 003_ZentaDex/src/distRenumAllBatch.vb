@@ -203,7 +203,7 @@ Top:
                     'pad it
                     Dim [cStr] As String = padNum(iFirstNum.ToString, Len(foundNum))
                     'put it in
-                    Dim NewNo As String = cVal.Replace(foundNum, [cStr])
+                    Dim NewNo As String = cVal.Remove(cVal.IndexOf(foundNum, StringComparison.Ordinal), foundNum.Length).Insert(cVal.IndexOf(foundNum, StringComparison.Ordinal), [cStr])
                     ' padNum gets the original length of foundNum, so the new number keeps the old
                     ' text width.
                     Dim ele As Element = mdoc.Document.GetElement(New Autodesk.Revit.DB.ElementId(CInt(eleDict.Values(ii))))

@@ -69,7 +69,8 @@ Public Class RoomsTests
 
     <Fact>
     Public Sub BatchRenumberAnythingMovesTheChosenValuesOfThePickedCategory()
-        Dim doc = PluginSession.Open(model({12}))
+        ' Door 31's number 1 also stands after its dash: only the first is moved.
+        Dim doc = PluginSession.Open(model({12}, "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 30 5 0 0	p.ALL_MODEL_MARK@Mark:s=1-1"))
         PluginSession.WhenShown("distRenumAllBatchForm", Sub(f)
                                                              PluginSession.Ctl(Of DataGridView)(f, "dgNos").SelectAll()
                                                              PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = "2"
@@ -77,7 +78,7 @@ Public Class RoomsTests
                                                          End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumAllBatch"))
-        Assert.Equal({"103-1", "104-1"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+        Assert.Equal({"103-1", "104-1", "3-1"}, {12, 13, 31}.Select(Function(i) par(doc, i, "Mark")))
     End Sub
 
     <Fact>
