@@ -223,8 +223,8 @@ Public Class distRenumRooms
                 Dim fi As FamilyInstance = CType(DoorElement, FamilyInstance)
                 Dim DoorMark As String = GetSetParVal(fi, "Mark")
 
-                ' Rooms are compared by Name, so a door whose From or To room shares the picked
-                ' room's name also qualifies.
+                ' Rooms are compared by element id, so only a door whose From or To room is the
+                ' picked room qualifies.
                 If DoorMark.Contains(oldNum) Then
 
                     Dim DoFrom As Boolean = False
@@ -232,13 +232,13 @@ Public Class distRenumRooms
                     ' The trailing True is passed to myGetRoom for both the From and To lookups.
                     Dim fromRoom As Room = myGetRoom(fi, roomType.FromRoom, , True)
                     If fromRoom IsNot Nothing Then
-                        If fromRoom.Name = room.Name Then
+                        If fromRoom.Id.IntegerValue = room.Id.IntegerValue Then
                             DoFrom = True
                         End If
                     End If
                     Dim toRoom As Room = myGetRoom(fi, roomType.ToRoom, , True)
                     If toRoom IsNot Nothing Then
-                        If toRoom.Name = room.Name Then
+                        If toRoom.Id.IntegerValue = room.Id.IntegerValue Then
                             DoFrom = True
                         End If
                     End If
@@ -285,13 +285,13 @@ Public Class distRenumRooms
 
                     Dim fromRoom As Room = myGetRoom(fi, roomType.FromRoom, , True)
                     If fromRoom IsNot Nothing Then
-                        If fromRoom.Name = room.Name Then
+                        If fromRoom.Id.IntegerValue = room.Id.IntegerValue Then
                             DoFrom = True
                         End If
                     End If
                     Dim toRoom As Room = myGetRoom(fi, roomType.ToRoom, , True)
                     If toRoom IsNot Nothing Then
-                        If toRoom.Name = room.Name Then
+                        If toRoom.Id.IntegerValue = room.Id.IntegerValue Then
                             DoFrom = True
                         End If
                     End If
@@ -330,12 +330,13 @@ Public Class distRenumRooms
                 For Each ViewElement In ViewElements
                     activeView = ViewElement
                     ' Revit refuses a duplicate view name. With Resume Next that view keeps its
-                    ' name, and its row is already in the log.
+                    ' name, and no row is logged for it.
                     On Error Resume Next
                     If activeView.Name.Contains(oldNum) Then
-                        log = log & "View Name" & fieldsplit & activeView.Name & fieldsplit & repString(activeView.Name, oldNum, newNum) & rowsplit
+                        Dim oldViewName As String = activeView.Name
 
                         activeView.Name = repString(activeView.Name, oldNum, newNum)
+                        If activeView.Name <> oldViewName Then log = log & "View Name" & fieldsplit & oldViewName & fieldsplit & activeView.Name & rowsplit
                         Dim stos As String
                         ' Title on sheet is only checked for views whose name contained the old
                         ' number.
@@ -344,9 +345,9 @@ Public Class distRenumRooms
                         If stos.Contains(oldNum) Then
                             Dim sefe As String = repString(stos, oldNum, newNum)
 
-                            stos = GetSetParVal(ViewElement, "title on sheet", sefe)
+                            Dim newTitle As String = GetSetParVal(ViewElement, "title on sheet", sefe)
 
-                            log = log & "Title on Sheet" & fieldsplit & stos & fieldsplit & sefe & rowsplit
+                            log = log & "Title on Sheet" & fieldsplit & stos & fieldsplit & newTitle & rowsplit
                         End If
                     End If
                 Next

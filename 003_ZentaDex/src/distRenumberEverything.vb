@@ -483,10 +483,10 @@ Public Class distRenumberEverything
                     Dim thisView As View = thing
                     On Error Resume Next
                     If thisView.Name.Contains(oldNum) Then
-                        ' The log row is written before the rename, using the name worked out
-                        ' here.
-                        log = log & "View Name" & fieldsplit & thisView.Name & fieldsplit & repString(thisView.Name, oldNum, newNum, False, True) & rowsplit
+                        ' The log row is written after the rename, and only if the name changed.
+                        Dim oldViewName As String = thisView.Name
                         thisView.Name = repString(thisView.Name, oldNum, newNum, False, True)
+                        If thisView.Name <> oldViewName Then log = log & "View Name" & fieldsplit & oldViewName & fieldsplit & thisView.Name & rowsplit
                         ' The sheet title is checked only for views whose name contained oldNum.
                         Dim tstr As String = GetSetParVal(thisView, "title on sheet", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                         If tstr.Contains(oldNum) Then

@@ -59,6 +59,28 @@ Public Class RenumberTests
         Assert.Equal("Lab B01 Plan", doc.GetElement(New ElementId(33)).Name)
     End Sub
 
+    ' Another room named Office (A-102) has a door whose mark holds 101: it keeps it.
+    <Fact>
+    Public Sub RenumberRoomsLeavesTheDoorsOfAnotherRoomOfTheSameName()
+        Dim lines = File.ReadAllLines(Path.Combine(Path.GetDirectoryName(GetType(RenumberTests).Assembly.Location), "sample.model")).
+            Select(Function(l) If(l.Contains("id=14" & vbTab), l, l.Replace(vbTab & "sel=1", ""))).Concat({
+            "Architecture.Room	id=30	cat=OST_Rooms	level=2	loc=P 5 -5 0 0	x.boundary:s=Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0	p.ROOM_NUMBER@Number:s=A-102	p.ROOM_NAME@Name:s=Office",
+            "FamilyInstance	id=31	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 5 -10 0 0	x.toroom:e=30	p.ALL_MODEL_MARK@Mark:s=101-2"})
+        Dim doc = PluginSession.Open(String.Join(vbLf, lines))
+        PluginSession.WhenShown("RenumRoomsform", Sub(f)
+                                             PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "B"
+                                             PluginSession.Ctl(Of TextBox)(f, "tbStart").Text = "1"
+                                             PluginSession.Ctl(Of TextBox)(f, "tbSuf").Text = ""
+                                             PluginSession.Ctl(Of RadioButton)(f, "rbSig2").Checked = True
+                                             PluginSession.Ctl(Of CheckBox)(f, "cbDoors").Checked = True
+                                             PluginSession.Ctl(Of Button)(f, "cmdModify").PerformClick()
+                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick())
+        PluginSession.WhenShown("RenumRoomsform", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRooms"))
+        Assert.Equal({"B01-1", "101-2"}, {12, 31}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mark").AsString()))
+    End Sub
+
     ' Three places step every letter of a lettered number, a Z to A.
     <Fact>
     Public Sub RenumberRoomsInThreePlacesStepsEveryLetter()
