@@ -55,8 +55,9 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
     End Function
 
     Public Shared Sub renumviewnames(oldNum As String, newNum As String, room As Room)
-        ' With this in force a failing statement is skipped and the next one runs. Log rows can
-        ' therefore appear for changes that did not take effect.
+        ' With this in force a failing statement is skipped and the next one runs. Err is
+        ' therefore cleared before a text or view rename and checked before its log row is
+        ' written. A mark or title row shows what GetSetParVal returned, "Failed" if refused.
         On Error Resume Next
 
         'search text notes
@@ -72,8 +73,9 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
                     Dim txtnote = CType(elem, TextElement)
                     Dim notetext As String = txtnote.Text
                     If notetext.Contains(oldNum) Then
+                        Err.Clear()
                         txtnote.Text = repString(notetext, oldNum, newNum, False, True)
-                        log = log & "Text" & fieldsplit & notetext & fieldsplit & txtnote.Text & rowsplit
+                        If Err.Number = 0 Then log = log & "Text" & fieldsplit & logSafe(notetext) & fieldsplit & logSafe(txtnote.Text) & rowsplit
                     End If
                 Next
             Else
@@ -163,18 +165,19 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
 
                     On Error Resume Next
                     If myview.Name.Contains(oldNum) Then
-                        ' The row is logged before the rename, so it appears even if the rename is
-                        ' rejected.
-                        log = log & "View Name" & fieldsplit & myview.Name & fieldsplit & repString(myview.Name, oldNum, newNum, False, True) & rowsplit
+                        ' The row is logged after the rename, and only if the rename took effect.
+                        Dim oldViewName As String = myview.Name
+                        Err.Clear()
                         myview.Name = repString(myview.Name, oldNum, newNum, False, True)
+                        If Err.Number = 0 Then log = log & "View Name" & fieldsplit & oldViewName & fieldsplit & myview.Name & rowsplit
                         'get the title on sheet
 
 
                         Dim parms = GetSetParVal(myview, "title on sheet", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                         If parms.Contains(oldNum) Then
                             Dim sheetname = repString(parms, oldNum, newNum, False, True)
-                            parms = GetSetParVal(myview, "title on sheet", sheetname, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                            log = log & "Title on Sheet" & fieldsplit & parms & fieldsplit & sheetname & rowsplit
+                            Dim newTitle As String = GetSetParVal(myview, "title on sheet", sheetname, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                            log = log & "Title on Sheet" & fieldsplit & parms & fieldsplit & newTitle & rowsplit
                         End If
 
                     End If
@@ -232,8 +235,8 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
                 step1 = 1
             End If
             For i = start To finish Step step1
-                ' Any failure for one room, such as a non-numeric suffix, is swallowed. That room
-                ' is skipped without a log row and the loop goes on.
+                ' Any failure for one room, such as a non-numeric suffix, is caught. That room
+                ' is skipped with an Error row and the loop goes on.
                 Try
                     ' Items read "Number:Name", so the room number is the text before the first
                     ' colon.
@@ -252,17 +255,17 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
                         Dim increm1 As Integer = CInt(Int(suffix))
                         increm1 = increm1 + CInt(rmform.tbInc.Text)
                         Dim newroomnumer As String = prefix & "." & padNum(increm1.ToString, Len(suffix))
-                        log = log & "Room" & fieldsplit & RmNum & fieldsplit & newroomnumer & rowsplit
-                        renumARoom(RmNum, newroomnumer)
+                        Dim at As Integer = log.Length
+                        If renumARoom(RmNum, newroomnumer) Then log = log.Insert(at, "Room" & fieldsplit & RmNum & fieldsplit & newroomnumer & rowsplit)
                     Else
                         Dim newroomnumer As String = myIncrement(RmNum, CInt(Int(rmform.tbInc.Text)), False, True)
-                        log = log & "Room" & fieldsplit & RmNum & fieldsplit & newroomnumer & rowsplit
-                        renumARoom(RmNum, newroomnumer)
+                        Dim at As Integer = log.Length
+                        If renumARoom(RmNum, newroomnumer) Then log = log.Insert(at, "Room" & fieldsplit & RmNum & fieldsplit & newroomnumer & rowsplit)
 
                     End If
 
                 Catch ex As Exception
-
+                    log = log & "Error|Room could not be renumbered" & fieldsplit & logSafe(CStr(rmform.lbRms.SelectedItems(i))) & rowsplit
                 End Try
 
             Next
@@ -319,5 +322,9 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
         Next
         result = False
         Return result
+    End Function
+
+    Private Shared Function logSafe(value As String) As String
+        Return value.Replace(fieldsplit, " ").Replace(rowsplit, " ")
     End Function
 End Class
