@@ -186,6 +186,8 @@ Public Class distRenumberEverything
                         Dim prevPoint As XYZ = sortedByLine.Last
                         Dim origPrevPoint As XYZ = d1.First
                         Dim finished As Boolean = False
+                        Dim usedCurves As New List(Of ElementId)
+                        usedCurves.Add(onecurve.Id)
                         ' delta is half of what myBBWidth(True) returns for the picked element's
                         ' box. It is passed on to myGetEndpoints.
                         Dim delta As Double = thiselem.BoundingBox(Nothing).myBBWidth(True) / 2
@@ -213,6 +215,7 @@ Public Class distRenumberEverything
                                 sortedByLine = myGetEndpoints(onecurve, delta, addTextNoteRadioPoints, onecurvereverse)
                             Else
                                 For Each lin As Element In detailCurvesWithStyle
+                                    If usedCurves.Contains(lin.Id) Then Continue For
 
                                     Dim bothlinends As List(Of XYZ) = myGetEndpoints(lin, delta, addTextNoteRadioPoints, False)
                                     If bothlinends.First.nearlyequals(prevPoint, 0.001, False, False, -1) AndAlso Not bothlinends.Last.nearlyequals(origPrevPoint, 0.001, False, False, -1) Then 'one curve, no loop
@@ -224,6 +227,7 @@ Public Class distRenumberEverything
                                         Next
                                         origPrevPoint = prevPoint
                                         prevPoint = bothlinends.Last
+                                        usedCurves.Add(lin.Id)
                                         finished = True
 
                                     ElseIf bothlinends.Last.nearlyequals(prevPoint, 0.001, False, False, -1) AndAlso Not bothlinends.First.nearlyequals(origPrevPoint, 0.001, False, False, -1) Then 'one curve, no loop
@@ -232,6 +236,7 @@ Public Class distRenumberEverything
                                         Next
                                         origPrevPoint = prevPoint
                                         prevPoint = bothlinends.First
+                                        usedCurves.Add(lin.Id)
                                         finished = True
                                     End If
                                 Next
@@ -491,8 +496,8 @@ Public Class distRenumberEverything
                         Dim tstr As String = GetSetParVal(thisView, "title on sheet", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                         If tstr.Contains(oldNum) Then
                             Dim repl As String = repString(tstr, oldNum, newNum, False, True)
-                            tstr = GetSetParVal(thisView, "title on sheet", repl, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                            log = log & "Title on Sheet" & fieldsplit & tstr & fieldsplit & repl & rowsplit
+                            Dim newTitle As String = GetSetParVal(thisView, "title on sheet", repl, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                            log = log & "Title on Sheet" & fieldsplit & tstr & fieldsplit & newTitle & rowsplit
                         End If
                     End If
                 Next
