@@ -277,7 +277,9 @@ next1:
                 ' A failed restore is only logged, not rethrown.
                 Utils.writelog("Failed in renumdoorwina: " & ex.Message & ex.StackTrace, "", False, False, False, False, True, False)
             End Try
-        Catch
+        Catch ex As Exception
+            Utils.writelog("Failed in renumdoorwina: " & ex.Message & ex.StackTrace, "", False, False, False, False, True, False)
+            MsgBox("Renumbering of " & sType & " did not complete: " & ex.Message)
         End Try
         Utils.transStop(True, False, False)
     End Sub
@@ -349,9 +351,19 @@ next1:
         If alphaLocal = 0 Then
             number2alpha = i.ToString
         ElseIf alphaLocal = 1 Then
-            number2alpha = (Chr(i + 64))
+            number2alpha = lettersFor(i, 65)
         Else
-            number2alpha = (Chr(i + 96))
+            number2alpha = lettersFor(i, 97)
         End If
+    End Function
+    Private Shared Function lettersFor(i As Integer, baseCode As Integer) As String
+        Dim s As String = ""
+        Dim n As Integer = i
+        Do While n > 0
+            n -= 1
+            s = Chr((n Mod 26) + baseCode) & s
+            n \= 26
+        Loop
+        Return s
     End Function
 End Class

@@ -603,6 +603,20 @@ Public Class RoomsTests
         ' mark.
         Assert.Equal({"D101-1", "D102-1", "D102-2", "D101-2", "D101-3", "X34", "X35"}, {12, 13, 31, 32, 33, 34, 35}.Select(Function(i) par(doc, i, "Mark")))
     End Sub
+    ' Letters run on past Z: a room's 27th door gets AA.
+    <Fact>
+    Public Sub RenumberAllDoorsLettersRunOnPastZ()
+        Dim doc = PluginSession.Open(model({}, Enumerable.Range(31, 26).Select(Function(i) "FamilyInstance	id=" & i & "	name=0915 x 2134mm	cat=OST_Doors	type=11	level=2	loc=P 30 5 0 0	p.ALL_MODEL_MARK@Mark:s=X").ToArray()))
+        PluginSession.WhenShown("RenumDoorsForm", Sub(f)
+                                                      numberRow(f, "D", "", "-", "AlphaUpper", "")
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text = ""
+                                                      press(f, "cmdAllDoors")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumDoorWinaDoor"))
+        Assert.Equal({"D102-A", "D102-Z", "D102-AA"}, {13, 55, 56}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
     <Fact>
     Public Sub BatchRenumberMovesOnlyThePartAfterTheDotOfADottedNumber()
         Dim doc = PluginSession.Open(model({}, lab.Replace("Number:s=301", "Number:s=2.05")))
