@@ -283,7 +283,7 @@ AddEl:
         advancedErrorlogbox(resultText, "Duplication Result", "OK", "{", "}", "Result{View Name", False, Nothing, False, 1, 0, 0, Nothing, False, True, Nothing, True, True,
                            True, "", False, True, Nothing, False, Nothing, False)
 
-        Command.batchMode = True
+        Command.batchMode = False
 
     End Sub
 
@@ -363,7 +363,7 @@ AddEl:
                     For Each c1 As Category In allUsedCategories(thisView.Document, CategoryType.Invalid)
                         If thisView.IsCategoryOverridable(c1.Id) = False Then Continue For
 
-                        If c1.AllowsVisibilityControl(thisView) = False Then
+                        If c1.AllowsVisibilityControl(thisView) = True Then
                             Try
                                 If c1.Visible(toView) <> c1.Visible(thisView) Then
                                     c1.Visible(toView) = c1.Visible(thisView)
@@ -533,6 +533,7 @@ AddEl:
 
                 Catch ex As Exception
                     Debug.Print(ex.Message)
+                    resultText &= "Copy FAILED{" & ex.Message & "}"
                 End Try
             Next
 
