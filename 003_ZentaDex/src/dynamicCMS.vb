@@ -291,8 +291,8 @@ Public Class dynamicCMS
 
         End If
 columnFound:
-        Dim xx = CType(x.Cells(col).Value, IComparable)
-        Dim yy = CType(y.Cells(col).Value, IComparable)
+        Dim xx = TryCast(x.Cells(col).Value, IComparable)
+        Dim yy = TryCast(y.Cells(col).Value, IComparable)
         Dim result = 0
         ' If either value is Nothing, the pair compares as equal.
         If xx IsNot Nothing AndAlso yy IsNot Nothing Then
