@@ -202,8 +202,13 @@ Partial Public Class ExcelUtils
             Else
                 ' otherwise insert the new row at the start.
                 row.RowIndex = rowIndex
-                ' With no lower row, the new row is appended at the end of SheetData.
-                sheetData.Append(row)
+                For Each cellxx In row.Elements(Of Cell)
+                    Dim newCellReference = getColumnName(cellxx) & rowIndex
+                    cellxx.CellReference = newCellReference
+                    cellxx.CellValue = Nothing
+                Next
+                ' With no lower row, the new row goes first in SheetData.
+                sheetData.InsertAt(row, 0)
             End If
             worksheet.Save()
 
@@ -341,8 +346,8 @@ Partial Public Class ExcelUtils
             Dim lastdetntry As UInteger = sheetData.Descendants(Of Row).Last.RowIndex
             If lastdetntry > lastRow Then
                 'delete all rows below
-                For i As Integer = (lastdetntry - 1) To lastRow Step -1
-                    sheetData.ElementAt(i).Remove()
+                For Each rowBelow In sheetData.Elements(Of Row).Where(Function(r) r.RowIndex IsNot Nothing AndAlso r.RowIndex.Value > lastRow).ToList
+                    rowBelow.Remove()
                 Next
 
             End If
@@ -598,15 +603,16 @@ Partial Public Class ExcelUtils
                 newcellFormat.ApplyFont = True
             Else
                 newcellFormat.FontId = Nothing
-                ' Without a style font, FontId ends as 0 while ApplyFont keeps the base value.
+                ' Without a style font, FontId ends as 0 and ApplyFont is cleared.
                 newcellFormat.FontId = 0
+                newcellFormat.ApplyFont = False
             End If
         End If
         Dim matchedFormat As CellFormat = Nothing
-        ' The search ignores font and border, so a format matching on fill and number format is
-        ' returned even when its font differs from the merged one.
+        ' The search ignores font and border, so a matched format is reused only when its font
+        ' and alignment also equal the merged ones.
         Dim cellfrmtid = getCEllFormatID(newcellFormat, ss, matchedFormat, True)
-        If Not (cellfrmtid Is Nothing) Then
+        If Not (cellfrmtid Is Nothing) AndAlso sameFontAndAlignment(matchedFormat, newcellFormat) Then
             Return cellfrmtid
         End If
         ' FormatId is set to the position the format is about to take, so later searches return it
@@ -620,10 +626,17 @@ Partial Public Class ExcelUtils
         Return retctidx
     End Function
 
+    Private Shared Function sameFontAndAlignment(a As CellFormat, b As CellFormat) As Boolean
+        Dim fontA As String = If(a.FontId Is Nothing, "", a.FontId.InnerText)
+        Dim fontB As String = If(b.FontId Is Nothing, "", b.FontId.InnerText)
+        Dim alignA As String = If(a.Alignment Is Nothing, "", a.Alignment.OuterXml)
+        Dim alignB As String = If(b.Alignment Is Nothing, "", b.Alignment.OuterXml)
+        Return fontA = fontB AndAlso alignA = alignB
+    End Function
+
     Public Shared Function setCellFormatIDValues(ss As Stylesheet)
-        ' Renumbers every FormatId to its position, 0 to n − 1, which getCEllFormatID relies on
-        ' when its result is used as an index. Any FormatId already in the workbook is
-        ' overwritten.
+        ' Renumbers every FormatId to its position, 0 to n − 1. Any FormatId already in the
+        ' workbook is overwritten.
         Dim allcellformats As List(Of CellFormat) = ss.CellFormats.Descendants(Of CellFormat)().ToList
         Dim index As UInt32
         index = 0
@@ -702,9 +715,8 @@ Partial Public Class ExcelUtils
                     End If
                 End If
                 retCelFormat = cf
-                ' Returns the first match's FormatId, not its position. The two agree only after
-                ' setCellFormatIDValues has run, or for formats added by mergeCellFormatsNew.
-                Return cf.FormatId
+                ' Returns the first match's position in CellFormats, which is the index cells use.
+                Return New UInt32Value(CUInt(i - 1))
             End If
 
         Next
@@ -756,9 +768,14 @@ Partial Public Class ExcelUtils
                 End If
             End If
         Next
-        ' The found fill is reused. This overload takes no asText, so the new format gets
-        ' numberFormatID only.
-        Return generateSolidFilledCellFormat(colVal, ss, fillid, numberFormatID)
+        ' The found fill is reused. That overload takes no asText, so the text number format is
+        ' passed to it and ApplyNumberFormat is set here.
+        Dim newFormatIdx As UInt32Value = generateSolidFilledCellFormat(colVal, ss, fillid, If(asText, CUInt(&H31), numberFormatID))
+        If asText Then
+            CType(ss.CellFormats.ElementAt(CInt(newFormatIdx.Value)), CellFormat).ApplyNumberFormat = True
+            ss.Save()
+        End If
+        Return newFormatIdx
     End Function
 
     ' Generate a CellFormat based on color and create the fill in the same process. Return the index of this CellFormat in the CellFormats.
@@ -773,8 +790,7 @@ Partial Public Class ExcelUtils
         Dim cellFormat As CellFormat
         ss.Fills.Count.Value += 1
         fillcount.Value = ss.Fills.Count
-        ' FormatId is 0 here, so getCEllFormatID reports 0 for this format until
-        ' setCellFormatIDValues renumbers it. The returned position is the usable index.
+        ' FormatId is 0 here. The returned position is the usable index.
         cellFormat = New CellFormat() With {
         .NumberFormatId = numberFormatID,
         .FontId = 0,
@@ -1141,8 +1157,9 @@ Partial Public Class ExcelUtils
 
         'For Now
         If asFormula Then
-            ' CellFormula must already exist on the cell. The shared string table is not touched
-            ' on this path.
+            ' A missing CellFormula is created first. The shared string table is not touched on
+            ' this path.
+            If acell.CellFormula Is Nothing Then acell.CellFormula = New CellFormula()
             acell.CellFormula.Text = value
             Return True
         End If
@@ -1210,8 +1227,12 @@ Partial Public Class ExcelUtils
                 Return "=" & thecell.CellFormula.InnerText
             End If
         End If
-        ' InnerText joins all text under the cell, a formula's text included.
+        ' InnerText joins all text under the cell, a formula's text included, so a formula cell
+        ' reads its CellValue alone.
         Dim acell = thecell.InnerText
+        If thecell.CellFormula IsNot Nothing Then
+            acell = If(thecell.CellValue Is Nothing, "", thecell.CellValue.InnerText)
+        End If
 
         If String.IsNullOrWhiteSpace(acell) Then
             Return ""
@@ -1375,7 +1396,7 @@ Partial Public Class ExcelUtils
                     ' setCellValue then returns False.
                     cellref = getInsertCellInWorksheet(CUInt(r + 1 + s1index), ExcelUtils.getIntegerAsColumnName(c + 1), wspart, True, rowTemplate)
 
-                    setCellValue(s(r, c), cellref)
+                    setCellValue(s(r, c), cellref, asTextCells)
                     If Not colorMatch Is Nothing Then
                         Dim colVarName As String = s(r, 0)
                         If indexcols Is Nothing Then
@@ -1514,7 +1535,7 @@ Partial Public Class ExcelUtils
 
     End Function
 
-    ' Add conditional formatting to the range: a three colour scale, or when onlyTop a fill on the top topPercent ranked cells.
+    ' Add conditional formatting to the range: a three colour scale, or when onlyTop a fill on the top topPercent percent of ranked cells.
     Public Shared Function heatmap(ByVal ws As Worksheet, ByVal ss As Stylesheet, Optional ByVal cellsRange As String = "", Optional ByVal onlyTop As Boolean = False, Optional ByVal topPercent As Integer = 20)
         If String.IsNullOrWhiteSpace(cellsRange) Then
             ' Without a range, the worksheet must have a dimension element.
@@ -1566,7 +1587,7 @@ Partial Public Class ExcelUtils
             ss.Descendants(Of DifferentialFormat)()
             ' The new differential format's index is the count before the append.
             ' DifferentialFormats must exist and carry Count.
-            Dim newFormatId As UInt32Value = ss.DifferentialFormats.Count
+            Dim newFormatId As New UInt32Value(ss.DifferentialFormats.Count.Value)
             Dim topFormat As New DifferentialFormat()
             Dim topFill As New Fill()
             Dim topPattern As New PatternFill()
@@ -1580,11 +1601,13 @@ Partial Public Class ExcelUtils
             topFill.Append(topPattern)
             topFormat.Append(topFill)
             ss.DifferentialFormats.Append(topFormat)
+            ss.DifferentialFormats.Count.Value += 1
             Dim topRank As New UInt32Value(CUInt(topPercent))
             Dim topRule As New ConditionalFormattingRule With {
                 .Type = ConditionalFormatValues.Top10,
                 .FormatId = newFormatId,
                 .Priority = 1,
+                .Percent = True,
                 .Rank = topRank
             }
             condFormatting.Append(topRule)

@@ -665,6 +665,28 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetImportReadsTheValueThatAFormulaCellShows()
+        Dim doc = Open(Sheets)
+        Dim list = Path.Combine(dir, "project-sheets-formula.xlsx")
+        Using wb As New ClosedXML.Excel.XLWorkbook()
+            Dim ws = wb.AddWorksheet("Sheets")
+            ws.Cell(1, 1).Value = "UniqueID"
+            ws.Cell(1, 2).Value = "Sheet Number"
+            ws.Cell(2, 1).Value = doc.GetElement(New ElementId(97)).UniqueId
+            ws.Cell(2, 2).FormulaA1 = "100+2"
+            wb.SaveAs(list, New ClosedXML.Excel.SaveOptions With {.EvaluateFormulasBeforeSaving = True})
+        End Using
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Assert.Equal("102", DirectCast(doc.GetElement(New ElementId(97)), ViewSheet).SheetNumber)
+    End Sub
+
+    <Fact>
     Public Sub SheetCreationSkipsRowsWhoseTitleBlockIsNotInTheProject()
         Dim doc = Open(TitleBlock)
         Dim list = Path.Combine(dir, "sheets-missing.csv")
