@@ -50,7 +50,7 @@ Autodesk.Revit.UI.IExternalCommand.Execute
         Dim allele = Utils.getAllElements(Nothing, True, False)
         Dim trOut As Boolean = transStart("Displace", False)
 
-        Dim baseElev = mlevels(0).Elevation 'get the elevation of the lowest level
+        Dim baseElev = mlevels.Values(0).Elevation 'get the elevation of the lowest level
 
         ' Factor mode moves each level by its own elevation times the factor. With a factor of
         ' 0.5, a level at 10 moves up 5, a level at 0 stays put, and levels below zero move down.

@@ -598,6 +598,19 @@ Public Class ViewsTests
     End Sub
 
     ' The south face of the south wall (10 feet high) is clicked.
+    ' No level at 0: levels at 4 and 14 feet move up by 4 and 14.
+    <Fact>
+    Public Sub Explode3dWorksWhenNoLevelIsAtZero()
+        Dim doc = Open(ThreeD, "Level	id=2	name=Level 1	cat=OST_Levels	x.elevation:d=4", "Level	id=3	name=Level 2	cat=OST_Levels	x.elevation:d=14")
+        PluginSession.WhenShown("explode3DForm", Sub(f)
+                                                    PluginSession.Ctl(Of RadioButton)(f, "rbFactor").Checked = True
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFactor").Text = "1"
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.explode3D"))
+        Assert.Equal({"x=0 0 4", "x=0 0 14"}, Saved(doc, "DisplacementElement").Select(Function(l) l.Substring(l.LastIndexOf("x="))))
+    End Sub
+
     <Fact>
     Public Sub SectionFromFaceLooksAtThePickedWallFace()
         Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE", Section)
