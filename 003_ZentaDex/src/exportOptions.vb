@@ -30,6 +30,7 @@ Public Class exportOptions
 
         opt.TargetUnit = ExportUnit.Centimeter
         Dim al = [Enum].GetValues(GetType(ExportUnit))
+        Return opt
 
     End Function
 
