@@ -353,13 +353,13 @@ Public Class extraFams
                                     Next
                                     logstr3 &= "Inserted " & fc & " families from GhostType " & myWrap(ghostFamilyType) & " to " & myWrap(rm.Name, """") & lineSeparator
                                 Else
-                                    Dim grm As Room = getrooms(MYactiveDoc.doc, False, , ghostFamilyType, False, True).First
-                                    Dim rmp As XYZ = myMidPoint(grm.BoundingBox(Nothing))
-
-                                    lvl = grm.Level.ProjectElevation
-                                    rmp = New XYZ(rmp.X, rmp.Y, lvl)
-
+                                    Dim grm As Room = getrooms(MYactiveDoc.doc, False, , ghostFamilyType, False, True).FirstOrDefault
                                     If Not grm Is Nothing Then
+                                        Dim rmp As XYZ = myMidPoint(grm.BoundingBox(Nothing))
+
+                                        lvl = grm.Level.ProjectElevation
+                                        rmp = New XYZ(rmp.X, rmp.Y, lvl)
+
                                         Dim famIDs As List(Of ElementId) = New List(Of ElementId)
                                         Dim fis As SortedList(Of FamilySymbol, Integer) = New SortedList(Of FamilySymbol, Integer)(New familySymbolComparer)
                                         Dim fil As SortedList(Of String, FamilyInstance) = roomData.getfamiliesInRoom(grm, "", fis)
