@@ -105,6 +105,8 @@ Public Class extraFamsForm
                     ' If the copy fails, the method stops without opening the file.
                     Return
                 End Try
+            Else
+                Return
             End If
         End If
         ExcelOpen(ExcelFile, False, True)
@@ -127,7 +129,7 @@ Public Class extraFamsForm
         End With
     End Sub
 
-    Private Sub comboGhostPar_SelectedIndexChanged(sender As Object, e As EventArgs) Handles comboGhostPar.Click
+    Private Sub comboGhostPar_SelectedIndexChanged(sender As Object, e As EventArgs) Handles comboGhostPar.SelectedIndexChanged
         roomData.extraFamPar = comboGhostPar.Text
     End Sub
 End Class
