@@ -669,10 +669,10 @@ Public Class faceUtils
     ''' </summary>
     Public Shared Function quadrantOfRadianAngle(radianAngle As Double) As Integer
         While radianAngle > Math.PI * 2
-            radianAngle -= Math.PI / 2
+            radianAngle -= Math.PI * 2
         End While
         While radianAngle < 0
-            radianAngle += Math.PI / 2
+            radianAngle += Math.PI * 2
         End While
         If radianAngle >= 0 And radianAngle <= Math.PI / 2 Then
             Return 1
@@ -810,15 +810,15 @@ Public Class faceUtils
         Dim f As Line = TryCast(cl.First, Line)
         Dim ctr As Integer = cl.Count - 1
         If f Is Nothing Then Return cl
-        ' If every curve matches the first, this loop takes them all and the list comes out in
-        ' reverse order.
+        ' If every curve matches the first, this loop takes them all and the list keeps its
+        ' order.
         For i As Integer = cl.Count - 1 To 0 Step -1
             Dim l As Line = TryCast(cl(i), Line)
             If l Is Nothing Then Exit For
             If nearlyEquals(l.Direction, f.Direction, 0.001, False, False) = False Then
                 Exit For
             End If
-            retList.Add(l)
+            retList.Insert(0, l)
             ctr = ctr - 1
         Next
         For i As Integer = 0 To ctr
@@ -872,7 +872,10 @@ Public Class faceUtils
             newRetCurves.Add(Line.CreateBound(retList(l), retList(l - 1)))
         Next
         newRetCurves.Add(Line.CreateBound(retList(0), retList.Last))
-        retCurves = newRetCurves
+        If retCurves IsNot Nothing Then
+            retCurves.Clear()
+            retCurves.AddRange(newRetCurves)
+        End If
         Return CurveLoop.Create(newRetCurves)
     End Function
     ''' <summary>
@@ -1039,11 +1042,17 @@ Public Class faceUtils
             Dim c As Curve = cl(i)
             Dim c2 As Line = TryCast(c, Line)
             If l Is Nothing OrElse c2 Is Nothing Then
-                retList.Add(c)
+                If linesJoined Then
+                    retList.Add(mycreateline(startP, endP))
+                    linesJoined = False
+                Else
+                    retList.Add(curCrv)
+                End If
                 curCrv = c
                 l = TryCast(curCrv, Line)
                 startP = curCrv.GetEndPoint(0)
                 endP = curCrv.GetEndPoint(1)
+                If i = cl.Count - 1 Then retList.Add(c)
                 Continue For
             End If
             If nearlyEquals(l.Direction, c2.Direction, tol, False, False) AndAlso nearlyEquals(l.GetEndPoint(1), c2.GetEndPoint(0), tol, False, False) Then
@@ -1721,7 +1730,7 @@ cont1:
             If tempLine IsNot Nothing Then
                 lins.Add(tempLine)
             End If
-            tempGelemInst = TryCast(geoBaseObj, GeometryInstance)
+            If TypeOf geoBaseObj Is GeometryInstance Then tempGelemInst = TryCast(geoBaseObj, GeometryInstance)
         Next
         If multipleLineLoop.Count > 0 Then
             tempSolid = multipleLineLoop.First
@@ -1928,8 +1937,9 @@ cont1:
     Public Shared Function matchFacefromGElemAndPoint(gelem As GeometryElement, pos As XYZ, ByRef retmaterial As List(Of Material), ByRef retdoc As Document, ByRef retfaceid As String) As Face
         Dim isFound As Face = Nothing
         Dim distance As Double = 999
+        Dim isFoundNo As Integer = 0
         For Each geoBaseObj As GeometryObject In gelem
-            If geoBaseObj.GetType = GetType(Solid) Then
+            If TypeOf geoBaseObj Is Solid OrElse TypeOf geoBaseObj Is GeometryInstance Then
                 Dim solid1 As Solid = TryCast(geoBaseObj, Solid)
                 If solid1 Is Nothing Then
                     Dim geoElemInst As GeometryInstance = TryCast(geoBaseObj, GeometryInstance)
@@ -1938,6 +1948,7 @@ cont1:
                         solid1 = TryCast(geoBaseObj2, Solid)
                         Exit For
                     Next
+                    If solid1 Is Nothing Then Continue For
                 End If
                 For x As Integer = 0 To solid1.Faces.Size - 1
                     Try
@@ -1954,6 +1965,7 @@ cont1:
                         If distance > tempTolDistance Then
                             distance = tempTolDistance
                             isFound = f
+                            isFoundNo = x
                         End If
                         If tempTolDistance < tol Then
                             If f.HasRegions Then
@@ -1982,7 +1994,7 @@ cont1:
                 Next
             End If
         Next
-        retfaceid = 0
+        retfaceid = isFoundNo.ToString
         If Not isFound Is Nothing AndAlso Not retmaterial Is Nothing Then
             retmaterial.Add(retdoc.GetElement(isFound.MaterialElementId))
         End If
@@ -2147,12 +2159,13 @@ cont1:
                                             Dim reg As Face = f1.GetRegions()(facNumbers(i))
                                             If reg IsNot Nothing Then
                                                 retlist.Add(reg)
+                                                If IDStringBuilder.Length > 0 Then IDStringBuilder &= "+"
                                                 IDStringBuilder &= facNumbers(i)
                                             End If
                                         End If
 
                                     Next
-                                    retFaceIDs = buildIDstring(item.Id, facNumber(0), item.Document, 0, , , IDStringBuilder)
+                                    retFaceIDs = buildIDstring(item.Id, facNumber(0), item.Document, -1, , , IDStringBuilder)
                                 Else
 
                                     Dim f2 As Face = f1.GetRegions()(facNumber(1))
@@ -2227,7 +2240,7 @@ cont1:
                 If f1.HasRegions = True Then
                     Try
                         Dim f2 As Face = f1.GetRegions()(facNumber(1))
-                        myFaceMaterial(f2, item)
+                        myFaceMaterial(f2, item, tempMat)
                     Catch ex As Exception
                         If debugAr Then writelog(ex.Message, "", False, False, False, False, debugVerbose, False)
                         Return Nothing
@@ -2251,7 +2264,7 @@ cont1:
                         Else
                             f1 = s.Faces(0)
                         End If
-                        myFaceMaterial(f1, item)
+                        myFaceMaterial(f1, item, tempMat)
                     End If
                 End If
             End If
@@ -2335,7 +2348,7 @@ cont1:
 
             Dim r As SetComparisonResult = theLine.Intersect(c)
             Select Case r
-                Case SetComparisonResult.Disjoint : Return True
+                Case SetComparisonResult.Disjoint : Return False
                 Case SetComparisonResult.Overlap : Return True
                 Case SetComparisonResult.Subset : Return True
                 Case SetComparisonResult.Superset : Return True
@@ -2432,7 +2445,7 @@ cont1:
                 End If
             Next
         Next
-        If lowestCurve Is Nothing Then
+        If lowestCurve Is Nothing AndAlso tol < 0.1 Then
             Return bottomEdgeofFaceAsCurve(face, 0.1)
         Else
             Return lowestCurve
