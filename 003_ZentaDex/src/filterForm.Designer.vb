@@ -560,7 +560,7 @@ Partial Class filterForm
         '
         'cmdHelp
         '
-        Me.cmdHelp.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.cmdHelp.DialogResult = System.Windows.Forms.DialogResult.None
         Me.cmdHelp.Location = New System.Drawing.Point(457, 464)
         Me.cmdHelp.Name = "cmdHelp"
         Me.cmdHelp.Size = New System.Drawing.Size(75, 23)
