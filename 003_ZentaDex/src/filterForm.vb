@@ -74,10 +74,15 @@ Public Class filterForm
 #Region "handlers"
 
     Private Sub TabControl1_TabIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.SelectedIndexChanged
-        ' Only the simple page at index 0 needs its lists rebuilt.
+        ' Only the simple page at index 0 needs its lists rebuilt; the complex page gets the full
+        ' parameter list back.
         Dim ind As Integer = TabControl1.SelectedIndex
         Select Case ind
             Case 0
+                If TabControl1.SelectedTab IsNot Nothing AndAlso TabControl1.SelectedTab.Name.ToLower.Equals("tabfiltercomplex") Then
+                    Utils.listBoxStuffer(mAllpars, lbFilPars, False, vbCrLf, ",", False)
+                    Exit Sub
+                End If
                 loadcomboBox(comboFilA1)
                 loadcomboBox(comboFilA2)
                 loadcomboBox(comboFilA3)
@@ -334,6 +339,7 @@ Public Class filterForm
     ''' segments are read.
     ''' </summary>
     Private Function stuffSimpleFilterPanel(ByVal multi As String)
+        clearSimpleRows()
         If Not String.IsNullOrWhiteSpace(multi) Then
             Dim chars As Char() = {"(", ")", "&", "|"}
             Dim complexfilter As Boolean = False
@@ -348,6 +354,12 @@ Public Class filterForm
                 complexfilter = False
                 comboFilA1.Text = multi
             Else
+                For Each seg As String In multi.Split(chars)
+                    If seg.Split("\").Length < 3 Then
+                        MsgBox("Unable to convert complex filter to simple filter.")
+                        Exit Function
+                    End If
+                Next
                 If Not complexfilter Then
                     Dim tstrings As String() = multi.Split("\")
                     comboFilA1.Text = tstrings(0)
@@ -405,6 +417,14 @@ Public Class filterForm
 
         End If
     End Function
+    Private Sub clearSimpleRows()
+        For Each cb As ComboBox In {comboFilA1, comboFilA2, comboFilA3, comboFilA4}
+            cb.Text = "(none)"
+        Next
+        rbFilA2And.Checked = True
+        rbFilA3And.Checked = True
+        rbFilA4And.Checked = True
+    End Sub
 #End Region
 
     ''' <summary>

@@ -806,6 +806,34 @@ Public Class FamiliesTests
         Assert.Equal(2, New FilteredElementCollector(doc, New ElementId(40)).ToElements().Count)
     End Sub
 
+    <Fact>
+    Public Sub ARScheduleFilterEditedInTheComplexEditorComesBackAsItsRowsAlone()
+        ' Three rows, the second joined by Or, edited to two rows joined by And: the simple rows give those two alone.
+        PluginSession.Open(sample({}, ln("View", "id=40", "name=Doors Template", "cat=OST_Views", "x.viewtype:s=Legend", "p.VIEW_SCALE:i=50")))
+        Dim filter As String = Nothing
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboViewTemplate").Text = "Doors Template"
+                                                     PluginSession.Ctl(Of ComboBox)(f, "comboLegType").Text = "Doors"
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text = "Width\=\""3""|Height\=\""7""&Mark\=\""A"""
+                                                     press(f, "cmdFilterSet")
+                                                 End Sub)
+        PluginSession.WhenShown("filterForm", Sub(f)
+                                                 ' Clicked unfocused: Mono fails to remove a tab page that holds the focus.
+                                                 PluginSession.Ctl(Of Button)(f, "cmdFilterComplex").PerformClick()
+                                                 PluginSession.Ctl(Of TextBox)(f, "tbFilterText").Text = "Width\=\""3""&Height\=\""7"""
+                                                 PluginSession.Ctl(Of Button)(f, "cmdFilterSimple").PerformClick()
+                                                 press(f, "cmdOK")
+                                             End Sub)
+        PluginSession.WhenShown("ARScheduleForm", Sub(f)
+                                                     filter = PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text
+                                                     ' Emptied again: the form keeps its filter for the next run.
+                                                     PluginSession.Ctl(Of TextBox)(f, "tbFilter").Text = ""
+                                                     press(f, "cmdCancel")
+                                                 End Sub)
+        run("ARSchedule")
+        Assert.Equal("Width\Equals\""3""&Height\Equals\""7""", filter)
+    End Sub
+
     ' ---- references ----
 
     Private Shared Function descendants(c As Control) As IEnumerable(Of Control)
