@@ -31,8 +31,8 @@ Partial Public Class Utils
         Dim c As String
         Dim reader As StreamReader
 
-        ' The test is case-sensitive and matches ".csv" anywhere in the name.
-        If fileName.Contains(".csv") = False Then
+        ' The test ignores case and matches ".csv" anywhere in the name.
+        If fileName.ToLower.Contains(".csv") = False Then
             ExcelReadCSV = ExcelRead(fileName, 0, 0, stopOnEmpty, checkColforVal, lookForVal, False, False, False, False, "Select Sheet")
             Exit Function
         End If
@@ -91,13 +91,15 @@ Partial Public Class Utils
                         ElseIf c3.Equals(vbCr) OrElse c3.Equals(vbLf) OrElse c3.Equals(vbCrLf) Then
 
                             currentcolstring.Add("")
-                            Dim astringcopy As New List(Of String)
-                            For Each aentry In currentcolstring
-                                astringcopy.Add(aentry)
-                            Next
-                            allrowsstring.Add(astringcopy)
-                            If currentcolstring.Count > maxcols Then
-                                maxcols = currentcolstring.Count
+                            If checkColforVal = -1 OrElse If(checkColforVal >= 0, If(currentcolstring.Count - 1 >= checkColforVal, currentcolstring(checkColforVal).ToLower.Contains(lookForVal), False), False) OrElse (checkColforVal = -2 AndAlso currentcolstring.Where(Function(x) x.ToLower.Contains(lookForVal)).Count > 0) Then
+                                Dim astringcopy As New List(Of String)
+                                For Each aentry In currentcolstring
+                                    astringcopy.Add(aentry)
+                                Next
+                                allrowsstring.Add(astringcopy)
+                                If currentcolstring.Count > maxcols Then
+                                    maxcols = currentcolstring.Count
+                                End If
                             End If
 
                             currentcolstring.Clear()
@@ -118,6 +120,9 @@ Partial Public Class Utils
                         currentcolstring.Add(afterquote)
                         afterquote = ""
                         inquote = False
+                    ElseIf Not String.IsNullOrWhiteSpace(afterquote) Then
+                        currentcolstring.Add(afterquote & c)
+                        afterquote = ""
                     Else
                         '"hello"," START CELL CONTENT
                         afterquote = c2
@@ -125,10 +130,10 @@ Partial Public Class Utils
                     End If
                     Continue Do
                 ElseIf c2 = vbCrLf OrElse c2 = vbCr OrElse c2 = vbLf Then
-                    If c.Equals(vbCr) Then
+                    If c2.Equals(vbCr) Then
                         Dim clf As String = ChrW(reader.Read())
                         If clf.Equals(vbLf) Then
-                            c &= clf
+                            c2 &= clf
                         Else
                             MsgBox("Carriage return not followed by line feed")
                         End If
@@ -250,6 +255,7 @@ Partial Public Class Utils
         Loop
         ' Cells finished on a final line with no trailing line break go through the same
         ' filter.
+        If currentcolstring.Count > 0 OrElse Not String.IsNullOrWhiteSpace(afterquote) Then currentcolstring.Add(afterquote)
         If currentcolstring IsNot Nothing AndAlso currentcolstring.Count > 0 Then
 
 

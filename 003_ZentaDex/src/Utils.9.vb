@@ -231,7 +231,7 @@ Partial Public Class Utils
                                   Optional selectSheet As Boolean = False, Optional shtMsg As String = "Select Sheet") As Object
         'checkcolforval = -1 no check >-1 location of columns to check for the val. -2 check across all columns
 
-        If FileName.Contains(".csv") Then
+        If FileName.ToLower.Contains(".csv") Then
             Return ExcelReadCSV(FileName, 0, 0, stopOnEmpty, checkColforVal, lookForVal, filefailed)
         End If
 

@@ -371,8 +371,9 @@ Public Class FamiliesTests
     <Fact>
     Public Sub ObjectStylesDeletesTheSubcategoriesMarkedForDelete()
         Dim doc = PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls") & ln("Category", "id=901", "name=Trim", "parent=OST_Walls")))
-        Dim csv = tempFile(".csv")
-        File.WriteAllLines(csv, {"Category,Sub Category,Red,Green,Blue,Projection Weight,Cut Weight,Material,Line Pattern,Delete", "Walls,Hatch,0,0,0,1,1,,,1"})
+        ' A file named in capitals whose last line has no line break.
+        Dim csv = tempFile(".CSV")
+        File.WriteAllText(csv, "Category,Sub Category,Red,Green,Blue,Projection Weight,Cut Weight,Material,Line Pattern,Delete" & vbCrLf & "Walls,Hatch,0,0,0,1,1,,,1")
         whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True)
         Dim log = whenGrid()
         run("objectStyles")
