@@ -255,6 +255,7 @@ loop1:
         End If
         Dim SheetName As String = Nothing
         Dim doc As SpreadsheetDocument
+        Dim fs As FileStream = Nothing
         If Not rdOnly Then
             If selectSheet Then
                 Dim shts As List(Of Sheet) = ExcelUtils.getExcelSheets(FileName, Nothing)
@@ -281,8 +282,10 @@ loop1:
             ' The read-only path opens its own read stream. A failure here leaves doc as Nothing,
             ' which the check below reports.
             Try
-                doc = SpreadsheetDocument.Open(New FileStream(FileName, FileMode.Open, FileAccess.Read), False)
+                fs = New FileStream(FileName, FileMode.Open, FileAccess.Read)
+                doc = SpreadsheetDocument.Open(fs, False)
             Catch ex As Exception
+                If fs IsNot Nothing Then fs.Dispose()
                 filefailed = True
             End Try
 
@@ -303,6 +306,7 @@ loop1:
             Dim wsPart As WorksheetPart = wbPart.GetPartById(targetSheet.Id)
             vals = ExcelUtils.getCellValuesAsArray(wbPart, wsPart, readValuesnotFormulas)
             doc.Close()
+            If fs IsNot Nothing Then fs.Dispose()
         Else
             MsgBox("Unable to open file " & wrap(FileName, False, False, ",") & ". Aborting routine.")
             filefailed = True : Return (Nothing)
@@ -389,9 +393,9 @@ loop1:
             Return (Nothing)
         End If
         Dim maxRow As Long = vals.GetUpperBound(0)
-        ' More than two columns is rejected. The first column is the key and the second the value.
-        If vals.GetUpperBound(1) > 1 Then
-            MsgBox("Excel file can only have two columns")
+        ' Anything but two columns is rejected. The first column is the key and the second the value.
+        If vals.GetUpperBound(1) > 1 OrElse vals.GetUpperBound(1) < 1 Then
+            MsgBox("Excel file must have two columns")
             doc.Close()
             Return (Nothing)
         End If
