@@ -133,8 +133,8 @@ Optional ByVal pars() As String = Nothing, Optional ByVal vbSwap As Boolean = Tr
             sortByFieldsBase1(0) = 1
         End If
         ' Line breaks and commas inside cells are replaced with tokens so they cannot split rows
-        ' or fields. The caller's array is changed in place.
-        If vbSwap Then vals = ZentaDex.Utils.swapVBItems(vals, False, True)
+        ' or fields. A copy is swapped, so the caller's array is left as it was.
+        If vbSwap Then vals = ZentaDex.Utils.swapVBItems(CType(vals.Clone(), String(,)), False, True)
         For i As Integer = 0 To vals.GetUpperBound(0)
             For j As Integer = 0 To vals.GetUpperBound(1)
                 If vals(i, j) IsNot Nothing Then s1 &= vals(i, j)
@@ -144,11 +144,11 @@ Optional ByVal pars() As String = Nothing, Optional ByVal vbSwap As Boolean = Tr
         Next
         s1 = s1.Trim
 
-        ' This also changes the caller's array. The default field 1 becomes 0, and
-        ' sortListNumericMulti then drops it.
+        ' This also changes the caller's array. Field 1 is left as 1, because
+        ' sortListNumericMulti drops a field of 0.
         If subtractOnetoSortCol Then
             For i As Integer = 0 To sortByFieldsBase1.GetUpperBound(0)
-                If sortByFieldsBase1(i) > 0 Then sortByFieldsBase1(i) -= 1
+                If sortByFieldsBase1(i) > 1 Then sortByFieldsBase1(i) -= 1
             Next
         End If
 
@@ -619,6 +619,7 @@ Optional nRows As Integer = -1, Optional nCols As Integer = -1) As String(,)
         ' This only checks that the excel.application class key exists under HKEY_CLASSES_ROOT.
         exc = Registry.ClassesRoot.OpenSubKey("excel.application")
         If exc Is Nothing Then Return 0
+        exc.Close()
         Return 1
     End Function
     Public Shared Function textFileRead _
@@ -641,9 +642,9 @@ Optional nRows As Integer = -1, Optional nCols As Integer = -1) As String(,)
         Try
             s1 = IO.File.ReadAllText(file_Name)
         Catch ex As Exception
-            ' This message box is shown even when quiet is True. s1 stays Nothing, so Nothing is
+            ' This message box is shown only when quiet is False. s1 stays Nothing, so Nothing is
             ' returned.
-            MsgBox("Failed reading file " & wrap(file_Name, False, False, ",") & vbCrLf & ex.Message)
+            If Not quiet Then MsgBox("Failed reading file " & wrap(file_Name, False, False, ",") & vbCrLf & ex.Message)
             writelog("Failed reading file " & wrap(file_Name, False, False, ",") & vbCrLf & ex.Message, "", False, False, False, False, False, False)
         End Try
         Return s1
