@@ -355,36 +355,40 @@ Partial Public Class Utils
                     Dim bmpSource As BitmapSource = getBitMapSourceFromFile(path, iconsize)
                     ' Both image paths share this one temp file, so each call overwrites it.
                     Dim imagePath As String = Command.arLogfolder + "tmpico.jpg"
-                    Dim fileStr As New FileStream(imagePath, FileMode.Create)
-                    Dim encoder As New JpegBitmapEncoder With
-                            {
-                                .FlipHorizontal = False, .FlipVertical = False,
-                                .QualityLevel = 100, .Rotation = Rotation.Rotate0
-                            }
-                    encoder.Frames.Add(BitmapFrame.Create(bmpSource))
-                    encoder.Save(fileStr)
-                    Dim imgsrc As Bitmap = CType(Image.FromStream(fileStr), Bitmap)
-                    fileStr.Close()
-                    fileStr.Dispose()
-                    Return imgsrc
+                    Using fileStr As New FileStream(imagePath, FileMode.Create)
+                        Dim encoder As New JpegBitmapEncoder With
+                                {
+                                    .FlipHorizontal = False, .FlipVertical = False,
+                                    .QualityLevel = 100, .Rotation = Rotation.Rotate0
+                                }
+                        encoder.Frames.Add(BitmapFrame.Create(bmpSource))
+                        encoder.Save(fileStr)
+                        fileStr.Position = 0
+                        Using img As Image = Image.FromStream(fileStr)
+                            Dim imgsrc As Bitmap = New Bitmap(img)
+                            Return imgsrc
+                        End Using
+                    End Using
 
                 Case GetType(ImageType)
                     Dim path As String = TryCast(ee, ImageType).Path
                     If path Is Nothing Then Exit Select
                     Dim bmpSource As BitmapSource = getBitMapSourceFromFile(path, iconsize)
                     Dim imagePath As String = Command.arLogfolder + "tmpico.jpg"
-                    Dim fileStr As New FileStream(imagePath, FileMode.Create)
-                    Dim encoder As New JpegBitmapEncoder With
-                            {
-                                .FlipHorizontal = False, .FlipVertical = False,
-                                .QualityLevel = 100, .Rotation = Rotation.Rotate0
-                            }
-                    encoder.Frames.Add(BitmapFrame.Create(bmpSource))
-                    encoder.Save(fileStr)
-                    Dim imgsrc As Bitmap = CType(Image.FromStream(fileStr), Bitmap)
-                    fileStr.Close()
-                    fileStr.Dispose()
-                    Return imgsrc
+                    Using fileStr As New FileStream(imagePath, FileMode.Create)
+                        Dim encoder As New JpegBitmapEncoder With
+                                {
+                                    .FlipHorizontal = False, .FlipVertical = False,
+                                    .QualityLevel = 100, .Rotation = Rotation.Rotate0
+                                }
+                        encoder.Frames.Add(BitmapFrame.Create(bmpSource))
+                        encoder.Save(fileStr)
+                        fileStr.Position = 0
+                        Using img As Image = Image.FromStream(fileStr)
+                            Dim imgsrc As Bitmap = New Bitmap(img)
+                            Return imgsrc
+                        End Using
+                    End Using
                 ' Only the first symbol of the family is used. If it has no preview a blank bitmap
                 ' is returned, and a family with no symbols ends up blank too.
                 Case GetType(Family) 'Here we get the first preview from the family types
@@ -602,6 +606,7 @@ Partial Public Class Utils
             End Try
 
         End If
+        Return True
     End Function
 
     ''' <summary>

@@ -267,8 +267,9 @@ Partial Public Class findfamForm
                         lvi.ImageIndex = imageKey
                         lvi.Name = fn.Name
                         lvFind.Items.AddRange(New ListViewItem() {lvi})
-                        ' The image is read from the still-open stream, so this must stay before
+                        ' The image is read from the start of the still-open stream, so this must stay before
                         ' Close and Dispose.
+                        JpegStream.Position = 0
                         ilistLvFindImages.Images.Add(Bitmap.FromStream(JpegStream))
                         JpegStream.Close()
                         JpegStream.Dispose()
