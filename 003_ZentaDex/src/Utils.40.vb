@@ -324,9 +324,9 @@ Partial Public Class Utils
         If unittype = Nothing Then
             unittype = getProjectDisplayUnitType(Nothing, Nothing)
         End If
-        UnitUtils.ConvertFromInternalUnits(CDbl(val), unittype)
-        ' Format takes the internal value and applies the document's length format options.
-        Return UnitFormatUtils.Format(MYactiveDoc.doc.GetUnits(), SpecTypeId.Length, CDbl(val), True)
+        Dim conv As Double = UnitUtils.ConvertFromInternalUnits(CDbl(val), unittype)
+        ' The internal value is converted to unittype and rounded to decimalplaces.
+        Return System.Math.Round(conv, decimalplaces).ToString
     End Function
     ''' <summary>
     ''' Empty or null input gives "0".

@@ -353,8 +353,8 @@ Public Class AnnotationTests
         Assert.Equal({"SOP1", "SOP1.1", "SOP1.2", "SOP1.3"}, marks.Select(Function(m) m.LookupParameter("Mark").AsString()))
         Assert.Equal({"9 11 0", "9 9 0", "11 11 0", "11 9 0"}, marks.Select(Function(m) DirectCast(m.Location, LocationPoint).Point).Select(Function(p) p.X & " " & p.Y & " " & p.Z))
         ' Their project coordinates, in millimetres, in their parameters and the log.
-        Assert.Equal({"2743.2", "3352.8", "0"}, {"SetoutX", "SetoutY", "SetoutZ"}.Select(Function(n) marks(0).LookupParameter(n).AsString()))
-        Assert.Contains(marks(0).Id.ToString() & "|SOP1|2743.2|3352.8|0", log)
+        Assert.Equal({"2743", "3353", "0"}, {"SetoutX", "SetoutY", "SetoutZ"}.Select(Function(n) marks(0).LookupParameter(n).AsString()))
+        Assert.Contains(marks(0).Id.ToString() & "|SOP1|2743|3353|0", log)
     End Sub
 
     ' ---- the rules the jobs rest on ----
@@ -521,7 +521,7 @@ Public Class AnnotationTests
         setupPointsForm("cmdRenumber", "-cbSuffix")
         run("setupPoints")
         Assert.Equal({"SOP1.1", "SOP1", "SOP2", "SOP2.1"}, {42, 43, 44, 45}.Select(Function(i) doc.GetElement(New ElementId(i)).LookupParameter("Mark").AsString()))
-        Assert.Equal("1219.2", doc.GetElement(New ElementId(45)).LookupParameter("SetoutX").AsString())
+        Assert.Equal("1219", doc.GetElement(New ElementId(45)).LookupParameter("SetoutX").AsString())
     End Sub
 
     <Fact>
