@@ -161,7 +161,7 @@ Partial Public Class Utils
     Public Shared Function getLinePatternElementByName(ByVal vName As String, ByVal doc As Document, Optional ByRef SolidID As ElementId = Nothing, Optional create As Boolean = False) As LinePatternElement
         ' A blank name or any casing of "solid" is searched as "Solid", and SolidID is set either
         ' way.
-        If vName.ToLower.Equals("solid") Or String.IsNullOrWhiteSpace(vName) Then
+        If String.IsNullOrWhiteSpace(vName) OrElse vName.ToLower.Equals("solid") Then
             vName = "Solid"
             SolidID = New ElementId(-3000010)
         End If
@@ -406,9 +406,10 @@ skip:
             Next
             Return result
         Catch ex As Exception
-            ' After an error the message is shown and the function returns Nothing, not an empty
-            ' list.
+            ' After an error the message is shown and the references gathered so far are
+            ' returned.
             MsgBox(ex.Message & vbCrLf & ex.StackTrace)
+            Return result
         End Try
 
     End Function
@@ -466,9 +467,8 @@ skip:
             Dim thisRevitlinks As New List(Of RevitLinkInstance)
             For Each elem In elems
                 Dim link = CType(elem, RevitLinkInstance)
-                ' GetLinkDocument has no document for an unloaded link. Any error that follows
-                ' shows the message and returns Nothing.
-                If linkDoc.PathName = link.GetLinkDocument.PathName Then
+                ' GetLinkDocument has no document for an unloaded link, which is skipped.
+                If link.GetLinkDocument IsNot Nothing AndAlso linkDoc.PathName = link.GetLinkDocument.PathName Then
                     thisRevitlinks.Add(link)
                 End If
             Next
