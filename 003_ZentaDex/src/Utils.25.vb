@@ -442,13 +442,14 @@ Partial Public Class Utils
 
         ' Only an OK result maps to Yes. Every other close gives Cancel and leaves
         ' useAsDefault unchanged.
-        Dim form As msgboxyesnodefaultform = New msgboxyesnodefaultform(formtitle, message, useAsDefault)
+        Using form As msgboxyesnodefaultform = New msgboxyesnodefaultform(formtitle, message, useAsDefault)
         form.ShowDialog()
         If form.DialogResult = System.Windows.Forms.DialogResult.OK Then
             useAsDefault = form.cbDefault.Checked
             Return MsgBoxResult.Yes
         End If
         Return MsgBoxResult.Cancel
+        End Using
     End Function
 
     ''' <summary>
@@ -466,7 +467,7 @@ Partial Public Class Utils
         Optional dropVals As List(Of String) = Nothing
         ) As String
 
-        Dim form As InputLineFormDropDown = New InputLineFormDropDown(formtitle, request, dropVals)
+        Using form As InputLineFormDropDown = New InputLineFormDropDown(formtitle, request, dropVals)
         form.comboBox1.Text = value
         Try
             form.NumericUpDown1.Value = CDec(value)
@@ -500,5 +501,6 @@ Partial Public Class Utils
                 Return CStr(form.NumericUpDown1.Value)
             End If
         End If
+        End Using
     End Function
 End Class
