@@ -141,12 +141,12 @@ Partial Public Class Utils
         If cn = 0 Then Return (Nothing)
         Dim cl As Integer = lView.Items(0).SubItems.Count
 
-        ' Bounds are inclusive, so the array has one more row and one more column than the list.
-        ' Reads past the last item or subitem throw and are caught, leaving "" there. Each row is
-        ' cut to the first item's subitem count plus one.
-        Dim str(CInt(cn), cl) As String
-        For i = 0 To cn
-            For c = 0 To cl
+        ' Bounds are inclusive, so each is the item or subitem count less one. Reads past a row's
+        ' last subitem throw and are caught, leaving "" there. Each row is cut to the first
+        ' item's subitem count.
+        Dim str(CInt(cn) - 1, cl - 1) As String
+        For i = 0 To cn - 1
+            For c = 0 To cl - 1
 
                 Try
                     str(i, c) = lView.Items(i).SubItems(c).Text
@@ -203,8 +203,8 @@ Partial Public Class Utils
     Public Shared Function ListViewtoStringSingle(ByRef lView As ListView) As String
 
         Dim cn As Integer = lView.Items.Count
-        ' This needs at least one item, because Items(0) throws on an empty list. Each item's text
-        ' is trimmed and followed by a comma, the last one included.
+        If cn = 0 Then Return ""
+        ' Each item's text is trimmed and followed by a comma, the last one included.
         Dim cl As Integer = lView.Items(0).SubItems.Count
 
         Dim str As String

@@ -30,7 +30,8 @@ Partial Public Class Utils
                 Case StorageType.String
                     value = myWrap(p.AsString, """", False, False)
                 Case StorageType.ElementId
-                    Dim eid As ElementId = p.Id
+                    Dim eid As ElementId = p.AsElementId
+                    value = myWrap("", """", False, False)
                     If eid.IntegerValue >= 0 Then
                         Dim idparameter As Element
                         Try
@@ -80,7 +81,7 @@ Partial Public Class Utils
         Dim totalcolwidth As Integer
         If impList Is Nothing Then Return False
 
-        Dim lines() As String = impList.Split(sep1)
+        Dim lines() As String = impList.Split(New String() {sep1}, StringSplitOptions.None)
 
         If NoClear = False Then lView.Items.Clear()
 
@@ -183,7 +184,7 @@ Partial Public Class Utils
         Dim totalcolwidth As Integer
         If impList Is Nothing Then Return False
 
-        Dim lines() As String = impList.Split(sep1)
+        Dim lines() As String = impList.Split(New String() {sep1}, StringSplitOptions.None)
 
         If NoClear = False Then lView.Items.Clear()
 
@@ -273,12 +274,11 @@ Partial Public Class Utils
         ' The column count is taken from the first item only.
         Dim colCount = lView.Items(0).SubItems.Count
 
-        ' VB array bounds are inclusive, so the array is one larger than the item and column
-        ' counts in each dimension; cells with no matching item or subitem are caught below and
-        ' left as an empty string.
-        Dim retStr(rowCount, colCount) As String
-        For i As Integer = 0 To rowCount
-            For j = 0 To colCount
+        ' VB array bounds are inclusive, so each bound is the item or column count less one;
+        ' cells with no matching subitem are caught below and left as an empty string.
+        Dim retStr(rowCount - 1, colCount - 1) As String
+        For i As Integer = 0 To rowCount - 1
+            For j = 0 To colCount - 1
 
                 Try
                     retStr(i, j) = lView.Items(i).SubItems(j).Text
@@ -294,6 +294,9 @@ Partial Public Class Utils
     End Function
     Public Shared Function ListViewtoStringSingle(ByRef lView As ListView) As String
         Dim rowCount As Long = lView.Items.Count
+
+        'Exit if no data
+        If rowCount = 0 Then Return ""
 
         Dim colCount = lView.Items(0).SubItems.Count
 
@@ -573,7 +576,7 @@ Partial Public Class Utils
         ' A line shorter than the application's short-curve tolerance cannot be created, so
         ' nothing is drawn and Nothing is returned.
         If XYZMath.FindDistance(pt, pt2, False) < MYactiveApp.app.ShortCurveTolerance Then Return Nothing
-        Dim t As New Transaction(doc, "Line")
+        Using t As New Transaction(doc, "Line")
         ' A transaction is started and committed here only when the document is not already inside
         ' one.
         If doc.IsModifiable = False Then
@@ -592,10 +595,11 @@ Partial Public Class Utils
 
         Dim aLine As Line = Line.CreateBound(pt, pt2)
 
-        dc = MYactiveDoc.doc.Create.NewDetailCurve(view, aLine)
+        dc = doc.Create.NewDetailCurve(view, aLine)
 
         If t.HasStarted Then t.Commit()
         Return dc
+        End Using
     End Function
 
     ''' <summary>
@@ -614,7 +618,7 @@ Partial Public Class Utils
         ' The default offset is in model X and Y, not along the view axes.
         If dir Is Nothing Then dir = New XYZ(10, 10, 0)
 
-        Dim t As New Transaction(doc, "Line")
+        Using t As New Transaction(doc, "Line")
         If doc.IsModifiable = False Then
             t.Start()
         End If
@@ -626,7 +630,7 @@ Partial Public Class Utils
         If Not String.IsNullOrWhiteSpace(text) Then
 
             placeNote(text, 5, view, False, pt, "Location for note", Nothing)
-            placeNote(text & "-a", 5, Nothing, False, pt.Add(dir), "Location for note", Nothing)
+            placeNote(text & "-a", 5, view, False, pt.Add(dir), "Location for note", Nothing)
 
 
         End If
@@ -634,11 +638,12 @@ Partial Public Class Utils
 
         Dim aLine As Line = Line.CreateBound(pt, pt.Add(dir))
 
-        dc = MYactiveDoc.doc.Create.NewDetailCurve(view, aLine)
+        dc = doc.Create.NewDetailCurve(view, aLine)
 
         If t.HasStarted Then t.Commit()
 
         Return dc
+        End Using
     End Function
 
 
