@@ -1219,7 +1219,7 @@ Public Class formUtils
       End If
     End If
 
-    Dim proc As New Process
+    Using proc As New Process
     proc.StartInfo.FileName = fname
     proc.Start()
 
@@ -1239,6 +1239,7 @@ Public Class formUtils
         windowUtils.waitForWindowtoClose(getFileNameOrPath(fname))
       End Try
     End If
+    End Using
 
   End Function
 

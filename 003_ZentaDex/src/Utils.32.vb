@@ -39,7 +39,7 @@ Partial Public Class Utils
                 ' A vertical line cannot lie in a horizontal plane. In that case the sketch plane
                 ' is built from X and Z through the start point.
                 If Not dir.Normalize.nearlyequals(XYZ.BasisZ, 0.001, False, True, -1) Then
-                    Dim pOri As Plane = Plane.CreateByOriginAndBasis(Line.CreateBound(pt, pt2).Direction, XYZ.BasisX, XYZ.BasisY)
+                    Dim pOri As Plane = Plane.CreateByOriginAndBasis(ml.GetEndPoint(0), dir.Normalize, dir.Normalize.CrossProduct(XYZ.BasisZ).Normalize)
                     Dim sp As SketchPlane = SketchPlane.Create(MYactiveDoc.doc, pOri)
                     drawModelLine = TryCast(MYactiveDoc.doc.Create.NewModelCurve(ml, sp), ModelLine)
                 Else
@@ -67,7 +67,7 @@ Partial Public Class Utils
                 ' Keeps the end point's X and Y but drops it to pt's height, giving the horizontal
                 ' part of dir.
                 Dim pt2 As XYZ = New XYZ(pt.Add(dir).X, pt.Add(dir).Y, pt.Z)
-                pOri = Plane.CreateByOriginAndBasis(Line.CreateBound(pt, pt2).Direction, XYZ.BasisX, XYZ.BasisY)
+                pOri = Plane.CreateByOriginAndBasis(pt, ml.Direction, ml.Direction.CrossProduct(XYZ.BasisZ).Normalize)
                 sp = SketchPlane.Create(MYactiveDoc.doc, pOri)
                 modelLineatPoint = TryCast(MYactiveDoc.doc.Create.NewModelCurve(ml, sp), ModelLine)
             Else
@@ -153,7 +153,7 @@ Partial Public Class Utils
                         gf.Subcategory = catTo
                         count += 1
                     ElseIf catTo Is Nothing Then
-                        If gf.Subcategory IsNot Nothing Then
+                        If gf.Subcategory IsNot Nothing AndAlso gf.Subcategory.Name = catFrom.Name Then
                             ' Setting the parameter to id -1 (InvalidElementId) clears the
                             ' subcategory.
                             gf.myParameter("Subcategory").Set(New ElementId(-1))
@@ -176,7 +176,7 @@ Partial Public Class Utils
                         count += 1
 
                     ElseIf catTo Is Nothing Then
-                        If mt.Subcategory IsNot Nothing Then
+                        If mt.Subcategory IsNot Nothing AndAlso mt.Subcategory.Name = catFrom.Name Then
                             mt.myParameter("Subcategory").Set(New ElementId(-1))
                             count += 1
                         End If
@@ -192,7 +192,7 @@ Partial Public Class Utils
                 Dim cbl As ModelCurve = TryCast(e, ModelCurve)
                 If cbl IsNot Nothing Then
                     If cbl.Subcategory Is Nothing And ownerCat.Name = catFrom.Name Then
-                        Dim gsTo As GraphicsStyle = cbl.Subcategory
+                        Dim gsTo As GraphicsStyle = TryCast(cbl.LineStyle, GraphicsStyle)
                         ' Picks the target style with the same GraphicsStyleType as the current
                         ' one, so a projection style stays projection and a cut style stays cut.
                         For Each gs As GraphicsStyle In allLinestyles
@@ -202,7 +202,7 @@ Partial Public Class Utils
                             End If
                         Next
                         count += 1
-                    ElseIf catTo Is Nothing Then
+                    ElseIf catTo Is Nothing AndAlso cbl.Subcategory IsNot Nothing AndAlso cbl.Subcategory.Name = catFrom.Name Then
                         Dim gsTo As GraphicsStyle = cbl.Subcategory
                         For Each gs As GraphicsStyle In allLinestyles
                             If gs.GraphicsStyleType = gsTo.GraphicsStyleType Then
@@ -229,7 +229,7 @@ Partial Public Class Utils
                 Dim cbp As CurveByPoints = TryCast(e, CurveByPoints)
                 If cbp IsNot Nothing Then
                     If cbp.Subcategory Is Nothing And ownerCat.Name = catFrom.Name Then
-                        Dim gsTo As GraphicsStyle = cbp.Subcategory
+                        Dim gsTo As GraphicsStyle = TryCast(cbp.LineStyle, GraphicsStyle)
                         For Each gs As GraphicsStyle In allLinestyles
                             If gs.GraphicsStyleType = gsTo.GraphicsStyleType Then
                                 cbp.Subcategory = gs
@@ -238,7 +238,7 @@ Partial Public Class Utils
                         Next
                         count += 1
 
-                    ElseIf catTo Is Nothing Then
+                    ElseIf catTo Is Nothing AndAlso cbp.Subcategory IsNot Nothing AndAlso cbp.Subcategory.Name = catFrom.Name Then
                         Dim gsTo As GraphicsStyle = cbp.Subcategory
                         For Each gs As GraphicsStyle In allLinestyles
                             If gs.GraphicsStyleType = gsTo.GraphicsStyleType Then
@@ -264,7 +264,7 @@ Partial Public Class Utils
                 Dim sl As SymbolicCurve = TryCast(e, SymbolicCurve)
                 If sl IsNot Nothing Then
                     If sl.Subcategory Is Nothing And ownerCat.Name = catFrom.Name Then
-                        Dim gsTo As GraphicsStyle = sl.Subcategory
+                        Dim gsTo As GraphicsStyle = TryCast(sl.LineStyle, GraphicsStyle)
                         For Each gs As GraphicsStyle In allLinestyles
                             If gs.GraphicsStyleType = gsTo.GraphicsStyleType Then
                                 sl.Subcategory = gs
@@ -273,7 +273,7 @@ Partial Public Class Utils
                         Next
                         count += 1
 
-                    ElseIf catTo Is Nothing Then
+                    ElseIf catTo Is Nothing AndAlso sl.Subcategory IsNot Nothing AndAlso sl.Subcategory.Name = catFrom.Name Then
                         Dim gsTo As GraphicsStyle = sl.Subcategory
                         For Each gs As GraphicsStyle In allLinestyles
                             If gs.GraphicsStyleType = gsTo.GraphicsStyleType Then
@@ -308,8 +308,8 @@ Partial Public Class Utils
                     Dim s As String = StIDl.myGetElement(Nothing).Name
                     Dim gs As GraphicsStyle = getLineStyle(s, Nothing, False)
                     If StIDl.myGetElement(Nothing).Name.Equals(catFrom.Name) Then
-                        gs = getLineStyle(catTo.Name, Nothing, False)
-                        dl.get_Parameter(BuiltInParameter.FAMILY_CURVE_GSTYLE_PLUS_INVISIBLE).Set(getLineStyle(catTo.Name, Nothing, False).Id)
+                        gs = getLineStyle(If(catTo Is Nothing, ownerCat.Name, catTo.Name), Nothing, False)
+                        dl.get_Parameter(BuiltInParameter.FAMILY_CURVE_GSTYLE_PLUS_INVISIBLE).Set(getLineStyle(If(catTo Is Nothing, ownerCat.Name, catTo.Name), Nothing, False).Id)
                     End If
                 End If
 n:
@@ -475,7 +475,7 @@ n:
         ' The wait cursor shows only while the start is in progress and is then restored.
         Dim sc As Cursor = Cursor.Current
         Cursor.Current = Cursors.WaitCursor
-        Dim pProcess As New Process
+        Using pProcess As New Process
         pProcess.StartInfo.FileName = fname
         pProcess.Start()
         windowUtils.windowToFront(getFileNameOrPath(fname, False, False), Nothing)
@@ -496,6 +496,7 @@ n:
                 Exit Function
             End Try
         End If
+        End Using
     End Function
     ''' <summary>
     ''' Opens and zooms each view in turn; the per-view log is thrown away.
@@ -533,7 +534,7 @@ n:
         End If
         Try
             localUIDoc.ActiveView = view
-            log = log & "Opened{" & view.Name & "{" & view.GetTypeId.myGetElement(Nothing).Name & "}"
+            log = log & "Opened{" & view.Name & "{" & If(view.GetTypeId <> ElementId.InvalidElementId, view.GetTypeId.myGetElement(Nothing).Name, "") & "}"
             If zoomExtents Then
                 ' ZoomToFit exists only on a UIView, which is available only for open views, so it
                 ' is looked up after activation.
