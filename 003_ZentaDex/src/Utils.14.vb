@@ -110,25 +110,7 @@ Partial Public Class Utils
     ''' Produces a 64-pixel thumbnail. The temporary file tmpico.jpg is overwritten on every call.
     ''' </summary>
     Public Shared Function getBitmapFromJPeg(fName As String) As Bitmap
-        Dim bms As BitmapSource = getBitMapSourceFromFile(fName, 64)
-        Dim outFileName As String = Command.artemp & "tmpico.jpg"
-        Dim stream As New FileStream(outFileName, FileMode.Create)
-        Try
-            Dim BE As New JpegBitmapEncoder() With {
-                .QualityLevel = 100
-            }
-            BE.Frames.Add(BitmapFrame.Create(bms))
-            BE.Save(stream)
-            stream.Position = 0
-            Dim bm As Bitmap
-            Using img As Image = Image.FromStream(stream)
-                bm = New Bitmap(img)
-            End Using
-            Return bm
-        Finally
-            stream.Close()
-            stream.Dispose()
-        End Try
+        Return getFilePreviewIcon(fName, 64)
     End Function
 
     ''' <summary>
