@@ -1041,21 +1041,8 @@ Public Class faceUtils
         For i As Integer = 1 To cl.Count - 1
             Dim c As Curve = cl(i)
             Dim c2 As Line = TryCast(c, Line)
-            If l Is Nothing OrElse c2 Is Nothing Then
-                If linesJoined Then
-                    retList.Add(mycreateline(startP, endP))
-                    linesJoined = False
-                Else
-                    retList.Add(curCrv)
-                End If
-                curCrv = c
-                l = TryCast(curCrv, Line)
-                startP = curCrv.GetEndPoint(0)
-                endP = curCrv.GetEndPoint(1)
-                If i = cl.Count - 1 Then retList.Add(c)
-                Continue For
-            End If
-            If nearlyEquals(l.Direction, c2.Direction, tol, False, False) AndAlso nearlyEquals(l.GetEndPoint(1), c2.GetEndPoint(0), tol, False, False) Then
+            ' A curve that is not a line ends the run, as a change of direction does.
+            If l IsNot Nothing AndAlso c2 IsNot Nothing AndAlso nearlyEquals(l.Direction, c2.Direction, tol, False, False) AndAlso nearlyEquals(l.GetEndPoint(1), c2.GetEndPoint(0), tol, False, False) Then
                 endP = c2.GetEndPoint(1)
                 linesJoined = True
                 l = c2
