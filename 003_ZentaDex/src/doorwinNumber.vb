@@ -351,19 +351,9 @@ next1:
         If alphaLocal = 0 Then
             number2alpha = i.ToString
         ElseIf alphaLocal = 1 Then
-            number2alpha = lettersFor(i, 65)
+            number2alpha = ExcelUtils.getIntegerAsColumnName(i)
         Else
-            number2alpha = lettersFor(i, 97)
+            number2alpha = ExcelUtils.getIntegerAsColumnName(i).ToLower
         End If
-    End Function
-    Private Shared Function lettersFor(i As Integer, baseCode As Integer) As String
-        Dim s As String = ""
-        Dim n As Integer = i
-        Do While n > 0
-            n -= 1
-            s = Chr((n Mod 26) + baseCode) & s
-            n \= 26
-        Loop
-        Return s
     End Function
 End Class
