@@ -52,7 +52,7 @@ Public Class findfarobjects
                 Next
                 Dim median As XYZ = mids.myMedian
                 Dim medDist As Double
-                Dim farPt As XYZ = Nothing
+                Dim farPts As New List(Of XYZ)
                 For Each e As Element In els
                     Dim bb As BoundingBoxXYZ = e.get_BoundingBox(Nothing)
                     If bb IsNot Nothing Then
@@ -61,8 +61,8 @@ Public Class findfarobjects
                         medDist = median.DistanceTo(midPt)
                         ' Strictly greater, so an element exactly at the distance is not selected.
                         If medDist > farDist Then
-                            ' Only the midpoint of the last far element found is kept.
-                            farPt = midPt
+                            ' farPts holds each far midpoint in order.
+                            farPts.Add(midPt)
                             elIds.Add(e.Id)
                         End If
                     End If
@@ -74,10 +74,12 @@ Public Class findfarobjects
                         ' No or Cancel here both lead on to the delete prompt.
                         If MsgBox("Selected " & elIds.Count & " elements." & vbNewLine.myRepeat(2) & "Move items to center of most items", MsgBoxStyle.YesNoCancel) = MsgBoxResult.Yes Then
                             Utils.transStart("ZentaDex", False)
-                            ' All selected elements shift by one vector, the median minus the last
-                            ' far midpoint. For example, median (0,0,0) and last midpoint
-                            ' (500,0,0) give (-500,0,0), so only that element lands on the median.
-                            ElementTransformUtils.MoveElements(MYactiveDoc.doc, elIds, median.Subtract(farPt))
+                            ' Each selected element shifts by its own vector, the median minus its
+                            ' own midpoint. For example, median (0,0,0) and midpoint
+                            ' (500,0,0) give (-500,0,0), so every element lands on the median.
+                            For i As Integer = 0 To elIds.Count - 1
+                                ElementTransformUtils.MoveElement(MYactiveDoc.doc, elIds(i), median.Subtract(farPts(i)))
+                            Next
                             Utils.transStop(True, False, False)
                             Utils.zoomToAndSelectElements(elIds.myAsElements(Nothing), Utils.setActiveView(Nothing, Nothing).Id, Nothing, Nothing)
                         ElseIf MsgBox("Delete items?", MsgBoxStyle.YesNoCancel) = MsgBoxResult.Yes Then
