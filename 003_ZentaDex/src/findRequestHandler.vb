@@ -136,6 +136,10 @@ Public Class findRequestHandler
         End Try
 
         If delete Then
+            If ele2 Is Nothing Then
+                log &= "FAILED Deletion: " & eid & "{Element no longer exists}"
+                Return log
+            End If
             Dim trans As New Autodesk.Revit.DB.Transaction(MYactiveDoc.doc, "Delete")
             trans.Start()
 
@@ -188,9 +192,9 @@ Public Class findRequestHandler
         Dim fams As FamilyInstance = TryCast(ele2, FamilyInstance)
         Dim hObj As HostObject = TryCast(ele2, HostObject)
         ' selectMode is reassigned here. The value passed in only decides, above, whether a Family
-        ' is swapped for a picked type. From here on it is True only for family instances and host
-        ' objects.
-        selectMode = (fams IsNot Nothing) Or (hObj IsNot Nothing)
+        ' is swapped for a picked type. From here on it is True only for family instances, host
+        ' objects, and families kept in select mode.
+        selectMode = (fams IsNot Nothing) Or (hObj IsNot Nothing) Or (selectMode And TypeOf ele2 Is Autodesk.Revit.DB.Family)
         If ele2.Category IsNot Nothing Or (selectMode And ele2.GetType.ToString.ToLower.Equals("autodesk.revit.db.family")) Then
             If Not selectMode Then
                 Select Case ele2.Category.Name
@@ -530,8 +534,10 @@ Public Class findRequestHandler
 
     Public Shared Function findFamsInstance(ByVal vName As String, ByRef mlist As List(Of String), Optional ByVal ParName As String = "", Optional ByVal incPars As Boolean = False, Optional ByVal specPar As String = "")
         Dim fams As List(Of Element) = New FilteredElementCollector(MYactiveDoc.doc).OfClass(GetType(FamilyInstance)).ToElements
-        ' The search text is lower-cased here whatever ignoreCase holds.
-        vName = vName.ToLower
+        ' The search text is lower-cased only when case is ignored.
+        If ignoreCase Then
+            vName = vName.ToLower
+        End If
         Dim fam2 As FamilyInstance
         ' Keyed by "Family:Type", so each type is listed once, in key order, with the first
         ' instance found.
@@ -624,12 +630,14 @@ jmp2:
         Try
             For i As Integer = 0 To sl.Count - 1
                 ' Each value is "Family:Type:id", or for parameter hits "Family:Type" & CRLF &
-                ' "Parameter Value - Name=value:id". Splitting on ":" therefore gives family, type
-                ' (with any parameter text) and id. For example, "Door:900 x 2100:12345" gives
-                ' "Door", "900 x 2100" and "12345". Names and values must not contain ":" for
-                ' these three indexes to line up.
-                Dim out() As String = sl.GetByIndex(i).Split(":")
-                mlist.Add("Family Instance: " & out(0).Trim & "{Type Name: " & out(1).Trim & "{" & out(2).Trim)
+                ' "Parameter Value - Name=value:id". The text before the first ":" is the family,
+                ' the text after the last ":" is the id, and the rest is the type (with any
+                ' parameter text). For example, "Door:900 x 2100:12345" gives
+                ' "Door", "900 x 2100" and "12345". Family names must not contain ":" for
+                ' these three parts to line up.
+                Dim out() As String = CStr(sl.GetByIndex(i)).Split(New Char() {":"c}, 2)
+                Dim idPos As Integer = out(1).LastIndexOf(":")
+                mlist.Add("Family Instance: " & out(0).Trim & "{Type Name: " & out(1).Substring(0, idPos).Trim & "{" & out(1).Substring(idPos + 1).Trim)
             Next
         Catch ex As Exception
             MsgBox(ex.Message & ex.StackTrace)
@@ -672,7 +680,7 @@ jmp2:
         Dim procFilter As FilteredElementCollector = New FilteredElementCollector(MYactiveDoc.doc)
         If eleOnly Then
             If oViews IsNot Nothing Then
-                aList = procFilter.WherePasses(oViews).WhereElementIsNotElementType.ToElements
+                aList = procFilter.WherePasses(cats).WherePasses(oViews).WhereElementIsNotElementType.ToElements
             Else
                 aList = procFilter.WherePasses(cats).WhereElementIsNotElementType.ToElements
             End If
@@ -836,7 +844,9 @@ jmp2:
         Dim s As String = ""
         Dim i As Integer = 0
         Dim matName As String = ""
-        vName = vName.ToLower
+        If ignoreCase Then
+            vName = vName.ToLower
+        End If
         For Each ele In collection
             Dim hostO As HostObjAttributes
             Try
@@ -910,7 +920,9 @@ jmp2:
         Dim collection As ICollection(Of Autodesk.Revit.DB.Element) = collect.ToElements()
 
         Dim countFound As Integer = 0
-        vName = vName.ToLower
+        If ignoreCase Then
+            vName = vName.ToLower
+        End If
         Dim form As New ProgressForm
         form.HelpButton = True
         form.pBar.Minimum = 0

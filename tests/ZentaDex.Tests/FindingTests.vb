@@ -97,6 +97,31 @@ Public Class FindingTests
         Assert.NotNull(doc.GetElement(Meeting))
     End Sub
 
+    ' A wall picked before its type, then the type: the type is deleted first, and the wall, gone with it, is logged.
+    <Fact>
+    Public Sub FindDeleteLogsAPickedWallThatWentWithItsType()
+        Dim doc = PluginSession.Open(Model("WallType	id=50	name=Brick	cat=OST_Walls", "Wall	id=51	name=Brick	cat=OST_Walls	type=50	level=2	loc=C Line 0 -5 0 10 -5 0"))
+        Assert.Contains("modalFindForm: Succeeded", PluginSession.Run("ZentaDex.modalFindForm"))
+        Dim log As String = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(PluginSession.Ctl(Of DataGridView)(f, "DataGridView"))
+                                                       PickAll(f)
+                                                   End Sub)
+        Work("FindForm", Sub(f)
+                             PluginSession.Ctl(Of TextBox)(f, "tbFind").Text = "Brick"
+                             PluginSession.Ctl(Of Button)(f, "cmdAll").PerformClick()
+                             PluginSession.Ctl(Of Button)(f, "cmdOK").PerformClick()
+                             Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgFind")
+                             grid.ClearSelection()
+                             grid.Rows(1).Selected = True
+                             grid.Rows(0).Selected = True
+                             grid.ContextMenuStrip.Items("miDelete").PerformClick()
+                         End Sub, Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+        Assert.Equal("Deleted;Brick; | FAILED Deletion: 51;Element no longer exists;", log)
+        ' No transaction is left open.
+        Assert.False(doc.IsModifiable)
+    End Sub
+
     <Fact>
     Public Sub QuickSelectSavesTheTickedGroupAsASelectionSet()
         Dim doc = PluginSession.Open(File.ReadAllText("sample.model").Replace("Wall" & vbTab & "id=5", "Wall" & vbTab & "id=5" & vbTab & "sel=1"))
