@@ -37,8 +37,10 @@ Partial Public Class findfamForm
         End If
         getSetStrVar("FileFind" & Command.RevitVersion, listViewItems, "lastSearch", mode, "", False, Nothing)
         If Not mode Then
-            ' Restores the last results with thumbnails at the saved size.
-            ilistLvFindImages.ImageSize = New System.Drawing.Size(cbPixels.Text, cbPixels.Text)
+            ' Restores the last results with thumbnails at the saved size, capped at 256.
+            Dim pixels As Integer = cbPixels.Text
+            If pixels > 256 Then pixels = 256
+            ilistLvFindImages.ImageSize = New System.Drawing.Size(pixels, pixels)
             ilistLvFindImages.Images.Clear()
             lvFind.LargeImageList = ilistLvFindImages
             ListViewStufferWithIcon(listViewItems, lvFind, False, vbCrLf, ",", False, ilistLvFindImages, cbPixels.Text, 2)
@@ -200,6 +202,7 @@ Partial Public Class findfamForm
                 ' Pass 1 swaps in the files gathered from folders whose names match, so pass 0
                 ' filters by file name and pass 1 only by extension and backup pattern.
                 If pass = 1 Then fi = finalList.ToArray
+                If fi Is Nothing Then Continue For
                 ' The progress form exists only above 150 files. The same test guards PerformStep
                 ' and Close below.
                 If fi.Count > 150 Then
@@ -216,7 +219,7 @@ Partial Public Class findfamForm
                         If pass = 0 Then
                             ' In Like, # is one digit, so names such as Door.0001.rfa are skipped.
                             If fn.Name Like "*.####.rfa" Then Continue For
-                            If Not compareStringsWild(fn.Name.Replace(fe, ""), f.Replace(fe, ""), True) Then Continue For
+                            If Not compareStringsWild(fn.Name.Replace(fe, ""), folderMatch.Replace(fe, ""), True) Then Continue For
                         Else
                             If Not (fn.Name Like "*.rfa") Then
                                 Debug.Print("Rejected: " & fn.Name)
@@ -248,6 +251,7 @@ Partial Public Class findfamForm
                             Exit For
                         End If
                         Dim JpegStream As New IO.FileStream(jpgfile, IO.FileMode.Create)
+                        Try
                         Dim encoder = New Windows.Media.Imaging.JpegBitmapEncoder With {
                     .FlipHorizontal = False,
                     .FlipVertical = False,
@@ -271,8 +275,10 @@ Partial Public Class findfamForm
                         ' Close and Dispose.
                         JpegStream.Position = 0
                         ilistLvFindImages.Images.Add(Bitmap.FromStream(JpegStream))
+                        Finally
                         JpegStream.Close()
                         JpegStream.Dispose()
+                        End Try
                         imageKey += 1
                         ' DoEvents keeps the form responsive and lets the progress form set Abort.
                         ' Abort is reset so the next search does not stop at once.
