@@ -188,6 +188,7 @@ relist:
             If Not success Then
                 ' Control goes back to picking without showing the form.
                 MsgBox("Item does not appear on any sheets. Pick again.")
+                refForm.Dispose()
                 GoTo try2
             End If
 
@@ -197,23 +198,26 @@ relist:
                 If refForm.ActiveControl.Equals(refForm.cmdAll) Then
                     all = True
                     ' This rebuilds the list with all set and shows a new form.
+                    refForm.Dispose()
                     GoTo relist
                 End If
             Else
+                refForm.Dispose()
                 GoTo fin
             End If
 
             ''****************Do the work here***********************
             'for each sheet item selected
 
-            Dim flag As Boolean
+            Dim flag As Boolean = False
             For count = 0 To refForm.lvFind.SelectedItems.Count - 1
                 ' SubItems(3) is the UniqueId that listViews wrote, so this finds the target view
                 ' by its unique id and not by its name.
-                flag = hideInView(stripQuote(refForm.lvFind.SelectedItems.Item(count).SubItems(3).Text), elem)
+                flag = hideInView(stripQuote(refForm.lvFind.SelectedItems.Item(count).SubItems(3).Text), elem) Or flag
             Next count
+            refForm.Dispose()
 
-            ' flag holds the result for the last selected row.
+            ' flag is True if any selected row succeeded.
             If flag Then
                 'if you successfully unhid
                 'Duplicate the view to capture current view format
@@ -302,7 +306,7 @@ fin:
     ''' <summary>
     ''' This fills mlist from index 0 and writes one row per matching view. It only lists section,
     ''' elevation and plan types that have a "Sheet Number" parameter and where the element is not
-    ''' hidden.
+    ''' hidden, unless all is set.
     ''' </summary>
     Public Shared Function listViews(eId As ElementId, ByRef mlist() As String,
                                       Optional all As Boolean = False)
@@ -341,10 +345,10 @@ fin:
                             'only list the views placed on a sheet in which the element is not hidden
                             'result is the unique callout locations
 
-                            If isItemHiddenInView(elem, v).Equals(hidden.NotHidden) Then
+                            If all OrElse isItemHiddenInView(elem, v).Equals(hidden.NotHidden) Then
 
-                                ' Only NotHidden views reach this line, so the third field is
-                                ' always the text of False.
+                                ' Unless all is set, only NotHidden views reach this line, so the
+                                ' third field is the text of False.
                                 mlist(count) = wrap(GetSetParVal(v, "Sheet Number", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False) & " - " & GetSetParVal(v, "Sheet Name", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False), True, False, ",") & wrap(v.Name, True, False, ",") & wrap(CStr(elem.IsHidden(v)), True, False, ",") & wrap(v.UniqueId.ToString, False, False, ",")
                                 count = count + 1
 
