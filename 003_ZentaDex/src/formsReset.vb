@@ -28,6 +28,8 @@ Public Class formsReset
                 MsgBox("ZentaDex form locations set to defaults.")
             Catch ex As Exception
                 MsgBox("Reset Failed" + vbCrLf + ex.Message)
+            Finally
+                If key IsNot Nothing Then key.Close()
             End Try
         End If
 
