@@ -133,9 +133,9 @@ Public Class goToSheet
 
         setActiveView(mdoc.Document)
         Dim vw As View = mdoc.ActiveView
-        ' Any view type whose name contains "sched" takes this branch, for example
-        ' ViewType.Schedule and ColumnSchedule.
-        If vw.ViewType.ToString.ToLower.Contains("sched") Then
+        ' Only ViewSchedule views take this branch, for example
+        ' ViewType.Schedule.
+        If TypeOf vw Is ViewSchedule Then
             Dim sched = CType(vw, ViewSchedule)
             Dim ss As List(Of ScheduleSheetInstance) = getScheduleSheetInstances(vw.Document, sched).ToList()
             If ss Is Nothing OrElse ss.Count = 0 Then
@@ -198,7 +198,7 @@ Public Class goToSheet
         ' Views other than legends are found through their Sheet Number parameter.
         If Not vw.ViewType.Equals(ViewType.Legend) Then
             Dim ss As String = GetSetParVal(vw, "Sheet Number", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-            If ss.Length > 1 Then
+            If ss.Length > 0 Then
                 Dim vSheet As View = getSheetByNumber(ss, mdoc.Document, Nothing, True)
                 If vSheet IsNot Nothing Then
                     mdoc.ActiveView = vSheet
