@@ -104,12 +104,16 @@ showForm:
 
                                 ' The 2D intersection is lifted to the grid's own Z so the new
                                 ' curve stays in the plane of the old one.
-                                ipoint = New XYZ(p2d.X, p2d.Y, c1.Z)
+                                If p2d IsNot Nothing Then ipoint = New XYZ(p2d.X, p2d.Y, c1.Z)
 
                                 ' When the view's up direction is world Z, as in elevations and
                                 ' sections, height matters, so the 3D intersection is used
                                 ' instead.
                                 If nearlyequals(v.UpDirection, New XYZ(0, 0, 1)) Then ipoint = p3d
+                                If ipoint Is Nothing Then
+                                    MsgBox("Unable to find intersection. Make sure lines visually overlap.")
+                                    GoTo losertwo
+                                End If
                             Else
                                 If TypeOf Lineh Is Arc Then
                                     Dim pickedArc As Arc = TryCast(Lineh, Arc)
@@ -473,7 +477,7 @@ skiprest:
                     badItems.Add(ef.Id)
                 Else
                     If isElev(v) Then
-                        If Math.Abs(midptCrop.Z - ((bbHeight + bbwidth) / 2)) > maxsize * 2 Then
+                        If Math.Abs(midptCrop.Z - myMidPoint(bbSect).Z) > maxsize * 2 Then
                             badItems.Add(ef.Id)
                         End If
                     Else
@@ -564,9 +568,9 @@ skiprest:
         Else
 
             ' This runs while the crop is still the enlarged one, and that routine starts from the
-            ' current crop shape. Its outline is therefore grown from the enlarged crop, not from
-            ' the original.
-            trimGridsToViewCrop(v)
+            ' current crop shape. Its outline is therefore pulled in one unit from the enlarged
+            ' crop, which leaves it one unit outside the original.
+            trimGridsToViewCrop(v, cropOffset:=-1)
 
         End If
 
@@ -698,9 +702,9 @@ skiprest:
     Shared Sub trimGridsinElevation(av As View, curve As Curve, Optional dp As DatumPlane = Nothing, Optional grids As List(Of Grid) = Nothing)
         If grids Is Nothing Then grids = getGrids(av.Document, av.Id)
         If grids.Count = 0 Then Exit Sub
-        ' The vertical middle of the crop box in view coordinates, compared below with the world Z
-        ' of grid ends. Example: crop Y from 0 to 30 gives 15.
-        Dim iHeightMid As Double = (av.CropBox.Max.Y + av.CropBox.Min.Y) / 2
+        ' The middle of the crop box taken to world coordinates, whose Z is compared below with
+        ' the world Z of grid ends.
+        Dim iHeightMid As Double = av.CropBox.Transform.OfPoint(XYZMath.Midpoint(av.CropBox.Min, av.CropBox.Max)).Z
         Dim needTrans As Boolean = True
         Dim c1 As Curve = curve
         If c1 IsNot Nothing Then
@@ -715,7 +719,7 @@ skiprest:
                 Dim ln As Line = TryCast(c1, Line)
                 Dim formerLine As Line = TryCast(curvesininview(0), Line)
                 ' A cutting line parallel to the grid, within 0.001, cannot cross it.
-                If ln.Direction.nearlyequals(formerLine.Direction, 0.001, False, True) Then Continue For
+                If ln IsNot Nothing AndAlso formerLine IsNot Nothing AndAlso ln.Direction.nearlyequals(formerLine.Direction, 0.001, False, True) Then Continue For
 
                 Dim trimFirstPoint As Boolean = True
                 Dim angl As Boolean = False
@@ -957,8 +961,9 @@ skiprest:
         Dim viewCropM As ViewCropRegionShapeManager = av.GetCropRegionShapeManager()
 
         Dim ddd As Boolean = False
-        ' The crop outline is grown by cropOffset, default 1, and split into separate edge curves.
-        Dim linelistC As List(Of Curve) = faceUtils.curveloopAscurveList(curveloopGrow(viewCropM.GetCropShape().First, cropOffset, False, ddd, True))
+        ' The crop outline is grown by cropOffset, default 1, or pulled in where it is negative, and split into
+        ' separate edge curves.
+        Dim linelistC As List(Of Curve) = faceUtils.curveloopAscurveList(curveloopGrow(viewCropM.GetCropShape().First, Math.Abs(cropOffset), cropOffset < 0, ddd, True))
 
 
         For Each dp In grids
