@@ -114,6 +114,7 @@ Public Class groupCleanup
             transStart("Ungroup", False)
             Dim ungrouped As Integer = 0
             Dim attachedGrouped As Integer = 0
+            Dim lockedTypeIds As New List(Of ElementId)
             For k = 0 To u.GetUpperBound(0)
 
                 Dim id As ElementId = New ElementId(CInt(u(k, 0)))
@@ -123,7 +124,7 @@ Public Class groupCleanup
                 While gr.MoveNext
                     Dim grup As Group = gr.Current
                     ' Instances on worksets that cannot be edited are skipped and listed in the
-                    ' result. Their type is still passed to Delete below.
+                    ' result. Their type is not passed to Delete below.
                     If getWSIsEditable(grup.WorksetId, Nothing) Then
                         ' Attached groups are matched by parent type name, not by instance, so
                         ' this runs for every instance of the type.
@@ -132,6 +133,7 @@ Public Class groupCleanup
                         ungrouped = ungrouped + 1
                     Else
                         message = message & "Unable to ungroup Group instance of " & grup.GroupType.Name & rowSplit
+                        lockedTypeIds.Add(id)
                     End If
                 End While
 
@@ -142,9 +144,11 @@ Public Class groupCleanup
 
                 Dim id As ElementId = New ElementId(CInt(u(k, 0)))
 
-                MYactiveDoc.doc.Delete(id)
-                ' Counts each selected id whether or not Delete removed anything.
-                deleted = deleted + 1
+                If Not lockedTypeIds.Contains(id) Then
+                    MYactiveDoc.doc.Delete(id)
+                    ' Counts each id passed to Delete whether or not Delete removed anything.
+                    deleted = deleted + 1
+                End If
 
 
             Next
@@ -190,7 +194,8 @@ Public Class groupCleanup
         Dim grups = collector.ToElements
         Dim cnt As Integer = 0
         For Each GRP As Group In grups
-            If GRP.Parameter(BuiltInParameter.GROUP_ATTACHED_PARENT_NAME).AsString.Equals(gName) Then
+            Dim parentParam As Parameter = GRP.Parameter(BuiltInParameter.GROUP_ATTACHED_PARENT_NAME)
+            If parentParam IsNot Nothing AndAlso String.Equals(parentParam.AsString, gName) Then
                 GRP.UngroupMembers()
                 cnt = cnt + 1
             End If
