@@ -171,7 +171,11 @@ Public Class reloadgrpsProc
         Dim fName As String = "Groups"
         Dim exportDir = projPath & fName
         If Not Directory.Exists(exportDir) Then
-            Directory.CreateDirectory(exportDir)
+            Try
+                Directory.CreateDirectory(exportDir)
+            Catch ex As UnauthorizedAccessException
+            Catch ex As IOException
+            End Try
             If Not Directory.Exists(exportDir) Then
                 MsgBox("Unable to create Groups folder in Project folder. Check permissions and try again.")
                 Return ""
