@@ -40,7 +40,7 @@ Public Class lineEqualityComparer
     End Function
 
     Public Overloads Function GetHashCode(obj As Line) As Integer Implements IEqualityComparer(Of Line).GetHashCode
-        Return obj.GetHashCode()
+        Return 0
     End Function
 End Class
 
