@@ -363,6 +363,7 @@ Public Class healthCheck
 
                 Case dia.cmdImports.Name, dia.cmdModel.Name
                     ' Returning here skips the save below, so the stored scan is not updated.
+                    dia.Dispose()
                     Exit Function
 
                 Case dia.cmdTypeMark.Name
@@ -397,6 +398,7 @@ Public Class healthCheck
                     End If
 
                 Case dia.cmdFamilies.Name
+                    dia.Dispose()
                     Exit Function
 
             End Select
@@ -404,6 +406,7 @@ Public Class healthCheck
             resp = dia.ActiveControl
 
         End While
+        dia.Dispose()
 
 
         Dim mfin As New myValMax
@@ -525,12 +528,12 @@ finishScan:
 
             Dim limitKB As Double
             Dim exceeded As Boolean
-            ' A numeric limit is compared as a number. If the setting does not parse, sX is
-            ' compared with it directly and no numeric conversion is done.
+            ' A numeric limit is compared as a number. If the setting does not parse, no
+            ' file is counted as exceeding it.
             If Double.TryParse(mv.CalcMethod.FileSize, limitKB) Then
                 exceeded = CInt(sX) >= limitKB
             Else
-                exceeded = sX >= mv.CalcMethod.FileSize
+                exceeded = False
             End If
 
             If exceeded Then
@@ -1243,10 +1246,12 @@ finishScan:
 
         e.Graphics.DrawLine(pen1, x, y, x + max,
                             y)
+        pen1.Dispose()
         ' The black tick is a quarter of the bar thickness, and the red critical line below is
         ' an eighth of it and 1.5 times as tall.
         pen1 = New System.Drawing.Pen(Color.Black, barWidth / 4)
         e.Graphics.DrawLine(pen1, x + toval, CSng(y - (barWidth / 2)), x + toval, CSng(y + (barWidth / 2)))
+        pen1.Dispose()
         ' critVal is an Int32, so Nothing here means 0. A critical marker at 0 is never drawn,
         ' and neither is one that sits exactly at the bar end.
         If critVal <> Nothing And critVal <> max Then
@@ -1254,6 +1259,7 @@ finishScan:
 
             e.Graphics.DrawLine(pen1, x + critVal, CSng(y - (barWidth * 0.75)),
                                 x + critVal, CSng(y + (barWidth * 0.75)))
+            pen1.Dispose()
 
         End If
         ' drawText subtracts 2 × barWidth, so with a bar at y, the end label is drawn at y -
@@ -1274,6 +1280,8 @@ finishScan:
         Dim myBrush As New System.Drawing.SolidBrush(Color.Black)
         e.Graphics.DrawString(label, font1, myBrush, x,
                               (y - (2 * barWidth)))
+        myBrush.Dispose()
+        font1.Dispose()
     End Function
 
     ''' <summary>
