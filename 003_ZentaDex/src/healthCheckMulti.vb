@@ -81,7 +81,7 @@ Public Class healthCheckMulti
 
 		End While
 
-		logfile = Command.artemp & "\" & logfile
+		logfile = Command.artemp & "\" & Path.GetFileName(logfile)
 
 		Dim subdirs As Boolean = ff.cbSubdirectories.Checked
 		Dim selectFiles As Boolean = ff.cbSelectFiles.Checked
@@ -235,6 +235,7 @@ Public Class healthCheckMulti
 					' file as the resume point.
 					textFileWrite(fileToStartFromFile, RVTFile.FullName, False, False, False, False, False)
 					Dim rvtPath As String = RVTFile.FullName
+					projDoc = Nothing
 					ff.label.Text = RVTFile.FullName.Replace("&", "&&")
 					Try
 						' The active document is reused instead of being opened a second time.
@@ -255,13 +256,15 @@ Public Class healthCheckMulti
 						MYactiveDoc.doc = currdoc
 						' Exits at once. No report is written, and the marker stays for a resume.
 						If res.Equals("Aborted") Then
-							projDoc.Close(False)
+							If projDoc IsNot currdoc Then projDoc.Close(False)
+							Command.batchMode = False
 							Exit Function
 						End If
 
 						' Close(False) discards changes. Close() saves, so audit and purge results
 						' are kept.
-						If Not cbAudit And Not cbPurge Then
+						If projDoc Is currdoc Then
+						ElseIf Not cbAudit And Not cbPurge Then
 							projDoc.Close(False)
 						Else
 							projDoc.Close()
@@ -282,6 +285,12 @@ Public Class healthCheckMulti
 
 						System.Windows.Forms.Application.DoEvents()
 					Catch ex As Exception
+						If projDoc IsNot Nothing AndAlso projDoc IsNot currdoc AndAlso projDoc.IsValidObject Then
+							Try
+								projDoc.Close(False)
+							Catch
+							End Try
+						End If
 
 						' Only these exact exception types ask whether to stop. Other errors are
 						' logged and the next file is tried.
@@ -323,8 +332,8 @@ doAbortProcessing:
 			File.Delete(fileToStartFromFile)
 
 		End Using
-		Command.batchMode = False
 noScanOutput:
+		Command.batchMode = False
 		Dim a1 = stringToArray(output, False, "}", "{", -1, -1)
 		' Five columns, matching the five "{" fields of each result row.
 		Dim hdrs = stringToSingleArray("Category{Total Items{Issue Items{Min Bar End Val{Colour", "{")

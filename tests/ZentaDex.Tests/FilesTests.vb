@@ -690,6 +690,24 @@ Public Class FilesTests
         Assert.Equal({"a.rvt", "b.rvt"}, rows.Where(Function(r) r(0) = "File").Select(Function(r) Path.GetFileName(r(1))))
         Assert.Equal({"3|0", "4|1"}, rows.Where(Function(r) r(0) = "Rooms").Select(Function(r) r(1) & "|" & r(2)))
     End Sub
+    ' The active model, lying in that folder, is checked as it is and stays open.
+    <Fact>
+    Public Sub MultiHealthCheckKeepsTheActiveModelOpen()
+        Dim doc = PluginSession.Open()
+        Dim dir = tempDir()
+        PluginSession.OnUi(Sub() doc.SaveAs(Path.Combine(dir, "a.rvt")))
+        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = dir
+                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                                 c.Checked = False
+                                                             Next
+                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
+                                                             press(f, "cmdAll")
+                                                         End Sub)
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+        Assert.True(doc.IsValidObject)
+        Assert.Equal({"3|0"}, sheetRows(Path.Combine(dir, "healthchk.xlsx")).Where(Function(r) r(0) = "Rooms").Select(Function(r) r(1) & "|" & r(2)))
+    End Sub
     ' With Purge ticked each model is closed keeping its purge: read again, it lacks its unused type.
     <Fact>
     Public Sub MultiHealthCheckKeepsEachModelsPurge()
