@@ -24,8 +24,8 @@ Public Class inplacefamViewCreator
 
     Public Shared Sub main()
 
-        ' The original active view is captured before the check view is opened, so hide
-        ' eligibility below is tested against the user's view.
+        ' The original active view is captured before the check view is opened, and its
+        ' document is used to collect the family instances.
         Dim orgview As View = setActiveView(Nothing, Nothing)
         Dim theFamInstances = Utils.getAllFamilyInstances(orgview.Document, Nothing, Nothing, Nothing) ' get all the family instances, and put them into the instances list
 
@@ -54,9 +54,8 @@ Public Class inplacefamViewCreator
             Dim hideids As New List(Of ElementId)
             For Each oid In Utils.getAllElementIDS(Nothing, True)
 
-                ' Tested against the original view, not the check view, so the batch hide below
-                ' can still fail.
-                If canbehidden(oid, orgview) Then
+                ' Tested against the check view, where the batch hide below is applied.
+                If canbehidden(oid, view3dX) Then
                     hideids.Add(oid)
                 End If
 
