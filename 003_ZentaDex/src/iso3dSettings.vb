@@ -12,8 +12,9 @@ Public Class iso3dSettings
     Public Function Execute(commandData As ExternalCommandData, ByRef message As String, elements As ElementSet) As Result Implements IExternalCommand.Execute
         Utils.myDocInit(commandData)
 
-        Dim frm As New iso3dSettingsForm
-        frm.ShowDialog()
+        Using frm As New iso3dSettingsForm
+            frm.ShowDialog()
+        End Using
 
         Return Result.Succeeded
     End Function
