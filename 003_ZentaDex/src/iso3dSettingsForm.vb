@@ -83,8 +83,8 @@ Public Class iso3dSettingsForm
             Dim sType As String = "3dView"
             getSetStrVar(sType, cmdEnable, "cmdEnable", False, "Enable")
             ' The saved caption names the next action, so a stored "Disable" means renaming was
-            ' left on. forcestart turns it on regardless of the stored caption.
-            If cmdEnable = "Disable" Or forcestart = True Then
+            ' left on. forcestop turns it off and forcestart on, whatever the stored caption.
+            If (cmdEnable = "Disable" Or forcestart = True) And forcestop = False Then
                 '---------------------------------------------------
                 'register updater if not already registered
                 Dim upd As IUpdater = New viewAddedUpdater(MYactiveControlledApp.app.ActiveAddInId)
