@@ -103,8 +103,8 @@ Public Class levelisolator
             If Not chkViewExists_Delete(nam, , v3View) Then
                 v3View = create3d(MYactiveDoc.doc)
             End If
-            v3View.Name = nam
             If v3View IsNot Nothing Then
+                v3View.Name = nam
                 Dim req As Boolean = True
                 ' req makes this body run exactly twice. The first pass commits and reopens the
                 ' transaction, and the second pass collects the view's elements again and
@@ -146,7 +146,7 @@ Public Class levelisolator
                         v3View.UnhideElements([set])
                     End If
                     txt += l.Name & "{Created view{" & v3View.Name & "}"
-                    createdViews.Add(v3View.Id)
+                    If Not req Then createdViews.Add(v3View.Id)
                     If req = False Then
                         feedback += txt
                         Exit Do
