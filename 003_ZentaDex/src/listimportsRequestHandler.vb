@@ -166,6 +166,10 @@ Public Class listimportsRequestHandler
             Case 2, 4 ' associated file
                 ' Only the first item row is used for opening or locating a file. Code 2 opens the
                 ' file and code 4 locates it.
+                If vals.GetUpperBound(0) < 1 Then
+                    MsgBox("Select an item first")
+                    Return
+                End If
                 Dim vs = vals(1, 8)
                 ' Paths shorter than five characters are treated as absent.
                 If vs.Length < 5 Then
