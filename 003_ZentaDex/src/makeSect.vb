@@ -113,12 +113,15 @@ Public Class makeSect
         trans.BasisY = XYZMath.FindUpDirection(trans.BasisZ)
         Command.batchMode = True
         Dim retval As ViewSection
+        Dim openedTrans As Boolean = False
 
         Try
             sectCrop.Transform = trans
             If Not MYactiveDoc.doc.IsModifiable Then
                 transStart("newsection", False)
+                openedTrans = True
                 If Not MYactiveDoc.doc.IsModifiable() Then
+                    Command.batchMode = False
                     MsgBox("Unable to generate isolated 3D")
                     Return Nothing
                 End If
@@ -152,6 +155,7 @@ Public Class makeSect
 
             End Try
         Catch ex As Exception
+            If openedTrans Then transRollBack()
             MsgBox("Section view creation failed." & vbCrLf & ex.Message & ex.StackTrace)
         End Try
         Command.batchMode = False
