@@ -303,9 +303,10 @@ Public Class materialUtils
                 Dim result As AssetVariesForm.assetresolution = AssetVariesForm.assetresolution.CreateNew
                 Dim newname As String = frmPSE.Name
 
-                ' The candidates are every property set whose name contains the myStripNumber form
-                ' of the linked name.
+                ' The candidates are every physical property set whose name contains the
+                ' myStripNumber form of the linked name.
                 Dim alllocal As List(Of PropertySetElement) = getPropertySetElements(myStripNumber(frmPSE.Name),, , True)
+                alllocal.RemoveAll(Function(x) x.GetStructuralAsset Is Nothing)
 
                 Dim nearestPSE As PropertySetElement = Nothing
                 Dim smallestDifference As Integer = 999
@@ -463,6 +464,7 @@ Public Class materialUtils
                 Dim newname As String = frmPSE.Name
 
                 Dim alllocal As List(Of PropertySetElement) = getPropertySetElements(myStripNumber(frmPSE.Name),, , True)
+                alllocal.RemoveAll(Function(x) x.GetThermalAsset Is Nothing)
 
                 Dim nearestPSE As PropertySetElement = Nothing
                 Dim smallestDifference As Integer = 999
@@ -614,8 +616,8 @@ Public Class materialUtils
                         End If
                         form.cmdDuplicate.Enabled = False
                     Else
-                        form.TextBox1.Text = "Rendering Asset of MATCHING name found: " & wrap(existingAapEle.Name) & myRepeat(vbCrLf) & appDetails.Replace("{", ", ").Replace("}", vbCrLf)
-                        form.TextBox1.Text = appDetails.Replace("{", ", ").Replace("}", vbCrLf)
+                        form.TextBox1.Text = "Rendering Asset of MATCHING name found: " & wrap(existingAapEle.Name) & myRepeat(vbCrLf)
+                        form.TextBox1.Text &= appDetails.Replace("{", ", ").Replace("}", vbCrLf)
                         form.cmdUseMatched.Enabled = False
                     End If
 
@@ -672,7 +674,7 @@ Public Class materialUtils
                         newMat.AppearanceAssetId = existingAapEle.Id
                         retmessage &= Chr(9) & "Using existing MATCHED Rendering Asset: " & existingAapEle.Name & vbCrLf
                     Case AssetVariesForm.assetresolution.NoChange
-                        retmessage &= Chr(9) & "Rendering Asset UNCHANGED. Using: " & locAppAss.Name & vbCrLf
+                        retmessage &= Chr(9) & "Rendering Asset UNCHANGED. Using: " & If(locAppAss Is Nothing, "Nothing", locAppAss.Name) & vbCrLf
                 End Select
 
                 Return Nothing
