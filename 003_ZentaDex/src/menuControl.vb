@@ -54,6 +54,7 @@ Public Class menuControl : Implements IExternalCommand
         ' The form changes ribbon visibility as boxes are clicked, so the loop below reads the
         ' final states.
         f.ShowDialog()
+        f.Dispose()
 
         'save menu txt file
         Dim visFALSE As String = ""
