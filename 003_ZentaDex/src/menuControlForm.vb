@@ -18,7 +18,7 @@ Public Class menuControlForm
             Dim currRowNew As DataGridViewRow = dgNew.Rows(e.RowIndex)
             If currRowNew.Cells(1).Value = "Help" Then
                 MsgBox("The HELP menu cannot be hidden.")
-                currRowNew.Cells(2).Value = False
+                currRowNew.Cells(2).Value = True
                 dgNew.CancelEdit()
                 Return
             End If
