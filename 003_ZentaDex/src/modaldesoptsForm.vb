@@ -170,7 +170,7 @@ Public Class desoptsRequestHandler
         ' A new colour set is built whenever the supplied list has fewer entries than there are
         ' options. For example, 5 options with 3 colours gets a new set, so Item(i) below stays in
         ' range.
-        If overrideInView And overRideGraphSet Is Nothing Or overRideGraphSet.Count < itemCount Then
+        If overRideGraphSet Is Nothing OrElse overRideGraphSet.Count < itemCount Then
             Dim c As Integer() = Utils.getDesignOptionsCount
             overRideGraphSet = desOptsForm.newCreateOverrideGraphicsSet(c(0), c(1))
         End If
