@@ -248,7 +248,11 @@ Public Class findfamRequestHandler
                     Dim loc = mdoc.Selection.PickPoint("Pick Point")
                     If Not loc Is Nothing Then
                         Try
-                            mdoc.Document.Create.NewFamilyInstance(loc, fsym, av)
+                            Using t As New Autodesk.Revit.DB.Transaction(mdoc.Document, "Place Family")
+                                t.Start()
+                                mdoc.Document.Create.NewFamilyInstance(loc, fsym, av)
+                                t.Commit()
+                            End Using
                             Return True
                         Catch ex As Exception
                             MsgBox("Active placement has failed for " & fsym.Name)
@@ -266,7 +270,12 @@ Public Class findfamRequestHandler
                         Dim wall As Wall = CType(MYactiveDoc.doc.GetElement(pickedRefrence.ElementId), Wall)
                         Dim loc = mdoc.Selection.PickPoint("Pick Point")
                         Try
-                            mdoc.Document.Create.NewFamilyInstance(loc, fsym, wall, plevel, StructuralType.NonStructural)
+                            Using t As New Autodesk.Revit.DB.Transaction(mdoc.Document, "Place Family")
+                                t.Start()
+                                mdoc.Document.Create.NewFamilyInstance(loc, fsym, wall, plevel, StructuralType.NonStructural)
+                                t.Commit()
+                            End Using
+                            Return True
                         Catch ex As Exception
                             MsgBox("Active placement has failed for " & fsym.Name)
                             Return False
