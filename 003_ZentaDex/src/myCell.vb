@@ -149,7 +149,7 @@ Public Class myCellFont
             ' 11 / 72 * 25.4 * 0.65 ≈ 2.522, which is formatted as "2.5 mm" (one decimal, current
             ' culture).
             Dim str As String = (CDbl(Me.Height) / 72 * 25.4 * 0.65).ToString
-            Dim a1 As Double = CDbl(str.Substring(0, str.Length - 3))
+            Dim a1 As Double = CDbl(Me.Height) / 72 * 25.4 * 0.65
             str = String.Format("{0:N1}", a1) & " mm"
             Return str
         End Get
