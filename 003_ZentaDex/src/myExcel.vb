@@ -111,12 +111,14 @@ Public Class myColour
     End Property
     Public isHex As Boolean = False
     Private lHex As String
+    Private lHexPreTint As String
     Public Property Hex As String
         Get
             Return lHex
         End Get
         Set(value As String)
             lHex = value
+            lHexPreTint = value
             isHex = True
         End Set
     End Property
@@ -189,6 +191,7 @@ Public Class myColour
             Call RGB2HTMLHex()
         ElseIf isTinted = True Then
             ' Darken or lighten a HTML hex colour code
+            lHex = lHexPreTint
             Call htmlHex2RGB()
             Call RGBtoHSL()
             lLightnessPreTint = lLightness
@@ -202,8 +205,9 @@ Public Class myColour
                 ' Closer to white
                 lLightness = (lLightnessPreTint * (1.0 - lTint)) + (1.0 - (1.0 * (1.0 - lTint)))
             ElseIf lTint = 0.0 Then
-                ' A zero tint keeps RGB and HSL as read from hex but returns before the Revit
-                ' colour is built, so RevitColour keeps its previous value.
+                ' A zero tint keeps RGB and HSL as read from hex and builds the Revit colour
+                ' from them.
+                lRevitColour = New Autodesk.Revit.DB.Color(Red, Green, Blue)
                 Return
             End If
             Call HSLtoRGB()
