@@ -77,7 +77,7 @@ Public Class myMasterRoomFamilies
             Dim retval As New List(Of mySymWithCount)
             Dim fams As New List(Of Autodesk.Revit.DB.FamilySymbol)
             For Each fi As Autodesk.Revit.DB.FamilyInstance In FamilyInstances
-                If String.IsNullOrWhiteSpace(Filter) Then
+                If Not String.IsNullOrWhiteSpace(Filter) Then
                     Dim cc As Integer = 0
                     cc = ImportExportFormatted.complexRule(fi.Symbol, Filter, Nothing)
                     If cc = 0 OrElse cc = -1 Then Continue For
