@@ -98,6 +98,9 @@ Public Class myFavourites
                                 Loop
 
                                 Utils.textFileRemoveLines(favfile, sLine, False)
+                                Do While flForm.lvFind.SelectedItems.Count > 0
+                                    flForm.lvFind.SelectedItems(0).Remove()
+                                Loop
                                 ' Resets the menu choice before the dialog is shown again.
                                 flForm.cMenuItem = 0
                             Case 3 'Open family'
