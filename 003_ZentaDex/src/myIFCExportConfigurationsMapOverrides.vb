@@ -158,6 +158,7 @@ Public Class myIFCExportConfigurationsMapOverrides : Inherits IFCExportConfigura
             ' on every call until it succeeds and is then cached for the process.
             If (m_schema Is Nothing) Then m_schema = Schema.Lookup(s_schemaId)
             If (m_mapSchema Is Nothing) Then m_mapSchema = Schema.Lookup(s_mapSchemaId)
+            Dim collectAllNames As Boolean = (returnAllNames IsNot Nothing)
             If (returnAllNames Is Nothing) Then returnAllNames = New List(Of String)
 
             ' The map layout is searched first. When it holds any stored settings, the
@@ -174,7 +175,7 @@ Public Class myIFCExportConfigurationsMapOverrides : Inherits IFCExportConfigura
                     ' Without a Name key, the name stays whatever the default configuration
                     ' carries.
                     If fieldMap.ContainsKey(s_setupName) Then ep.Name = fieldMap(s_setupName)
-                    If returnAllNames IsNot Nothing Then
+                    If collectAllNames Then
                         returnAllNames.Add(ep.Name)
                     Else
                         If ep.Name.ToLower <> name.ToLower Then Continue For
