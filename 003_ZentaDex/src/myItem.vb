@@ -132,8 +132,8 @@ Public Class myItemComparer
     Function Compare(x As myItem, y As myItem) As Integer _
         Implements IComparer(Of myItem).Compare
         ' Compare is invoked when Sort is executed.
-        If x IsNot Nothing And y Is Nothing Then
-            Return (x.Item = y.Item)
+        If x IsNot Nothing And y IsNot Nothing Then
+            Return String.Compare(x.Item, y.Item)
         Else
             Return Nothing
         End If
