@@ -46,10 +46,10 @@ Public Class myParFilElement
                     catsDesc = Me.getCatsDescription(filter)
 
                     abc = abc & " - " & catsDesc
-                    ' A filter with other than one parameter replaces everything gathered so far
-                    ' with its own entry, and its parameter part lists only names not already in
+                    ' A filter with other than one parameter adds its own entry after those
+                    ' gathered so far, and its parameter part lists only names not already in
                     ' the list, each followed by "/".
-                    mylist.Clear()
+                    mylist.RemoveAll(Function(s) paramNames.Contains(s))
                     mylist.Add(abc)
 
 
@@ -110,12 +110,12 @@ Public Class myParFilElement
 
     Public Property ViewFiltersAsParFilElement As List(Of DB.ParameterFilterElement)
         Get
-            'return the the private variable containing a list of parameterfilterelement, if it has been initialised, otherwise gather the list of filter as parameterfilterelements
-            If Me.m_ViewFiltersAsParFilElement Is Nothing Then
+            'return the the private variable containing a list of parameterfilterelement, if it has been initialised with items, otherwise gather the list of filter as parameterfilterelements
+            If Me.m_ViewFiltersAsParFilElement Is Nothing OrElse (Me.m_ViewFiltersAsParFilElement.Count = 0 AndAlso Me.View IsNot Nothing) Then
                 Dim pfel As New List(Of DB.ParameterFilterElement)
                 ' The rebuilt list is not stored, so each read looks the filters up again. This
                 ' does not loop, because ViewFilters uses the view's filters while the field is
-                ' Nothing.
+                ' Nothing or empty.
                 For Each fid As DB.ElementId In Me.ViewFilters
                     pfel.Add(CType(fid.myGetElement(Nothing), DB.ParameterFilterElement))
                 Next
@@ -210,6 +210,8 @@ Public Class myParFilElement
                     ruleCats = ruleCats & catId.myGetElement(Nothing).Name & "/"
                 Next
                 ruleCats = ruleCats.trimEnd("/")
+                ruleBehaviour = "Category Rule"
+                ruleValue = ruleCats
 
             Case GetType(DB.FilterInverseRule)
 
@@ -344,9 +346,12 @@ Public Class myParFilElement
         For Each cname As String In catnames
             retstring = retstring & cname & "/"
             ctr = ctr + 1
-            ' Once five names are written, "etal../" follows each further name. Five sorted names
+            ' Once five names are written, "etal../" is added and the rest are skipped. Five sorted names
             ' A to E give "A/B/C/D/E/etal..", since the trailing slash is trimmed.
-            If ctr > 4 Then retstring = retstring & "etal../"
+            If ctr > 4 Then
+                retstring = retstring & "etal../"
+                Exit For
+            End If
         Next
 
         retstring = retstring.trimEnd("/")
