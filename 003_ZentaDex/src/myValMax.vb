@@ -57,9 +57,9 @@ Public Class myValMax
                     .TotalCategoryItemsCount & sepC & _
                     .ExtendedSummaryForSave & sepd
 
-                ' Group is written after the setter has removed "fast" from it.
+                ' The setter removes "fast" from Group, so it is written back here when Fast is set.
                 With .CalcMethod
-                    Dim calcsave As String = .Group & sepC & .BarMinMaxVal & sepC & .CalcPercentMaximum & sepC & _
+                    Dim calcsave As String = If(.Fast, .Group & "Fast", .Group) & sepC & .BarMinMaxVal & sepC & .CalcPercentMaximum & sepC & _
                     .CalcSet & sepC & .CalcValue & sepC & .Comment & sepC & .FileSize & sepC & _
                     .LibraryFolder & sepC & .FamilyExcluderRule & sepC & .Index
 
