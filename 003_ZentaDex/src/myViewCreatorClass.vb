@@ -48,14 +48,20 @@ Public Class myViewCreatorClass
             mViewSheetNameTemplateStr = myvc.mViewSheetNameTemplateStr
             mSheetNameTemplateStr = myvc.mSheetNameTemplateStr
             mSheetNumberTemplateStr = myvc.mSheetNumberTemplateStr
+            mCreateSheet = myvc.mCreateSheet
             mTag = myvc.mTag
             mTagModeStr = myvc.mTagModeStr
+            mTagMode = myvc.mTagMode
             mTagCatsStr = myvc.mTagCatsStr
+            mTagCats = myvc.mTagCats
             mTagClash = myvc.mTagClash
             mTagRotationStr = myvc.mTagRotationStr
             mTagOriginStr = myvc.mTagRotationStr
+            mTagRotation = myvc.mTagRotation
             mTagOriginStr = myvc.mTagOriginStr
+            mtagOrigin = myvc.mtagOrigin
             mTagLeaders = myvc.mTagLeaders
+            mScopeSet = myvc.mScopeSet
             mLevel = myvc.mLevel
             mTblock = myvc.mTblock
             mMultiTagCatFam = myvc.mMultiTagCatFam
@@ -375,9 +381,9 @@ Public Class myViewCreatorClass
             mTagRotationStr = value
             ' Horizontal and Vertical are recognised; every other value sets Free.
             Select Case value
-                Case Utils.tagRot.Horizontal.ToString, Utils.tagRot.Horizontal
+                Case Utils.tagRot.Horizontal.ToString, Utils.tagRot.Horizontal.ToString("D")
                     mTagRotation = Utils.tagRot.Horizontal
-                Case Utils.tagRot.Vertical.ToString, Utils.tagRot.Vertical
+                Case Utils.tagRot.Vertical.ToString, Utils.tagRot.Vertical.ToString("D")
                     mTagRotation = Utils.tagRot.Vertical
                 Case Else
                     mTagRotation = Utils.tagRot.Free
