@@ -64,8 +64,8 @@ Public Class nwcRequestHandler
             ' Row 0 is a header: column 0 holds the mode and later columns hold options. Rows 1
             ' onward are clashes.
             nwcData = Utils.stringToArray(nwcRequest.Take(), False, "}", "{", -1, -1)
-            ' Starts at the upper bound and drops by one for each blanked duplicate, so it becomes
-            ' the upper bound of the trimmed array.
+            ' Starts at the upper bound and drops by one for each blanked duplicate; it is counted
+            ' again below from the rows left, as the upper bound of the trimmed array.
             Dim nwcDataCount As Integer = nwcData.GetUpperBound(0)
 
             'remove duplicate entries
@@ -88,6 +88,10 @@ Public Class nwcRequestHandler
                         End If
                     End If
                 Next
+            Next
+            nwcDataCount = -1
+            For r1 As Integer = 0 To nwcData.GetUpperBound(0)
+                If Not String.IsNullOrWhiteSpace(nwcData(r1, 0)) Then nwcDataCount += 1
             Next
             'make a new  array to cover for decrease in rows
             Dim nwcDataTrimmed(,) As String = New String(nwcDataCount, nwcData.GetUpperBound(1) + 2) {}
@@ -125,6 +129,7 @@ Public Class nwcRequestHandler
 
                     If Not dbg And Not make2d Then
                         MsgBox("You must enable generation of plan, 3dview, or both.")
+                        transStop(False, False, False)
                         Exit Sub
                     End If
 
@@ -239,6 +244,18 @@ Public Class nwcRequestHandler
                             End If
 
                         Catch ex As Exception
+                            ' Without a readable clash point a missing element or a type id is left
+                            ' unresolved: that row is logged and skipped, instances go on as their own
+                            ' items.
+                            If el1 Is Nothing Or el2 Is Nothing Or TypeOf el1 Is ElementType Or TypeOf el2 Is ElementType Then
+                                errorStr &= "Unable to process " &
+                                        nwcDataTrimmed(i, nwcform.cClashName) & ". " & ex.Message & " " &
+                                        nwcDataTrimmed(i, nwcform.id1) & ":" &
+                                        nwcDataTrimmed(i, nwcform.id2) & vbCrLf
+                                Continue For
+                            End If
+                            els1.Insert(el1)
+                            els1.Insert(el2)
                         End Try
 
 
@@ -351,6 +368,7 @@ Public Class nwcRequestHandler
                     ' A Nothing sheet is reported as a missing title block.
                     If nwctmpSheet Is Nothing Then
                         MsgBox("No valid title Block is available. Correct and try again.")
+                        transStop(False, False, False)
                         Exit Sub
                     End If
                     Dim nwctmpSheet_TBlock As FamilyInstance = getTblockFamily(nwctmpSheet, False)
@@ -596,10 +614,12 @@ Public Class nwcRequestHandler
             overrideElements(newView, nestedEls, colors, lps, 8)
         End If
 
-        ' flItems is the same ElementSet object as ss, not a copy, so the nested elements and the
-        ' note below are also added to the caller's items set. The caller clears that set at the
-        ' start of each clash.
-        Dim flItems As ElementSet = ss
+        ' flItems is a copy of ss, so the nested elements and the note below are not added to
+        ' the caller's items set.
+        Dim flItems As ElementSet = New ElementSet
+        For Each el As Element In ss
+            flItems.Insert(el)
+        Next
 
         For Each el As Element In nestedEls
             flItems.Insert(el)
