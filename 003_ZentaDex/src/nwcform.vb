@@ -307,8 +307,8 @@ Public Class nwcform
                     Next
                     headerRow &= sep2
                 End If
-                ' With onlyFirst, only row 0 is examined, whether or not it is selected.
-                If onlyFirst Then
+                ' With onlyFirst, the loop stops after the first selected row.
+                If onlyFirst And rw.Selected Then
                     Exit For
                 End If
 
@@ -347,6 +347,7 @@ Public Class nwcform
     End Sub
 
     Private Sub tbFile_TextChanged(sender As Object, e As EventArgs)
+        If Not File.Exists(tbFile.Text) Then Exit Sub
         setvars(True)
         main(tbFile.Text)
 
