@@ -85,7 +85,11 @@ Public Class objectStyles
         ' delColIndex, Delete is read from linePatColIndex and -1 switches off line pattern
         ' checks. For example, a sheet with columns 0 to 8 reads Delete from column 8.
         If d.GetUpperBound(1) >= delColIndex Then
-            If d(0, delColIndex) <> "Delete" AndAlso d(0, linePatColIndex) = "Delete" Then delColIndex = linePatColIndex 'columns have switched
+            If d(0, delColIndex) <> "Delete" AndAlso d(0, linePatColIndex) = "Delete" Then 'columns have switched
+                Dim tmpIndex As Integer = delColIndex
+                delColIndex = linePatColIndex
+                linePatColIndex = tmpIndex
+            End If
 
         Else
             delColIndex = linePatColIndex
@@ -167,7 +171,6 @@ Public Class objectStyles
                         Catch ex As Exception
                             rer &= "FAILED Delete{" & catNme & "}"
                         End Try
-                        log &= rer
 
                     Else 'Update
                         Dim colorDiff As Boolean = False
@@ -220,8 +223,12 @@ Public Class objectStyles
                             End If
 
                             If projWDiff Then
-                                cat.SetLineWeight(d(r, 5), GraphicsStyleType.Projection)
-                                rer &= "-- Projection Weight Updated{" & d(r, 5) & "}"
+                                Try
+                                    cat.SetLineWeight(d(r, 5), GraphicsStyleType.Projection)
+                                    rer &= "-- Projection Weight Updated{" & d(r, 5) & "}"
+                                Catch ex As Exception
+                                    rer &= "-- FAILED Setting Projection Weight to{" & d(r, 5) & "}"
+                                End Try
                             End If
                             If cutWDiff Then
                                 If cat.GetLineWeight(GraphicsStyleType.Cut).HasValue Then
@@ -294,6 +301,7 @@ Public Class objectStyles
                             If projWDiff Then rer &= "-- Project weight differs}"
                             If cutWDiff Then rer &= "-- Cut weight differs}"
                             If matDiff Then rer &= "-- Material differs}"
+                            If lpDiff Then rer &= "-- Line pattern differs}"
                         End If
 
                     End If
@@ -350,7 +358,7 @@ Public Class objectStyles
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
 
         Dim s As Settings
-        s = MYactiveDoc.doc.Settings
+        s = localDoc.Settings
 
         ' Declining to overwrite the file ends the export with False.
         If Not fileOverwrite(outFile) Then Return False

@@ -377,8 +377,24 @@ Public Class FamiliesTests
         whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True)
         Dim log = whenGrid()
         run("objectStyles")
+        Assert.Single(log, Function(l) l.StartsWith("Deleted"))
         Assert.Contains("Deleted|Walls|Hatch||", log)
         Assert.Equal({"Trim"}, doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Cast(Of Category)().Select(Function(c) c.Name))
+    End Sub
+
+    ' A sheet with Delete before Line Pattern: the pattern (Solid, as set) is read from its own column; a blank projection
+    ' weight is reported and the colour still updated.
+    <Fact>
+    Public Sub ObjectStylesReadsTheLinePatternAfterDeleteAndReportsABlankWeight()
+        Dim doc = PluginSession.Open(sample({}, ln("Category", "id=900", "name=Hatch", "parent=OST_Walls", "x.weight.Projection:i=3")))
+        Dim csv = tempFile(".csv")
+        File.WriteAllText(csv, "Category,Sub Category,Red,Green,Blue,Projection Weight,Cut Weight,Material,Delete,Line Pattern" & vbCrLf & "Walls,Hatch,255,0,0,,1,,0,Solid")
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True)
+        Dim log = whenGrid()
+        run("objectStyles")
+        Assert.Equal({"Category Walls|Hatch|||", "-- Color Updated|(255,0,0)||", "-- FAILED Setting Projection Weight to|||"}, log)
+        Dim hatch = doc.Settings.Categories.Item(BuiltInCategory.OST_Walls).SubCategories.Item("Hatch")
+        Assert.Equal({255, 3}, {CInt(hatch.LineColor.Red), hatch.GetLineWeight(GraphicsStyleType.Projection).Value})
     End Sub
 
     <Fact>
