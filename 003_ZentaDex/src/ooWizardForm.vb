@@ -115,9 +115,9 @@ Public Class ooWizardForm
                 If fams IsNot Nothing Then
                     For Each eid As ElementId In fams
                         Dim fs As FamilySymbol = eid.myGetElement(Nothing)
-                        ' Each title block family is written once. The check searches the whole
-                        ' script text built so far.
-                        If Not scr.Contains(fs.FamilyName) Then scr = scr & "DeleteFamily{" & fs.FamilyName & vbNewLine
+                        ' Each title block family is written once. The check looks for that whole
+                        ' DeleteFamily line in the script text built so far.
+                        If Not scr.Contains(vbNewLine & "DeleteFamily{" & fs.FamilyName & vbNewLine) Then scr = scr & "DeleteFamily{" & fs.FamilyName & vbNewLine
                     Next
                 End If
             End If
@@ -140,7 +140,7 @@ Public Class ooWizardForm
                     scr = scr & "PDFSettings{" & lbExportConfig.Text & vbNewLine
                     scr = scr & "set{" & lbSheetSet.Text & vbNewLine
                 Case "PDFOLD"
-                    scr = scr & "PDFPrinter{" & lbExportConfig.Text & "{" & lblPrintSetup.Text & vbNewLine
+                    scr = scr & "PDFPrinter{" & lbExportConfig.Text & "{" & lbPrintSetup.Text & vbNewLine
                     scr = scr & "set{" & lbSheetSet.Text & vbNewLine
                 Case "DWG"
                     scr = scr & "DWGConfig{" & lbExportConfig.Text & vbNewLine
