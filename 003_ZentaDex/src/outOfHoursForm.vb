@@ -15,7 +15,7 @@ Public Class outOfHoursForm
                 getFileNameOrPath(tbControlFile.Text, True, False), "Select file", True, True, "Data", "dat", False, Nothing)
     End Sub
     Private Sub cmdEdit_Click(sender As Object, e As EventArgs) Handles cmdEdit.Click
-        Dim newform As New outofhoursEditForm
+        Using newform As New outofhoursEditForm
         Dim s As String = ""
         Dim example As String = "Process{Export" & vbCrLf &
             "file{c:\temp\sample.rvt" & vbCrLf &
@@ -43,6 +43,7 @@ Public Class outOfHoursForm
             If Not String.IsNullOrWhiteSpace(newfile) Then Me.tbControlFile.Text = newfile
         End If
         textFileWrite(Me.tbControlFile.Text, newform.tbText.Text, False, False, False, False, False)
+        End Using
     End Sub
     Private Sub tbControlFile_TextChanged(sender As Object, e As EventArgs) Handles tbControlFile.DoubleClick
         Call ArExplorerSelFile(tbControlFile.Text, 0)
@@ -70,7 +71,8 @@ Public Class outOfHoursForm
     ''' dialog returns.
     ''' </summary>
     Private Sub cmdSubmit_Click(sender As Object, e As EventArgs) Handles cmdSubmit.Click
-        Dim f As New outOfHoursSubmitForm(Me.tbControlFile.Text)
-        Call f.ShowDialog()
+        Using f As New outOfHoursSubmitForm(Me.tbControlFile.Text)
+            Call f.ShowDialog()
+        End Using
     End Sub
 End Class
