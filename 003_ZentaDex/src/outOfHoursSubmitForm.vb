@@ -15,7 +15,7 @@ Public Class outOfHoursSubmitForm
 
     Private Sub cmdBrowse_Click(sender As Object, e As EventArgs) Handles cmdBrowse.Click
         Dim browseFailed As Boolean = False
-        Dim out As String = browseForFolder(getFileNameOrPath(tbSubFolder.Text, False, False), "Server Submitted Folder", browseFailed)
+        Dim out As String = browseForFolder(tbSubFolder.Text, "Server Submitted Folder", browseFailed)
         ' A cancelled or failed browse keeps the current folder text.
         If Not browseFailed Then
             tbSubFolder.Text = out
