@@ -22,9 +22,9 @@ Partial Public Class outofhours
     Optional ByVal nestedCall As Boolean = False, Optional ByVal deleteviewsStr As String = Nothing, Optional ByVal deletefamily As List(Of String) = Nothing, Optional ByVal excludeViews As String = Nothing, Optional ByVal parlist As List(Of myParameterUpdaterClass) = Nothing,
     Optional ByVal backup As Boolean = True, Optional ByVal ignoreLinks As Boolean = False, Optional ByVal openWorksetConfOption As WorksetConfigurationOption = WorksetConfigurationOption.OpenLastViewed, Optional ByVal purgeFile As Boolean = False) As String
 
+        Dim logger As String = ""
 ' Reached again after a reopen, so links are collected afresh from the reopened document.
 torestart:
-        Dim logger As String = ""
         Dim closeFile As Boolean = True
         ' A linked document cannot be saved or closed on its own, so it is refused before any
         ' work.
@@ -176,7 +176,7 @@ torestart:
 
 
         ' A model already saved in this run is skipped unless overWrite is set.
-        If (overWrite Or processedFiles.Contains(newsavepath & filename) = False) Then
+        If (overWrite Or (processedFiles.Contains(newsavepath & filename) = False And processedFiles.Contains(newsavepath & filename & ext) = False)) Then
 
             ' Purge is passed as False here because purging is done separately just below.
             logger &= processDeletion(doc, deleteviewsStr, deletefamily, excludeViews, parlist, False)
