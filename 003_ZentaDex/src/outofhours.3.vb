@@ -45,6 +45,7 @@ Partial Public Class outofhours
         Dim aScriptArray(,) As String
         If controlString Is Nothing Then
             If sofh.ShowDialog = DialogResult.Cancel Then
+                Command.batchMode = False
                 Exit Function
             Else
                 Dim controlFilePath As String = sofh.tbControlFile.Text
@@ -563,7 +564,7 @@ Partial Public Class outofhours
 
                                 ' Hours and minutes are converted from text implicitly, so
                                 ' non-numeric parts throw to the outer Catch.
-                                opTime = New DateTime(Now.Date.Year, Now.Date.Month, Now.Date.Day + earlyDay, earlytime(0), earlytime(1), "0")
+                                opTime = New DateTime(Now.Date.Year, Now.Date.Month, Now.Date.Day, earlytime(0), earlytime(1), "0").AddDays(earlyDay)
                                 If rollOver Then
                                     If Now() > opTime Then
                                         opTime = opTime.AddDays(1)
@@ -571,7 +572,7 @@ Partial Public Class outofhours
                                 End If
 
                                 If Not nolatetime Then
-                                    stopTime = New DateTime(Now.Date.Year, Now.Date.Month, Now.Date.Day + lateday, latetime(0), latetime(1), "0")
+                                    stopTime = New DateTime(Now.Date.Year, Now.Date.Month, Now.Date.Day, latetime(0), latetime(1), "0").AddDays(lateday)
 
                                 Else
                                     ' With no end time, the window stays open for ten days after
@@ -749,9 +750,9 @@ Partial Public Class outofhours
                                 If aScriptArray.GetUpperBound(1) > 1 Then
                                     printersettingname = aScriptArray(rownum, 2)
                                 Else
-                                    printersettingname = aScriptArray(rownum, 2)
+                                    printersettingname = ""
                                 End If
-                                logdet &= "Information{Definition{PDF Printer{" & aScriptArray(rownum, 1) & "{" & aScriptArray(rownum, 2) & "}"
+                                logdet &= "Information{Definition{PDF Printer{" & aScriptArray(rownum, 1) & "{" & printersettingname & "}"
 
                             Case "dxfconfig"
                                 ' dxfoptions starts as a default instance, so when no document is
@@ -1079,6 +1080,8 @@ Partial Public Class outofhours
                                                 End If
                                                 If pdfSettings Is Nothing Then
                                                     logdet = logdet & "FAILED{PDF Settings{" & PDFSettingName & "{Not found}"
+                                                    rownum += 1
+                                                    Continue Do
                                                 End If
                                                 esPDF = pdfSettings
                                                 pdfO = pdfSettings.GetOptions
@@ -1423,6 +1426,7 @@ Exit1:
                     If Not progForm Is Nothing Then
                         progForm.Dispose()
                     End If
+                    countdown.Dispose()
                 End Try
                 logP(ps, "End of routine")
             Else
