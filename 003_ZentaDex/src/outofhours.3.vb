@@ -254,7 +254,7 @@ Partial Public Class outofhours
                                 ' These checks test the width of the whole array, not whether this
                                 ' row filled the column.
                                 If aScriptArray.GetUpperBound(1) >= 2 Then
-                                    ' Column 2 overwrites families and column 3 overwrites
+                                    ' Column 2 includes subfolders and column 3 overwrites
                                     ' parameters; column 4 is an optional Excel control file. The
                                     ' loadfamilies columns are in a different order.
                                     overwriterfamilies = isTrue(aScriptArray(rownum, 2))
@@ -272,7 +272,7 @@ Partial Public Class outofhours
                                 Else
                                     ' reloadedFiles and reloadTable are declared outside the row
                                     ' loop, so they live for the whole run.
-                                    Dim reportStr As String = reloadFamiliesClass.reloadFamilies(newdoc, famFolder, excelControlFilePath, overwritepars, reloadedFiles, reloadTable, False, True, True)
+                                    Dim reportStr As String = reloadFamiliesClass.reloadFamilies(newdoc, famFolder, excelControlFilePath, overwritepars, reloadedFiles, reloadTable, False, True, overwriterfamilies)
                                     reportStr = "-- Reload Families{" & reportStr
                                     ' Each "}"-terminated report record gets the prefix. The
                                     ' prefix left after the last "}" is then trimmed. For example,
@@ -755,9 +755,9 @@ Partial Public Class outofhours
                                 logdet &= "Information{Definition{PDF Printer{" & aScriptArray(rownum, 1) & "{" & printersettingname & "}"
 
                             Case "dxfconfig"
-                                ' dxfoptions starts as a default instance, so when no document is
-                                ' open yet the lookup is skipped and the default options stay in
-                                ' use.
+                                ' Without an open document, or without the setup in it, the open
+                                ' project documents are searched.
+                                dxfoptions = Nothing
                                 If newdoc IsNot Nothing Then
                                     dxfoptions = dxfoptions.GetPredefinedOptions(newdoc, aScriptArray(rownum, 1))
                                 End If
@@ -786,8 +786,8 @@ Partial Public Class outofhours
                                 logdet &= "Information{Definition{DWG Export Configuration{" & aScriptArray(rownum, 1) & "}"
 
                             Case "dwgconfig"
-                                ' As for DXF: without an open document the default
-                                ' DWGExportOptions created above stay in use.
+                                ' As for DXF.
+                                DWGOptions = Nothing
                                 If newdoc IsNot Nothing Then
                                     DWGOptions = DWGExportOptions.GetPredefinedOptions(newdoc, aScriptArray(rownum, 1))
                                 End If

@@ -208,7 +208,7 @@ Partial Public Class outofhours
                         Dim bothSubfolders As Boolean = False
                         Dim excelPath As String = ""
 
-                        ' Optional columns: 2 sets overwrite parameters, 3 sets subfolders, 4
+                        ' Optional columns: 2 sets subfolders, 3 sets overwrite parameters, 4
                         ' gives an Excel control file that switches to the class-based reload.
                         If mArray.GetUpperBound(1) >= 2 Then pars = isTrue(mArray(i, 2))
                         If mArray.GetUpperBound(1) >= 3 Then bothSubfolders = isTrue(mArray(i, 3))
@@ -221,7 +221,7 @@ Partial Public Class outofhours
                         If String.IsNullOrWhiteSpace(excelPath) Then
                             myLog += reloadFamilies(amyDocument, familyFolder, Nothing, bothSubfolders, pars)
                         Else
-                            Dim comres As String = reloadFamiliesClass.reloadFamilies(amyDocument, familyFolder, excelPath, bothSubfolders, , , False, True, True)
+                            Dim comres As String = reloadFamiliesClass.reloadFamilies(amyDocument, familyFolder, excelPath, bothSubfolders, , , False, True, pars)
                             ' Each entry in the result is prefixed so it shows as its own log
                             ' line, and trimEnd removes the prefix left dangling after the last
                             ' "}". For example, "a}b}" becomes "-- Reload Families{a}-- Reload
@@ -657,12 +657,13 @@ Partial Public Class outofhours
                         If mArray.GetUpperBound(1) > 1 Then
                             mySettingsName = mArray(i, 2)
                         Else
-                            mySettingsName = mArray(i, 2)
+                            mySettingsName = ""
                         End If
                         myLog += "Information{Definition{PDF Printer{" + _
-                            mArray(i, 1) + "{" + mArray(i, 2) + "}"
+                            mArray(i, 1) + "{" + mySettingsName + "}"
 
                     Case "dxfconfig"
+                        dxfo = Nothing
                         If Not amyDocument Is Nothing Then dxfo = DXFExportOptions.GetPredefinedOptions(amyDocument, mArray(i, 1))
 
                         ' If the working document does not hold the named setup, every open
@@ -688,6 +689,7 @@ DxfFound:
                         myLog += "Information{Definition{DWG Export Configuration{" + _
                             mArray(i, 1) + "}"
                     Case "dwgconfig"
+                        dwgo = Nothing
                         If Not amyDocument Is Nothing Then dwgo = DWGExportOptions.GetPredefinedOptions(amyDocument, mArray(i, 1))
 
                         If dwgo Is Nothing Then
@@ -986,6 +988,8 @@ IFCFound:
                                     If pdfSettings Is Nothing Then
                                         myLog += "FAILED{PDF Settings{" + _
                                             pdfsettingname + "{Not found}"
+                                        i += 1
+                                        Continue While
                                     End If
                                     pdfOptions = pdfSettings.GetOptions()
                                 End If
