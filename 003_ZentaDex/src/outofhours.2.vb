@@ -108,7 +108,12 @@ torestart:
 
                                     Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=WorksetConfigurationOption.OpenLastViewed)
 
-                                    logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
+                                    Try
+                                        logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
+                                    Catch
+                                        If curDoc IsNot Nothing Then curDoc.Close(False)
+                                        Throw
+                                    End Try
                                     ' Recorded only after the recursive call has saved and closed
                                     ' the copy.
                                     processedFiles.Add(linkFilePath)
@@ -138,7 +143,12 @@ torestart:
 
                                     Dim curDoc As Document = sharedFileOpen.openDocWithWorksets(linkFilePath, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=openWorksetConfOption)
 
-                                    logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
+                                    Try
+                                        logger &= linkcopynew(curDoc, savepath, curDoc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks, openWorksetConfOption:=openWorksetConfOption, purgeFile:=purgeFile)
+                                    Catch
+                                        If curDoc IsNot Nothing Then curDoc.Close(False)
+                                        Throw
+                                    End Try
                                     processedFiles.Add(linkFilePath)
                                 End If
 
@@ -313,7 +323,13 @@ torestart:
                     doc = sharedFileOpen.openDocWithWorksets(link, "", "", detachFromCentral:=(Not backup), openWorksetsConfigOptions:=WorksetConfigurationOption.OpenLastViewed)
 
                     ' Purge is passed as False, so only the first model is ever purged.
-                    logger &= linkcompact(doc, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks:=False, purgeFile:=False)
+                    Try
+                        logger &= linkcompact(doc, deleteviewsStr, deletefamily, excludeViews, parlist, backup, ignoreLinks:=False, purgeFile:=False)
+                    Catch
+                        If doc IsNot Nothing Then doc.Close(False)
+                        doc = Nothing
+                        Throw
+                    End Try
                 End If
             Next
         End If

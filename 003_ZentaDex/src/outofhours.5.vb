@@ -61,6 +61,11 @@ Partial Public Class outofhours
 
         End If
 
+        If Not System.IO.File.Exists(oldfile) Then
+            MsgBox("Was unable to find '" + oldfile + "'.")
+            Return False
+        End If
+
         ' File.Move does not overwrite, so an existing target is removed first.
         If System.IO.File.Exists(newfile) Then
             'delete existing file
@@ -70,11 +75,6 @@ Partial Public Class outofhours
                 MsgBox("Unable to delete and '" + newfile + "'.")
                 Return False
             End Try
-        End If
-
-        If Not System.IO.File.Exists(oldfile) Then
-            MsgBox("Was unable to find '" + oldfile + "'.")
-            Return False
         End If
 
         Try
@@ -329,7 +329,13 @@ Partial Public Class outofhours
                         doc = sharedFileOpen.openDocWithWorksets(s, "", "", False, True, False, True, False, "", True, True, WorksetConfigurationOption.OpenLastViewed)
                         ' nestedCall True keeps appendVersion off the name again. ignoreLinks
                         ' is passed as False, so links of links are processed too.
-                        linkcopyold = linkcopyold & linkcopyold(doc, savepath, doc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parList, False, purgeFile)
+                        Try
+                            linkcopyold = linkcopyold & linkcopyold(doc, savepath, doc.PathName, relativePath, appendVersion, True, deleteviewsStr, deletefamily, excludeViews, parList, False, purgeFile)
+                        Catch
+                            If doc IsNot Nothing Then doc.Close(False)
+                            doc = Nothing
+                            Throw
+                        End Try
                     End If
                 Next
 
