@@ -76,10 +76,12 @@ Partial Public Class outofhours
 
 
         Dim str As String = ""
-        For Each kvp As KeyValuePair(Of String, String) In bv
-            str &= kvp.Key & "," & kvp.Value & vbCrLf
+        If bv IsNot Nothing Then
+            For Each kvp As KeyValuePair(Of String, String) In bv
+                str &= kvp.Key & "," & kvp.Value & vbCrLf
 
-        Next
+            Next
+        End If
         writelog("Installed Addins: " & vbCrLf & str, "", False, False, False, False, False, False)
 
         ' Shared fields keep their contents between runs in the same session, so the lists are
@@ -88,9 +90,15 @@ Partial Public Class outofhours
         processedFiles.Clear()
         ' batchMode is True only while main runs.
         Command.batchMode = True
-        main()
-        transStop(True, False, False)
-        Command.batchMode = False
+        Try
+            main()
+        Finally
+            Try
+                transStop(True, False, False)
+            Finally
+                Command.batchMode = False
+            End Try
+        End Try
 
         Return ret
     End Function
@@ -173,12 +181,21 @@ Partial Public Class outofhours
                 trans.Start()
                 started = True
             End If
-            ' Prefixing "" makes loadResult a non-null string.
-            Dim loadResult As String = "" & loadFams(localdoc, famPaths, overwritepars, overwriteFamily)
-            If started Then
-                trans.Commit()
-            End If
-            ret = loadResult
+            Try
+                ' Prefixing "" makes loadResult a non-null string.
+                Dim loadResult As String = "" & loadFams(localdoc, famPaths, overwritepars, overwriteFamily)
+                If started Then
+                    trans.Commit()
+                End If
+                ret = loadResult
+            Catch
+                If started AndAlso trans.HasStarted() Then
+                    trans.RollBack()
+                End If
+                Throw
+            Finally
+                trans.Dispose()
+            End Try
         End If
         Return ret
     End Function
@@ -229,11 +246,20 @@ Partial Public Class outofhours
                 trans.Start()
                 started = True
             End If
-            ' loadOverExisting is True, so families already in the document are loaded again.
-            ret &= loadFams(localdoc, famPaths, OverWritePars, True)
-            If started Then
-                trans.Commit()
-            End If
+            Try
+                ' loadOverExisting is True, so families already in the document are loaded again.
+                ret &= loadFams(localdoc, famPaths, OverWritePars, True)
+                If started Then
+                    trans.Commit()
+                End If
+            Catch
+                If started AndAlso trans.HasStarted() Then
+                    trans.RollBack()
+                End If
+                Throw
+            Finally
+                trans.Dispose()
+            End Try
         End If
         Return ret
     End Function
@@ -500,6 +526,7 @@ Partial Public Class outofhours
             ' Each deletion is tried on its own, so one failure is recorded and the remaining
             ' views are still deleted.
             Try
+                viewName = delId.ToString()
                 Dim delView As View = CType(localDoc.GetElement(delId), View)
                 viewName = delView.Name
                 vt = delView.ViewType
