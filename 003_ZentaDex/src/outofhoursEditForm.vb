@@ -103,7 +103,11 @@ Public Class outofhoursEditForm
         Dim char_index As Integer = tbText.GetFirstCharIndexFromLine(line_index)
         ' The selection now starts at the beginning of its line, so the first line gets its quote
         ' at the line start.
-        tbText.SelectionStart = char_index
+        If tbText.SelectionLength > 0 Then
+            tbText.Select(char_index, tbText.SelectionStart + tbText.SelectionLength - char_index)
+        Else
+            tbText.SelectionStart = char_index
+        End If
 
         If tbText.SelectionLength = 0 Then
             Dim start As String = tbText.Text.Substring(0, char_index)
@@ -128,7 +132,11 @@ Public Class outofhoursEditForm
         Dim it As String = tbText.SelectedText
         Dim line_index As Integer = tbText.GetLineFromCharIndex(tbText.SelectionStart)
         Dim char_index As Integer = tbText.GetFirstCharIndexFromLine(line_index)
-        tbText.SelectionStart = char_index
+        If tbText.SelectionLength > 0 Then
+            tbText.Select(char_index, tbText.SelectionStart + tbText.SelectionLength - char_index)
+        Else
+            tbText.SelectionStart = char_index
+        End If
 
         If tbText.SelectionLength = 0 Then
             Dim start As String = tbText.Text.Substring(0, char_index)
