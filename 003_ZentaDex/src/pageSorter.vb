@@ -45,8 +45,8 @@ Public Class pageSorter
         Dim lastRow = 0
         Dim lastColumn = 0
         ' Walks group leaders only; itemGrouping must be at least 1. With 7 items and a grouping
-        ' of 2, n runs 0, 2 and 4, so item 6 is never positioned here.
-        For n = 0 To nl.Count - itemGrouping Step itemGrouping
+        ' of 2, n runs 0, 2, 4 and 6, and item 6 forms a group of its own.
+        For n = 0 To nl.Count - 1 Step itemGrouping
             Dim buf = nl(n)
             ' Wrapping steps the row by itemGrouping, so the rows used by one group's members are
             ' not reused by the next line of groups.
@@ -59,9 +59,9 @@ Public Class pageSorter
             buf.Row = lastRow
             buf.Column = lastColumn
             ' Members share the leader's X and column; AlignWith stores the leader's index in nl.
-            For i = 1 To itemGrouping - 1
+            For i = 1 To Math.Min(itemGrouping - 1, nl.Count - 1 - n)
                 nl(n+i).X = lastx
-                nl(n + i).Row = lastRow + 1
+                nl(n + i).Row = lastRow + i
                 nl(n+i).Column = lastColumn
                 nl(n+i).AlignWith=n
             Next
