@@ -27,6 +27,7 @@ Public Class pageSorterClass
             End If
             index = index + 1
         Next
+        Return -1
     End Function
 
     Property viewPort As Autodesk.Revit.DB.Viewport
@@ -249,11 +250,7 @@ Class pageSorterSortByRowColClass
             End If
         Else
             'rows are equal
-            If x.Column < y.Column Then
-                Return -1
-            Else
-                Return 1
-            End If
+            Return x.Column.CompareTo(y.Column)
         End If
     End Function
 End Class
