@@ -59,9 +59,9 @@ Public Class parPickerForm
         Dim p As String = comboPar.Text
 
         For Each pp As par In vals
-            ' Matches on name alone, so the first par with this name in vals sets the type,
-            ' whatever its group.
-            If p.Equals(pp.Name) Then
+            ' Matches on name and the chosen group, so a par with this name in another
+            ' group is passed over.
+            If p.Equals(pp.Name) AndAlso comboGroup.Text.Equals(pp.Group) Then
                 tbParType.Text = pp.Type
                 Exit For
             End If
