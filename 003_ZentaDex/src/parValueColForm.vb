@@ -38,10 +38,12 @@ Public Class parValueColForm
         getSetStrVar(iniSectionName, Me.tbSwatchWidth.Text, "SwatchWidth", mode, unitsNativetoProj(CStr(0.01)))
 
         'Fill text style dropdown with items from project
-        Me.comboTextStyle.Items.Clear()
-        For Each tnt As TextNoteType In getTextNoteTypes(MYactiveDoc.doc)
-            Me.comboTextStyle.Items.Add(tnt.Name)
-        Next
+        If Not mode Then
+            Me.comboTextStyle.Items.Clear()
+            For Each tnt As TextNoteType In getTextNoteTypes(MYactiveDoc.doc)
+                Me.comboTextStyle.Items.Add(tnt.Name)
+            Next
+        End If
 
         getSetStrVar(iniSectionName, Me.comboTextStyle.Text, "TextStyle", mode, "", , Me.comboTextStyle)
 
