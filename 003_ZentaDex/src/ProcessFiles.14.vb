@@ -321,6 +321,7 @@ Partial Public Class ProcessFiles
             If Not String.IsNullOrWhiteSpace(value) Then
                 getSetParValForAllTypes(fdoc_shared, m_manager.Parameters, parName, value, "")
             End If
+            Return False
         End Try
         Return True
     End Function

@@ -150,7 +150,7 @@ Public Class parameterRenamer
                 ' Re-read from the document so pp2 reflects what was actually bound rather
                 ' than what was requested.
                 pplist = getProjPars(localdoc, "{", "}", Nothing, "Project", nam2)
-                If pplist Is Nothing Or pplist.Count > 1 Then
+                If pplist Is Nothing OrElse pplist.Count <> 1 Then
                     MsgBox("Creation of parameter " & nam2 & " failed.")
                     Return False
                 Else
@@ -325,9 +325,9 @@ Public Class parameterRenamer
     ''' </summary>
     Public Shared Function compareMyProjectParClass(p1 As projParClass, p2 As projParClass, ByRef severity As projParDiffSeverity) As String
         Dim s As String = ""
-        ' Each differing property overwrites severity, so the result is the severity of the
-        ' last differing check in this order, not the highest one. For example, if
-        ' Type/Instance (30) and Parameter Type (20) both differ, severity ends at 20.
+        ' The checks before Parameter Type run in rising severity, so each overwrite raises
+        ' it, and the Parameter Type check only raises it. For example, if
+        ' Type/Instance (30) and Parameter Type (20) both differ, severity ends at 30.
         ' Reordering these lines changes what copySharedParameter allows.
         If p1.ParameterGroup <> p2.ParameterGroup Then s &= "Varies by 'Parameter Group'}" : severity = parameterRenamer.projParDiffSeverity.Minor
         If p1.CanVaryinGroups <> p2.CanVaryinGroups Then s &= "Varies by 'Can vary in groups'}" : severity = parameterRenamer.projParDiffSeverity.Minor
@@ -340,7 +340,7 @@ Public Class parameterRenamer
         If p1.isType <> p2.isType Then s &= "Varies by 'Type/Instance'}" : severity = parameterRenamer.projParDiffSeverity.TypeInstance
         ' 'Found In' is not compared when the second row has no Found In value.
         If p1.FoundIn <> p2.FoundIn AndAlso Not String.IsNullOrWhiteSpace(p2.FoundIn) Then s &= "Varies by 'Found In'}" : severity = parameterRenamer.projParDiffSeverity.StoredIn
-        If p1.ParameterType <> p2.ParameterType Then s &= "Varies by 'Parameter Type'}" : severity = parameterRenamer.projParDiffSeverity.ParameterType
+        If p1.ParameterType <> p2.ParameterType Then s &= "Varies by 'Parameter Type'}" : If severity < parameterRenamer.projParDiffSeverity.ParameterType Then severity = parameterRenamer.projParDiffSeverity.ParameterType
         Return s
     End Function
     ''' <summary>
@@ -490,11 +490,10 @@ Public Class parameterRenamer
                                     Continue For
                                 Else
                                     MsgBox("Unable to find matching parameter item")
-                                    ' exitExecute sits after the cleanup. Leaving this way
-                                    ' keeps Command.suspendUpdater and Command.batchMode as
-                                    ' they were set above and leaves any open transaction as
-                                    ' it is.
-                                    GoTo exitExecute
+                                    ' Leaving through the cleanup restores
+                                    ' Command.suspendUpdater and Command.batchMode and closes
+                                    ' any open transaction.
+                                    GoTo endoftheraininthespainstaysmainlyinthe
                                 End If
                             Else
                                 'Separate definitions can have the same GUID and the same NAME.
@@ -504,7 +503,7 @@ Public Class parameterRenamer
                                         Continue For
                                     Else
                                         MsgBox("Unable to find matching parameter item")
-                                        GoTo exitExecute
+                                        GoTo endoftheraininthespainstaysmainlyinthe
                                     End If
                                 End If
                             End If
@@ -628,7 +627,7 @@ gotit:
                                             "This may / may not match your PROJECT family." & myRepeat(vbCrLf, 2) &
                                             "Continue?", MsgBoxStyle.YesNo) Then
                                             fdoc_shared.Close(False)
-                                            GoTo exitExecute
+                                            GoTo endoftheraininthespainstaysmainlyinthe
                                         End If
                                         showexistingFamilyparameterEditor = False
                                         ' Only the file on disk is opened below; the in-memory
@@ -682,7 +681,7 @@ gotit:
                                         errorEncountered = True
                                     End If
                                 Else
-                                    errstr &= "FAILED: Family is not editable{" & fam.Name & "}"
+                                    If fam Is Nothing Then errstr &= "FAILED: Family not found{" & md(i, 10) & "}" Else errstr &= "FAILED: Family is not editable{" & fam.Name & "}"
                                     errorEncountered = True
                                 End If
 
@@ -814,8 +813,8 @@ gotit:
                                 Call GUIDprojParClassConflict(l1, True) 'update to show any SharedParameterElement conflict
                                 dgStuffer(l1, parmanagerform.dgview, True)
                             Case "DeleteAll" 'deletes the parameter from all families of the categories
-                                ' DeleteAll works through families, so project and global rows
-                                ' are refused.
+                                ' DeleteAll works through families, so project, global and other
+                                ' rows without a family are refused.
                                 If pc.FoundIn.Contains("Project") Then
                                     errstr &= "FAILED: Delete All is only intended for Family parameters}"
                                     Exit Select
@@ -825,6 +824,10 @@ gotit:
                                     Exit Select
                                 End If
 
+                                If pc.Family Is Nothing Then
+                                    errstr &= "FAILED: Delete All is only intended for Family parameters}"
+                                    Exit Select
+                                End If
                                 Dim mm As String = pc.Name & pc.Family.FamilyCategory.Name
                                 If okaytocontinue.Contains(mm) Then Exit Select
                                 Dim famID As ElementId = pc.FamilyId
@@ -911,6 +914,8 @@ gotit:
                                         Dim fam As Family = myGetElement(famid1, Nothing)
                                         For Each pc In pplist ' the known selected list of matches with GUIDS
                                             Dim fp As projParClass = Nothing
+                                            Dim parGuid As Guid
+                                            If Not Guid.TryParse(pc.GUID, parGuid) Then Continue For
                                             If pc.isType Then
                                                 Dim typePar As Parameter = myGETFamilySymbols(fam).First.Parameter(New Guid(pc.GUID))
                                                 If typePar Is Nothing Then
@@ -1287,6 +1292,7 @@ exitExecute:
                                 Dim isUserModifiable As Boolean = Not pc1.isType
                                 Dim b3 As Boolean = pc1.CanVaryinGroups
                                 Dim s7 As String = pc1.ParameterType.ToString
+                                Dim parReplaced As Boolean = False
 
                                 'first get the current value of the parameter from the first family type
                                 Dim fsId As ElementId = fam.GetFamilySymbolIds.First
@@ -1374,10 +1380,11 @@ exitExecute:
                                         End If
 
                                         Call replaceSharedFamilyParWithExternalDefinitionSharedParameter(famPar, fDoc_local, pc1.Name, A1, errstr)
-                                        ' replacedPar is never reset in this method. Once it
-                                        ' is set, values are not copied for any later
-                                        ' parameter or family in this call.
+                                        ' replacedPar tells the caller a replacement happened;
+                                        ' parReplaced skips the value copy for this parameter
+                                        ' in this family only.
                                         replacedPar = True 'alter so we don't copy any values.
+                                        parReplaced = True
                                     End If
                                 Else 'The family parameter already exists
                                     'if the Type/Instance requirement differs, convert the family parameter.
@@ -1404,7 +1411,7 @@ exitExecute:
                                     End If
                                 End If
                                 Dim s10 As String = pc1.Value
-                                If Not replacedPar Then
+                                If Not parReplaced Then
                                     ' Without updatedExiVals, s10 is blank, so values come per
                                     ' type from the source family instead of from the grid.
                                     If Not updatedExiVals Then s10 = ""
@@ -1564,8 +1571,9 @@ timetoabandenship:
                         tt.Start()
                         Dim successfulparameterdeletion As Boolean = False
                         ' A family is touched only if its category is in pp.Categories, and
-                        ' this holds when allFams is False as well.
-                        If fam.Name <> "" AndAlso pp.Categories.Contains(fam.FamilyCategory) Then
+                        ' this holds when allFams is False as well. A row without categories
+                        ' touches only its own family.
+                        If fam.Name <> "" AndAlso If(pp.Categories Is Nothing, Not allFams, pp.Categories.Contains(fam.FamilyCategory)) Then
                             Dim ppuName As String = pp.Name
                             Dim frpp As FamilyParameter = getFamilyParameter(ppuName, fDoc_local.FamilyManager.Parameters, False)
                             If frpp IsNot Nothing Then
@@ -1641,7 +1649,7 @@ finishFamily:
             End If
             If par Is Nothing Then 'No such parameter. SO the parameter is skipped
                 errs &= ProcessFiles.errFiller & "Parameter{" & famParName & "{Not part of this family.}"
-                Return False
+                Return errs
             Else
                 Dim typesEInfo As New SortedList(Of String, String)
                 If Not par.IsInstance Then 'We find the type parameter list
@@ -1800,6 +1808,7 @@ finishFamily:
                                  ByVal parType As ForgeTypeId, ByVal asInstance As Boolean,
                                  ByVal value As String, ByVal fdoc_shared As Document, ByVal parCanVaryinGroups As Boolean) As Boolean
         Dim fmgr As FamilyManager = fdoc_shared.FamilyManager
+        Dim added As Boolean = False
 
         Try
 
@@ -1814,6 +1823,7 @@ finishFamily:
             Dim pgtypeid As ForgeTypeId = ParameterUtils.GetParameterGroupTypeId(bg)
             Dim fp As FamilyParameter = Nothing
             fp = fmgr.AddParameter(parName, pgtypeid, defType, asInstance)
+            added = True
             ' Can vary in groups is applied right after creation.
             myChkSetCanVaryinGroups(fp, True, parCanVaryinGroups, fdoc_shared)
             If Not String.IsNullOrWhiteSpace(value) Then
@@ -1824,6 +1834,7 @@ finishFamily:
             If Not String.IsNullOrWhiteSpace(value) Then
                 ProcessFiles.getSetParValForAllTypes(fdoc_shared, fmgr.Parameters, parName, value, "")
             End If
+            Return added
         End Try
 
         Return True
@@ -2060,6 +2071,7 @@ finishFamily:
         pp.ParameterGroup = definition.ParameterGroup.ToString
         pp.Parameter = par
         pp.Family = fam
+        pp.FamilyId = fam.Id
         pp.Name = definition.Name
         pp.isVisible = definition.Visible
         pp.FoundIn = "Family Type"
@@ -2076,6 +2088,7 @@ finishFamily:
         categories.Insert(fam.FamilyCategory)
         pp.Value = GetSetParVal(myGetElement(myGETFamilySymbolIds(fam).First, Nothing), pp.Name, "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         pp.Categories = categories
+        setCatFamStr(pp)
         Return pp
     End Function
 
