@@ -176,7 +176,7 @@ Public Class parameterValueColoriser
         Next
         parFilsSorted.Sort(New elementNameComparer)
         transStart("Create Legend", False)
-        dlgMessage &= parFEle.createLegend(parFilView, legView, PubSwatchSize, PubTextStyle, PubFillPatName, PubLegendText)
+        dlgMessage &= parFEle.createLegend(parFilView, legView, PubSwatchSize, txtNT, PubFillPatName, PubLegendText)
 
         transStop(True, False, False)
         openView(legView.Id, Nothing, "", True)
@@ -468,6 +468,8 @@ Public Class parameterValueColoriser
                     Dim bipar As BuiltInParameter = parID.IntegerValue
                     par = fi.Symbol.Parameter(bipar)
                 End If
+            ElseIf Not fi Is Nothing AndAlso parID.IntegerValue > 0 Then
+                par = fi.Parameter(projpar.Definition)
             ElseIf Not fi Is Nothing Then
                 Dim bipar As BuiltInParameter = parID.IntegerValue
                 par = fi.Parameter(bipar)
@@ -479,7 +481,10 @@ Public Class parameterValueColoriser
                 ' Elements that are not family instances try their type first and fall back to the
                 ' instance.
                 Dim typ As ElementType = el.GetTypeId.myGetElement(el.Document)
-                If Not typ Is Nothing Then
+                If Not typ Is Nothing AndAlso parID.IntegerValue > 0 Then
+                    par = typ.Parameter(projpar.Definition)
+                    If par Is Nothing Then par = el.Parameter(projpar.Definition)
+                ElseIf Not typ Is Nothing Then
                     Dim bipar As BuiltInParameter = parID.IntegerValue
                     par = typ.Parameter(bipar)
                     If par Is Nothing Then
@@ -576,8 +581,9 @@ Public Class parameterValueColoriser
         Dim dlgErrorOutput As String
         dlgErrorOutput = getParameterFilterName(av, parId, parFilter, legOnly:=legendOnly, parFilLis:=parFils)
         ' dlgErrorOutput holds the parameter name. In legend-only mode getParameterFilterName
-        ' fills parFils but returns Nothing, so both must be empty to stop.
-        If dlgErrorOutput Is Nothing AndAlso parFils.Count = 0 Then
+        ' fills parFils but returns Nothing, so there both must be empty to stop; otherwise an
+        ' empty name stops.
+        If dlgErrorOutput Is Nothing AndAlso (parFils.Count = 0 OrElse Not legendOnly) Then
             MsgBox("Unable to find a View Filter or the Name of the parameter in use. Make sure a view filter is applied to the current view.")
             Exit Sub
         End If
@@ -732,6 +738,7 @@ RandomCols:
 
                         End Try
                         av.SetFilterVisibility(pf.Id, True)
+                        usedCols.Add(myOverride.SurfaceForegroundPatternColor)
                         av.SetFilterOverrides(pf.Id, myOverride)
                         ' position advances only for values that succeed, so a failed value does
                         ' not use up a colour.
@@ -781,8 +788,9 @@ RandomCols:
                             End If
                         End If
                         If Not viewsUsedInCLoning.Contains(pf.Id) Then viewsUsedInCLoning.Add(pf.Id)
-                        av.AddFilter(pf.Id)
+                        If Not av.GetFilters.Contains(pf.Id) Then av.AddFilter(pf.Id)
                         av.SetFilterVisibility(pf.Id, True)
+                        usedCols.Add(myOverride.SurfaceForegroundPatternColor)
                         av.SetFilterOverrides(pf.Id, myOverride)
                         position += 1
                     Catch ex As Exception
@@ -826,8 +834,9 @@ RandomCols:
 
                         End If
                         If Not viewsUsedInCLoning.Contains(pf.Id) Then viewsUsedInCLoning.Add(pf.Id)
-                        av.AddFilter(pf.Id)
+                        If Not av.GetFilters.Contains(pf.Id) Then av.AddFilter(pf.Id)
                         av.SetFilterVisibility(pf.Id, True)
+                        usedCols.Add(myOverride.SurfaceForegroundPatternColor)
                         av.SetFilterOverrides(pf.Id, myOverride)
                         position += 1
                     Catch ex As Exception

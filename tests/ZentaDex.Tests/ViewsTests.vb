@@ -556,6 +556,24 @@ Public Class ViewsTests
         Assert.Equal(3, plan.GetFilters().Select(Function(i) plan.GetFilterOverrides(i).SurfaceForegroundPatternColor).Select(Function(c) c.Red * 65536 + c.Green * 256 + c.Blue).Distinct().Count())
     End Sub
 
+    ' A project parameter (a parameter element, positive id) bound to walls, which have a type, is read from each wall.
+    <Fact>
+    Public Sub ParameterValueColoriserReadsAProjectParameterOfWalls()
+        Dim doc = Open(Fill, TextType, "Document	title=sample	activeview=20	x.bind|:Fire Rating:s=instance	x.bindcats|:Fire Rating:E=-2100072",
+                       "ParameterElement	id=31	name=Fire Rating", WallComments.Replace("p.ALL_MODEL_INSTANCE_COMMENTS", "p:Fire Rating"),
+                       "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.filters:E=110",
+                       "ParameterFilterElement	id=110	name=Shell Walls	x.categories:E=-2100072	x.filter:s=and 1 param 0 1 str FilterStringEquals 31 0 Shell")
+        PluginSession.WhenShown("parValueColForm", Sub(f)
+                                                      Check(f, "-cbCreateLeg", "-cbLinked")
+                                                      Press(f, "cmdOK")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Shell Walls"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.parameterValueColoriser"))
+        Dim plan = DirectCast(doc.GetElement(New ElementId(20)), Autodesk.Revit.DB.View)
+        Assert.Equal({"Fire Rating = Core - Walls", "Fire Rating = Shell - Walls"}, plan.GetFilters().Select(Function(i) doc.GetElement(i).Name).OrderBy(Function(n) n))
+    End Sub
+
     <Fact>
     Public Sub SiteDrapesThePickedLinesOntoThePickedTopography()
         ' A surface rising 1 foot in 10 eastwards; a line across it at height 0.
