@@ -72,8 +72,8 @@ Public Class parameterViewCreator
                 ' the trailing "+" is trimmed.
                 retCats = retCats & thisCat.Name & "+"
             End If
-            retCats = trimEnd(retCats, "+")
         Next
+        retCats = trimEnd(retCats, "+")
         Dim filter As ElementFilter = pfe.GetElementFilter
         If (filter Is Nothing) Then
             Return Nothing
