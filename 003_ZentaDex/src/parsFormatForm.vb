@@ -353,6 +353,7 @@ Public Class parsFormatForm
     End Sub
 
     Private Sub dgvPars_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs) Handles dgvPars.CurrentCellDirtyStateChanged
+        If dgvPars.IsCurrentCellDirty Then dgvPars.CommitEdit(DataGridViewDataErrorContexts.Commit)
         preview()
     End Sub
 
