@@ -143,6 +143,7 @@ Public Class placeElevsNew
 
                     If ElevSheet Is Nothing Then
                         MsgBox("No valid title Block is available. Correct and try again.")
+                        Utils.transRollBack(True)
                         Exit Sub
                     End If
 
