@@ -13,6 +13,7 @@ Public Class quickSelect
         ' ShowDialog blocks this command until the form closes, so the form can work on the
         ' document directly.
         qf.ShowDialog()
+        qf.Dispose()
         Return Nothing
     End Function
 
