@@ -42,6 +42,7 @@ Public Class quickSelectForm
         Dim eleList As New List(Of Element)
         Dim selcats As New List(Of Category)
 
+        useSelection = False
         If selset.Count > 0 Then
             If MsgBox("Filter the current selection set of elements?", vbYesNo) = vbYes Then
                 For Each Id In selset
@@ -296,6 +297,7 @@ Public Class quickSelectForm
                     For Each val As KeyValuePair(Of String, List(Of String)) In getAllUsedParameters(eleset)
                         Dim ar() As String = val.Key.Split(CChar("|"))
                         Dim catnm As String = ar(0)
+                        If catnm <> eNode.Text Then Continue For
                         Dim parnm As String = ar(1)
                         Dim vallis As List(Of String) = val.Value
                         vallis.Sort()
@@ -364,7 +366,7 @@ Public Class quickSelectForm
 
             ' AND keeps the ids common to every checked value and OR merges them without
             ' duplicates. For values A {1,2,3} and B {2,4}, AND gives {2} and OR gives {1,2,3,4}.
-            ek = eleLis.Item(valstrs.ElementAt(0))
+            ek = New List(Of ElementId)(eleLis.Item(valstrs.ElementAt(0)))
             Dim idc As New elementIDComparer
             For u = 1 To valstrs.Count - 1
                 Dim tstr As String = valstrs.ElementAt(u)
