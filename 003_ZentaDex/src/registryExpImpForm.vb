@@ -55,7 +55,7 @@ Public Class registryExpImpForm
             End Try
         End If
         ' regedit /E writes the whole ZentaDex key and its subkeys to the temp file.
-        Shell("regedit /E " & myWrap(expfile, Chr(34), False, False) & " " & myWrap(ZentaDexRegKey, Chr(34), False, False), AppWinStyle.Hide, False, -1)
+        Shell("regedit /E " & myWrap(expfile, Chr(34), False, False) & " " & myWrap(ZentaDexRegKey, Chr(34), False, False), AppWinStyle.Hide, True, -1)
         If Not File.Exists(expfile) Then
             MsgBox("Registry Export FAILED")
             Exit Sub
