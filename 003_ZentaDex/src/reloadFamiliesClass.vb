@@ -94,9 +94,9 @@ Public Class reloadFamiliesClass
 
         myFamFile = ""
 
-        ' Nothing selects matching project families against the library scan. Any other value uses
-        ' the control rows.
-        If excelControl Is Nothing Then
+        ' Nothing, or an empty value with no control rows, selects matching project families
+        ' against the library scan. Otherwise the control rows are used.
+        If excelControl Is Nothing OrElse controlVals Is Nothing Then
             For Each fam As Family In getFamilies(localDoc, False)
                 Dim scannedFile As IO.FileInfo
                 Dim notEditableMessage As String = Nothing
@@ -179,11 +179,12 @@ Public Class reloadFamiliesClass
             If Not genExcel Then
                 ' All loads, swaps and deletions share this one transaction and are committed
                 ' together.
-                Dim trans As New Autodesk.Revit.DB.Transaction(localDoc, "Update Fams")
-                trans.Start()
-                Dim loadResult As String = loadFams(localDoc, myFamFile, OverWritePars, False, existingOnly)
-                trans.Commit()
-                Return myCode & loadResult
+                Using trans As New Autodesk.Revit.DB.Transaction(localDoc, "Update Fams")
+                    trans.Start()
+                    Dim loadResult As String = loadFams(localDoc, myFamFile, OverWritePars, False, existingOnly)
+                    trans.Commit()
+                    Return myCode & loadResult
+                End Using
             End If
             Dim swappedVals(,) As String = stringToArray(myFamFile, False, "}", "{", -1, -1)
             For row As Integer = 0 To swappedVals.GetUpperBound(0)
@@ -205,6 +206,7 @@ Public Class reloadFamiliesClass
             Dim myStr() As String = str.Split(CChar(rowSplitChar))
             Dim aform As ProgressForm
             aform = New ProgressForm
+            Try
             aform.HelpButton = True
             aform.Show()
             aform.pBar.Minimum = 0
@@ -224,6 +226,7 @@ Public Class reloadFamiliesClass
                     myVals(0) = myVals(0).Trim
                     myVals(1) = myVals(1).Trim
                     aform.label.Text = myVals(0)
+                    myFamily = Nothing
 
                     If IO.File.Exists(myVals(0)) Then
                         Dim famexists As Family = getFamilybyName(myVals(1), Nothing)
@@ -260,22 +263,24 @@ Public Class reloadFamiliesClass
                                 End If
                             End If
                             aform.pBar.PerformStep()
+                            If myFamily Is Nothing Then myFamily = getFamilybyName(myGetPathlessFileName(myVals(0), True), Nothing)
                             If res Then
                                 ' reportStr starts with the field separator, so the load result
                                 ' becomes the third report column.
-                                myRet = myRet & myVals(1) & fieldSplitChar & myVals(0) & reportStr & rowSplitChar
+                                myRet = myRet & myVals(0) & fieldSplitChar & myVals(1) & reportStr & rowSplitChar
                             Else
-                                myRet = myRet & myVals(1) & fieldSplitChar & myVals(0) & reportStr & rowSplitChar
+                                myRet = myRet & myVals(0) & fieldSplitChar & myVals(1) & fieldSplitChar & "Not loaded" & rowSplitChar
                             End If
                         End If
                     Else
-                        myRet = myRet & myVals(1) & fieldSplitChar & myVals(0) & fieldSplitChar & "File no longer exists" & rowSplitChar
+                        myRet = myRet & myVals(0) & fieldSplitChar & myVals(1) & fieldSplitChar & "File no longer exists" & rowSplitChar
                     End If
                     ' Instances of every type of the old family are moved to the type of the same
                     ' name in myFamily. Instances with no type of that name are reported and left
                     ' on the old family.
-                    If myVals.GetUpperBound(0) = 2 AndAlso myVals(2) = "swap" Then
+                    If myVals.GetUpperBound(0) = 2 AndAlso myVals(2) = "swap" AndAlso myFamily IsNot Nothing Then
                         Dim famExists As Family = getFamilybyName(myVals(1), Nothing)
+                        Dim allReplaced As Boolean = True
                         If famExists IsNot Nothing Then
                             For Each symbolId As ElementId In famExists.GetFamilySymbolIds
                                 Dim fm As FamilySymbol = CType(myGetElement(symbolId, localDoc), FamilySymbol)
@@ -290,6 +295,7 @@ Public Class reloadFamiliesClass
                                             myRet = myRet & "Replaced family instance{" & myGetFamilyName(fi, "NotSet", False) & ":" & fi.Name & "{" & famTyps.FamilyName & ":" & famTyps.Name & "}"
                                         Else
                                             myRet = myRet & "No matching Type found in family{" & myFamily.Name & "}"
+                                            allReplaced = False
                                         End If
 
                                     Next
@@ -301,6 +307,7 @@ Public Class reloadFamiliesClass
                                             fi.ChangeTypeId(replaceList.ElementAt(i2).Value)
                                         Catch ex As Exception
                                             myRet = myRet & "FAILED change of type{" & ex.Message & "}"
+                                            allReplaced = False
                                         End Try
                                     Next
                                 ElseIf fullReport Then
@@ -313,10 +320,11 @@ Public Class reloadFamiliesClass
                         End If
                         ' Instances are retyped above before this delete, because deleting a
                         ' family also removes its placed instances.
-                        If famExists IsNot Nothing AndAlso Not myVals(0).ToLower.Contains(myVals(1) & ".rfa") Then
+                        If famExists IsNot Nothing AndAlso allReplaced AndAlso Not myVals(0).ToLower.Contains(myVals(1) & ".rfa") Then
                             Try
-                                myRet = myRet & "Deleted swapped family from project{" & famExists.Name & "}"
+                                Dim deletedName As String = famExists.Name
                                 localDoc.Delete(famExists.Id)
+                                myRet = myRet & "Deleted swapped family from project{" & deletedName & "}"
                             Catch ex As Exception
                                 myRet = myRet & "FAILED deletion for{" & famExists.Name & "}"
                             End Try
@@ -336,6 +344,9 @@ Public Class reloadFamiliesClass
                 End If
             Next
             aform.Hide()
+            Finally
+                aform.Dispose()
+            End Try
         End If
 
         Return myRet

@@ -581,9 +581,34 @@ Public Class FamiliesTests
         Dim log = whenGrid()
         PluginSession.WhenShown("reloadFamiliesForm", Sub(f) press(f, "cmdCancel"))
         run("reloadFamiliesClass")
-        Assert.Equal("Single-Flush|" & Path.Combine(library, "Doors", "Single-Flush.rfa") & "|Reloaded", log.Single())
+        Assert.Equal(Path.Combine(library, "Doors", "Single-Flush.rfa") & "|Single-Flush|Reloaded", log.Single())
         Dim types = New FilteredElementCollector(doc).OfClass(GetType(FamilySymbol)).Cast(Of FamilySymbol)().Where(Function(t) t.Family.Name = "Single-Flush")
         Assert.Equal({"0813 x 2134mm", "0915 x 2134mm"}, types.Select(Function(t) t.Name).OrderBy(Function(n) n))
+        Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
+        Assert.Equal("Single-Flush:0915 x 2134mm", door.Symbol.Family.Name & ":" & door.Symbol.Name)
+    End Sub
+
+    ' A control row swaps Single-Flush for a family that lacks the placed door's type: the door stays on the old family.
+    <Fact>
+    Public Sub ReloadFamiliesSwapKeepsTheOldFamilyForADoorWithNoMatchingType()
+        Dim library = doorLibrary()
+        File.WriteAllText(Path.Combine(library, "Doors", "Door-New.rfa"), family("Door-New", {"x.ft.ids:E=60", "x.ft.60.name:s=0813 x 2134mm"},
+            ln("Family", "id=2", "name=Door-New", "x.ownerfamily:b=1", "x.familycategory:e=-2000023")))
+        Dim control = tempFile(".xlsx")
+        Using wb As New ClosedXML.Excel.XLWorkbook()
+            wb.AddWorksheet("Sheet1").Cell(1, 1).InsertData({New String() {"Single-Flush", "Door-New"}})
+            wb.SaveAs(control)
+        End Using
+        Dim doc = PluginSession.Open(sample({}))
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = library
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbControlFile").Text = control
+                                                         press(f, "cmdReloadExcel")
+                                                     End Sub)
+        Dim log = whenGrid()
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f) press(f, "cmdCancel"))
+        run("reloadFamiliesClass")
+        Assert.Contains(Path.Combine(library, "Doors", "Door-New.rfa") & "|Single-Flush|Swapped", log)
         Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
         Assert.Equal("Single-Flush:0915 x 2134mm", door.Symbol.Family.Name & ":" & door.Symbol.Name)
     End Sub
