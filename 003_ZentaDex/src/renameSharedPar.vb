@@ -133,7 +133,7 @@ Public Class renameSharedPar
                             newschedFix.isUsedasFilter = True
                             ' Stored as the filter position followed by myAsString output. It is
                             ' read back split on commas as position, filter type name, value kind
-                            ' and value, so a value holding a comma would shift those fields.
+                            ' and value, with the value taken as everything after the third comma.
                             newschedFix.FilterString.Add(iFilt.ToString & "," & myAsString(currFilt))
                         End If
                     Next
@@ -218,7 +218,7 @@ Public Class renameSharedPar
             For Each filterString In fix.FilterString
                 If Not String.IsNullOrEmpty(filterString) Then
                     Dim fieldID As ScheduleFieldId = schedDfD.GetFieldId(fix.ParIndex)
-                    Dim dstrings As String() = filterString.Split(",")
+                    Dim dstrings As String() = filterString.Split(New Char() {","c}, 4)
 
                     ' The stored type name is matched against the enum names; Equal is used when
                     ' none matches.
@@ -235,9 +235,9 @@ Public Class renameSharedPar
                         End Try
                     Next
 
-                    ' Only the value kinds double, string, integer and elementid are rebuilt.
+                    ' The value kinds double, string, integer and elementid carry a value; other filters have none.
                     Dim myFilter As ScheduleFilter
-                    Select Case dstrings(2).ToString.ToLower
+                    Select Case If(dstrings.Length > 2, dstrings(2), "").ToLower
                         Case "double"
                             myFilter = New ScheduleFilter(fieldID, type, CDbl(dstrings(3)))
                         Case "string"
@@ -246,6 +246,8 @@ Public Class renameSharedPar
                             myFilter = New ScheduleFilter(fieldID, type, CInt(dstrings(3)))
                         Case "elementid"
                             myFilter = New ScheduleFilter(fieldID, type, New ElementId(myStringasInteger(dstrings(3))))
+                        Case Else
+                            myFilter = New ScheduleFilter(fieldID, type)
                     End Select
                     Dim iNosort As Integer = myStringasInteger(dstrings(0))
                     ' The filter goes back at its old position; if that position is no longer
@@ -325,6 +327,7 @@ Public Class renameSharedPar
         ' roll it all back when Abort is set.
         Dim tg As New TransactionGroup(doc, "Parameter Sync")
         tg.Start()
+        Try
         Dim confs As New List(Of mySPConf)
         ' A conflict is a SharedParameterElement with the same GUID as a file definition but a
         ' different name. A name equal to the file name with trialAddon trimmed off is not
@@ -380,7 +383,7 @@ Public Class renameSharedPar
                 If doc.OwnerFamily.FamilyCategory.IsTagCategory AndAlso allSpes.Count > 0 Then
 
                     For Each conf As mySPConf In confs
-                        For Each spe As SharedParameterElement In allSpes
+                        For Each spe As SharedParameterElement In getallSharedparameterelements("", doc)
                             If conf.oldName = spe.Name Then
                                 MsgBox("Tag Family uses '" & conf.oldName & "'. Requires manual rectification.")
                                 tagfamfail = True
@@ -635,6 +638,7 @@ Public Class renameSharedPar
                 transStart("UpdVal", False)
 
                 Dim holdFamIDs As New List(Of ElementId)
+                Dim swappedIDs As New List(Of ElementId)
                 logstring &= "Updating types for families}"
                 pBar.label.Text = "Updating Types for Families"
                 myPerformStep(pBar.pBar)
@@ -645,12 +649,13 @@ Public Class renameSharedPar
                     Dim myInstance As FamilyInstance = TryCast(doc.GetElement(idt.ID), FamilyInstance)
                     logstring &= "Updating{" & myInstance.Symbol.Family.Name & " : " & myInstance.Symbol.Name & "}"
                     Dim typeTochangeTo As String = myInstance.Symbol.Name
-                    If Not holdFamIDs.Contains(myInstance.Symbol.Family.Id) Then holdFamIDs.Add(myInstance.Symbol.Family.Id)
+                    If Not swappedIDs.Contains(idt.ID) AndAlso Not holdFamIDs.Contains(myInstance.Symbol.Family.Id) Then holdFamIDs.Add(myInstance.Symbol.Family.Id)
                     ' The saved copy loads as a separate family called "tmp" plus the old name,
                     ' for example "Door" becomes "tmpDoor". The instance is moved to the type of
                     ' the same name there, or to "tmp" plus the type name if that is how it came
                     ' back.
                     Dim tempfam As FamilySymbol = getFamilybyNameandType("tmp" & myGetFamilyName(myInstance, "NotSet", False), typeTochangeTo, False, True)
+                    If swappedIDs.Contains(idt.ID) Then tempfam = myInstance.Symbol
                     If tempfam Is Nothing Then
                         tempfam = getFamilybyNameandType("tmp" & myGetFamilyName(myInstance, "NotSet", False), "tmp" & typeTochangeTo, False, True)
                         If tempfam Is Nothing Then
@@ -660,6 +665,7 @@ Public Class renameSharedPar
                     transStart("Change Type", False)
                     myInstance.Symbol = tempfam
                     transStop(False, False, False)
+                    swappedIDs.Add(idt.ID)
                     ' oldParName is Nothing for type parameters, so those instances only change
                     ' type; only instance values are written back, under the name that
                     ' resolveAllPars reported for the old one.
@@ -727,14 +733,19 @@ Public Class renameSharedPar
                 transStart("Fix Scheds", False)
                 'schedules
                 If ParsInSchedList.Count > 0 Then
+                    Dim renamedSchedFixes As New List(Of mySchedFix)
                     For Each schedFix In ParsInSchedList
                         Dim newName As String = myGetNewName(confs, schedFix.ParName)
                         schedFix.NewParName = newName
+                        If Not String.IsNullOrEmpty(newName) Then renamedSchedFixes.Add(schedFix)
                     Next
-                    setParsUsedinScheds(ParsInSchedList)
+                    setParsUsedinScheds(renamedSchedFixes)
                 End If
             End If
         End If
+        Catch ex As Exception
+            Abort = True
+        End Try
 ' Reached both at the normal end and on abort. The progress form is disposed and any open
 ' transaction is closed before the group is assimilated or rolled back.
 finishSync:
@@ -930,11 +941,12 @@ finishSync:
                     parameterA = fdm2.ReplaceParameter(tPar, sharedParDef, grp, tPar.IsInstance)
                 Catch ex As Exception
                     log &= ex.Message & vbCrLf
+                    failedResolve = True
                 End Try
                 tempTrans.Commit()
 
-                ' Success is judged by the resulting name rather than by the call above, since a
-                ' failed ReplaceParameter is only logged. The caller reads failedResolve.
+                ' Success is judged by the resulting name as well as by the call above, since a
+                ' failed ReplaceParameter is logged and flagged. The caller reads failedResolve.
                 If parameterA.Definition Is Nothing OrElse Not parameterA.Definition.Name = sharedParDef.Name Then
                     log &= ProcessFiles.errFiller & "FAILED: Name Change: Shared parameter named " & parName & " failed rename to " & sharedParDef.Name & vbCrLf
                     failedResolve = True

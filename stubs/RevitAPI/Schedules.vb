@@ -537,6 +537,10 @@ Namespace Autodesk.Revit.DB
             Me.Value = value
         End Sub
 
+        Public Sub New(fieldId As ScheduleFieldId, filterType As ScheduleFilterType)
+            Me.New(fieldId, filterType, CObj(Nothing))
+        End Sub
+
         Public Sub New(fieldId As ScheduleFieldId, filterType As ScheduleFilterType, value As Double)
             Me.New(fieldId, filterType, CObj(value))
         End Sub

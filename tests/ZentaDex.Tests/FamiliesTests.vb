@@ -534,6 +534,22 @@ Public Class FamiliesTests
         Assert.Equal("F2", param(doc.GetElement(New ElementId(14)), "Finish Code-ZentaDex"))
     End Sub
 
+    ' The room schedule also shows another shared parameter, Cost Code, whose name is the same in the file: it stays as it was.
+    <Fact>
+    Public Sub RenameSharedParLeavesTheScheduleFieldsOfOtherSharedParameters()
+        Const guid2 = "1b2c3d4e-0000-4000-8000-000000000002"
+        Dim doc = PluginSession.Open(sample({"x.bind|:Fin Code:s=instance", "x.bindcats|:Fin Code:E=-2000160", "x.guid|:Fin Code:s=" & guid1,
+                                             "x.bind|:Cost Code:s=instance", "x.bindcats|:Cost Code:E=-2000160", "x.guid|:Cost Code:s=" & guid2},
+                                           ln("SharedParameterElement", "id=30", "name=Fin Code", "x.guid:s=" & guid1) & ln("SharedParameterElement", "id=31", "name=Cost Code", "x.guid:s=" & guid2)).
+                                     Replace("x.fields:s=0 1	x.nextfield:i=2", "x.fields:s=0 1 2	x.nextfield:i=3	x.field.2.param:s=31	x.field.2.type:i=0	x.field.2.heading:s=Cost Code").
+                                     Replace("p.ROOM_NAME@Name:s=Office", "p.ROOM_NAME@Name:s=Office" & vbTab & "p:Fin Code#" & guid1 & ":s=F2" & vbTab & "p:Cost Code#" & guid2 & ":s=C1"))
+        userSharedFile(doc, "Finish Code", guid1)
+        whenGrid()
+        run("renameSharedPar")
+        Dim sched = DirectCast(doc.GetElement(New ElementId(22)), ViewSchedule).Definition
+        Assert.Equal({"Number", "Name", "Cost Code"}, Enumerable.Range(0, sched.GetFieldCount()).Select(Function(i) sched.GetField(i).ColumnHeading))
+    End Sub
+
     <Fact>
     Public Sub ParameterRenamerListsTheProjectParametersAndDeletesTheOneChosen()
         Dim doc = PluginSession.Open(sample({"x.bind|:Fire Rating:s=instance", "x.bindcats|:Fire Rating:E=-2000160", "x.bind|:Finish Floor:s=instance", "x.bindcats|:Finish Floor:E=-2000160"}))
