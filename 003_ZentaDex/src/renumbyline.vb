@@ -47,6 +47,7 @@ Public Class renumbyline
         If equalLevel Then Utils.transStart("Renum Line String", False)
         Dim numrenum As Integer = 0
         Dim alreadyrenumbered As New List(Of ElementId)
+        Dim nextPts As List(Of XYZ) = Nothing
         Do
             Dim pts As New List(Of XYZ)
             If inPts Is Nothing Then
@@ -54,7 +55,11 @@ Public Class renumbyline
                 ' two segments is numbered again. With inPts it persists, so each element is
                 ' numbered once across the whole path.
                 alreadyrenumbered.Clear()
-                pts = Utils.pick2points("Pick first point", "Pick second point", False)
+                If nextPts Is Nothing Then
+                    pts = Utils.pick2points("Pick first point", "Pick second point", False)
+                Else
+                    pts = nextPts
+                End If
             Else
                 pts.Clear()
                 ' Pairs overlap by one point, so inPts of n points gives n-1 segments. Fewer than
@@ -70,6 +75,7 @@ Public Class renumbyline
                 entry = entry + 1
             End If
             If pts Is Nothing Then Exit Do
+            Dim segEnd As XYZ = pts(1)
             Dim foundEles As New List(Of ElementId)
 
             If iscountnumber Then
@@ -154,7 +160,7 @@ Public Class renumbyline
                                     Utils.GetSetParVal(elem, parName, firstnewnum, False, Nothing, False, Nothing, False, -1, result, False, Nothing, False, False)
                                     If result Then
                                         msg = msg & "Existing " & parName & " value updated{" & curval & "{" & firstnewnum & "}"
-                                    ElseIf trycount = True Then
+                                    Else
                                         msg = msg & "FAILED UPDATE of " & parName & "{" & curval & "{" & firstnewnum & "}"
                                     End If
                                 End If
@@ -175,8 +181,9 @@ Public Class renumbyline
                 Dim pt As XYZ = Utils.pickapoint("Pick the next point")
                 If pt Is Nothing Then Exit Do
                 ' The next segment starts where the previous one ended.
-                pts(0) = pts(1)
-                pts(1) = pt
+                nextPts = New List(Of XYZ)
+                nextPts.Add(segEnd)
+                nextPts.Add(pt)
             End If
         Loop
         Dim endCancelled As Boolean = False
@@ -255,7 +262,7 @@ Public Class renumbyline
                         ewfilter = New LogicalAndFilter(filtlist)
                     End If
                     If Not levelID.Equals(ElementId.InvalidElementId) Then
-                        filtlist.Add(New ElementLevelFilter(lvlelev))
+                        filtlist.Add(New ElementLevelFilter(levelID))
                         ewfilter = New LogicalAndFilter(filtlist)
                     End If
 
