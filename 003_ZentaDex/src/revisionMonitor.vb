@@ -126,7 +126,9 @@ Public Class revisionMonitor
                             Utils.GetSetParVal(ElementProjectInfo, parFamilyMonitor, "False")
                             Utils.transStop(True, False)
                             If MsgBox("Family Reload Monitor is now OFF. Do you wish to remove all FamilyReloadMonitor & RevisionMonitor parameters from your project?", vbYesNo) = vbYes Then
+                                Utils.transStart("Disable RevMonitor")
                                 Utils.GetSetParVal(ElementProjectInfo, parRevisionMonitor, "False")
+                                Utils.transStop(True, False)
                                 'CONFIRM PROJECT PARAMETERS WORKSET is editable
                                 If Not Utils.getWSIsEditable("Project Parameters") Then
                                     MsgBox("Revision Monitor is still ENABLED. Project Parameters are not editable and Revision Monitor parameters cannot be deleted. Current owner is " & Utils.getWSIsEditable("Project Parameters", True))
