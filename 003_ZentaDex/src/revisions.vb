@@ -155,7 +155,7 @@ Public Class revisions
                     revCurves = curveList(bl, tr, True)
                     Dim cl As RevisionCloud = RevisionCloud.Create(MYactiveDoc.doc, avs, adR.Id, revCurves)
 
-                    errMsg &= avs.SheetNumber & "{" & "Added revision" & "{" & adR.RevisionNumber & ":" & adR.Description & "}"
+                    errMsg &= avs.SheetNumber & "{" & "Added revision" & "{" & If(getPerSheetRev, "Per Sheet", adR.RevisionNumber) & ":" & adR.Description & "}"
                     '   Hide the cloud if necessary
                     If hideCloud Then
                         Dim iList As New List(Of ElementId)
@@ -184,7 +184,7 @@ Public Class revisions
                 revCurves = curveList(bl, tr, True)
                 Dim cl As RevisionCloud = RevisionCloud.Create(MYactiveDoc.doc, avs, nextAvailRev.Id, revCurves)
 
-                errMsg &= avs.SheetNumber & "{" & "Applied revision" & "{" & nextAvailRev.RevisionNumber & ":" & nextAvailRev.Description & "}"
+                errMsg &= avs.SheetNumber & "{" & "Applied revision" & "{" & If(getPerSheetRev, "Per Sheet", nextAvailRev.RevisionNumber) & ":" & nextAvailRev.Description & "}"
                 '   Hide the cloud if necessary
                 If hideCloud Then
                     Dim iList As New List(Of ElementId)
@@ -203,17 +203,18 @@ Public Class revisions
 
 
     ''' <summary>
-    ''' Returns the first revision in list order whose sequence is higher than curRev. If the sheet
-    ''' has no current revision, it returns the first entry. Returns Nothing when no entry is
+    ''' Returns the revision with the lowest sequence number higher than curRev. If the sheet
+    ''' has no current revision, it returns the lowest in sequence. Returns Nothing when no entry is
     ''' higher.
     ''' </summary>
     Private Function getNextRevision(ByVal curRev As Revision, ByVal revLis As List(Of Revision)) As Revision
+        Dim best As Revision = Nothing
         For Each thisRev As Revision In revLis
-            If curRev Is Nothing Then Return thisRev
-            ' This gives the lowest higher revision only if revLis is sorted by sequence number.
-            If thisRev.SequenceNumber > curRev.SequenceNumber Then Return thisRev
+            If curRev IsNot Nothing AndAlso thisRev.SequenceNumber <= curRev.SequenceNumber Then Continue For
+            ' Keeps the lowest sequence number whatever the order of revLis.
+            If best Is Nothing OrElse thisRev.SequenceNumber < best.SequenceNumber Then best = thisRev
         Next
-        Return Nothing
+        Return best
     End Function
 
     ''' <summary>
