@@ -16,13 +16,13 @@ Partial Public Class roomData
         'INITIALISE from annocrop file values
         Dim xref As AreaVolumeSettings = AreaVolumeSettings.GetAreaVolumeSettings(MYactiveDoc.doc)
         ' Family documents are rejected here, before any grid or link work starts.
-        If xref Is Nothing AndAlso MYactiveDoc.doc.IsFamilyDocument = True Then
+        If MYactiveDoc.doc.IsFamilyDocument = True Then
             MsgBox("Unable to process family files.")
             Exit Sub
         End If
         ' Changing the setting edits the document, so it is wrapped in its own transaction.
         ' Declining leaves volumes off and the command carries on.
-        If xref.ComputeVolumes = False Then
+        If xref IsNot Nothing AndAlso xref.ComputeVolumes = False Then
             If vbYes = MsgBox("This command benefits from Volume computation. Enable?", MsgBoxStyle.YesNo) Then
                 transStart("Enable Volume Comps")
                 xref.ComputeVolumes = True
@@ -176,7 +176,7 @@ getRooms:
             Else
                 'a complete list go and make allRoomdata nothing... (dgv is empty) so ' request new list
                 selectedRoomPars = getallRoomPars(Nothing, roomDataF.cbIncLinks.Checked, False)
-                selectedRoomPars = setFirstVal(roomData)
+                selectedRoomPars = setFirstVal(selectedRoomPars)
             End If
         End If
         roomDataF.tbRoomPars.Text = arrayToString(selectedRoomPars)
@@ -370,7 +370,7 @@ RESHOW:
                             ' views are produced for any row.
                             GoTo RESHOW
                         End If
-                        myRoomList.Add(New myRoomAndRef(rm, New Reference(rm).CreateLinkReference(rmhostinstance)))
+                        myreference = New Reference(rm).CreateLinkReference(rmhostinstance)
                     Else
                         myreference = New Reference(rm)
                     End If
@@ -554,7 +554,7 @@ RESHOW:
                 If Not myEquals(selectedRoomPars, array1) Then
                     roomDataF.tbRoomPars.Text = arrayToString(selectedRoomPars)
                     selectedRoomPars = setFirstVal(selectedRoomPars)
-                    allRoomData = getAllRoomData(selectedRoomPars, True, rooms, roomDataF.cbIncLinks.Checked)
+                    allRoomData = getAllRoomData(selectedRoomPars, roomDataF.cbIgnoreZeroAreaRooms.Checked, rooms, roomDataF.cbIncLinks.Checked)
                     dataGridViewStuffer(allRoomData, roomDataF.dgv, , , True, selectedRoomPars)
                     dgAddFilters.handlersEnabled = False
                     dgvOrderColumns(roomDataF.dgv, selectedRoomPars)
