@@ -71,33 +71,35 @@ Partial Public Class roomData
         transStart("VP", False)
         Dim vpCat As New myViewportCatVis(fView)
         vpCat.ClearVisOfCats()
-        Dim oL As Outline = vp.GetBoxOutline
-        Try
-            Dim idOL As Outline = vp.GetLabelOutline().myOutLineCheck
+        If vp IsNot Nothing Then
+            Dim oL As Outline = vp.GetBoxOutline
+            Try
+                Dim idOL As Outline = vp.GetLabelOutline().myOutLineCheck
 
-            If Not idOL Is Nothing Then
-                Dim idMin As Double = Math.Min(oL.MinimumPoint.X, idOL.MinimumPoint.X)
-                Dim idMax As Double = Math.Max(oL.MinimumPoint.X, idOL.MinimumPoint.X)
-                centroidOffset = 0
-                ' For example, a box at min X 0 with width 1 and a label at min X 1.5 give a
-                ' spread of 1.5, so the offset is 0.5.
-                If idMax - idMin > oL.myOutLineWidth Then
+                If Not idOL Is Nothing Then
+                    Dim idMin As Double = Math.Min(oL.MinimumPoint.X, idOL.MinimumPoint.X)
+                    Dim idMax As Double = Math.Max(oL.MaximumPoint.X, idOL.MaximumPoint.X)
+                    centroidOffset = 0
+                    ' For example, a box from X 0 to 1 and a label from X 0.5 to 1.5 give a
+                    ' spread of 1.5, so the offset is 0.5.
+                    If idMax - idMin > oL.myOutLineWidth Then
 
-                    centroidOffset = idMax - idMin - oL.myOutLineWidth
+                        centroidOffset = idMax - idMin - oL.myOutLineWidth
+                    End If
+
+
+                    ' Positive when the label's bottom sits below the box's bottom. This extra height
+                    ' is added to every row.
+                    IdOffset = oL.MinimumPoint.Y - idOL.MinimumPoint.Y
                 End If
+            Catch ex As Exception
+                If Command.debugAr = True Then
+                    writelog(ex.Message, "", False, False, False, False, Command.debugVerbose, False)
+                End If
+            End Try
 
-
-                ' Positive when the label's bottom sits below the box's bottom. This extra height
-                ' is added to every row.
-                IdOffset = oL.MinimumPoint.Y - idOL.MinimumPoint.Y
-            End If
-        Catch ex As Exception
-            If Command.debugAr = True Then
-                writelog(ex.Message, "", False, False, False, False, Command.debugVerbose, False)
-            End If
-        End Try
-
-        vp.Document.Delete(vp.Id)
+            vp.Document.Delete(vp.Id)
+        End If
 
 
 
