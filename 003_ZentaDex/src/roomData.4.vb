@@ -448,7 +448,6 @@ hasnib:
         Dim reffilter As FindReferenceTarget = FindReferenceTarget.All
         ' walls3D must be a 3D view for the ray cast.
         Dim refintersectLine As ReferenceIntersector = New ReferenceIntersector(catfilt, reffilter, walls3D)
-        refintersectLine = New ReferenceIntersector(walls3D)
         Dim throughAll As Boolean = False
         While True
             Dim refwthcntx As ReferenceWithContext = refintersectLine.FindNearest(point, dir)
