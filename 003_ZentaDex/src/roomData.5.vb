@@ -117,6 +117,7 @@ Partial Public Class roomData
         ' Borrowing rooms copy the instances of their source room, which the pass above collected
         ' because the source was added to sortedrms.
         For Each rmw As myMasterRoomFamilies In masterList
+            rmw.Parameters = If(pars Is Nothing, Nothing, pars.ToList)
             If Not rmw.RoomSourceForFamilies Is Nothing Then
                 Dim found As Boolean = myMasterRoomFamilies.myContains(newMasterList, rmw.RoomSourceForFamilies, temp)
                 rmw.FamilyInstances = temp.FamilyInstances
@@ -248,6 +249,7 @@ Partial Public Class roomData
                 Dim lFams As List(Of FamilyInstance) = Nothing
 
                 If Not foundIndex Is Nothing Then lFams = foundIndex.FamilyInstances
+                rmMasterList.RemoveAll(Function(m) m.Room Is rm AndAlso m.RoomSourceForFamilies IsNot Nothing AndAlso m.FamilyInstances Is Nothing)
                 If Not lFams Is Nothing Then
                     Dim tempmaster As New myMasterRoomFamilies With {.Room = rm, .RoomSourceForFamilies = rmref, .FamilyInstances = lFams, .Parameters = pars.ToList, .CatsString = myCatsAsString(cats, "/")}
                     rmMasterList.Add(tempmaster)
