@@ -66,6 +66,7 @@ Partial Public Class roomData
 
             For Each tbl As Word.Table In doc.Tables
                 Dim fHead As String = tbl.Rows.Item(1).Cells.Item(1).Range.Text.Trim
+                If fHead.Length < 2 Then Continue For
                 ' Word cell text ends with the two-character end-of-cell marker, which Trim does
                 ' not remove, so the last two characters are cut off.
                 fHead = fHead.Substring(0, fHead.Length - 2) ' strip table legacy meta data
@@ -111,6 +112,7 @@ Partial Public Class roomData
             ' The copy is taken before any field is filled, so every pasted copy keeps its
             ' unfilled merge fields.
             docW.Selection.Copy() ' copy the complete template document with fields
+            Dim secPerRoom As Integer = doc.Sections.Count ' sections in one template copy
             If multiRDSDoc Then
                 ' Count - 1 pastes plus the original give one copy per room; with a single room
                 ' nothing is pasted.
@@ -166,7 +168,13 @@ Partial Public Class roomData
                 i += 1 ' count for next cycle
                 Dim rmFams As List(Of myMasterRoomFamilies) = getRoomFamiliesNew(New List(Of Room) From {rm}, Nothing, Nothing, True, True, Nothing)
 
-                For Each sec As Word.Section In doc.Sections
+                ' In combined mode each room uses only its own template copy, counted from the end of the document.
+                Dim secLast As Integer = doc.Sections.Count - If(multiRDSDoc, (rmList.Count - i) * secPerRoom, 0)
+                Dim roomSecs As New List(Of Word.Section)
+                For si = If(multiRDSDoc, secLast - secPerRoom + 1, 1) To secLast
+                    roomSecs.Add(doc.Sections(si))
+                Next
+                For Each sec As Word.Section In roomSecs
 
                     Dim hasDataatSection As Boolean = False
 
@@ -238,9 +246,8 @@ Partial Public Class roomData
                             Dim gubb As Integer = fileStr.GetUpperBound(0)
                             If gubb < 2 Then ' not squashed or folder are invalid array length always = 3 if correct
                                 MsgBox("Invalid view definition " & fileStr(0))
-                                ' This leaves every remaining table in the section, not only this
-                                ' one.
-                                Exit For
+                                ' This skips only this table.
+                                Continue For
                             End If
                             ' strip disruptor
                             fileStr(2) = fileStr(2).Substring(0, fileStr(2).Count - 2)
@@ -343,10 +350,9 @@ Partial Public Class roomData
 
                     If Utils.Abort Then
                         progressForm.Hide()
-                        ' This path leaves genDoc unassigned, so the function returns Nothing, and
-                        ' Word is left open.
+                        ' This path continues at bye like the other abort checks.
                         Command.batchMode = False
-                        Exit Function
+                        GoTo bye
                     End If
 
                     ' Delete any dataless pages

@@ -307,6 +307,12 @@ Namespace Global.Microsoft.Office.Interop.Word
             End Get
         End Property
 
+        Default Public ReadOnly Property Item(Index As Integer) As Section
+            Get
+                Return New Section(doc, doc.SectionList()(Index - 1))
+            End Get
+        End Property
+
         Public Function GetEnumerator() As IEnumerator(Of Section) Implements IEnumerable(Of Section).GetEnumerator
             Return doc.SectionList().Select(Function(s) New Section(doc, s)).ToList().GetEnumerator()
         End Function
