@@ -493,9 +493,9 @@ Public Class roomData2
     Public Shared Function colorDataGridRows(dg As System.Windows.Forms.DataGridView, planType As String, planNameStr As String, shtNameStr As String, Optional localDoc As Document = Nothing)
 
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
-        Dim existingPlans As List(Of View) = roomData2.getViewsOfTypeName(planType, Nothing),
-           allSheets As List(Of View) = Utils.getViewsByName(Nothing, Nothing, ViewType.DrawingSheet, True),
-           linkedDocs As List(Of Document) = Utils.GetLinkedDocuments(MYactiveDoc.doc, "").ToList,
+        Dim existingPlans As List(Of View) = roomData2.getViewsOfTypeName(planType, localDoc),
+           allSheets As List(Of View) = Utils.getViewsByName(Nothing, localDoc, ViewType.DrawingSheet, True),
+           linkedDocs As List(Of Document) = Utils.GetLinkedDocuments(localDoc, "").ToList,
            vcmp As New viewNameComparer
         If existingPlans Is Nothing Then existingPlans = New List(Of View)
         If allSheets Is Nothing Then allSheets = New List(Of View)
@@ -503,7 +503,7 @@ Public Class roomData2
             ' Column 0 holds the room's UniqueId string. The host document is searched first, then
             ' each linked document in turn.
             Dim roomID As String = row.Cells(0).Value,
-                    rm As Room = MYactiveDoc.doc.GetElement(roomID)
+                    rm As Room = localDoc.GetElement(roomID)
             If rm Is Nothing Then
                 For i As Integer = 0 To linkedDocs.Count - 1
                     rm = linkedDocs(i).GetElement(roomID)
@@ -822,7 +822,7 @@ x:
             If elevLOH_Sym Is Nothing Then elevLOH_Sym = Utils.getFamilybyNameandType(lohFam, lohSym.Name, False, True)
 
             If elevExists And recreate And elevLOH_Sym IsNot Nothing Then
-                Dim fams As List(Of FamilyInstance) = Utils.getFamilyInstances(doc, vs, elevLOH_Sym)
+                Dim fams As List(Of FamilyInstance) = Utils.getFamilyInstances(doc, vsCallout, elevLOH_Sym)
                 If fams.Count > 0 Then
                     Dim toDel As New List(Of ElementId)
                     For Each f As FamilyInstance In fams
@@ -864,7 +864,7 @@ x:
             If cropPlaneBB IsNot Nothing Then
                 Dim gridFam As FamilyInstance
                 If elevExists And recreate And gridSym IsNot Nothing Then
-                    Dim fams As List(Of FamilyInstance) = Utils.getFamilyInstances(doc, vs, gridSym)
+                    Dim fams As List(Of FamilyInstance) = Utils.getFamilyInstances(doc, vsCallout, gridSym)
                     If fams.Count > 0 Then
                         Dim toDel As New List(Of ElementId)
                         For Each f As FamilyInstance In fams
@@ -1181,7 +1181,7 @@ x:
             Dim minDeltaToHd As Double = 1000
             Dim hd As Double = 270
             y = 0
-            For Each l As myRoomLines In zeroLinesAll
+            For Each l As myRoomLines In lines
                 Dim delta As Double = Math.Abs(myAngle(XYZMath.Normal(l.MainLine).Negate, False) - hd)
                 If delta < minDeltaToHd Then
                     zeroLineIndex = y
@@ -1194,8 +1194,7 @@ x:
 
         newList = New List(Of myRoomLines)
         ' Output is the input in reverse cyclic order starting at the chosen line. With 5 lines
-        ' and zeroLineIndex 2 the order is 2, 1, 0, 4, 3. If the index stays -1, the first loop
-        ' adds nothing and the result is the whole list reversed.
+        ' and zeroLineIndex 2 the order is 2, 1, 0, 4, 3.
         For i As Integer = zeroLineIndex To 0 Step -1
             newList.Add(lines(i))
         Next
@@ -1388,7 +1387,7 @@ x:
         Return True
     End Function
     Public Shared Function sortLinesbyLongest(ll As List(Of Line), minlength As Double) As List(Of Line)
-        Dim maxLn As Integer = 0
+        Dim maxLn As Double = 0
         Dim longestIndex As Integer = 0
         Dim index As Integer = 0
         For Each ln As Line In ll
@@ -1711,7 +1710,7 @@ x:
 
             Dim p0 As XYZ = lines(i).GetEndPoint(0)
             Dim y As Integer = 0
-            Do While i + y < endPtNext - 1 AndAlso nearlyequals(lines(i + y + 1).Direction, lines(i).Direction, 0.001, False, False, -1)
+            Do While i + y < endPtNext AndAlso nearlyequals(lines(i + y + 1).Direction, lines(i).Direction, 0.001, False, False, -1)
                 y += 1
             Loop
 
