@@ -59,7 +59,13 @@ GetSpace:
             End If
 
             If frm.ActiveControl.Name = frm.cmdPick.Name Then
-                returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Try
+                    returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Catch ex As Exception
+                    Command.batchMode = False
+                    Command.suspendUpdater = False  ' UPDATER
+                    Throw
+                End Try
                 ' Pick mode loops back for another room. Each pass appends to returnMessage, so
                 ' the log shown at the end covers every pick.
                 If IsPickRoom = True Then GoTo GetSpace
@@ -73,7 +79,14 @@ finishme:
                 ' for the whole run.
                 myGroup = New TransactionGroup(doc, "Creating " & rms.Count & " floors")
                 myGroup.Start()
-                returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Try
+                    returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Catch ex As Exception
+                    If myGroup.HasStarted Then myGroup.RollBack()
+                    Command.batchMode = False
+                    Command.suspendUpdater = False  ' UPDATER
+                    Throw
+                End Try
                 advancedErrorlogbox(returnMessage, "Floor Creation Log", "OK", "{", "}", "Description{Room{Information", False, "ROOM Floors", False, 1.0, 0, 0, Nothing, False, True, Nothing, True, True, True, "", False, True, Nothing, False, Nothing, False)
                 myGroup.Assimilate()
 
@@ -83,7 +96,14 @@ finishme:
                 myGroup.Start()
                 ' This call differs from the in-view call only in its second argument.
                 rms = getAllofCategoryInstances(getCatbyID(BuiltInCategory.OST_Rooms, Nothing), False, Nothing, Nothing)
-                returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Try
+                    returnMessage += floorInRooms(rms, frm.comboFloors.Text, frm.comboFinish.Text, frm.cbDoors.Checked, CDbl(frm.tbOffset.Text), frm.cbOffsetbyThickness.Checked, frm.cbUseRoomFloor.Checked, frm.cbUseDefaultFloor.Checked, doc, flrTypes, frm.cbRoomNum.Checked, "RoomNumber_ZentaDex")
+                Catch ex As Exception
+                    If myGroup.HasStarted Then myGroup.RollBack()
+                    Command.batchMode = False
+                    Command.suspendUpdater = False  ' UPDATER
+                    Throw
+                End Try
                 advancedErrorlogbox(returnMessage, "Floor Creation Log", "OK", "{", "}", "Description{Room{Information", False, "ROOM Floors", False, 1.0, 0, 0, Nothing, False, True, Nothing, True, True, True, "", False, True, Nothing, False, Nothing, False)
                 myGroup.Assimilate()
             End If
@@ -124,7 +144,7 @@ finishme:
         If doc Is Nothing Then doc = MYactiveDoc.doc
         If flrTypes Is Nothing Then flrTypes = myGetFloorTypes(doc, Nothing, True)
         Dim returnmessage As String = ""
-        If assignRmNums = True Then
+        If assignRmNums = True AndAlso rms.Count > 0 Then
             Dim rmE As Element
             ' rms must not be empty here, since First throws on an empty list. The parameter is
             ' checked once, on the first element only.
@@ -211,7 +231,11 @@ trans1:
                 rmboundarycurve = bdrys.ElementAt(bd)
 
                 If processDoors = True Then
-                    rmFloorCurves = doorOffsets(rm, rmboundarycurve)
+                    Try
+                        rmFloorCurves = doorOffsets(rm, rmboundarycurve)
+                    Catch ex As Exception
+                        ' The door outline is built again below, which falls back to the room boundary.
+                    End Try
                 Else
                     For Each bdseg As BoundarySegment In rmboundarycurve
                         rmFloorCurves.Append(bdseg.GetCurve)
@@ -226,8 +250,8 @@ trans1:
             trans.Start()
             Command.batchMode = True
 
+            Dim flr As Floor = Nothing
             Try
-                Dim flr As Floor = Nothing
                 If processDoors Then
                     Dim rmCurves As CurveArray = Nothing
                     Try
@@ -235,7 +259,11 @@ trans1:
                         flr = Floor.Create(doc, rmCurves.myCrvArrayasCrvLoop, fl.Id, rm.Level.Id)
                         GoTo floorCreated
                     Catch ex As Exception
-                        MsgBox("Failed creating door ")
+                        returnmessage &= "Failed creating door outline{" & rm.Name & "{Using room boundary}"
+                        rmFloorCurves = New CurveArray
+                        For Each bdseg As BoundarySegment In bdrys(0)
+                            rmFloorCurves.Append(bdseg.GetCurve)
+                        Next
                     End Try
                 End If
                 flr = Floor.Create(doc, rmFloorCurves.myCrvArrayasCrvLoop, fl.Id, rm.Level.Id)
@@ -275,9 +303,9 @@ floorCreated:
 
             Catch ex As Exception
 
-                ' On the first pass, a failure with door allowance queues the room for a retry
-                ' without doors. On the retry pass, failures are logged as final.
-                If processDoors And isRetry = False Then
+                ' On the first pass, a failure with door allowance before a floor exists queues the
+                ' room for a retry without doors. Otherwise, failures are logged as final.
+                If processDoors And isRetry = False And flr Is Nothing Then
                     returnmessage &= "FAILED: Floor Curveloop with Doors failed{Trying without door allowance}"
                     rmsforRetry.Add(rm)
                 Else
@@ -417,8 +445,8 @@ skiproom:
                         Dim toRm As Architecture.Room = fi.myGetRoom(roomType.ToRoom, False, False)
                         ' A door counts only when its from-room or to-room is this room, so doors
                         ' to other rooms on the same wall leave the outline straight.
-                        If (fromRm IsNot Nothing AndAlso fromRm.Id = myspace.Id) OrElse (toRm IsNot Nothing AndAlso toRm.Id = myspace.Id AndAlso
-                            Not doors.Contains(fi.Id)) Then
+                        If ((fromRm IsNot Nothing AndAlso fromRm.Id = myspace.Id) OrElse (toRm IsNot Nothing AndAlso toRm.Id = myspace.Id)) AndAlso
+                            Not doors.Contains(fi.Id) Then
                             doors.Add(fi.Id)
                             wlDoors.Add(fi)
                             wiDoors.Add(fiId)

@@ -462,6 +462,18 @@ Public Class RoomsTests
         Assert.Equal("101", floor.LookupParameter("RoomNumber_ZentaDex").AsString())
     End Sub
     <Fact>
+    Public Sub RoomFloorsNumberingFloorsInAViewWithoutRoomsLaysNone()
+        Dim doc = PluginSession.Open(String.Join(vbLf, model({}, floorTypes).Split(ControlChars.Lf).Where(Function(l) Not l.Contains("cat=OST_Rooms"))))
+        PluginSession.WhenShown("roomFloorsForm", Sub(f)
+                                                      PluginSession.Ctl(Of ComboBox)(f, "comboFloors").Text = "Generic 150mm"
+                                                      PluginSession.Ctl(Of CheckBox)(f, "cbRoomNum").Checked = True
+                                                      press(f, "cmdAllInView")
+                                                  End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomFloors"))
+        Assert.Empty(floors(doc))
+    End Sub
+    <Fact>
     Public Sub RoomHeightsRaisesEachRoomToTheCeilingAboveIt()
         Dim doc = PluginSession.Open(model({},
             "ViewFamilyType	id=30	name=3D View	x.viewfamily:s=ThreeDimensional",
