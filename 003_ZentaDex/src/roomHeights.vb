@@ -186,6 +186,8 @@ SingleRoom:
                                 If MsgBox("Process the room anyway", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                                     GoTo SingleRoomStart
                                 Else
+                                    transRollBack(True)
+                                    Command.batchMode = False
                                     GoTo SingleRoom
                                 End If
                             End If
@@ -290,7 +292,7 @@ RoomLevelStart:
                                 Dim changeLvlHeight As Double = floorBB.Max.Z - curRoom.Level.ProjectElevation
                                 If curRoom.Parameter(BuiltInParameter.ROOM_LOWER_OFFSET).AsDouble <> changeLvlHeight Then
                                     badResult &= curRoom.Name & ", Lower Offset Adjusted " & unitsNativetoProjDisplay(CStr(changeLvlHeight)) & vbCrLf
-                                    curRoom.Parameter(BuiltInParameter.ROOM_LOWER_OFFSET).SetValueString(CStr(changeLvlHeight))
+                                    curRoom.Parameter(BuiltInParameter.ROOM_LOWER_OFFSET).Set(changeLvlHeight)
                                 End If
                             Else
                                 badResult &= curRoom.Name & ", may require Base adjustment. A floor exists above the bottom level of the room." & vbCrLf
@@ -321,6 +323,7 @@ cont1:
                 'check for unbounded room
                 If rmBBx Is Nothing Then
                     badResult &= curRoom.Name & ", Bounding Box failed." & vbCrLf
+                    rmBaseheight.Set(currentRmBaseHt)
                     Continue For
                 End If
                 ' This is the height of the box top above the room's level. Example: a level at 10
@@ -513,6 +516,7 @@ cont1:
         End If
 
         Dim rsorted As New SortedList(Of Double, PlanCircuit)
+        Dim dupFound As Boolean = False
 
         For Each circ As PlanCircuit In circs.Circuits
 
@@ -522,13 +526,17 @@ cont1:
             End If
             Dim areaDif As Double = Math.Abs(circ.Area - area)
             If Math.Abs(circ.Area - area) < 0.001 Then
-                rsorted.Add(areaDif, circ)
+                If rsorted.ContainsKey(areaDif) Then
+                    dupFound = True
+                Else
+                    rsorted.Add(areaDif, circ)
+                End If
             End If
 
         Next
         If rsorted.Count = 0 Then
             Return Nothing
-        ElseIf rsorted.Count = 1 Then
+        ElseIf rsorted.Count = 1 AndAlso Not dupFound Then
             Return rsorted.Values(0)
         Else
             MsgBox("Unable to determine a unique area for placing this room. Multiple empty circuits of Area " & unitsNativetoProjDisplay(area) & " found.")
