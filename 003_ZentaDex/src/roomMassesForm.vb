@@ -26,6 +26,7 @@ Public Class roomMassesForm
         getSetStrVar("roomMasses", cbLinks.Checked, "links", mode, False, False, Nothing)
         If mode = False Then
             Dim pars() As String
+fillPars:
             pars = tableParVals(New List(Of Category) From {getCat("Rooms", "", Nothing, BuiltInCategory.INVALID)}, True, True, False, Nothing, True, Nothing, False, False, ":", True, Nothing, False, Nothing,
                                 Nothing, False, False, cbLinks.Checked, False)
             If pars IsNot Nothing Then
@@ -37,10 +38,11 @@ Public Class roomMassesForm
                 If GetLinkedDocuments(MYactiveDoc.doc, "").Count = 0 Then
                     MsgBox("There are no rooms in your project. Please create and try again.")
 
-                Else
-                    ' No room parameters were found but the model has links, so turn on links. The
-                    ' lists are not refilled in this call.
+                ElseIf Not cbLinks.Checked Then
+                    ' No room parameters were found but the model has links, so turn on links and
+                    ' build the lists again from the linked rooms.
                     cbLinks.Checked = True
+                    GoTo fillPars
                 End If
 
 
