@@ -45,7 +45,7 @@ Public Class roomSizes
             MsgBox("Place some rooms before using this command.")
             Exit Sub
         End If
-        setupParamsSize()
+        If Not setupParamsSize() Then Exit Sub
 
         Dim fam As Family = loadZentaDexFamily("Room Tag-WithSizes", Nothing, Nothing, Nothing, Nothing, False, True, Nothing, Nothing, False, True)
         transStart("RoomSizes", False)
@@ -141,7 +141,7 @@ Public Class roomSizes
             ' A boundary loop can start mid-wall, splitting one wall into a first and a last run.
             ' Joining them gives the full wall: 2.0 at the start plus 3.0 at the end stores 5.0.
             If strMainAng IsNot Nothing AndAlso strMainAng = strPrevAngle Then
-                sldMain(strMainAng) = dblNonContinousLength + dblMainLength
+                sldMain(strMainAng) = Math.Max(sldMain(strMainAng), dblNonContinousLength + dblMainLength)
             End If
             ' Keyed by length rounded to 2 places, sorted ascending, so the last key is the
             ' longest run. Equal rounded lengths keep only the first angle.
