@@ -61,7 +61,7 @@ Public Class ruleCheckTypeMarks
             m_AllIDs.Add(etype.Id)
             ' A mark made only of whitespace counts as missing.
             If Not String.IsNullOrWhiteSpace(pSymbolMark.AsString) Then Continue For 'This element type has a mark
-            m_FailedID.Add(etype.Id)
+            If Not m_FailedID.Contains(etype.Id) Then m_FailedID.Add(etype.Id)
         Next
     End Sub
     Public Function WillCheckElements() As Boolean Implements IPerformanceAdviserRule.WillCheckElements
