@@ -35,7 +35,7 @@ Public Class selectNestedFace
         Dim retFaceid As String = Nothing
         Dim associatedSplitFaces As List(Of Autodesk.Revit.DB.Face) = Nothing
         Dim associatedSplitMaterials As List(Of Autodesk.Revit.DB.Material) = Nothing
-        Dim retFace As Autodesk.Revit.DB.PlanarFace = SelectFace(uiapp, hitpt, pickedRef, retElement, retdoc, unhandled, filter, prompt, retMaterial, retFaceid, associatedSplitFaces, associatedSplitMaterials)
+        Dim retFace As Autodesk.Revit.DB.Face = SelectFace(uiapp, hitpt, pickedRef, retElement, retdoc, unhandled, filter, prompt, retMaterial, retFaceid, associatedSplitFaces, associatedSplitMaterials)
         Return Result.Succeeded
     End Function
     ''' <summary>
@@ -81,6 +81,7 @@ Public Class selectNestedFace
                 ' Reset on every attempt so materials from a rejected pick do not carry into the
                 ' next one.
                 retMaterial = New List(Of Material)
+                unhandled = False
                 Dim e As Element = doc.GetElement(pickedRef.ElementId)
 
                 ' -1 means the reference does not point into a linked model.
@@ -93,7 +94,7 @@ Public Class selectNestedFace
                         MsgBox("Selected item is not a face.")
                         Continue While
                     End If
-                    Dim pickedFace As Face = e.GetGeometryObjectFromReference(pickedRef)
+                    Dim pickedFace As Face = TryCast(e.GetGeometryObjectFromReference(pickedRef), Face)
                     If pickedFace Is Nothing Then
                         Dim geoObj As GeometryObject = e.GetGeometryObjectFromReference(pickedRef)
                         If geoObj Is Nothing Then
@@ -116,8 +117,9 @@ Public Class selectNestedFace
                             For Each wallObj As GeometryObject In wallGeo
                                 Dim wallSolid As Solid = TryCast(wallObj, Solid)
                                 If wallSolid IsNot Nothing Then
-                                    associatedSplitFaces = faceUtils.matchAllFacesfromSolidandFaceDirection(wallSolid, pickedFace.ComputeNormal(New UV(0.5, 0.5)))
-                                    For Each splitFace As Face In associatedSplitFaces
+                                    Dim solidFaces As List(Of Face) = faceUtils.matchAllFacesfromSolidandFaceDirection(wallSolid, pickedFace.ComputeNormal(New UV(0.5, 0.5)))
+                                    associatedSplitFaces.AddRange(solidFaces)
+                                    For Each splitFace As Face In solidFaces
                                         Dim splitMat As Material = Nothing
                                         myFaceMaterial(splitFace, pickedWall, splitMat)
                                         If splitMat IsNot Nothing Then associatedSplitMaterials.Add(splitMat)
@@ -243,7 +245,7 @@ Public Class selectNestedFace
                     ' handled as a host element.
                     retElement = e
                     retdoc = doc
-                    Dim myface As Face = e.GetGeometryObjectFromReference(pickedRef)
+                    Dim myface As Face = TryCast(e.GetGeometryObjectFromReference(pickedRef), Face)
                     If myface Is Nothing Then
 
                         Dim go As GeometryObject = e.GetGeometryObjectFromReference(pickedRef)
