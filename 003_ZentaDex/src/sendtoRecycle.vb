@@ -194,7 +194,7 @@ Public Class sendToRecycle
             .wFunc = FO_DELETE
             ' pFrom is a list ended by two nulls. The marshaller adds one terminator, and this
             ' vbNullChar supplies the other.
-            .pFrom = sPath & vbNullChar
+            .pFrom = System.IO.Path.GetFullPath(sPath) & vbNullChar
             'Note the vbNullChar at the end here.
             'It will cause you no end of pain if you
             'miss it.
