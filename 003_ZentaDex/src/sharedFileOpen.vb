@@ -52,10 +52,10 @@ Public Class sharedFileOpen
 
             Dim lastviewed As Boolean = False
             ' lastviewed is passed in the ignoreErrors slot, so a missing control file or an
-            ' undefined set does not stop the open.
+            ' undefined set does not stop the open, and then opens the last viewed worksets.
             If wets = "<LastViewed>" Then lastviewed = True
             Dim doc As UIDocument
-            doc = openDocWithWorksets(pathfile, myform.tbControlFile.Text, wets, True, myform.cbDetach.Checked, True, lastviewed, myform.cbLocal.Checked, myform.tbLocalFolder.Text)
+            doc = openDocWithWorksets(pathfile, myform.tbControlFile.Text, wets, True, myform.cbDetach.Checked, True, lastviewed, myform.cbLocal.Checked, myform.tbLocalFolder.Text, openWorksetsConfigOptions:=If(lastviewed, WorksetConfigurationOption.OpenLastViewed, WorksetConfigurationOption.OpenAllWorksets))
             ' Any Nothing result for an existing file lands here, including control file failures
             ' and caught exceptions, not only files that are not workshared.
             If doc Is Nothing AndAlso System.IO.File.Exists(pathfile) Then
@@ -134,6 +134,7 @@ Public Class sharedFileOpen
                         If interactive Then MsgBox("Shared File Open: Failure: Non defined workset Set: " & wsSet)
                         Return Nothing
                     End If
+                    If wscol = 0 Then controlfound = False
                 End If
                 If detachFromCentral Then opts.DetachFromCentralOption = DetachFromCentralOption.DetachAndPreserveWorksets
 
@@ -166,7 +167,7 @@ Public Class sharedFileOpen
                 End If
             End If
             If activateDoc Then
-                If Not createLocal Then
+                If Not createLocal OrElse desiredLocalPath Is Nothing Then
                     msgtext = msgtext & "Shared File open: " & vpath & vbCrLf
                     writelog(msgtext, "", False, False, False, False, False, False)
                     Dim uiapp As New UIApplication(MYactiveApp.app)
@@ -188,9 +189,12 @@ Public Class sharedFileOpen
                     ' after.
                     Command.batchMode = True
                     Dim uiapp As New UIApplication(MYactiveApp.app)
-                    Dim uidoc As UIDocument = uiapp.OpenAndActivateDocument(partPath, opts, False)
-
-                    Command.batchMode = False
+                    Dim uidoc As UIDocument
+                    Try
+                        uidoc = uiapp.OpenAndActivateDocument(partPath, opts, False)
+                    Finally
+                        Command.batchMode = False
+                    End Try
                     msgtext = msgtext & "Shared File open: " & desiredLocalPath & vbCrLf
                     writelog(msgtext, "", False, False, False, False, False, False)
                     Return uidoc

@@ -435,12 +435,12 @@ Public Class FilesTests
         Assert.Contains("Succeeded", out)
     End Sub
     ' A central model opened with the workset set "Arch" of its control workbook: the worksets ticked in that column
-    ' open, the others stay closed.
-    <Fact>
-    Public Sub WorksetFileOpenOpensTheSetsWorksets()
+    ' open, the others stay closed; with "<LastViewed>" the worksets open as last viewed (Site closed).
+    <Theory, InlineData("Arch", "True False True"), InlineData("<LastViewed>", "True True False")>
+    Public Sub WorksetFileOpenOpensTheSetsWorksets(setName As String, open As String)
         Dim doc = PluginSession.Open()
         Dim dir = tempDir(), central = Path.Combine(dir, "central.rvt"), control = Path.Combine(dir, "worksets.xlsx")
-        File.WriteAllText(central, "Document" & vbTab & "title=central" & vbTab & "x.workshared:b=1" & vbTab & "x.central:b=1" & vbTab & "x.workset.1:s=Shared Levels" & vbTab & "x.workset.2:s=Furniture" & vbTab & "x.workset.3:s=Site" & vbLf &
+        File.WriteAllText(central, "Document" & vbTab & "title=central" & vbTab & "x.workshared:b=1" & vbTab & "x.central:b=1" & vbTab & "x.workset.1:s=Shared Levels" & vbTab & "x.workset.2:s=Furniture" & vbTab & "x.workset.3:s=Site" & vbTab & "x.workset.3.closed:b=1" & vbLf &
                           "Level" & vbTab & "id=2" & vbTab & "name=Level 1" & vbTab & "cat=OST_Levels" & vbTab & "x.elevation:d=0" & vbLf)
         Dim setNames As String() = Nothing
         Using wb As New XLWorkbook()
@@ -458,13 +458,13 @@ Public Class FilesTests
                                                            PluginSession.Ctl(Of CheckBox)(f, "cbLocal").Checked = False
                                                            Dim sets = PluginSession.Ctl(Of ComboBox)(f, "comboWorksetSet")
                                                            setNames = sets.Items.Cast(Of Object)().Select(Function(x) x.ToString()).ToArray()
-                                                           sets.Text = "Arch"
+                                                           sets.Text = setName
                                                            press(f, "cmdOpen")
                                                        End Sub)
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.sharedFileOpen"))
         Assert.Equal({"<LastViewed>", "Site only", "Arch"}, setNames)
         Dim table = doc.Application.Documents.Cast(Of Document)().Last(Function(d) d.Title = "central").GetWorksetTable()
-        Assert.Equal({True, False, True}, {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen))
+        Assert.Equal(open, String.Join(" ", {1, 2, 3}.Select(Function(i) table.GetWorkset(New WorksetId(i)).IsOpen)))
     End Sub
     ' The folder offered is the model's: the model is exported there to the NavisWorks file named after the project.
     <Fact>
