@@ -107,7 +107,7 @@ Public Class sharedFileOpenForm
                             Dim addrows() As String = stringToSingleArray(added, "{")
                             If Not addrows Is Nothing Then
                                 Dim upper As Integer = vals.GetUpperBound(0)
-                                tmpVals = addRowstoArray(vals, addrows.GetUpperBound(0) + 1)
+                                tmpVals = addRowstoArray(vals, addrows.GetUpperBound(0) + 1, , "Y")
                                 For row = 0 To addrows.GetUpperBound(0)
                                     ' New names go after the old last row, e.g. header plus 3 rows
                                     ' (upper = 3) and 2 new worksets fill rows 4 and 5.
