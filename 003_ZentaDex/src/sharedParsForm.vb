@@ -211,8 +211,9 @@ Public Class sharedParsForm
             Dim thiscol As Integer = .CurrentCell.ColumnIndex
             'check for new para name and set proj shared automatically
             If .CurrentCell.ColumnIndex = .Columns("colNewParName").Index Then
+                Dim projSharedWasBlank As Boolean = String.IsNullOrWhiteSpace(CType(.CurrentRow.Cells("colProjShared").Value, String))
                 .CurrentRow.Cells("colProjShared").Value = "Project Parameter"
-                If String.IsNullOrWhiteSpace(CType(.CurrentRow.Cells("colProjShared").Value, String)) Then
+                If projSharedWasBlank Then
                     .Rows(thisRow).Cells("colNewParGroup").Value = "Automatic"
                     .Rows(thisRow).Cells("colRenRep").Value = "Add"
                 Else
