@@ -532,6 +532,7 @@ Sel5:
         ' transaction is opened inside it and must be closed before the scope commits.
         Dim tes As Architecture.TopographyEditScope = New Architecture.TopographyEditScope(MYactiveDoc.doc, "SiteToFLoor")
         tes.Start(top.Id)
+        Try
         transStart("Site to Floor", False)
         Dim flrgeo = flr.get_Geometry(New Options())
         Dim edgePtList As New List(Of XYZ)
@@ -677,6 +678,14 @@ Sel5:
         ' The inner transaction closes before the edit scope commits, as the scope requires.
         transStop(True, False, False)
         tes.Commit(New RoomWarningSwallower())
+        Catch
+            ' Closing the inner transaction lets the edit scope be cancelled, which discards its changes.
+            transStop(True, False, False)
+            If tes.IsActive Then tes.Cancel()
+            Throw
+        Finally
+            tes.Dispose()
+        End Try
     End Function
     ''' <summary>
     ''' Returns the first point where a vertical line through p, in plan, meets the face, or Nothing

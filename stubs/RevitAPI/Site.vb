@@ -94,17 +94,36 @@ Namespace Autodesk.Revit.DB.Architecture
         End Sub
     End Class
 
-    ' Edits of a toposurface's points; they are made on the surface as they come, so the scope only opens and closes.
-    Partial Public Class TopographyEditScope
+    ' Edits of a toposurface's points; they are made on the surface as they come, and Cancel puts back the points that the
+    ' surface had at Start.
+    Partial Public Class TopographyEditScope : Implements IDisposable
         Private surfaceId As ElementId
+        Private ReadOnly document As Document
+        Private startPoints As List(Of XYZ)
 
         Public Sub New(document As Document, transactionName As String)
+            Me.document = document
         End Sub
 
         Public Function Start(topoSurfaceId As ElementId) As ElementId
             surfaceId = topoSurfaceId
+            startPoints = CType(document.GetElement(topoSurfaceId), TopographySurface).PointList
             Return surfaceId
         End Function
+
+        Public ReadOnly Property IsActive As Boolean
+            Get
+                Return surfaceId IsNot Nothing
+            End Get
+        End Property
+
+        Public Sub Cancel()
+            CType(document.GetElement(surfaceId), TopographySurface).PointList = startPoints
+            surfaceId = Nothing
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
         Public Function Commit(failuresPreprocessor As IFailuresPreprocessor) As TransactionStatus
             surfaceId = Nothing
