@@ -1,7 +1,7 @@
 Public Class sorting
     ''' <summary>
-    ''' Bubble-sorts whole rows in place, ascending by column sortCol. On any exception it returns
-    ''' False, and the rows may be only partly sorted.
+    ''' Bubble-sorts whole rows in place by column sortCol, ascending, or descending when descending
+    ''' is True. On any exception it returns False, and the rows may be only partly sorted.
     ''' </summary>
     Public Shared Function sortArray(ByRef arr(,) As String, ByVal sortCol As Integer, Optional descending As Boolean = False) As Boolean
 
@@ -18,7 +18,7 @@ Public Class sorting
             For i As Integer = lb0 To ub0 - 1
                 For j As Integer = lb0 To ub0 - 1
                     ' This is a text comparison, so "10" sorts before "9".
-                    If arr(j, sortCol) > arr(j + 1, sortCol) Then
+                    If (Not descending AndAlso arr(j, sortCol) > arr(j + 1, sortCol)) OrElse (descending AndAlso arr(j, sortCol) < arr(j + 1, sortCol)) Then
                         For k As Integer = lb1 To ub1
                             temp(k) = arr(j, k)
                         Next
@@ -58,11 +58,12 @@ Public Class sorting
             Return False
         End Try
 
-        Dim sortedStringList() = Utils.sortListNumeric(temp, vbCrLf, ",", False, ":", sortCol).Split(vbCr)
+        Dim sortedStringList() = Utils.sortListNumeric(temp, vbCrLf, ",", False, ":", sortCol).Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        If descending Then Array.Reverse(sortedStringList)
 
         For i As Integer = lb0 To sortedStringList.GetUpperBound(0)
             Dim tempArray = sortedStringList(i).Split(",")
-            For j = 0 To tempArray.GetUpperBound(0)
+            For j = 0 To tempArray.GetUpperBound(0) - 1
                 ' Cells are written back by position, starting at row lb0 and column 0.
                 arr(i, j) = tempArray(j)
             Next
