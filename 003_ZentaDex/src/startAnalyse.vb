@@ -26,10 +26,10 @@ Public Class startAnalyse
         ' A blank or whitespace-only path starts the tool with no arguments; otherwise the path is
         ' quoted after /1 so spaces keep it one argument.
         If Not String.IsNullOrWhiteSpace(timeFilePath) Then
-            ' Wait is True, so this command blocks until the tool exits.
-            Shell(t & " /1""" & timeFilePath & """", AppWinStyle.NormalFocus, True)
+            ' Wait is False, so this command returns while the tool keeps running.
+            Shell(t & " /1""" & timeFilePath & """", AppWinStyle.NormalFocus, False)
         Else
-            Shell(t, AppWinStyle.NormalFocus, True)
+            Shell(t, AppWinStyle.NormalFocus, False)
         End If
         windowToFront(getFileNameOrPath(t, False, False), Nothing)
         ' Nothing converts to enum value 0, which is Result.Succeeded.

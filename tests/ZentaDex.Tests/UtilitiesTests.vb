@@ -279,8 +279,8 @@ Public Class UtilitiesTests
         Assert.StartsWith("Version 1.0.0.0 - Revit Build", version)
     End Sub
 
-    ' The analyser (001) lies in the plug-in's folder; the command runs it on the time tracker's log and waits for
-    ' it, so the analyser's window is closed as its user would close it.
+    ' The analyser (001) lies in the plug-in's folder; the command starts it on the time tracker's log without waiting
+    ' for it, and the analyser's window is closed as its user would close it.
     <Fact>
     Public Sub AnalyseRunsTheTimeReportProgramOnTheTimeLog()
         PluginSession.Open()
