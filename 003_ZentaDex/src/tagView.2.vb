@@ -56,8 +56,9 @@ Partial Public Class tagView
 				End If
 			End If
 		Next
-		If tcats.Count = 0 Then Return retStr
+		If tcats.Count = 0 Then Return ""
 		cats = tcats
+		Dim openTx As Transaction = Nothing
 		With v
 			Try
 				tagViewClashDetect = clashD
@@ -120,8 +121,13 @@ Partial Public Class tagView
 						Next
 					End If
 				Else
-					rms.Add(myGetElement(rmRef, Nothing))
-					refs.Add(rmRef)
+					If rmRef Is Nothing Then
+						rms.Add(rm)
+						refs.Add(New Reference(rm))
+					Else
+						rms.Add(myGetElement(rmRef, Nothing))
+						refs.Add(rmRef)
+					End If
 				End If
 				If Not ignoreRoomCount And rms.Count = 0 Then
 					logStr &= v.Name & "{Room(s) not found in this view{Tagging Skipped}"
@@ -202,6 +208,7 @@ Partial Public Class tagView
 						Dim Mytrans As Transaction
 						Dim trMod As Boolean = Not .Document.IsModifiable
 						Mytrans = New Transaction(v.Document, "Placing Tags")
+						openTx = Mytrans
 						If trMod Then Mytrans.Start()
 						Dim myMode As TagMode = TagMode.TM_ADDBY_CATEGORY
 						If Not multiCatTagFam Is Nothing Then myMode = TagMode.TM_ADDBY_MULTICATEGORY
@@ -218,6 +225,7 @@ Partial Public Class tagView
 							End If
 							' then there are rooms so we only want uintersected tags
 							pnt = lt.OfPoint(myMidPoint(fiEl.BoundingBox(v)))
+							If Not tg Is Nothing Then v.Document.Delete(tg.Id)
 							tg = IndependentTag.Create(v.Document, v.Id, tagRef, False, myMode, TagOrientation.Horizontal, pnt)
 							' do once only to establish type and width
 							Dim tHeight As Double = myBBHeight(tg.BoundingBox(v), Not vFlat) * 1.05
@@ -320,6 +328,7 @@ Partial Public Class tagView
 							'need to avoid multiple tag by Category??
 							Dim trMod As Boolean = Not .Document.IsModifiable
 							Dim tx As New Transaction(v.Document, "Placing Tags")
+							openTx = tx
 							If trMod Then tx.Start()
 							Dim usedCats As New List(Of ElementId)
 							For Each dr As Reference In myAllRefs
@@ -344,8 +353,8 @@ Partial Public Class tagView
 										If tagged = True Then retTagClash = True
 										If Not newTg Is Nothing Then
 											Try
-												logStr &= cat.Name & "{Created Tag{" & myIsNull(newTg.TagText, "Null") & "}"
 												tags.Add(newTg)
+												logStr &= cat.Name & "{Created Tag{" & myIsNull(newTg.TagText, "Null") & "}"
 											Catch
 												logStr &= cat.Name & "{Created Tag}"
 											End Try
@@ -367,6 +376,11 @@ Partial Public Class tagView
 				End If
 				retStr = logStr & msgStr
 			Catch ex As Exception
+				If Not openTx Is Nothing Then
+					If openTx.GetStatus() = TransactionStatus.Started Then openTx.RollBack()
+					openTx.Dispose()
+				End If
+				retStr = logStr & "Failed in tagFamiliesinView{" & ex.Message & "}"
 				MsgBox("Failed in tagFamiliesinView" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace)
 				Utils.writelog("Failed in tagFamiliesinView" & vbCrLf & ex.Message & vbCrLf & ex.StackTrace, "", False, False, False, False, False, False)
 			End Try

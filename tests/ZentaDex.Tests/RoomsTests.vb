@@ -277,6 +277,20 @@ Public Class RoomsTests
         Assert.Equal({"201-Store"}, views.Keys.Where(Function(n) n.StartsWith("201-")))
     End Sub
 
+    ' Create Views with the plan auto-tagged for doors: the office's door (into it) gets a tag in its plan.
+    <Fact>
+    Public Sub RoomDataTagsTheDoorsOfTheRoomInItsPlan()
+        Dim doc = PluginSession.Open(model({}))
+        roomDataRun("101", "cmdViewCreate", Sub(f)
+                                                plansOnly(f)
+                                                PluginSession.Ctl(Of ListBox)(f, "lbTagCatsPlanString").Items.Add("Doors")
+                                                PluginSession.Ctl(Of CheckBox)(f, "cbAutoTagPlan").Checked = True
+                                            End Sub)
+        Dim plan = viewsByName(doc)("101-Office-Plan")
+        Assert.Equal({12}, New FilteredElementCollector(doc, plan.Id).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().
+            SelectMany(Function(t) t.GetTaggedLocalElementIds()).Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
+    End Sub
+
     ' The lab with other outlines: 10 x 16 feet, its long side north–south, and an L (30 x 24 without its north-east 15 x 12).
     Private Shared ReadOnly northSouth As String = lab.Replace("-10 0", "-16 0")
     Private Shared ReadOnly lShaped As String = lab.Replace("Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0",
