@@ -42,8 +42,8 @@ Partial Public Class tagView
             If leftoffset < rightoffset Then tagDirection = v.RightDirection.Negate : newpt = mypolypt0leftminbbpt
 
             ' Rows count downward from the top of the view box. With bbmin 0, bbmax 10, ht 2 and
-            ' an element at Z 6, the row is (10 + 0 - 6) / 2 = 2.
-            Dim rownum As Integer = CInt((bbmax + bbmin - mypolypt0leftminbbpt.Z) / ht)
+            ' an element at Z 6, the row is (10 - 6) / 2 = 2.
+            Dim rownum As Integer = CInt((bbmax - mypolypt0leftminbbpt.Z) / ht)
             ' An element goes to the nearer side, keeping the tag point at that side's corner.
             If Math.Abs(leftoffset) < Math.Abs(rightoffset) Then
                 leftlist.Add(New myFamilyInstanceforTags With {.familyInstance = refEle, .tagPnt = newpt, .Offset = leftoffset, .CalcRow = rownum, .Reference = ref})
@@ -104,9 +104,9 @@ Partial Public Class tagView
     Public Shared Function assignrowstoNearest(ByRef fams As List(Of myFamilyInstanceforTags), first As Integer, last As Integer)
 
         If first = last Then Exit Function
-        ' The block is centred on the first row of the whole list. With that row at 6 and a block
+        ' The block is centred on the row of its own first entry. With that row at 6 and a block
         ' over indices 2 to 5, newfirst is CInt(4.5), which rounds to even, giving rows 4 to 7.
-        Dim newfirst As Integer = CInt(fams.First.Row - ((last - first) / 2))
+        Dim newfirst As Integer = CInt(fams(first).Row - ((last - first) / 2))
         Dim newlast As Integer = newfirst + (last - first)
 
         insertValues(fams, first, last, newfirst, newlast)
