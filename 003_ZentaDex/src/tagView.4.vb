@@ -104,8 +104,7 @@ Partial Public Class tagView
                         totalTrans = r.GetTotalTransform
                         Dim tagEleRef As Reference
                         tagEleRef = (New Reference(ele)).CreateLinkReference(r)
-                        ' A tag is created for every link instance whose reference matches, and
-                        ' only the last one is kept.
+                        ' A tag is created for the first link instance whose reference matches.
                         If tagEleRef.ElementId.IntegerValue = r.Id.IntegerValue Then
 
                             newTag = IndependentTag.Create(
@@ -116,6 +115,7 @@ Partial Public Class tagView
                                 tagMd,
                                 tmpOrientation,
                                 tmpTagLocation)
+                            Exit For
 
                         End If
                     Next
@@ -135,7 +135,7 @@ Partial Public Class tagView
             End If
 
             ' Without clash detection the tag keeps its creation point and rotation only.
-            If Not detectClashes Then Return newTag
+            If Not detectClashes OrElse newTag Is Nothing Then Return newTag
 
         Catch ex As Exception
             failure = ex.Message
@@ -267,7 +267,7 @@ Partial Public Class tagView
                     If ctrdist > CropBoxWidth(vc) / 2 Then
                         '  Ceiling too far from center, move to center
                         If tagHeight = 0 Then tagHeight = vc.Scale * 0.01
-                        Dim newTagLoc As New XYZ(tagLoc.X, tagLoc.Y, tagLoc.Z + tagHeight)
+                        Dim newTagLoc As New XYZ(tagLoc.X, tagLoc.Y, tagLoc.Z - tagHeight)
                         ElementTransformUtils.MoveElement(newTag.Document, newTag.Id, tagLocCeiling.Subtract(newTagLoc))
                     End If
                 End If
