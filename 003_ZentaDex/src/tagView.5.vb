@@ -107,7 +107,7 @@ Partial Public Class tagView
                     End If
                 Else
                     Dim els As RevitLinkInstance = ExtensionsModule.myGetLinkInstance(elementRef)
-                    If Not famInst Is Nothing Then
+                    If Not famInst Is Nothing AndAlso Not els Is Nothing Then
 
                         If Not els.GetTransform.OfVector(famInst.FacingOrientation).Normalize.IsAlmostEqualTo(v.ViewDirection, 0.001) Then
                             failure &= ele.Name & "{Ignoring side on element}"
@@ -166,7 +166,7 @@ Partial Public Class tagView
         gT = Autodesk.Revit.DB.Transform.Identity
 
         'sample by ele id
-        Dim els1 As List(Of RevitLinkInstance) = New List(Of RevitLinkInstance)
+        Dim els1 As List(Of RevitLinkInstance) = New FilteredElementCollector(v.Document).OfClass(GetType(RevitLinkInstance)).Cast(Of RevitLinkInstance).Where(Function(li) li.GetLinkDocument() IsNot Nothing AndAlso li.GetLinkDocument().Equals(ele.Document)).ToList()
         Dim myLinkInstance As RevitLinkInstance = ExtensionsModule.myGetLinkInstance(elementRef)
         Dim tag1 As IndependentTag = Nothing
         Try
@@ -182,6 +182,7 @@ Partial Public Class tagView
 
                         If elRef1.ElementId.IntegerValue = lnk.Id.IntegerValue Then
                             tag1 = independenttag.Create(v.Document, v.Id, elRef1, hasleader, tagMd, op, gT.OfPoint(atMidpoint))
+                            Exit For
                         End If
                     Next
                 Else
@@ -390,7 +391,7 @@ Partial Public Class tagView
                             ' Positions below minZofView are not applied. The default of -9999
                             ' lets every position through.
                             If newloc.Z >= minZofView Then
-                                ElementTransformUtils.MoveElement(document, tag1.Id, newloc - movvec)
+                                ElementTransformUtils.MoveElement(document, tag1.Id, newloc - atMidpoint)
                             End If
                             If hasclash = True Then
                                 retClashMoveFailed = True
