@@ -89,6 +89,7 @@ Partial Public Class tagView
         If v.ViewType.ToString.ToLower.Contains("plan") Then
             For Each tempcat In cat
                 Dim cropelements As List(Of Element) = updGetCatElementsinPlanView(v, rms, tempcat, subFams, includeLinks, refLis, True, True, rmRefLis)
+                tmp.myAdd(cropelements.myGetFamilyInstances)
             Next
         Else 'and elevstion or section
             For Each tempcat In cat
@@ -104,9 +105,9 @@ Partial Public Class tagView
     Public Shared Function UpdGetCatFamilyInstancesinElevationView(v As View, rms As List(Of Architecture.Room), Optional cat As Category = Nothing, Optional subFams As Boolean = False, Optional includeLinks As Boolean = False, Optional ByRef refLis As List(Of Reference) = Nothing) As List(Of FamilyInstance)
 
         Dim ListoflinkInstances As New List(Of RevitLinkInstance)
-        ' Sub-families are not filtered at collection time; the cast below drops anything that is
-        ' not a FamilyInstance.
-        Dim cropelements As List(Of Element) = UpdGetCatElementsinElevationView(v, rms, cat, False, includeLinks, refLis, False)
+        ' subFams decides whether sub-family references are added to refLis; the cast below drops
+        ' anything that is not a FamilyInstance.
+        Dim cropelements As List(Of Element) = UpdGetCatElementsinElevationView(v, rms, cat, subFams, includeLinks, refLis, False)
         Dim tmp As New List(Of FamilyInstance)
         For Each e In cropelements
             Dim vfi As FamilyInstance = TryCast(e, FamilyInstance)
@@ -200,7 +201,7 @@ Partial Public Class tagView
         ' The Z of the crop or fallback box is always replaced by the view's levels, so the Z
         ' values in the large fallback points have no effect.
         tbb1 = cropBB.Min.mySetZ(viewElevation.Y - 1)
-        tbb2 = cropBB.Max.mySetZ(viewElevation.X - 1)
+        tbb2 = cropBB.Max.mySetZ(viewElevation.X + 1)
 
         ' Transforms and the Z overrides can leave a component of tbb1 above tbb2, so both are
         ' reordered before building the Outline.
@@ -351,10 +352,13 @@ Partial Public Class tagView
             For Each bs As Autodesk.Revit.DB.BoundarySegment In seg
 
                 Dim ble As Element = bs.ElementId.myGetElement(rm.Document)
+                Dim ble2 As RevitLinkInstance = TryCast(ble, RevitLinkInstance)
+                If (ble2 IsNot Nothing AndAlso ble2.GetLinkDocument IsNot Nothing) Then
+                    ble = ble2.GetLinkDocument.GetElement(bs.LinkElementId)
+                End If
                 If (TypeOf ble Is Wall) Then
                     refEles.Add(ble)
                     Dim link1 As ElementId = bs.LinkElementId
-                    Dim ble2 As RevitLinkInstance = TryCast(ble, RevitLinkInstance)
 
                     If (ble2 Is Nothing) Then
                         Dim rwtp As New myRoomWallTagPoint(ble, bs, LinkInstance, isElev, rpz, rmMid, rm, Nothing)
