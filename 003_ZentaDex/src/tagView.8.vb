@@ -242,7 +242,7 @@ Partial Public Class tagView
     Public Shared Function visibleRoomsInView(doc As Document, v As View) As List(Of Room)
         Dim roomInstances As List(Of Room) = New List(Of Room)
         Dim viewFilter = New VisibleInViewFilter(doc, v.Id)
-        Dim collector As Autodesk.Revit.DB.FilteredElementCollector = (New FilteredElementCollector(doc)).OfClass(GetType(Room)).WherePasses(viewFilter)
+        Dim collector As Autodesk.Revit.DB.FilteredElementCollector = (New FilteredElementCollector(doc)).OfClass(GetType(SpatialElement)).WherePasses(viewFilter)
         Dim instances = collector.WhereElementIsViewIndependent().WhereElementIsNotElementType().ToElements()
         If roomInstances Is Nothing Then
             roomInstances = New List(Of Room)
