@@ -47,7 +47,8 @@ Partial Public Class tagView
         If fi.FacingOrientation.nearlyequals(v.ViewDirection) Then
             Dim p1 = midpt.Add(v.RightDirection.Multiply(width / 2)).Add(XYZ.BasisZ.Multiply(height / 2))
             Dim p2 = midpt.Subtract(v.RightDirection.Multiply(width / 2)).Subtract(XYZ.BasisZ.Multiply(height / 2))
-            Return New BoundingBoxXYZ With {.Max = p1, .Min = p2}
+            Return New BoundingBoxXYZ With {.Max = New XYZ(Math.Max(p1.X, p2.X), Math.Max(p1.Y, p2.Y), Math.Max(p1.Z, p2.Z)),
+                                            .Min = New XYZ(Math.Min(p1.X, p2.X), Math.Min(p1.Y, p2.Y), Math.Min(p1.Z, p2.Z))}
         Else
             Return fi.BoundingBox(v)
         End If
@@ -62,13 +63,16 @@ Partial Public Class tagView
         ' object.
         If superDoc Is Nothing OrElse superDoc.IsValidObject = False Then
             superDoc = doc
+            superFamilies = Nothing
         End If
         ' The family list is rebuilt only when it is empty or the document path changed. Within
         ' the same path the earlier list is reused.
         If superFamilies Is Nothing OrElse superDoc.PathName <> doc.PathName Then
             superDoc = doc
             superFamilies = Utils.getFamiliesWithNestedSharedFamilies(doc, superfams)
+            Return True
         End If
+        Return False
     End Function
 End Class
 
@@ -130,7 +134,7 @@ Public Class mylinkedID
     End Property
     Public ReadOnly Property LinkedDocument As Document
         Get
-            Return LinkInstance.Document
+            Return LinkInstance.GetLinkDocument()
         End Get
     End Property
 End Class
