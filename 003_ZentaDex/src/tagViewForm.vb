@@ -108,7 +108,7 @@ Public Class tagViewForm
         getsetStrVar(saveSet, lbMultiCat.Text, "lbMultiCat", mode, "", False, lbMultiCat)
 
         ' Model families are forced on whatever was saved.
-        cbModel.Checked = True
+        If Not mode Then cbModel.Checked = True
 
         getsetStrVar(saveSet, cbTag.Checked, "Tags", mode, False)
         getsetStrVar(saveSet, cbDelExi.Checked, "RedoTags", mode, False)
@@ -139,7 +139,7 @@ Public Class tagViewForm
             End Select
         End If
 
-        cbTag.Checked = False
+        If Not mode Then cbTag.Checked = False
         ' If the origin cannot be restored, tagOrigin keeps its previous value.
         Try
             getsetStrVar(saveSet, tagOrigin, "Origin", mode, tagView.textOrigin.MiddleCenter)
@@ -425,6 +425,7 @@ Public Class tagViewForm
             rbVertTag.Checked = False
             rbVertTag.Enabled = False
             rbHorizTag.Checked = True
+            tagRotation = tagRot.Horizontal
             rbHorizTag.Enabled = True
         Else
             withLeader = False
