@@ -38,7 +38,7 @@ Public Class testfam
         ' The doubled quotes put literal inch marks into the type name, which must match a type in
         ' the file exactly.
         Dim typename As String = "36"" x 84"""
-        Dim t1 As New Transaction(mdoc.Document, "Reload")
+        Using t1 As New Transaction(mdoc.Document, "Reload")
         t1.Start()
         If IO.File.Exists(rfa) Then
             Dim f As Boolean
@@ -67,6 +67,7 @@ Public Class testfam
             End If
         End If
         t1.Commit()
+        End Using
         Return Nothing
     End Function
 
