@@ -207,12 +207,13 @@ usePrevCurve:
                             ' uses the plain MeasureString width above.
                             wid2 = measDis(gra, tch, f1) / 12 / 100 * 1.23
                         End If
+                        gra.Dispose()
                         Dim restDis = 0.898 * CDbl(restIt) 'ft number - not real
                         If EquSpacing Then
                             ' Equal spacing pins the first letter to the start and the last to
                             ' the end. Example: 5 letters on parameters 0 to 8 land at 0, 2,
                             ' 4, 6 and 8.
-                            curVprm = (crvEnd - crvStart) / (textToInsert.Length - 1) * n + crvStart
+                            curVprm = If(textToInsert.Length > 1, (crvEnd - crvStart) / (textToInsert.Length - 1) * n, 0) + crvStart
                         ElseIf normSpacing Then
                             ' Normal spacing accumulates parameter distance rather than
                             ' length. Half of this letter's width is added here and the other
@@ -298,14 +299,19 @@ unitsProjtoNative(tof.tbElev.Text, Nothing)))
                         prevChar = tch
                         topure += wid2 / 2 * restDis / tempCurve.Length * (crvEnd - crvStart)
                     Next
+                    f1.Dispose()
                     ' Regenerate before grouping so the new elements are up to date when the
                     ' group is built.
                     MYactiveDoc.doc.Regenerate()
 
                     If dIDs.Count > 0 Then
                         Dim ngrp = MYactiveDoc.doc.Create.NewGroup(dIDs)
-                        ' The group type is named after the phrase placed.
-                        ngrp.GroupType.Name = textToInsert
+                        ' The group type is named after the phrase placed, unless a type already
+                        ' has that name.
+                        Try
+                            ngrp.GroupType.Name = textToInsert
+                        Catch ex As Autodesk.Revit.Exceptions.ArgumentException
+                        End Try
                         ' Kept so the next Redo knows what to delete; it stays Nothing if no
                         ' letters were created.
                         newGroupID = ngrp.Id
@@ -437,6 +443,7 @@ picNext:
                             spaces = ra.OfCategory(BuiltInCategory.OST_Areas).ToElements
                             rspaces = getAllRefsofType(mdoc.Document, GetType(Area), Nothing, tof.cbIncLinks.Checked)
                             If fareas.Count > 0 Then
+                                ExistingRefespaces.AddRange(reareas)
                                 For Each area In fareas
                                     Dim sp = GetSetParVal(area, "RoomID", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                     If IsNumber(sp) Then existingTagIDs.Add(New ElementId(CInt(sp)))
@@ -478,9 +485,9 @@ picNext2:
                         Dim mtInst = MYactiveDoc.doc.Create.NewFamilyInstance(pointN, fs, insLevel,
                                                                                Autodesk.Revit.DB.Structure.StructuralType.NonStructural)
                         Dim uvalue = TryCast(mtInst.Location, LocationPoint).Point
-                        ' Set() takes internal units (feet), so the text box value is written
-                        ' as feet.
-                        Dim desiredzzElevation = CDbl(tof.tbElev.Text)
+                        ' Set() takes internal units (feet), so the text box value is converted
+                        ' from project units to feet.
+                        Dim desiredzzElevation = CDbl(unitsProjtoNative(tof.tbElev.Text, Nothing))
                         mtInst.get_Parameter(
             BuiltInParameter.INSTANCE_FREE_HOST_OFFSET_PARAM).Set(desiredzzElevation)
                         GetSetParVal(mtInst, "Letter", bl, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
@@ -744,6 +751,9 @@ MYactiveDoc.doc, MYactiveDoc.doc.ActiveView.Id)
 ByVal nPairs As Integer, <Out, MarshalAs(UnmanagedType.LPArray, SizeParamIndex:=1)> ByVal pairs() As KERNINGPAIR) As Integer
     End Function
     <DllImport("gdi32.dll")>
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+    <DllImport("gdi32.dll")>
     Private Shared Function SelectObject(ByVal hdc As IntPtr,
 ByVal hObject As IntPtr) As IntPtr
     End Function
@@ -758,11 +768,11 @@ ByVal hObject As IntPtr) As IntPtr
             ' previously selected object back.
             Dim hFont = SelectObject(hDC, hPrevFont)
             Try
-                ' The first call with no buffer returns the pair count. Zero pairs is treated
-                ' the same as failure and throws.
+                ' The first call with no buffer returns the pair count. Zero pairs, as for
+                ' failure, gives an empty list.
                 Dim size = GetKerningPairs(hDC, 0,
                  Nothing)
-                If size <= 0 Then Throw New Win32Exception
+                If size <= 0 Then Return New KERNINGPAIR() {}
 
                 Dim kerningPairs =
   New KERNINGPAIR(size - 1) {}
@@ -771,6 +781,7 @@ ByVal hObject As IntPtr) As IntPtr
                 Return kerningPairs
             Finally
                 hFont = SelectObject(hDC, hFont)
+                DeleteObject(hPrevFont)
             End Try
         End Using
     End Function

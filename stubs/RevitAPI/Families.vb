@@ -378,6 +378,19 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Partial Public Class GroupType
+        ' A group type's name is refused when another group type of its kind has it, as the host does.
+        Public Overrides Property Name As String
+            Get
+                Return MyBase.Name
+            End Get
+            Set(value As String)
+                If Doc IsNot Nothing AndAlso Doc.Elements.OfType(Of GroupType)().Any(Function(t) t IsNot Me AndAlso t.FamilyName = FamilyName AndAlso t.Name = value) Then
+                    Throw New Autodesk.Revit.Exceptions.ArgumentException("The name is in use: " & value)
+                End If
+                MyBase.Name = value
+            End Set
+        End Property
+
         Public ReadOnly Property Groups As ElementSet
             Get
                 Dim s As New ElementSet()

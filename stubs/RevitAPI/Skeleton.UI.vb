@@ -93,6 +93,12 @@ Namespace Autodesk.Revit.Exceptions
         End Sub
     End Class
 
+    Partial Public Class ArgumentException : Inherits ApplicationException
+        Public Sub New(message As String)
+            MyBase.New(message)
+        End Sub
+    End Class
+
     Partial Public Class OperationCanceledException : Inherits ApplicationException
         Public Sub New()
         End Sub
