@@ -165,7 +165,7 @@ Public Class updateReferences
                             End If
 
                             If tmp IsNot Nothing Then
-                                resultStr1 = resultStr1 & "Unable to process{" & filePath & "{Incompatible Revit Version{" & tmp & "}"
+                                resultStr1 = resultStr1 & "Unable to process{" & newFilePath & "{Incompatible Revit Version{" & tmp & "}"
                             Else
                                 Dim userstr As String = ModelPathUtils.ConvertModelPathToUserVisiblePath(extRef.GetPath())
                                 Dim newPathstr As String = ""
