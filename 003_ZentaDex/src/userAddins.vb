@@ -26,7 +26,10 @@ Public Class userAddin1
 
         Dim e As Element = Utils.GetProjectInfoElem(MYactiveDoc.doc, MYactiveApp.app)
         Dim CurrentFPath As String = MYactiveDoc.doc.PathName
-        If MYactiveDoc.doc.IsWorkshared Then CurrentFPath = MYactiveDoc.doc.GetWorksharingCentralModelPath.CentralServerPath
+        If MYactiveDoc.doc.IsWorkshared Then
+            Dim centralPath As ModelPath = MYactiveDoc.doc.GetWorksharingCentralModelPath
+            CurrentFPath = If(centralPath.ServerPath, centralPath.CentralServerPath, ModelPathUtils.ConvertModelPathToUserVisiblePath(centralPath))
+        End If
 
         Dim csf As String = cs.Replace("{File{", CurrentFPath) 'fullfilepath
         Dim cda As String = Utils.getFileNameOrPath(MYactiveDoc.doc.PathName, True, False) 'filepath
@@ -70,11 +73,11 @@ Public Class userAddin1
                             ArExplorer(cda)
                         End If
                     Case Else
-                        If cs.Contains(":") Or cs.Contains("\\") Then
-                            Return ArExplorer(cs)
+                        If csf.Contains(":") Or csf.Contains("\\") Then
+                            Return ArExplorer(csf)
 
                         Else
-                            Return ArExplorer(cda & cs)
+                            Return ArExplorer(cda & csf)
 
                         End If
                 End Select
@@ -91,19 +94,26 @@ Public Class userAddin1
                 Return Shell("cmd /c """ & csf & """", AppWinStyle.Hide)
 
             Case "internet", "web", "http" 'the website may already be specified in css or may need to be filled in here
-                Dim strProgId As String = Registry.CurrentUser.OpenSubKey("Software"). _
-                                          OpenSubKey("Microsoft"). _
-                                          OpenSubKey("Windows"). _
-                                          OpenSubKey("CurrentVersion"). _
-                                          OpenSubKey("Explorer"). _
-                                          OpenSubKey("FileExts"). _
-                                          OpenSubKey(".htm"). _
-                                          OpenSubKey("UserChoice"). _
-                                          GetValue("Progid")
+                Dim strProgId As String = Nothing
+                Using choiceKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\FileExts\.htm\UserChoice")
+                    If choiceKey IsNot Nothing Then strProgId = CStr(choiceKey.GetValue("Progid"))
+                End Using
+                If String.IsNullOrEmpty(strProgId) Then
+                    Using extKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(".htm")
+                        If extKey IsNot Nothing Then strProgId = CStr(extKey.GetValue(""))
+                    End Using
+                End If
 
-                Dim strCmd As String = Registry.ClassesRoot. _
-                    OpenSubKey(strProgId).OpenSubKey("Shell").OpenSubKey("open").OpenSubKey("command"). _
-                    GetValue("")
+                Dim strCmd As String = Nothing
+                If Not String.IsNullOrEmpty(strProgId) Then
+                    Using cmdKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(strProgId & "\Shell\open\command")
+                        If cmdKey IsNot Nothing Then strCmd = CStr(cmdKey.GetValue(""))
+                    End Using
+                End If
+                If strCmd Is Nothing Then
+                    MsgBox("No default web browser could be found.")
+                    Return False
+                End If
 
                 Dim strCmdRev As String = strCmd.Replace("%1", csf)
 
@@ -130,7 +140,7 @@ Public Class userAddin1
         Dim cnt As Integer = 0
         Dim startPos As Integer = -1
         Dim endPos As Integer = 0
-        Dim vars(5) As String
+        Dim vars(outStr.Length \ 2) As String
 
         For p As Integer = 0 To outStr.Count - 1
             If outStr(p) = delimChar Then
@@ -163,6 +173,7 @@ Public Class userAddin1
                 If ans = MsgBoxResult.Yes Then
                     If Not Utils.chkCreateSharedProjectParameterForge(parName, True, SpecTypeId.String.Text, True, False, BuiltInParameterGroup.INVALID) Then
                         msgStr = msgStr & "Unable to create shared project parameter " & parName
+                        MsgBox(msgStr)
                         Return Nothing
                     End If
                     msgStr = msgStr & "Parameter " & parName & " created. You will need to set the value in Project Information."

@@ -21,6 +21,12 @@ Namespace Autodesk.Revit.DB
     Partial Public Class ModelPath
         Friend Text As String = ""
 
+        Public ReadOnly Property ServerPath As Boolean
+            Get
+                Return TypeOf Me Is ServerPath
+            End Get
+        End Property
+
         ' The server's name, for a path on a server; empty for a file path.
         Public ReadOnly Property CentralServerPath As String
             Get

@@ -250,6 +250,17 @@ Public Class UtilitiesTests
         End Try
     End Sub
 
+    ' A user command (as the user commands' sheet sets it) whose file name holds six project information fields.
+    <Fact>
+    Public Sub UserCommandFillsEveryProjectInformationFieldOfItsFileName()
+        PluginSession.Open()
+        Dim name = String.Concat(Enumerable.Repeat("{Project Number{-{Project Name{-", 3))
+        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ZentaDex").GetType("ZentaDex.Command").GetField("userAddins").SetValue(Nothing, New String(,) {{"", "", ""}, {"file", "Brief", name & ".pdf"}})
+        Dim output = PluginSession.Run("ZentaDex.userAddin1")
+        Assert.Contains("File " & String.Concat(Enumerable.Repeat("2024-001-Sample Office-", 3)) & ".pdf does not exist.", output)
+        Assert.Contains("userAddin1: Succeeded", output)
+    End Sub
+
     <Fact>
     Public Sub ShortcutsMarkSharedKeysAndSaveTheEditedOnes()
         PluginSession.Open()
