@@ -381,16 +381,20 @@ Partial Public Class Utils
         ' parameters survive it.
         myIt = catSet.ForwardIterator
         myIt.Reset()
+        Dim toErase As New List(Of Category)
         Do While myIt.MoveNext
             Dim temp As Category = myIt.Current
             ' Nothing entries are left in place; only categories that exist and disallow bound
             ' parameters are erased.
             If Not IsNothing(temp) Then
                 If Not temp.AllowsBoundParameters Then
-                    catSet.Erase(myIt.Current())
+                    toErase.Add(temp)
                 End If
             End If
         Loop
+        For Each eraseCat As Category In toErase
+            catSet.Erase(eraseCat)
+        Next
         ' The items 4 and addGenAnnotations inserts come after the erase pass, so they stay in the
         ' set whether or not they allow bound parameters.
         If items = 4 Then
