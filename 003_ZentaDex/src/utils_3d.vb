@@ -100,15 +100,14 @@ Public Class Isolate3d
             If ISO3d_useNewViewfor_isolatedView Then
                 'check if a view already with this name
                 While chkViewExists_Delete(String.Format("{0}-{1}", newName, padNum(myNum, 2)), False, chkView, ViewType.Undefined, Nothing, False, Nothing, Nothing, Nothing) 'Returns new view in chkview
-                    If chkView IsNot Nothing Then
-                        If fromView IsNot Nothing AndAlso
-                           Not (chkView.Id.Equals(fromView.Id)) AndAlso
-                           Math.Abs(fromView.Id.IntegerValue - chkView.Id.IntegerValue) <> 2 Then
-                            myNum += 1
-                        End If
-                    End If
                     If fromView Is Nothing Then
                         myNum += 1
+                    ElseIf chkView IsNot Nothing AndAlso
+                           Not (chkView.Id.Equals(fromView.Id)) AndAlso
+                           Math.Abs(fromView.Id.IntegerValue - chkView.Id.IntegerValue) <> 2 Then
+                        myNum += 1
+                    Else
+                        Exit While
                     End If
                 End While
                 newName = newName & "-" & padNum(myNum, 2)
