@@ -242,8 +242,8 @@ nextStep:
             'get parameter values
             'if values are the same, return nothing
             'if values are different, add text to return value
-            pipValue1 = getBIPParVal(v1, bip)
-            pipValue2 = getBIPParVal(v2, bip)
+            pipValue1 = If(getBIPParVal(v1, bip), "")
+            pipValue2 = If(getBIPParVal(v2, bip), "")
             ' A difference record lists the first template's value, then the second's.
             If Not pipValue1.Equals(pipValue2) Then
                 diffStr = diffStr & parName & "{Differs{" & pipValue1 & "{" & pipValue2 & "}"
