@@ -52,9 +52,8 @@ Public Class viewTo3d
             bbTo3d.Min = ll3d
             bbTo3d.Max = ur3d
             Dim trTo3d As Transform = Transform.Identity
-            ' This reduces to RightDirection times crop Max.X. Its angle matches the right
-            ' direction only while Max.X is positive.
-            Dim vNormal As XYZ = sectView.Origin.Subtract(sectView.Origin.Subtract(xTo3d.Multiply(currentView.CropBox.Max.X)))
+            ' The heading is the section's right direction, whatever the crop extents are.
+            Dim vNormal As XYZ = xTo3d
             Dim degreeOffset As Double = XYZMath.vectorToAngle(vNormal, False, False, False, Nothing, False)
             ' The box is turned about the vertical axis to the section's heading, then moved to
             ' the section origin.
