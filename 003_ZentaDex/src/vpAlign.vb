@@ -40,12 +40,11 @@ Public Class vpAlign
         Dim vpts = getViewportsInViewSheet(activevs)
 
         Dim rm As Room
-        ' First throws when no room comes back, so the model needs at least one room matching
-        ' these arguments.
+        ' When no room matches these arguments, rm and the room point stay Nothing.
         Dim rms = roomData.getrooms(doc, False, Nothing, "8", False, True, Nothing, False)
-        rm = TryCast(rms.First, Room)
-        Dim myrmpt As XYZ
-        myrmpt = TryCast(rm.Location, LocationPoint).Point
+        rm = TryCast(rms.FirstOrDefault, Room)
+        Dim myrmpt As XYZ = Nothing
+        If rm IsNot Nothing Then myrmpt = TryCast(rm.Location, LocationPoint).Point
 
         Try
             ' A missing or locked log file must not stop the command, so any failure here is
