@@ -249,6 +249,7 @@ Imports Autodesk.Revit.UI.Selection
                     ' line has no material, so its area is unbounded height times segment length
                     ' and both texts read "Open".
                     mainWalls(cntr) = cntr.ToString & "{" & lineDirection(myseg.GetCurve) & "{" & Area.ToString & "{Open{Open{" & strXYZ(sp, False, "{") & "{" & strXYZ(ep, False, "{") & "{" & myseg.ElementId.IntegerValue.ToString
+                    rmCrvs.Add(myseg.GetCurve)
                     cntr += 1
                     Continue For
                   Else
@@ -314,15 +315,15 @@ Imports Autodesk.Revit.UI.Selection
                   Else
                     Dim matList As List(Of Material) = myGetMaterials(fInst)
                     Dim mat As Material
-                    Dim Mark As String
-                    Dim Description As String
+                    Dim Mark As String = ""
+                    Dim Description As String = ""
                     If matList.Count = 0 Then
                       Mark = "UNSET"
                       Description = "UNSET"
                     Else
                       For Each mat In matList
-                        Mark = getMatParameter(mat.Name, "Mark") & "/"
-                        Description = getMatParameter(mat.Name, "Description") & "/"
+                        Mark &= getMatParameter(mat.Name, "Mark") & "/"
+                        Description &= getMatParameter(mat.Name, "Description") & "/"
                       Next
                     End If
                     Try
@@ -400,7 +401,7 @@ Imports Autodesk.Revit.UI.Selection
           Dim mWallCount As Integer = cntr - 1
           Dim k As Integer = 0
           Dim mWall As Integer = getMainWall(mainWallArray, 180, tol, NEWSselect)
-          Dim orderedWalls(100) As String
+          Dim orderedWalls(mainWalls.GetUpperBound(0)) As String
           If k <> 0 Then
             errMsg += "Boundary goes round clockwise. This should be impossible. Report to Fabrikam Tools." & vbCrLf
           Else
@@ -414,7 +415,7 @@ Imports Autodesk.Revit.UI.Selection
             ElseIf getMainWall(mainWallArray, 0, tol, NEWSselect) <> -1 Then
               mWall = getMainWall(mainWallArray, 0, tol, NEWSselect)
               orderedWalls(0) = mainWalls(mWall)
-            ElseIf getMainWall(mainWallArray, 270, tol, NEWSselect) <> 0 Then
+            ElseIf getMainWall(mainWallArray, 270, tol, NEWSselect) <> -1 Then
               mWall = getMainWall(mainWallArray, 270, tol, NEWSselect)
               orderedWalls(0) = mainWalls(mWall)
             Else
@@ -434,8 +435,10 @@ Imports Autodesk.Revit.UI.Selection
                   walls += 1
                 Loop
               Case walls
-                k = mWallCount - 1
-                Do Until k < 0
+                orderedWalls(walls) = mainWalls(0)
+                walls += 1
+                k = mWallCount
+                Do Until k < 2
                   orderedWalls(walls) = mainWalls(k)
                   k -= 1
                   walls += 1
@@ -743,8 +746,8 @@ nextRoom: Next
   ''' <returns></returns>
   ''' <remarks></remarks>
   Private Function LinesAreCoincident(l1 As Curve, l2 As Curve) As Boolean
-    ' Two curves count as coincident when their XY chords are parallel (zero cross product) and
-    ' XYZMath.DistToSegment gives the same value, within 1e-7, from the origin to each. Z is
+    ' Two curves count as coincident when their XY chords are parallel (cross product near zero)
+    ' and both ends of the second chord lie within 1e-7 of the line through the first. Z is
     ' dropped, so segments at different heights can match.
     Dim ax As Double = l1.GetEndPoint(0).X
     Dim ay As Double = l1.GetEndPoint(0).Y
@@ -756,11 +759,11 @@ nextRoom: Next
     Dim dy As Double = l2.GetEndPoint(1).Y
     Dim lineAB As New XYZ(bx - ax, by - ay, 0)
     Dim lineCD As New XYZ(dx - cx, dy - cy, 0)
-    Dim normCross As XYZ = lineAB.CrossProduct(lineCD).Normalize()
-    If normCross.X = 0 And normCross.Y = 0 And normCross.Z = 0 Then
-      Dim dist1 As Double = XYZMath.DistToSegment(0, 0, ax, ay, bx, by)
-      Dim dist2 As Double = XYZMath.DistToSegment(0, 0, cx, cy, dx, dy)
-      If Math.Abs(dist1 - dist2) < 0.0000001 Then
+    Dim normCross As XYZ = lineAB.CrossProduct(lineCD)
+    If normCross.GetLength() < 0.0000001 * lineAB.GetLength() * lineCD.GetLength() Then
+      Dim dist1 As Double = lineAB.CrossProduct(New XYZ(cx - ax, cy - ay, 0)).GetLength() / lineAB.GetLength()
+      Dim dist2 As Double = lineAB.CrossProduct(New XYZ(dx - ax, dy - ay, 0)).GetLength() / lineAB.GetLength()
+      If dist1 < 0.0000001 And dist2 < 0.0000001 Then
         Return True
       End If
     End If

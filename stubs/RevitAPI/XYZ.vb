@@ -52,7 +52,7 @@ Namespace Autodesk.Revit.DB
             Return DotProduct(b.CrossProduct(c))
         End Function
 
-        Friend Function GetLength() As Double
+        Public Function GetLength() As Double
             Return Math.Sqrt(X * X + Y * Y + Z * Z)
         End Function
 

@@ -683,6 +683,15 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub WallFinishesKeepsTheOrderWhenTheNorthWallIsTheBoundarysSecondSegment()
+        ' The office's boundary begun at its east wall; the same order from the north wall round.
+        Dim south = "Line 0.328 0.328 0 19.672 0.328 0@5"
+        Dim model = finishes(ln("ViewFamilyType", "id=18", "name=3D View", "x.viewfamily:s=ThreeDimensional")).Replace("s=" & south & ";", "s=").Replace("0.328 0.328 0@8", "0.328 0.328 0@8;" & south)
+        Dim room = finishOffice(model, "rbSeq", True)
+        Assert.Equal({"P1", "B2", "P1", "P1", ""}, Enumerable.Range(1, 5).Select(Function(i) If(param(room, "WallFinish" & i & "_ZentaDex"), "")))
+    End Sub
+
+    <Fact>
     Public Sub WallFinishesWritesThePickedRoomsWallFinishesByCompassSide()
         Dim room = finishOffice(finishes(""), "rbNorth", False)
         ' The office's west wall (its boundary running towards -Y) is West; no wall is left for the numbered slots.
