@@ -119,11 +119,18 @@ getDialog:
                 If dialog.ActiveControl.Equals(dialog.cmdUpd) Then
                     'Find the annotation symbol to modify
                     Dim annoFilter As New AnnotationSymbolSelectionFilter
-                    Dim annoRef As Reference = MYactiveUIDoc.uidoc.Selection.PickObject(ObjectType.Element, annoFilter, "Select existing tag")
+                    Dim annoRef As Reference
+                    Try
+                        annoRef = MYactiveUIDoc.uidoc.Selection.PickObject(ObjectType.Element, annoFilter, "Select existing tag")
+                    Catch ex As Exception
+                        transRollBack()
+                        GoTo getDialog
+                    End Try
                     newsym = MYactiveDoc.doc.GetElement(annoRef.ElementId)
                     If newsym Is Nothing Then
                         GoTo getDialog
                     End If
+                    lpoint = TryCast(newsym.Location, LocationPoint).Point
                 Else
                     Try
                         'Create a family symbol with identity nesting track
@@ -210,7 +217,7 @@ getDialog:
                 ' whose third part must appear in the link's title. Any other shape cannot be
                 ' resolved and is deleted or marked UNSET.
                 Dim eidList = val.Split("{"c)
-                Dim wall As Element
+                Dim wall As Element = Nothing
                 Dim isSet As Boolean
 
                 If eidList.GetUpperBound(0) = 1 Then
@@ -307,8 +314,8 @@ nextSymbol:
             lead = annSym.GetLeaders(0).End
             Dim leadLine As Line = Line.CreateBound((TryCast(annSym.Location, LocationPoint).Point), lead)
 
-            ' Any result other than Subset leaves the tag where it is.
-            If face.Intersect(leadLine) <> SetComparisonResult.Subset Then
+            ' Any result other than Disjoint leaves the tag where it is.
+            If face.Intersect(leadLine) <> SetComparisonResult.Disjoint Then
                 'Stable, don't need to do anything
                 Return True
             ElseIf face.Project(lead) IsNot Nothing Then
@@ -330,12 +337,12 @@ nextSymbol:
 
                 If botEdge.GetType.Equals(GetType(Arc)) Then
                     Dim myloc As XYZ = TryCast(annSym.Location, LocationPoint).Point
-                    leadLine = Line.CreateUnbound(myloc, topoint)
-                    Dim myLine As Line = Line.CreateUnbound(myloc, topoint)
+                    leadLine = Line.CreateUnbound(myloc, topoint.Subtract(myloc))
+                    Dim myLine As Line = Line.CreateUnbound(myloc, topoint.Subtract(myloc))
                     Dim results As IntersectionResultArray
                     face.Intersect(myLine, results)
 
-                    If results.Size > 1 Then
+                    If results IsNot Nothing AndAlso results.Size > 1 Then
                         'choose the closest point to the lead
                         If XYZMath.FindDistance(results(0).XYZPoint, topoint, False) > XYZMath.FindDistance(results(1).XYZPoint, topoint, False) Then
                             annSym.Location.Move(results(1).XYZPoint.Subtract(topoint))
@@ -343,7 +350,7 @@ nextSymbol:
                             annSym.Location.Move(results(0).XYZPoint.Subtract(topoint))
                         End If
                         Return True
-                    ElseIf results.Size > 0 Then
+                    ElseIf results IsNot Nothing AndAlso results.Size > 0 Then
                         annSym.Location.Move(results(0).XYZPoint.Subtract(topoint))
                         Return True
                     End If
