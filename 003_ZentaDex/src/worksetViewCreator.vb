@@ -40,6 +40,7 @@ Public Class worksetViewCreator
             MsgBox("No User defined worksets. Nothing to do.")
             Return
         End If
+        Dim wsAll As List(Of Workset) = New List(Of Workset)(ws)
         If wsIn IsNot Nothing Then
             ws.Clear()
             ws.Add(wsIn)
@@ -66,7 +67,7 @@ Public Class worksetViewCreator
                 ' The template is cleared so the view's own workset visibility applies.
                 vw.ViewTemplateId = ElementId.InvalidElementId
 
-                For Each wset2 In ws
+                For Each wset2 In wsAll
                     ' The view's own workset is left at its current visibility.
                     If wset2.Id.IntegerValue.Equals(wset.Id.IntegerValue) = False Then
                         vw.SetWorksetVisibility(wset2.Id, WorksetVisibility.Hidden)

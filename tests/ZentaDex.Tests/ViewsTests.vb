@@ -444,6 +444,21 @@ Public Class ViewsTests
         Assert.Equal({False, True}, {views("Workset-Interiors").IsWorksetVisible(New WorksetId(1)), views("Workset-Interiors").IsWorksetVisible(New WorksetId(2))})
     End Sub
 
+    ' One workset double-clicked in the health check: its view too hides the other workset.
+    <Fact>
+    Public Sub WorksetViewCreatorHidesTheOtherWorksetsInTheViewOfOneWorkset()
+        Dim doc = Open("Document	title=sample	activeview=20	x.workshared:b=1	x.workset.1:s=Shell	x.workset.2:s=Interiors", ThreeDType)
+        PluginSession.WhenShown("healthCheckForm", Sub(f)
+                                                        Dim grid = PluginSession.Ctl(Of DataGridView)(f, "dgSummary")
+                                                        grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)()).First(Function(c) "Shell".Equals(c.Value))
+                                                        GetType(DataGridView).GetMethod("OnCellContentDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(grid, {New DataGridViewCellEventArgs(grid.CurrentCell.ColumnIndex, grid.CurrentCell.RowIndex)})
+                                                        f.Close()
+                                                    End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.healthCheck"))
+        Dim shell = Elements(Of View3D)(doc).Single(Function(v) v.Name = "Workset-Shell")
+        Assert.Equal({True, False}, {shell.IsWorksetVisible(New WorksetId(1)), shell.IsWorksetVisible(New WorksetId(2))})
+    End Sub
+
     ' Walls 5 and 6 are "Shell", wall 9 "Core"; the 3D view hides walls that are not "Shell" through one filter.
     Private Const WallComments As String = "Wall	id=5	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 0 0 0 40 0 0	p:Unconnected Height:d=10	p.ALL_MODEL_INSTANCE_COMMENTS:s=Shell" & vbLf &
         "Wall	id=6	name=Generic - 200mm	cat=OST_Walls	type=4	level=2	loc=C Line 40 0 0 40 20 0	p:Unconnected Height:d=10	p.ALL_MODEL_INSTANCE_COMMENTS:s=Shell" & vbLf &
