@@ -10,15 +10,11 @@ Public Class wsPreviewComparer
 
 #Region "Revit - Compare worksets"
     ''' <summary>
-    ''' Returns 1 when the names are equal ignoring case and 0 otherwise. The names are never
-    ''' ordered against each other.
+    ''' Returns 0 when the names are equal ignoring case, otherwise a negative or positive
+    ''' value ordering the names against each other ignoring case.
     ''' </summary>
     Public Function Compare(ByVal x As WorksetPreview, ByVal y As WorksetPreview) As Integer Implements IComparer(Of WorksetPreview).Compare
-        If x.Name.ToLower.Equals(y.Name.ToLower()) Then
-            Return 1
-        Else
-            Return 0
-        End If
+        Return String.Compare(x.Name, y.Name, StringComparison.CurrentCultureIgnoreCase)
     End Function
 #End Region
 
