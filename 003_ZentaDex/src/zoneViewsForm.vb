@@ -109,6 +109,8 @@ Imports Autodesk.Revit.DB
             Dim Arr As String(,)
             Arr = ExcelRead(zoneControlFile, 0, 0, False, -1, "", False, False, False, False, "Select Sheet")
 
+            If Arr Is Nothing Then Exit Sub
+
             Dim changedLayout As Boolean = False
             ' The grid and spreadsheet must have 22 columns (upper bound 21). An older file with
             ' an upper bound of 20 gets 1 column filled with "False". This marks the table as
@@ -138,8 +140,6 @@ Imports Autodesk.Revit.DB
                 ' to the spreadsheet.
                 MsgBox("View Tagging Update: 'Shared nested families' can now be tagged. A save to Excel will be required.")
             End If
-
-            If Arr Is Nothing Then Exit Sub
 
             ' reset can only become True through getsetFormValsinProject above. It is never set
             ' when defaultDialog is True, so a default dialog always takes the plain load path
@@ -521,7 +521,7 @@ Imports Autodesk.Revit.DB
                     If cellA.Items.Contains(selectedItem) Then
                         cellA.Value = selectedItem
                     Else
-                        cellA.Value = cellA.Items(0)
+                        If cellA.Items.Count > 0 Then cellA.Value = cellA.Items(0)
                     End If
                     dgViews.CommitEdit(DataGridViewDataErrorContexts.Commit)
                     Dim dr As DataGridViewRow = cell.OwningRow
@@ -833,6 +833,7 @@ Imports Autodesk.Revit.DB
             myUserKey.DeleteValue(Me.Name)
         Catch ex As Exception
         End Try
+        If myUserKey IsNot Nothing Then myUserKey.Close()
         Try
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKey("Software\VB and VBA Program Settings\ZentaDex\ZoneViews")
         Catch ex As Exception
