@@ -708,6 +708,7 @@ onex:
 ' Command.suspendUpdater is set before the form and cleared here, so every path should leave
 ' through this label.
 exitRoutine:
+        myAreaMassesForm.Dispose()
         Call setSharedParameterFileToZentaDex(True, False, False)
         Command.suspendUpdater = False
         Return Result.Succeeded

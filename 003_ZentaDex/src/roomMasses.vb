@@ -93,7 +93,7 @@ RESET:
                 ' The first room only serves as a sample for finding each checked parameter and
                 ' its data type. The Mass_ parameter is created with that same type. A parameter
                 ' missing on this room is skipped and never copied.
-                Dim roomSelection As Room = roomData.getrooms(MYactiveDoc.doc, False, Nothing, Nothing, AreIncludingLinks, True, Nothing, False).First
+                Dim roomSelection As Room = roomData.getrooms(MYactiveDoc.doc, False, Nothing, Nothing, AreIncludingLinks, True, Nothing, False).FirstOrDefault
                 If roomSelection Is Nothing Then
                     MsgBox("No rooms to colour. Try enabling include links.")
                     GoTo Reset
@@ -464,6 +464,7 @@ finishLog:
 
                 Call advancedErrorlogbox(writeOutputString, "Mass Creation Log. Created " & idx & " areas", "OK", "{", "}", "Description{Information}", False, "ROOM MASSES", False, 1, 0, 0, Nothing, False, True, Nothing, True, True, True, "", False, False, Nothing, False, Nothing, False)
 
+                If massotalviewID = ElementId.InvalidElementId Then GoTo routineexit
                 Dim viewName As String = "Room Masses-" & colourBy & "-" & myGetElement(massotalviewID, Nothing).Name
                 Dim etext As String = "Create/Open overall view '" & viewName & "'?"
 
@@ -483,6 +484,7 @@ finishLog:
         End If
 #End Region
 routineexit:
+        myform.Dispose()
         Call setSharedParameterFileToZentaDex(True, False, False)
 
         Command.suspendUpdater = False
