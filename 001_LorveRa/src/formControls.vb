@@ -1029,13 +1029,13 @@ Public Class formControls
     End Function
 
     ''' <summary>
-    ''' Parses with the default separators. Column 0 of the data is not copied, so fields fill grid
+    ''' Parses on sep1 and sep2. Column 0 of the data is not copied, so fields fill grid
     ''' columns 1 and up, and the grid needs at least as many columns as the data.
     ''' </summary>
     Public Shared Function dataGridViewStufferWithIcon(ByVal impList As String, ByRef dgView As DataGridView, Optional ByVal NoClear As Boolean = False, Optional ByVal sep1 As String = vbCrLf, Optional ByVal sep2 As String = ",", Optional ByVal fit As Boolean = False, Optional ByRef ilist As ImageList = Nothing, Optional ByVal iSize As Int32 = 64, Optional ByVal ipathCol As Int32 = 0) As Boolean
 
         If String.IsNullOrWhiteSpace(impList) Then Return False
-        Dim list(,) As String = stringToArray(impList)
+        Dim list(,) As String = stringToArray(impList, False, sep1, sep2)
 
 
         If NoClear = False Then dgView.Rows.Clear()

@@ -40,6 +40,7 @@ Public Class formControls
                 maxWidth = CShort(txtWidth)
             End If
         Next
+        gr.Dispose()
         cb.DropDownWidth = maxWidth
         ' A zero-length selection at the start clears any text highlight in the edit part.
         cb.Select(0, 0)
@@ -57,6 +58,7 @@ Public Class formControls
                 maxWidth = CShort(txtWidth)
             End If
         Next
+        gr.Dispose()
         cb.DropDownWidth = maxWidth
     End Function
 
@@ -203,7 +205,7 @@ Public Class formControls
             If s.GetUpperBound(0) > -1 Then
                 firstrowindex = CInt(s(0))
                 ' A scroll row past the end falls back to the top.
-                If firstrowindex > dgv.RowCount Then
+                If firstrowindex >= dgv.RowCount Then
                     firstrowindex = 0
                 End If
             End If
@@ -476,7 +478,7 @@ Public Class formControls
         Else
             Dim setVals As String(,) = Utils.stringToArray(setDGVvals, False, "}", "{", -1, -1)
             For col As Integer = 0 To setVals.GetUpperBound(0)
-                Dim dgvc As DataGridViewColumn = dgv.Columns(setVals(col, 2))
+                Dim dgvc As DataGridViewColumn = dgv.Columns.Cast(Of DataGridViewColumn)().FirstOrDefault(Function(x) x.HeaderText = setVals(col, 2))
                 If dgvc IsNot Nothing Then
                     dgvc.Width = CInt(setVals(col, 4))
                     If Not widthonly Then
@@ -924,7 +926,7 @@ Public Class formControls
                 For Each n As TreeNode In l
                     nodeList.Add(n)
                 Next
-            Else
+            ElseIf Not subnode.Checked Then
                 nodeList.Add(subnode)
             End If
         Next
@@ -1272,7 +1274,7 @@ Public Class formControls
         Next
     End Function
     ''' <summary>
-    ''' Splits on CRLF and comma. Field 0 is an icon file name looked up under Command.arIcons plus
+    ''' Splits on sep1 and sep2. Field 0 is an icon file name looked up under Command.arIcons plus
     ''' RevitIcons\. Its image goes to cell 0, and the other fields go to cells with the same index,
     ''' so the grid needs at least as many columns as there are fields.
     ''' </summary>
@@ -1280,7 +1282,7 @@ Public Class formControls
 
         If String.IsNullOrWhiteSpace(impList) Then Return False
 
-        Dim vals As String(,) = Utils.stringToArray(impList, False, vbCrLf, ",", -1, -1)
+        Dim vals As String(,) = Utils.stringToArray(impList, False, sep1, sep2, -1, -1)
 
         If Not NoClear Then dgView.Rows.Clear()
         If vals IsNot Nothing Then
@@ -1534,7 +1536,7 @@ Public Class formControls
         Dim currow As Integer = 0
         ' Rows are walked from the end of the list, so the data comes out in reverse grid order
         ' after any header row.
-        For row As Integer = lng - firstRow To 0 Step -1
+        For row As Integer = datarows.Count - 1 To 0 Step -1
             If Not ignoreHidden OrElse datarows(row).Visible Then
                 Dim idx As Integer = 0
                 For col As Integer = 0 To dGrid.Columns.Count - 1
