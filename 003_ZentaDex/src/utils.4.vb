@@ -121,9 +121,9 @@ Partial Public Class Utils
             If rowstart + itemGrouping - 1 <> vals.GetUpperBound(0) Then
                 Dim lastfullset As Integer = vals.GetUpperBound(0)
                 lastfullset -= lastfullset Mod itemGrouping
-                ' With fewer items than one group, lastfullset is 0 and no item gets position
-                ' columns.
-                If lastfullset = 0 Then
+                ' With fewer items than one group, lastfullset is 0 and those items are placed as
+                ' one final group.
+                If lastfullset < 0 Then
                     'no more full sets can be found
                 Else
                     Dim totw As Double = 0
@@ -143,6 +143,9 @@ Partial Public Class Utils
                             i = 0
                             ypos = 0
                             ynext = 0
+                        Else
+                            'new row test
+                            i += 1
                         End If
 
                         'update value of previous rows before a change in y occurs
@@ -198,9 +201,9 @@ Partial Public Class Utils
             Dim ttttt As String = ""
             ' Embedded quotes are doubled for CSV. A Nothing entry becomes an empty field.
             If str(iii) IsNot Nothing Then ttttt = str(iii).Replace("""", """""")
-            ' Quoting is triggered by a comma or a CR. vbCrLf contains vbCr, so that test covers
-            ' both line endings.
-            If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) Then ttttt = ttttt.myWrap("""", False, False)
+            ' Quoting is triggered by a comma, a quote or a line break. The quotes are already
+            ' doubled, so the field is only wrapped.
+            If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) OrElse ttttt.Contains("""") OrElse ttttt.Contains(vbLf) Then ttttt = """" & ttttt & """"
             ' No comma follows the last field, and no line ending is added.
             If iii = str.GetUpperBound(0) Then
                 arraytoCSVstring &= ttttt
@@ -216,8 +219,8 @@ Partial Public Class Utils
             For jjj As Integer = 0 To str.GetUpperBound(1)
                 Dim ttttt As String = ""
                 If str(iii, jjj) IsNot Nothing Then ttttt = str(iii, jjj).Replace("""", """""")
-                If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) Then
-                    ttttt = ttttt.myWrap("""", False, False)
+                If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) OrElse ttttt.Contains("""") OrElse ttttt.Contains(vbLf) Then
+                    ttttt = """" & ttttt & """"
                 End If
                 ' Every row ends with vbCrLf, including the last.
                 If jjj = str.GetUpperBound(1) Then
