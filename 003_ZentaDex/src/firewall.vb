@@ -709,7 +709,9 @@ nextpick:
                                     Dim xfTx = crv.ComputeDerivatives(0.5, True)
                                     Dim cl = xfTx.BasisX
                                     Dim rotAxis As Autodesk.Revit.DB.Line = Autodesk.Revit.DB.Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
-                                    Dim rotAngle = (New XYZ(0, 0, 0)).AngleTo(cl)
+                                    Dim rotAngle = Math.Atan2(cl.Y, cl.X)
+                                    If rotAngle > Math.PI / 2 Then rotAngle = rotAngle - Math.PI
+                                    If rotAngle < -Math.PI / 2 Then rotAngle = rotAngle + Math.PI
                                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                                     GetSetParVal(pi, wallFinishesTape.famEidPar, wallIDstr, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                     GetSetParVal(pi, wallFinishesTape.wallTapePar, ExtensionsModule.trimEnd(parType, "-") & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
@@ -1001,7 +1003,9 @@ nextpick:
                     Dim xfTx = ucrv.ComputeDerivatives(0.5, True)
                     Dim cl = xfTx.BasisX
                     Dim rotAxis As Line = Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
-                    Dim rotAngle = (New XYZ(0, 0, 0)).AngleTo(cl)
+                    Dim rotAngle = Math.Atan2(cl.Y, cl.X)
+                    If rotAngle > Math.PI / 2 Then rotAngle = rotAngle - Math.PI
+                    If rotAngle < -Math.PI / 2 Then rotAngle = rotAngle + Math.PI
                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                 Else
                     Dim numb As Integer = len / 4

@@ -310,7 +310,7 @@ again:
                                 If ptType Is Nothing And mform.cbCreate.Checked Then
                                     createNewPointType(parType, parToUse, newStr, ptFam, graphStyles, pointTapeName, fsyms, ptType, textVal)
                                 End If
-                                myActivate(ptType)
+                                If ptType IsNot Nothing Then myActivate(ptType)
 
                                 Dim lineFound As Boolean = False
                                 Dim graphStyle As GraphicsStyle
@@ -346,6 +346,10 @@ gotGs:
                                 ' family instance.
                                 Select Case crv1.GetType
                                     Case GetType(Arc), GetType(Ellipse), GetType(HermiteSpline), GetType(NurbSpline)
+                                        If ptType Is Nothing Then
+                                            logMsg = logMsg & "No matching 'TYPE' in '" & pointTapeName & "' for " & parType & parToUse & " value """ & newStr & """}"
+                                            GoTo nextFinish
+                                        End If
                                         Dim dCurveElementIds As New List(Of ElementId)
 
                                         ' This is a trial creation inside a rolled-back
@@ -387,7 +391,9 @@ gotGs:
                                             dCurveElementIds.Add(fi.Id)
                                             Dim fiTrans As Transform = crv1.ComputeDerivatives(0.5, True)
                                             Dim axis As Line = Line.CreateBound(mPoint, New XYZ(mPoint.X, mPoint.Y, mPoint.Z + 10))
-                                            Dim rotAng As Double = XYZ.Zero.AngleTo(fiTrans.BasisX)
+                                            Dim rotAng As Double = Math.Atan2(fiTrans.BasisX.Y, fiTrans.BasisX.X)
+                                            If rotAng > 0.5 * Math.PI Then rotAng = rotAng - Math.PI 'don't want the family to flip
+                                            If rotAng < -0.5 * Math.PI Then rotAng = rotAng + Math.PI 'don't want the family to flip
                                             ElementTransformUtils.RotateElement(doc, fi.Id, axis, rotAng)
                                             GetSetParVal(fi, famEidPar, wallVal)
                                             GetSetParVal(fi, wallTapePar, trimEnd(parType, "-") & "{" & parToUse & "{" & newStr) 'put a marker in to make sense of what the element is.
@@ -429,7 +435,7 @@ gotGs:
                                         ' The group type name contains parType & parToUse.
                                         ' deleteExistingTape finds tape groups by that substring,
                                         ' so renaming them would leave old tape undeleted.
-                                        gt.Name = parType & parToUse & "Group-" & arm.Id.ToString
+                                        gt.Name = parType & parToUse & "Group-" & arm.Id.ToString & "-" & g.Id.ToString
                                     Case GetType(Line)
                                         Dim myLine As Line = crv1
                                         Dim crv1P0 As XYZ = myLine.GetEndPoint(0)
@@ -486,7 +492,7 @@ nextrm:
                     Else
                         transStop(True)
                     End If
-                    logMsg = "Processed " & refsUsed.Count & " rooms.}}"
+                    logMsg = "Processed " & refsUsed.Count & " rooms.}}" & logMsg
                     advancedErrorlogbox(logMsg, "Missing " & parToUse & " line types", , , , , , "WALL FINISH TAPE", , 1)
                     Return
                 ' Update re-reads each existing tape's source face. Unchanged values are skipped,
@@ -521,7 +527,7 @@ nextrm:
                         transStart("UpdWallTape")
                         For Each eleId As ElementId In fitems
                             Dim el As FamilyInstance = myGetElement(eleId)
-                            Dim rvm As Element
+                            Dim rvm As Element = Nothing
                             ' Only instances whose type name contains "material" are considered.
                             If el.Name.ToLower.Contains("material") Then
                                 Dim upDir As String = GetSetParVal(el, famEidPar, "NotSet")
@@ -600,7 +606,7 @@ nextrm:
                                                 createNewPointType(parType, parToUse, newString2, ptFam, graphStyles, pointTapeName, fsyms, ptType, textVal)
                                                 exceptions = exceptions & "Created new Line Type{" & ptType.Name & "}"
                                             End If
-                                            myActivate(ptType)
+                                            If ptType IsNot Nothing Then myActivate(ptType)
                                             Dim graphStyle As GraphicsStyle
                                             If graphStyles.Count > 0 Then graphStyle = graphStyles(0)
                                             Dim lineName As String = parType & parToUse & "-" & newString2.ToLower
@@ -617,6 +623,10 @@ nextrm:
                                             End If
 gotgs2:
                                             If String.IsNullOrWhiteSpace(newString2) Then Continue For
+                                            If (I = 0 AndAlso fsym Is Nothing) OrElse (I = 1 AndAlso ptType Is Nothing) Then
+                                                exceptions = exceptions & "No matching type{" & parType & parToUse & "-" & newString2 & "}"
+                                                Continue For
+                                            End If
                                             ' Pass 0 swaps the line-based type. Pass 1 swaps the
                                             ' point type and restyles the first detail line in the
                                             ' same group.
@@ -631,7 +641,7 @@ gotgs2:
                                                 ' grouptoRetain ensures each group's line is
                                                 ' restyled once, and keeps that group from being
                                                 ' purged later in the pass.
-                                                If el.GroupId IsNot ElementId.InvalidElementId Then
+                                                If Not el.GroupId.Equals(ElementId.InvalidElementId) Then
                                                     If Not grouptoRetain.Contains(el.GroupId) Then
                                                         For Each crvel As CurveElement In colcrv1
                                                             If crvel.GroupId.Equals(el.GroupId) Then
@@ -660,9 +670,9 @@ gotgs2:
                                     purgeLists.Add(el.Id)
                                     ' Deleting a grouped point label also queues one line from its
                                     ' group and the group itself.
-                                    If I = 1 AndAlso el.GroupId IsNot ElementId.InvalidElementId AndAlso Not grouptoRetain.Contains(el.GroupId) Then
+                                    If I = 1 AndAlso Not el.GroupId.Equals(ElementId.InvalidElementId) AndAlso Not grouptoRetain.Contains(el.GroupId) Then
                                         Dim colcrv1 As List(Of Element) = collectorsAR.collectorElemInView(doc.ActiveView.Id).OfCategory(BuiltInCategory.OST_Lines).ToElements
-                                        For Each crvel As DetailCurve In colcrv1
+                                        For Each crvel As CurveElement In colcrv1
                                             If crvel.GroupId.Equals(el.GroupId) Then
                                                 purgeLists.Add(crvel.Id)
                                                 purgeLists.Add(el.GroupId)
@@ -703,7 +713,7 @@ gotgs2:
                                             myActivate(ptType)
                                             el.Symbol = ptType
                                         End If
-                                        If el.GroupId IsNot ElementId.InvalidElementId Then
+                                        If Not el.GroupId.Equals(ElementId.InvalidElementId) Then
                                             If Not grouptoRetain.Contains(el.GroupId) Then
                                                 Dim colcrv1 As List(Of Element) = collectorsAR.collectorElemInView(doc.ActiveView.Id).OfCategory(BuiltInCategory.OST_Lines).ToElements
                                                 Dim gstyle1 As GraphicsStyle
@@ -721,7 +731,7 @@ gotgs2:
                                                     Next
                                                 End If
 GotIt:
-                                                For Each crvel As DetailCurve In colcrv1
+                                                For Each crvel As CurveElement In colcrv1
                                                     If crvel.GroupId.Equals(el.GroupId) Then
                                                         crvel.LineStyle = gstyle1
                                                         Exit For

@@ -802,6 +802,25 @@ Public Class FamiliesTests
     End Sub
 
     <Fact>
+    Public Sub WallFinishesTapeWithoutCreateSkipsTheWallsThatHaveNoTapeType()
+        ' No tape types and Create unchecked: the picked rooms' walls get no tape (each logged), and the run goes on.
+        Dim doc = PluginSession.Open(finishes(""))
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbOffset").Text = "0"
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbMulti").Checked = False
+                                                           PluginSession.Ctl(Of CheckBox)(f, "cbCreate").Checked = False
+                                                           press(f, "cmdTag")
+                                                       End Sub)
+        PluginSession.WhenShown("wallFinishesTapeForm", Sub(f) press(f, "cmdCancel"))
+        ' The logs it shows: the categories made visible, then one for each room picked.
+        For i = 1 To 3
+            whenGrid()
+        Next
+        run("wallFinishesTape")
+        Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(FamilyInstance)).Cast(Of FamilyInstance)().Where(Function(t) t.Symbol.Family.Name = "line_based_text"))
+    End Sub
+
+    <Fact>
     Public Sub ARScheduleDrawsOneLegendPerDoorTypeFromTheTemplate()
         ' A legend template view "Doors Template": a plan and an elevation component of door type 11 and a sample text; two
         ' door types (3 and 2.5 wide, boxes in their family's coordinates), one placed of each; a dimension type, a line
