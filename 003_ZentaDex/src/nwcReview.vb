@@ -64,9 +64,6 @@ Public Class nwcRequestHandler
             ' Row 0 is a header: column 0 holds the mode and later columns hold options. Rows 1
             ' onward are clashes.
             nwcData = Utils.stringToArray(nwcRequest.Take(), False, "}", "{", -1, -1)
-            ' Starts at the upper bound and drops by one for each blanked duplicate; it is counted
-            ' again below from the rows left, as the upper bound of the trimmed array.
-            Dim nwcDataCount As Integer = nwcData.GetUpperBound(0)
 
             'remove duplicate entries
             For r1 As Integer = 0 To nwcData.GetUpperBound(0)
@@ -84,12 +81,12 @@ Public Class nwcRequestHandler
                             For c As Integer = 0 To (nwcData.GetUpperBound(1))
                                 nwcData(r2, c) = ""
                             Next
-                            nwcDataCount -= 1
                         End If
                     End If
                 Next
             Next
-            nwcDataCount = -1
+            ' The upper bound of the trimmed array, counted from the rows left.
+            Dim nwcDataCount As Integer = -1
             For r1 As Integer = 0 To nwcData.GetUpperBound(0)
                 If Not String.IsNullOrWhiteSpace(nwcData(r1, 0)) Then nwcDataCount += 1
             Next
