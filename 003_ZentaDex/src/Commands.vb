@@ -115,9 +115,7 @@ Public Class Application_Idling
         Return Result.Succeeded
     End Function
 
-    Private WithEvents fsw As FileSystemWatcher
-
-    Sub fswEvent(ByVal sender As System.Object, ByVal e As System.IO.FileSystemEventArgs) Handles fsw.Created
+    Shared Sub fswEvent(ByVal sender As System.Object, ByVal e As System.IO.FileSystemEventArgs)
         If e.Name.ToLower.Contains("abort") Then Utils.Abort = True
     End Sub
     Shared Sub idling(ByVal sender As Object, ByVal e As IdlingEventArgs)
@@ -143,9 +141,7 @@ Public Class Application_Idling
             Dim fsw As New FileSystemWatcher
             fsw.Path = newDir
             fsw.IncludeSubdirectories = False
-            AddHandler fsw.Created, Sub(s As Object, a As FileSystemEventArgs)
-                                        If a.Name.ToLower.Contains("abort") Then Utils.Abort = True
-                                    End Sub
+            AddHandler fsw.Created, AddressOf fswEvent
             fsw.EnableRaisingEvents = True
 
             Dim outofhoursLogfile As String = newDir & "\outOfHoursLog.txt"
