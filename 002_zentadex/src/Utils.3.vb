@@ -266,7 +266,7 @@ Partial Public Class Utils
         Dim usedRangeAdd As Int32 = 1
         Dim newFile As Boolean = (Dir(fileName) = "")
         Try
-            If Dir(fileName) = "" Then
+            If newFile Then
                 xlwb = xlapp.Workbooks.Add
                 xlwb.SaveAs(fileName)
             Else
