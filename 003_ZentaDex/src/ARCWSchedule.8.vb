@@ -100,21 +100,23 @@ Partial Public Class ARCWSchedule
             End If
         Next
         Dim mullionsFound As Boolean = listNdx.Count > 0 AndAlso VertsIn.Count > 0
-        For Each Idk As ElementId In cgrd.GetPanelIds
-            Dim thisPanel1 As Panel = TryCast(Idk.myGetElement(w.Document), Panel)
-            If thisPanel1 IsNot Nothing AndAlso Not mullionsFound Then
-                Dim bb2 As BoundingBoxXYZ = thisPanel1.BoundingBox(v)
-                If bb2 IsNot Nothing Then
-                    Dim maxT As XYZ = linkTrans.OfPoint(bb2.Max)
-                    Dim minT As XYZ = linkTrans.OfPoint(bb2.Min)
-                    ' Panels are tested against the cut elevation in host coordinates, after the
-                    ' link transform is applied to their view bounding box.
-                    If viewCutElev <= maxT.Z AndAlso viewCutElev >= minT.Z Then
-                        VertsIn.Add(Idk)
+        If Not mullionsFound Then
+            For Each Idk As ElementId In cgrd.GetPanelIds
+                Dim thisPanel1 As Panel = TryCast(Idk.myGetElement(w.Document), Panel)
+                If thisPanel1 IsNot Nothing Then
+                    Dim bb2 As BoundingBoxXYZ = thisPanel1.BoundingBox(v)
+                    If bb2 IsNot Nothing Then
+                        Dim maxT As XYZ = linkTrans.OfPoint(bb2.Max)
+                        Dim minT As XYZ = linkTrans.OfPoint(bb2.Min)
+                        ' Panels are tested against the cut elevation in host coordinates, after the
+                        ' link transform is applied to their view bounding box.
+                        If viewCutElev <= maxT.Z AndAlso viewCutElev >= minT.Z Then
+                            VertsIn.Add(Idk)
+                        End If
                     End If
                 End If
-            End If
-        Next
+            Next
+        End If
 
 
         Dim op As Options = MYactiveApp.app.Create.NewGeometryOptions()
