@@ -183,7 +183,7 @@ Partial Friend Module ExtensionsModule
 
         If viewcrM.CanHaveShape Then
             ' Only the first crop loop is used.
-            Dim cropLoop = If(viewcrM.GetCropShape().Count > 0, viewcrM.GetCropShape()(0), Nothing)
+            Dim cropLoop = viewcrM.GetCropShape().FirstOrDefault()
             If cropLoop IsNot Nothing Then
                 cropbb = Utils.curveListasBoundingbox(faceUtils.curveloopAscurveList(cropLoop))
                 cropBBCenter = (cropbb.Max + cropbb.Min) / 2.0
