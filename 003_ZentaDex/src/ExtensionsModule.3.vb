@@ -390,8 +390,7 @@ nxt:        Next
     Public Function myMustBeIn(fil As List(Of FamilyInstance), visFiL As List(Of FamilyInstance)) As List(Of FamilyInstance)
         Dim nfil As New List(Of FamilyInstance)
         For Each fi In fil
-            If fi.Document.PathName <> MYactiveDoc.doc.PathName Then nfil.Add(fi)
-            If fi.Document.PathName = MYactiveDoc.doc.PathName AndAlso myContainsFamily(visFiL, fi) Then nfil.Add(fi)
+            If fi.Document.PathName <> MYactiveDoc.doc.PathName OrElse myContainsFamily(visFiL, fi) Then nfil.Add(fi)
         Next
         Return nfil
     End Function
