@@ -331,7 +331,6 @@ Public Class AddRooms
 
         myparams = myArr.ToArray
 
-        If myparams Is Nothing Then Return False
         myparams = checkForDuplicates(myparams)
         Dim mydata(,) As String = tableParVals(myCatList, writeableonly, True, False, myparams, False, Nothing, False, False, ":", True, Nothing, False, Nothing, Nothing, False, False, False, False)
         If mydata Is Nothing Then Return False
