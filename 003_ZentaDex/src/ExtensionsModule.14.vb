@@ -242,10 +242,12 @@ Partial Module ExtensionsModule
         End If
 
         Dim defaultV As Double = 0.01042
-        If left = 0 AndAlso Not increment Then left = defaultV
-        If right = 0 AndAlso Not increment Then right = defaultV
-        If top = 0 AndAlso Not increment Then top = defaultV
-        If bot = 0 AndAlso Not increment Then bot = defaultV
+        If Not increment Then
+            If left = 0 Then left = defaultV
+            If right = 0 Then right = defaultV
+            If top = 0 Then top = defaultV
+            If bot = 0 Then bot = defaultV
+        End If
 
         ' This is checked after the values are adjusted. When it fails, the view is left
         ' untouched.
