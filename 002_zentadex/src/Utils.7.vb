@@ -301,8 +301,10 @@ Optional ByVal fieldSplitChar As String = ",", Optional ByVal keyed As Boolean =
                 If findFirstNum(s(field - 1), 1) IsNot Nothing Then
                     Dim pos As Integer = s(field - 1).IndexOf(findFirstNum(s(field - 1), 1))
                     ' The first number found sets both bounds.
-                    If lowCount = 0 Then lowNum = pos
-                    If lowCount = 0 Then highNum = pos
+                    If lowCount = 0 Then
+                        lowNum = pos
+                        highNum = pos
+                    End If
                     If pos < lowNum Then lowNum = pos
                     If pos > highNum Then highNum = pos
                     lowCount = lowCount + 1
