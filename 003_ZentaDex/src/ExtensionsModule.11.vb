@@ -563,8 +563,9 @@ Partial Module ExtensionsModule
             Try
                 ' Phase Created is tried first. Rooms and views fall back to their own phase
                 ' parameter, and any exception ends with Nothing.
-                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED)?.AsValueString
-                Dim curPh As Phase = If(elem.Parameter(BuiltInParameter.PHASE_CREATED) Is Nothing, Nothing, TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase))
+                Dim phCreated As Parameter = elem.Parameter(BuiltInParameter.PHASE_CREATED)
+                Dim curPhNo As String = phCreated?.AsValueString
+                Dim curPh As Phase = If(phCreated Is Nothing, Nothing, TryCast(myGetElement(phCreated.AsElementId, elem.Document), Phase))
                 If curPh IsNot Nothing Then Return curPh
                 If TypeOf elem Is Room Then
                     Return TryCast(myGetElement(elem.Parameter(BuiltInParameter.ROOM_PHASE).AsElementId, elem.Document), Phase)
@@ -579,8 +580,9 @@ Partial Module ExtensionsModule
 
             Dim tr As New Transaction(elem.Document, "Change Phase")
             Try
-                Dim curPhNo As String = elem.Parameter(BuiltInParameter.PHASE_CREATED)?.AsValueString
-                Dim curPh As Phase = If(elem.Parameter(BuiltInParameter.PHASE_CREATED) Is Nothing, Nothing, TryCast(myGetElement(elem.Parameter(BuiltInParameter.PHASE_CREATED).AsElementId, elem.Document), Phase))
+                Dim phCreated As Parameter = elem.Parameter(BuiltInParameter.PHASE_CREATED)
+                Dim curPhNo As String = phCreated?.AsValueString
+                Dim curPh As Phase = If(phCreated Is Nothing, Nothing, TryCast(myGetElement(phCreated.AsElementId, elem.Document), Phase))
                 If curPh IsNot Nothing Then
                     If setToPhase.Id <> curPh.Id Then
                         ' A transaction is opened only when the caller has not already got one
