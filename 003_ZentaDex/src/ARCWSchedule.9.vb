@@ -384,9 +384,10 @@ Partial Public Class ARCWSchedule
                         ' 0.5) offsets. For example, 2 dimensions, a DimOffset of 0.01 and a scale
                         ' of 50 give 2.5 × 0.5 = 1.25 feet beyond the crop edge, plus one unit
                         ' along RightDirection.
-                        Dim startdim = startpoint.Add(edgeS.Direction.Multiply((If(cwcl.PlanDims Is Nothing, 0, cwcl.PlanDims.Count) + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
+                        Dim dimShift As Double = (If(cwcl.PlanDims Is Nothing, 0, cwcl.PlanDims.Count) + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale
+                        Dim startdim = startpoint.Add(edgeS.Direction.Multiply(dimShift)).Add(dupview.RightDirection)
                         Dim endpoint = edgeE.GetEndPoint(0)
-                        Dim enddim = endpoint.Subtract(edgeE.Direction.Multiply((If(cwcl.PlanDims Is Nothing, 0, cwcl.PlanDims.Count) + 0.5) * CWSettings.DimOffset * CWSettings.ViewScale)).Add(dupview.RightDirection)
+                        Dim enddim = endpoint.Subtract(edgeE.Direction.Multiply(dimShift)).Add(dupview.RightDirection)
                         Dim uvgpoint As XYZ = Nothing
                         If nearlyequals(endpoint.Subtract(startpoint), dupview.RightDirection, 0.001) Then
                             uvgpoint = startdim
