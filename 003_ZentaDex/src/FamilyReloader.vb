@@ -435,7 +435,6 @@ Public Class FamilyReloader
                         Try
                             createdDirectory = Directory.CreateDirectory(categoryDirectory)
                         Catch ex As Exception
-                            createdDirectory = Nothing
                         End Try
                         If createdDirectory Is Nothing Then
                             MsgBox("Category Directory Creation FAILED{" & categoryDirectory & ". " &
