@@ -231,10 +231,13 @@ trans1:
                 rmboundarycurve = bdrys.ElementAt(bd)
 
                 If processDoors = True Then
+                    ' The door outline is built inside the Try below, which falls back to the room
+                    ' boundary. Only the active-view check that doorOffsets starts with is made here,
+                    ' once per room and outside the room's transaction, so it can still switch away
+                    ' from a view that has no type.
                     Try
-                        rmFloorCurves = doorOffsets(rm, rmboundarycurve)
+                        setActiveView(Nothing, Nothing)
                     Catch ex As Exception
-                        ' The door outline is built again below, which falls back to the room boundary.
                     End Try
                 Else
                     For Each bdseg As BoundarySegment In rmboundarycurve
