@@ -166,7 +166,6 @@ Partial Public Class tagView
         gT = Autodesk.Revit.DB.Transform.Identity
 
         'sample by ele id
-        Dim els1 As List(Of RevitLinkInstance) = New FilteredElementCollector(v.Document).OfClass(GetType(RevitLinkInstance)).Cast(Of RevitLinkInstance).Where(Function(li) li.GetLinkDocument() IsNot Nothing AndAlso li.GetLinkDocument().Equals(ele.Document)).ToList()
         Dim myLinkInstance As RevitLinkInstance = ExtensionsModule.myGetLinkInstance(elementRef)
         Dim tag1 As IndependentTag = Nothing
         Try
@@ -176,7 +175,7 @@ Partial Public Class tagView
                 tag1 = independenttag.Create(v.Document, v.Id, New Reference(ele), hasleader, tagMd, op, gT.OfPoint(atMidpoint))
             Else
                 If elementRef Is Nothing Then
-                    For Each lnk In els1
+                    For Each lnk In Utils.getRevitLinkInstancesOfElement(ele, v.Document)
                         gT = lnk.GetTotalTransform
                         Dim elRef1 As Reference = New Reference(ele).CreateLinkReference(lnk)
 
