@@ -382,8 +382,9 @@ Public Class renameSharedPar
                 ' reported for manual work instead of being counted as resolved.
                 If doc.OwnerFamily.FamilyCategory.IsTagCategory AndAlso allSpes.Count > 0 Then
 
+                    Dim docSpes As List(Of SharedParameterElement) = getallSharedparameterelements("", doc)
                     For Each conf As mySPConf In confs
-                        For Each spe As SharedParameterElement In getallSharedparameterelements("", doc)
+                        For Each spe As SharedParameterElement In docSpes
                             If conf.oldName = spe.Name Then
                                 MsgBox("Tag Family uses '" & conf.oldName & "'. Requires manual rectification.")
                                 tagfamfail = True
