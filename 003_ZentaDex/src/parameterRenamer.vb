@@ -917,7 +917,7 @@ gotit:
                                             Dim parGuid As Guid
                                             If Not Guid.TryParse(pc.GUID, parGuid) Then Continue For
                                             If pc.isType Then
-                                                Dim typePar As Parameter = myGETFamilySymbols(fam).First.Parameter(New Guid(pc.GUID))
+                                                Dim typePar As Parameter = myGETFamilySymbols(fam).First.Parameter(parGuid)
                                                 If typePar Is Nothing Then
                                                     errstr &= "FAILED: Unable to find replaced/new Type Parameter{" & pc.Name & "}"
 
@@ -929,7 +929,7 @@ gotit:
                                                 Dim fi As FamilyInstance = myGetFamilyInstaceofFamily(fam)
                                                 'tag families expose their parameters through the tag type
                                                 If fi Is Nothing OrElse fam.FamilyCategory.IsTagCategory Then
-                                                    Dim tagPar As Parameter = getTagTypebyFamNameandTypeName(CType(fam.FamilyCategoryId.IntegerValue, BuiltInCategory), fam.Name & ":*", activeDoc).Parameter(New Guid(pc.GUID))
+                                                    Dim tagPar As Parameter = getTagTypebyFamNameandTypeName(CType(fam.FamilyCategoryId.IntegerValue, BuiltInCategory), fam.Name & ":*", activeDoc).Parameter(parGuid)
                                                     If tagPar Is Nothing Then
                                                         errstr &= "FAILED: Unable to find replaced/new Instance Parameter{" & pc.Name & "}"
                                                     Else
@@ -938,7 +938,7 @@ gotit:
                                                     End If
                                                 Else
 
-                                                    Dim instPar As Parameter = fi.Parameter(New Guid(pc.GUID))
+                                                    Dim instPar As Parameter = fi.Parameter(parGuid)
                                                     If instPar Is Nothing Then
                                                         errstr &= "FAILED: Unable to find replaced/new Instance Parameter{" & pc.Name & "}"
                                                     Else
