@@ -815,16 +815,7 @@ gotit:
                             Case "DeleteAll" 'deletes the parameter from all families of the categories
                                 ' DeleteAll works through families, so project, global and other
                                 ' rows without a family are refused.
-                                If pc.FoundIn.Contains("Project") Then
-                                    errstr &= "FAILED: Delete All is only intended for Family parameters}"
-                                    Exit Select
-                                End If
-                                If pc.FoundIn.Contains("Global") Then
-                                    errstr &= "FAILED: Delete All is only intended for Family parameters}"
-                                    Exit Select
-                                End If
-
-                                If pc.Family Is Nothing Then
+                                If pc.FoundIn.Contains("Project") OrElse pc.FoundIn.Contains("Global") OrElse pc.Family Is Nothing Then
                                     errstr &= "FAILED: Delete All is only intended for Family parameters}"
                                     Exit Select
                                 End If
