@@ -469,7 +469,7 @@ Public Class parameterValueColoriser
                     par = fi.Symbol.Parameter(bipar)
                 End If
             ElseIf Not fi Is Nothing AndAlso parID.IntegerValue > 0 Then
-                par = fi.Parameter(projpar.Definition)
+                ' par already holds el.Parameter(projpar.Definition) from the top of the loop (fi is el).
             ElseIf Not fi Is Nothing Then
                 Dim bipar As BuiltInParameter = parID.IntegerValue
                 par = fi.Parameter(bipar)
@@ -482,8 +482,8 @@ Public Class parameterValueColoriser
                 ' instance.
                 Dim typ As ElementType = el.GetTypeId.myGetElement(el.Document)
                 If Not typ Is Nothing AndAlso parID.IntegerValue > 0 Then
-                    par = typ.Parameter(projpar.Definition)
-                    If par Is Nothing Then par = el.Parameter(projpar.Definition)
+                    Dim typPar As Parameter = typ.Parameter(projpar.Definition)
+                    If typPar IsNot Nothing Then par = typPar
                 ElseIf Not typ Is Nothing Then
                     Dim bipar As BuiltInParameter = parID.IntegerValue
                     par = typ.Parameter(bipar)
