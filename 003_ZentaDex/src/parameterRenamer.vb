@@ -1146,7 +1146,6 @@ endoftheraininthespainstaysmainlyinthe:
         transStop(True, False, False)
         Command.suspendUpdater = False
         Command.batchMode = False
-exitExecute:
     End Function
     ''' <summary>
     ''' Compared by id value because Family objects from separate queries are different
@@ -1374,8 +1373,8 @@ exitExecute:
                                         ' replacedPar tells the caller a replacement happened;
                                         ' parReplaced skips the value copy for this parameter
                                         ' in this family only.
-                                        replacedPar = True 'alter so we don't copy any values.
-                                        parReplaced = True
+                                        replacedPar = True
+                                        parReplaced = True 'alter so we don't copy any values.
                                     End If
                                 Else 'The family parameter already exists
                                     'if the Type/Instance requirement differs, convert the family parameter.
