@@ -59,10 +59,9 @@ Partial Public Class tagView
     ''' refresh the super families collection when the document has changed
     ''' </summary>
     Public Shared Function setSuperFamilyIDS(doc As Document, Optional ByRef superfams As List(Of Element) = Nothing) As Boolean
-        ' Rebinds to the given document when the cached one was never set or is no longer a valid
-        ' object.
+        ' When the cached document was never set or is no longer a valid object, the list is
+        ' cleared, so the block below rebinds to the given document.
         If superDoc Is Nothing OrElse superDoc.IsValidObject = False Then
-            superDoc = doc
             superFamilies = Nothing
         End If
         ' The family list is rebuilt only when it is empty or the document path changed. Within
