@@ -1089,10 +1089,9 @@ startAgain:
                         Return False
                     End If
                 Next
-                Dim posO As Integer = -1
-                ' When a count column exists, each data line's field at posO - 1 is
+                ' When a count column exists, each data line's field at posOfCount - 1 is
                 ' overwritten with the count held in listrowsToProc.
-                If myContains(tempParList, "count", posO) Then
+                If hasCountCol Then
                     Dim OutputValues As New List(Of String)
                     For Each row As myStringAndCount In listrowsToProc
                         Dim outrow As String = ""
@@ -1101,7 +1100,7 @@ startAgain:
                         End If
                         If row.Count >= 0 Then
                             Dim tsplitStr() As String = row.Str.Split(totStringSep)
-                            tsplitStr(posO - 1) = CStr(row.Count)
+                            tsplitStr(posOfCount - 1) = CStr(row.Count)
                             outrow &= arrayToString(tsplitStr, totStringSep, False)
                             OutputValues.Add(outrow)
                         Else
