@@ -234,12 +234,9 @@ cleanup:
             Dim doc As Document = Nothing
             ' A family named like the document itself refers to localdoc, which is not opened,
             ' searched again or closed.
-            If fam.Name.ToLower = If(localdoc.Title.ToLower.EndsWith(".rfa"), localdoc.Title.ToLower.Substring(0, localdoc.Title.Length - 4), localdoc.Title.ToLower) Then
-                doc = localdoc
-            Else
-                doc = localdoc.EditFamily(fam)
-            End If
-            If doc Is Nothing OrElse doc Is localdoc Then Continue For
+            If fam.Name.ToLower = trimEnd(localdoc.Title.ToLower, ".rfa") Then Continue For
+            doc = localdoc.EditFamily(fam)
+            If doc Is Nothing Then Continue For
             ' The search only descends into families that carry shared parameters.
             If doc.myHasSharedParameterElements Then
                 'add to list
