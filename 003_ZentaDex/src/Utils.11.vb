@@ -215,12 +215,9 @@ Partial Public Class Utils
                         Dim req As RegistryKey = y.OpenSubKey(subKeyReq)
                         If req Is Nothing Then Continue For
                         req.Close()
-                        closeRegistryKeys(rs, y)
-                        Return y
-                    Else
-                        closeRegistryKeys(rs, y)
-                        Return y
                     End If
+                    closeRegistryKeys(rs, y)
+                    Return y
                 End If
             Next
             Dim rs2 As IList(Of RegistryKey) = New List(Of RegistryKey)
