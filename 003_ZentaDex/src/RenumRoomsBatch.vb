@@ -60,9 +60,6 @@ Public Class RenumRoomsBatch
                 End If
             Next
 
-        Else
-            fr.Dispose()
-            Return Nothing
         End If
 
         fr.Dispose()
