@@ -47,8 +47,8 @@ Public Class MaterialsForm
         getSetStrVar(secName, t, "ParString", mode, "Mark|0|Mark:|Code|,|False|False|0" & vbCrLf &
                                                 "Description|1|Description: |My Description||False|False|0")
 
-        Dim textNoteTypes As List(Of TextNoteType) = getTextNoteTypes(MYactiveDoc.doc)
         If Not mode Then
+            Dim textNoteTypes As List(Of TextNoteType) = getTextNoteTypes(MYactiveDoc.doc)
             lbTextNotes.Items.Clear()
             For Each textNoteType As TextNoteType In textNoteTypes
                 lbTextNotes.Items.Add(textNoteType.Name)
