@@ -1553,7 +1553,6 @@ writeExport:
                     ElseIf TypeOf item Is HostObject Then
                         heads = "UniqueID,Name,"
                         If cbType Then
-                            heads = "UniqueID,Name,"
                             ' The type is resolved in item.Document, so a linked element reads the
                             ' type from its own document.
                             Dim temp As String = ",Name," & ListPars(item.GetTypeId.myGetElement(item.Document).Parameters, MustBeWritable:=writeableonly).ToString
