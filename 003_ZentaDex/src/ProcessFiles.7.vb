@@ -407,11 +407,14 @@ finishedCheck:
             If sourceArray(i) Is Nothing Then
                 'done
             ElseIf sourceArray(i) = "None" Then
-            ElseIf getFamilyParameter(sourceArray(i), fm.Parameters, False) Is Nothing Then
-                ' A tag that names no parameter of the family is kept as written.
-                outparvalue = outparvalue & tagstart & sourceArray(i) & tagend & destArray(i)
             Else
-                outparvalue = outparvalue & getFamilyTypeParameterValue(ft, getFamilyParameter(sourceArray(i), fm.Parameters, False), False) & destArray(i)
+                Dim tagPar As FamilyParameter = getFamilyParameter(sourceArray(i), fm.Parameters, False)
+                If tagPar Is Nothing Then
+                    ' A tag that names no parameter of the family is kept as written.
+                    outparvalue = outparvalue & tagstart & sourceArray(i) & tagend & destArray(i)
+                Else
+                    outparvalue = outparvalue & getFamilyTypeParameterValue(ft, tagPar, False) & destArray(i)
+                End If
             End If
         Next
         Return outparvalue
