@@ -347,12 +347,13 @@ opencsv:
             Try
                 ' The path is accepted as written, with quotes stripped, or wrapped, since control
                 ' files may store it in any of these forms.
-                If Not (IO.File.Exists(fullPath) Or IO.File.Exists(Utils.stripQuote(fullPath)) Or IO.File.Exists(Utils.wrap(fullPath, False, False, ","))) Then
+                Dim foundPath As String = Utils.existingPathForm(fullPath)
+                If foundPath Is Nothing Then
                     errlogString &= "File """ & fullPath & """ was not found." & vbCrLf
                     System.Windows.Forms.Application.DoEvents()
                     Continue For
                 Else
-                    If Not IO.File.Exists(fullPath) Then fullPath = If(IO.File.Exists(Utils.stripQuote(fullPath)), Utils.stripQuote(fullPath), Utils.wrap(fullPath, False, False, ","))
+                    fullPath = foundPath
                     fdoc_shared = Nothing
                     ' Compared case-insensitively with the active document's path so that document
                     ' is reused rather than opened a second time. It is also never closed below.

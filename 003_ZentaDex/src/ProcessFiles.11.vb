@@ -65,14 +65,13 @@ Partial Public Class ProcessFiles
 
             Try
 
-                If Not (File.Exists(filename) Or File.Exists(stripQuote(filename)) Or File.Exists(wrap(filename))) Then
+                Dim foundName As String = existingPathForm(filename)
+                If foundName Is Nothing Then
                     errlogString = errlogString & "File " & Chr(34) & filename & Chr(34) & " was not found." & vbCrLf
                     System.Windows.Forms.Application.DoEvents()
                     Continue For
                 End If
-                If Not File.Exists(filename) Then
-                    If File.Exists(stripQuote(filename)) Then filename = stripQuote(filename) Else filename = wrap(filename)
-                End If
+                filename = foundName
 
                 ' A row naming the document already open is edited in place and is never closed by
                 ' this loop. Other files are opened here and closed after saving or on failure.

@@ -462,6 +462,16 @@ Optional nRows As Integer = -1, Optional nCols As Integer = -1) As String(,)
         Return s1
     End Function
     ''' <summary>
+    ''' Returns the first form of p that names an existing file: as written, with quotes stripped,
+    ''' or wrapped. Nothing when none exists.
+    ''' </summary>
+    Public Shared Function existingPathForm(ByVal p As String) As String
+        If IO.File.Exists(p) Then Return p
+        If IO.File.Exists(stripQuote(p)) Then Return stripQuote(p)
+        If IO.File.Exists(wrap(p)) Then Return wrap(p)
+        Return Nothing
+    End Function
+    ''' <summary>
     ''' Every cell must be non-Nothing, because Contains is called on each one. The array is changed
     ''' in place.
     ''' </summary>
