@@ -278,8 +278,6 @@ Partial Public Class ProcessFiles
                                         Return True
                                     End If
                                 Next
-                                ' The search moves on to the remaining types and families.
-                                Continue For
                             End If
                         Next
                     End If

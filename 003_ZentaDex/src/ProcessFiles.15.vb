@@ -137,7 +137,6 @@ Partial Public Class ProcessFiles
                             ' If this throws, the outer Catch retries the add in GroupTypeId.Data.
                             m_manager.AddParameter(definition, pgroup, asInstance)
                             errlogString += (errFiller + "added Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
-                            Continue For
                         Catch ex As Exception
                             ' Locals declared in the Try are out of scope in the Catch, so the
                             ' labels are read again.
@@ -147,7 +146,6 @@ Partial Public Class ProcessFiles
                             Try
                                 m_manager.AddParameter(definition, GroupTypeId.Data, asInstance)
                                 errlogString += (errFiller + "added Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString + Chr(13) + Chr(10))
-                                Continue For
                             Catch ex1 As Exception
                                 errlogString += (errFiller + "FAILED adding Shared Parameter: " + definition.Name + ", type: " + paramDataType + ", to group: " + paramTypeString)
                                 result = False
