@@ -255,8 +255,8 @@ Partial Public Class Utils
         Loop
         ' Cells finished on a final line with no trailing line break go through the same
         ' filter.
-        If currentcolstring.Count > 0 OrElse Not String.IsNullOrWhiteSpace(afterquote) Then currentcolstring.Add(afterquote)
-        If currentcolstring IsNot Nothing AndAlso currentcolstring.Count > 0 Then
+        If currentcolstring.Count > 0 OrElse Not String.IsNullOrWhiteSpace(afterquote) Then
+            currentcolstring.Add(afterquote)
 
 
             If checkColforVal = -2 Or checkColforVal <> -1 Then
