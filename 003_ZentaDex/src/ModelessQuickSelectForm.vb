@@ -1419,10 +1419,10 @@ Public Class modelessQuickSelectForm
     End Function
 
     ''' <summary>
-    ''' Collects the element IDs stored in eleLis under keys that begin with keyPrefix, or under
-    ''' keys equal to it when exactMatch is set. It starts at the first matching index and stops at
-    ''' the first miss after a hit. That early exit relies on eleLis being a SortedList, so keys
-    ''' sharing a prefix sit next to each other.
+    ''' Collects the element IDs stored in eleLis under keyPrefix itself and under keys below it
+    ''' (keyPrefix followed by "|"), or under keys equal to it when exactMatch is set. It starts at
+    ''' the first matching index and stops at the first miss after a hit. That early exit relies on
+    ''' eleLis being a SortedList, so keys sharing a prefix sit next to each other.
     ''' </summary>
     Private Function getrelatedIDS(keyPrefix As String, Optional exactMatch As Boolean = False) As List(Of ElementId)
         Dim idS As List(Of ElementId) = New List(Of ElementId)
