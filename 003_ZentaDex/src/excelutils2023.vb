@@ -186,27 +186,20 @@ Partial Public Class ExcelUtils
             If sheetData.Elements(Of Row).Where(Function(r) r.RowIndex IsNot Nothing AndAlso r.RowIndex.Value < rowIndex).Count() > 0 Then
                 refRow = sheetData.Elements(Of Row).Where(Function(r) r.RowIndex IsNot Nothing AndAlso r.RowIndex.Value < rowIndex).Last()
             End If
+            row.RowIndex = rowIndex
+            For Each cellxx In row.Elements(Of Cell)
+                Dim newCellReference = getColumnName(cellxx) & rowIndex
+                cellxx.CellReference = newCellReference
+                cellxx.CellValue = Nothing
+            Next
             If refRow IsNot Nothing Then
                 ' if we have a reference row, insert the new row after it
-                row.RowIndex = rowIndex
-
-                For Each cellxx In row.Elements(Of Cell)
-                    Dim newCellReference = getColumnName(cellxx) & rowIndex
-                    cellxx.CellReference = newCellReference
-                    cellxx.CellValue = Nothing
-                Next
                 ' SheetData rows must stay in ascending RowIndex order. Inserting after the
                 ' highest lower row keeps that order. Example: with rows 2, 4 and 9, row 6 goes in
                 ' after row 4.
                 sheetData.InsertAfter(row, refRow)
             Else
                 ' otherwise insert the new row at the start.
-                row.RowIndex = rowIndex
-                For Each cellxx In row.Elements(Of Cell)
-                    Dim newCellReference = getColumnName(cellxx) & rowIndex
-                    cellxx.CellReference = newCellReference
-                    cellxx.CellValue = Nothing
-                Next
                 ' With no lower row, the new row goes first in SheetData.
                 sheetData.InsertAt(row, 0)
             End If
