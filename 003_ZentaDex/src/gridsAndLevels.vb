@@ -110,10 +110,6 @@ showForm:
                                 ' sections, height matters, so the 3D intersection is used
                                 ' instead.
                                 If nearlyequals(v.UpDirection, New XYZ(0, 0, 1)) Then ipoint = p3d
-                                If ipoint Is Nothing Then
-                                    MsgBox("Unable to find intersection. Make sure lines visually overlap.")
-                                    GoTo losertwo
-                                End If
                             Else
                                 If TypeOf Lineh Is Arc Then
                                     Dim pickedArc As Arc = TryCast(Lineh, Arc)
@@ -158,12 +154,12 @@ showForm:
                                     Lineh = Lineh.CreateTransformed(trans)
                                     ipoint = XYZMath.intersectcurves(Lineh, a, clickpointpickB)
                                 End If
-                                If ipoint Is Nothing Then
-                                    MsgBox("Unable to find intersection. Make sure lines visually overlap.")
-                                    ' Jumps to the loop end so the next grid can be picked against
-                                    ' the same cutting line.
-                                    GoTo losertwo
-                                End If
+                            End If
+                            If ipoint Is Nothing Then
+                                MsgBox("Unable to find intersection. Make sure lines visually overlap.")
+                                ' Jumps to the loop end so the next grid can be picked against
+                                ' the same cutting line.
+                                GoTo losertwo
                             End If
 
 
