@@ -38,11 +38,7 @@ Partial Public Class findfamForm
         getSetStrVar("FileFind" & Command.RevitVersion, listViewItems, "lastSearch", mode, "", False, Nothing)
         If Not mode Then
             ' Restores the last results with thumbnails at the saved size, capped at 256.
-            Dim pixels As Integer = cbPixels.Text
-            If pixels > 256 Then pixels = 256
-            ilistLvFindImages.ImageSize = New System.Drawing.Size(pixels, pixels)
-            ilistLvFindImages.Images.Clear()
-            lvFind.LargeImageList = ilistLvFindImages
+            resetThumbnailList()
             ListViewStufferWithIcon(listViewItems, lvFind, False, vbCrLf, ",", False, ilistLvFindImages, cbPixels.Text, 2)
             ' Empty folder boxes take library paths in order, and i advances only when a path is
             ' used. If only box 1 is set, box 2 gets pp(0) and box 3 gets pp(1). Running out of
@@ -135,10 +131,11 @@ Partial Public Class findfamForm
         Return pp
     End Function
 
-    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        Dim pf As ProgressForm = Nothing
-        setvars(True)
-        lvFind.Items.Clear()
+    ''' <summary>
+    ''' Empties the thumbnail list, sizes it from cbPixels and gives it to lvFind. Returns the
+    ''' thumbnail size used.
+    ''' </summary>
+    Private Function resetThumbnailList() As Integer
         ' The Text converts implicitly to Integer, so non-numeric text throws. It is capped at
         ' 256, the largest ImageList image size.
         Dim pixels As Integer = cbPixels.Text
@@ -146,6 +143,14 @@ Partial Public Class findfamForm
         ilistLvFindImages.ImageSize = New System.Drawing.Size(pixels, pixels)
         ilistLvFindImages.Images.Clear()
         lvFind.LargeImageList = ilistLvFindImages
+        Return pixels
+    End Function
+
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        Dim pf As ProgressForm = Nothing
+        setvars(True)
+        lvFind.Items.Clear()
+        Dim pixels As Integer = resetThumbnailList()
         lvFind.Items.Clear()
         Dim imageKey As Integer = 0
         For Each dirInt As Integer In {1, 2, 3}
