@@ -188,12 +188,8 @@ Partial Public Class outofhours
                     trans.Commit()
                 End If
                 ret = loadResult
-            Catch
-                If started AndAlso trans.HasStarted() Then
-                    trans.RollBack()
-                End If
-                Throw
             Finally
+                ' Dispose rolls back a transaction that was started and not committed.
                 trans.Dispose()
             End Try
         End If
@@ -252,12 +248,8 @@ Partial Public Class outofhours
                 If started Then
                     trans.Commit()
                 End If
-            Catch
-                If started AndAlso trans.HasStarted() Then
-                    trans.RollBack()
-                End If
-                Throw
             Finally
+                ' Dispose rolls back a transaction that was started and not committed.
                 trans.Dispose()
             End Try
         End If
