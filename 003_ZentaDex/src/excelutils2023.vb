@@ -761,14 +761,8 @@ Partial Public Class ExcelUtils
                 End If
             End If
         Next
-        ' The found fill is reused. That overload takes no asText, so the text number format is
-        ' passed to it and ApplyNumberFormat is set here.
-        Dim newFormatIdx As UInt32Value = generateSolidFilledCellFormat(colVal, ss, fillid, If(asText, CUInt(&H31), numberFormatID))
-        If asText Then
-            CType(ss.CellFormats.ElementAt(CInt(newFormatIdx.Value)), CellFormat).ApplyNumberFormat = True
-            ss.Save()
-        End If
-        Return newFormatIdx
+        ' The found fill is reused.
+        Return generateSolidFilledCellFormat(colVal, ss, fillid, numberFormatID, asText)
     End Function
 
     ' Generate a CellFormat based on color and create the fill in the same process. Return the index of this CellFormat in the CellFormats.
@@ -804,7 +798,7 @@ Partial Public Class ExcelUtils
         Return retctidx
     End Function
 
-    Public Shared Function generateSolidFilledCellFormat(colVal As String, ByRef ss As Stylesheet, fillId As UInt32Value, Optional numberFormatID As UInt32 = 0) As UInt32Value
+    Public Shared Function generateSolidFilledCellFormat(colVal As String, ByRef ss As Stylesheet, fillId As UInt32Value, Optional numberFormatID As UInt32 = 0, Optional asText As Boolean = False) As UInt32Value
         Dim cellFormat As CellFormat
         cellFormat = New CellFormat() With {
         .NumberFormatId = numberFormatID,
@@ -815,6 +809,10 @@ Partial Public Class ExcelUtils
         .FillId = fillId.Value
         }
 
+        If asText Then
+            cellFormat.NumberFormatId = &H31
+            cellFormat.ApplyNumberFormat = True
+        End If
         ss.CellFormats.AppendChild(cellFormat)
         ' Example: CellFormats Count 7 gives the new format position 7 and returns 7.
         ss.CellFormats.Count.Value += 1
