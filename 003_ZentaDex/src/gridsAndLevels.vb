@@ -700,7 +700,7 @@ skiprest:
         If grids.Count = 0 Then Exit Sub
         ' The middle of the crop box taken to world coordinates, whose Z is compared below with
         ' the world Z of grid ends.
-        Dim iHeightMid As Double = av.CropBox.Transform.OfPoint(XYZMath.Midpoint(av.CropBox.Min, av.CropBox.Max)).Z
+        Dim iHeightMid As Double = mymidpointtransformed(av.CropBox).Z
         Dim needTrans As Boolean = True
         Dim c1 As Curve = curve
         If c1 IsNot Nothing Then
