@@ -709,9 +709,7 @@ nextpick:
                                     Dim xfTx = crv.ComputeDerivatives(0.5, True)
                                     Dim cl = xfTx.BasisX
                                     Dim rotAxis As Autodesk.Revit.DB.Line = Autodesk.Revit.DB.Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
-                                    Dim rotAngle = Math.Atan2(cl.Y, cl.X)
-                                    If rotAngle > Math.PI / 2 Then rotAngle = rotAngle - Math.PI
-                                    If rotAngle < -Math.PI / 2 Then rotAngle = rotAngle + Math.PI
+                                    Dim rotAngle As Double = uprightAngle(cl)
                                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                                     GetSetParVal(pi, wallFinishesTape.famEidPar, wallIDstr, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                     GetSetParVal(pi, wallFinishesTape.wallTapePar, ExtensionsModule.trimEnd(parType, "-") & "{" & parToUse & "{" & val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
@@ -726,16 +724,7 @@ nextpick:
                                         ellpoints.Add(pi.Id)
                                         Dim xfTx = crv.ComputeDerivatives(i, True)
                                         Dim cl = xfTx.BasisX
-                                        Dim rotangle As Double = Math.Atan2(cl.Y, cl.X)
-                                        ' The angle is folded into the range from -pi/2 to pi/2 so
-                                        ' that text never reads upside down. A tangent of (-1, 0)
-                                        ' gives pi, which becomes 0.
-                                        If rotangle > Math.PI / 2 Then
-                                            rotangle = rotangle - Math.PI
-                                        End If
-                                        If rotangle < -Math.PI / 2 Then
-                                            rotangle = rotangle + Math.PI
-                                        End If
+                                        Dim rotangle As Double = uprightAngle(cl)
                                         Dim rotAxis As Autodesk.Revit.DB.Line = Autodesk.Revit.DB.Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 1))
                                         ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotangle)
                                         GetSetParVal(pi, wallFinishesTape.famEidPar, wallIDstr, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
@@ -1003,9 +992,7 @@ nextpick:
                     Dim xfTx = ucrv.ComputeDerivatives(0.5, True)
                     Dim cl = xfTx.BasisX
                     Dim rotAxis As Line = Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 10))
-                    Dim rotAngle = Math.Atan2(cl.Y, cl.X)
-                    If rotAngle > Math.PI / 2 Then rotAngle = rotAngle - Math.PI
-                    If rotAngle < -Math.PI / 2 Then rotAngle = rotAngle + Math.PI
+                    Dim rotAngle As Double = uprightAngle(cl)
                     ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotAngle)
                 Else
                     Dim numb As Integer = len / 4
@@ -1016,13 +1003,7 @@ nextpick:
                         ellpoints.Add(pi.Id)
                         Dim xfTx = ucrv.ComputeDerivatives(i, True)
                         Dim cl = xfTx.BasisX
-                        Dim rotangle As Double = Math.Atan2(cl.Y, cl.X)
-                        If rotangle > Math.PI / 2 Then
-                            rotangle = rotangle - Math.PI
-                        End If
-                        If rotangle < -Math.PI / 2 Then
-                            rotangle = rotangle + Math.PI
-                        End If
+                        Dim rotangle As Double = uprightAngle(cl)
                         Dim rotAxis As Line = Line.CreateBound(pt, New XYZ(pt.X, pt.Y, pt.Z + 1))
                         ElementTransformUtils.RotateElement(doc, pi.Id, rotAxis, rotangle)
                     Next
@@ -1066,6 +1047,17 @@ nextpick:
 
         genLine = msgs
 
+    End Function
+
+    ''' <summary>
+    ''' Angle of dir in plan, folded into the range from -pi/2 to pi/2 so that text never reads
+    ''' upside down. A tangent of (-1, 0) gives pi, which becomes 0.
+    ''' </summary>
+    Private Shared Function uprightAngle(dir As XYZ) As Double
+        Dim a As Double = Math.Atan2(dir.Y, dir.X)
+        If a > Math.PI / 2 Then a = a - Math.PI
+        If a < -Math.PI / 2 Then a = a + Math.PI
+        Return a
     End Function
 
 
