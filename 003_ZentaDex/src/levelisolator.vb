@@ -146,8 +146,8 @@ Public Class levelisolator
                         v3View.UnhideElements([set])
                     End If
                     txt += l.Name & "{Created view{" & v3View.Name & "}"
-                    If Not req Then createdViews.Add(v3View.Id)
                     If req = False Then
+                        createdViews.Add(v3View.Id)
                         feedback += txt
                         Exit Do
                     Else
