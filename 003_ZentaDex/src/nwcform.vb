@@ -306,10 +306,8 @@ Public Class nwcform
                         headerRow &= myValue(rw.Cells(colCnt)) & sep1
                     Next
                     headerRow &= sep2
-                End If
-                ' With onlyFirst, the loop stops after the first selected row.
-                If onlyFirst And rw.Selected Then
-                    Exit For
+                    ' With onlyFirst, the loop stops after the first selected row.
+                    If onlyFirst Then Exit For
                 End If
 
             Next
