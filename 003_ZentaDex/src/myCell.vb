@@ -148,10 +148,8 @@ Public Class myCellFont
             ' Converts points to millimetres and then scales by 0.65. For example, Height 11 gives
             ' 11 / 72 * 25.4 * 0.65 ≈ 2.522, which is formatted as "2.5 mm" (one decimal, current
             ' culture).
-            Dim str As String = (CDbl(Me.Height) / 72 * 25.4 * 0.65).ToString
             Dim a1 As Double = CDbl(Me.Height) / 72 * 25.4 * 0.65
-            str = String.Format("{0:N1}", a1) & " mm"
-            Return str
+            Return String.Format("{0:N1}", a1) & " mm"
         End Get
     End Property
     Public ReadOnly Property isBlack As Boolean
