@@ -608,9 +608,9 @@ Partial Public Class ExcelUtils
         If Not (cellfrmtid Is Nothing) AndAlso sameFontAndAlignment(matchedFormat, newcellFormat) Then
             Return cellfrmtid
         End If
-        ' FormatId is set to the position the format is about to take, so later searches return it
-        ' as the index. Example: Count 5 gives FormatId 5, the format goes in at position 5, Count
-        ' becomes 6, and 5 is returned. Count must match the number of child formats.
+        ' FormatId is set to the position the format is about to take. Example: Count 5 gives
+        ' FormatId 5, the format goes in at position 5, Count becomes 6, and 5 is returned. Count
+        ' must match the number of child formats.
         newcellFormat.FormatId = ss.CellFormats.Count.Value
         ss.CellFormats.AppendChild(newcellFormat)
         ss.CellFormats.Count.Value += 1
@@ -641,9 +641,9 @@ Partial Public Class ExcelUtils
     End Function
 
     ''' <summary>
-    ''' This function retrieves a Cellformatid from the ss Stylesheet using refCF - the Cell Format reference passed to it. It returns Nothing if not found; optionally the matching cell format is returned in retCelFormat.
+    ''' This function returns the position in CellFormats of the first matching format from the ss Stylesheet using refCF - the Cell Format reference passed to it. It returns Nothing if not found; optionally the matching cell format is returned in retCelFormat.
     ''' </summary>
-    ''' <param name="refCF">The format to be searched for.  the attributes of this format will be used to find the FormatId of a format which has the same attributes.  If Font or border or other such attributes are not in the refcf format then these will be ignored this is particularly useful for terse format comparisons</param>
+    ''' <param name="refCF">The format to be searched for.  the attributes of this format will be used to find a format which has the same attributes.  If Font or border or other such attributes are not in the refcf format then these will be ignored this is particularly useful for terse format comparisons</param>
     ''' <param name="ss">The stylesheet which contains the cell formats</param>
     ''' <param name="retCelFormat">If retrieved the matching cell format.</param>
     ''' <param name="ignoreFontandBorder">True to find Format based on immediate attributes.</param>
