@@ -95,6 +95,18 @@ Public Class outofhoursEditForm
         undoText = ut
     End Sub
 
+    ''' <summary>
+    ''' Moves the start of the selection back to char_index, the start of its first line, keeping
+    ''' its end. With nothing selected, the caret moves there.
+    ''' </summary>
+    Private Sub selectFromLineStart(char_index As Integer)
+        If tbText.SelectionLength > 0 Then
+            tbText.Select(char_index, tbText.SelectionStart + tbText.SelectionLength - char_index)
+        Else
+            tbText.SelectionStart = char_index
+        End If
+    End Sub
+
     Private Sub cmdComment_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdComment.Click
         undoText = tbText.Text
 
@@ -103,11 +115,7 @@ Public Class outofhoursEditForm
         Dim char_index As Integer = tbText.GetFirstCharIndexFromLine(line_index)
         ' The selection now starts at the beginning of its line, so the first line gets its quote
         ' at the line start.
-        If tbText.SelectionLength > 0 Then
-            tbText.Select(char_index, tbText.SelectionStart + tbText.SelectionLength - char_index)
-        Else
-            tbText.SelectionStart = char_index
-        End If
+        selectFromLineStart(char_index)
 
         If tbText.SelectionLength = 0 Then
             Dim start As String = tbText.Text.Substring(0, char_index)
@@ -132,11 +140,7 @@ Public Class outofhoursEditForm
         Dim it As String = tbText.SelectedText
         Dim line_index As Integer = tbText.GetLineFromCharIndex(tbText.SelectionStart)
         Dim char_index As Integer = tbText.GetFirstCharIndexFromLine(line_index)
-        If tbText.SelectionLength > 0 Then
-            tbText.Select(char_index, tbText.SelectionStart + tbText.SelectionLength - char_index)
-        Else
-            tbText.SelectionStart = char_index
-        End If
+        selectFromLineStart(char_index)
 
         If tbText.SelectionLength = 0 Then
             Dim start As String = tbText.Text.Substring(0, char_index)
