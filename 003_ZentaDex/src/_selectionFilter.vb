@@ -726,20 +726,13 @@ Public Class elementParameterValueSelectionFilter : Implements ISelectionFilter
 
     Private mParName As String = ""
     Private mParValue As Integer = -1
-    Private mPar As Parameter = Nothing
 
     Public Function AllowElement(element As Element) As Boolean Implements ISelectionFilter.AllowElement
-        If element.GetParameters(mParName).Count > 0 Then
-            ' The Parameter is taken from the first element that has one named mParName and is
-            ' kept for the life of the filter. Each element is read through its own first
-            ' parameter of that name.
-            If mPar Is Nothing Then
-                Dim lPars = element.GetParameters(mParName)
-                If lPars.Count >= 0 Then mPar = lPars.First
-            End If
-
-            ' Only the integer value is compared with mParValue.
-            If element.GetParameters(mParName).First.AsInteger = mParValue Then
+        Dim pars = element.GetParameters(mParName)
+        If pars.Count > 0 Then
+            ' Each element is read through its own first parameter of that name; only the
+            ' integer value is compared with mParValue.
+            If pars.First.AsInteger = mParValue Then
                 Return True
             Else
                 Return False
