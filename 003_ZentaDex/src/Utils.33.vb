@@ -140,7 +140,6 @@ Partial Public Class Utils
                 ' A failure is only printed to debug output and the method falls through to return
                 ' False.
                 Debug.Print(ex.Message & ex.StackTrace)
-                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
                 t.Dispose()
             End Try
         Else
@@ -158,7 +157,6 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
-                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
                 t.Dispose()
             End Try
         End If
@@ -195,7 +193,6 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
-                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
                 t.Dispose()
             End Try
         Else
@@ -213,7 +210,6 @@ Partial Public Class Utils
                 Return ret
             Catch ex As Exception
                 Debug.Print(ex.Message & ex.StackTrace)
-                If t.GetStatus() = TransactionStatus.Started Then t.RollBack()
                 t.Dispose()
             End Try
         End If
@@ -248,32 +244,22 @@ Partial Public Class Utils
         pbind = localdoc.ParameterBindings
         ' Bind the categories to the parameter 
         If toInstance Then
-            Dim t1 As New Transaction(localdoc, "AddPar")
-            Try
+            Using t1 As New Transaction(localdoc, "AddPar")
                 If (Not localdoc.IsModifiable) Then t1.Start()
                 Dim instanceBinding As InstanceBinding = localdoc.Application.Create.NewInstanceBinding(categories)
                 ' Only Insert is used here; ReInsert is never tried for an already bound definition.
                 Dim ret = pbind.Insert(pDef, instanceBinding, ParGroup)
                 If (t1.HasStarted()) Then t1.Commit()
                 Return ret
-            Catch
-                If t1.GetStatus() = TransactionStatus.Started Then t1.RollBack()
-                t1.Dispose()
-                Throw
-            End Try
+            End Using
         Else
-            Dim t2 As New Transaction(localdoc, "AddPar")
-            Try
+            Using t2 As New Transaction(localdoc, "AddPar")
                 If (Not localdoc.IsModifiable) Then t2.Start()
                 Dim typeBinding As TypeBinding = localdoc.Application.Create.NewTypeBinding(categories)
                 Dim ret = pbind.Insert(pDef, typeBinding, ParGroup)
                 If (t2.HasStarted()) Then t2.Commit()
                 Return ret
-            Catch
-                If t2.GetStatus() = TransactionStatus.Started Then t2.RollBack()
-                t2.Dispose()
-                Throw
-            End Try
+            End Using
         End If
     End Function
 

@@ -277,7 +277,6 @@ Partial Public Class Utils
             End If
         Catch ex As Exception
             ' Any failure, including inside the transaction, is reported as False, not thrown.
-            If tempTrans IsNot Nothing AndAlso tempTrans.GetStatus() = TransactionStatus.Started Then tempTrans.RollBack()
             If tempTrans IsNot Nothing Then tempTrans.Dispose()
             Return False
         End Try

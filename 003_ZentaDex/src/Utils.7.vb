@@ -214,9 +214,6 @@ Partial Public Class Utils
             t.Commit()
 
         End If
-        Catch
-            If IsDocMod AndAlso t.GetStatus() = TransactionStatus.Started Then t.RollBack()
-            Throw
         Finally
             t.Dispose()
         End Try
