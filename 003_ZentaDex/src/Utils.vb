@@ -173,11 +173,6 @@ Partial Public Class Utils
                         fec = New FilteredElementCollector(d, v.Id)
 
                     End If
-                    If thisGetType.Equals(GetType(Area)) Then
-                        thisGetType = GetType(SpatialElement)
-                        doAreas = True
-                    End If
-
                     Dim eles As IList(Of Element) = fec.OfClass(thisGetType).ToElements
                     If doAreas Then
                         Dim tempEles As New List(Of Element)
