@@ -29,7 +29,7 @@ Public Class areaMasses
         myDocInit(commandData)
 
         Dim famPrefix As String = "areaMass_"
-        Dim matPrefix As String = "RmMassMat_"
+        Dim matPrefix As String = "AreaMat_"
         Dim areaHPar As String = "AreaHeight_ZentaDex"
         Dim ogsList As List(Of OverrideGraphicSettings) = createOverrideGraphicsSet(20, 1)
         Dim matIndex As Integer = 0
@@ -184,7 +184,7 @@ Pick:
                 ' Colouring continues from the number of materials that already carry this
                 ' prefix. A second run therefore does not restart at the first colour. The
                 ' index is wrapped into the palette range.
-                matIndex = getMatsbyName("AreaMat_" & floorPar, Nothing).Count
+                matIndex = getMatsbyName(matPrefix & floorPar, Nothing).Count
                 If matIndex > ogsList.Count - 1 Then matIndex = 0
 
                 Dim famTempPath As String = rvtApp.FamilyTemplatePath
@@ -459,9 +459,9 @@ Pick:
                             End Try
 
                             If Not String.IsNullOrWhiteSpace(catName) Then
-                                catName = "AreaMat_" & floorPar & "_" & catName & "_" & sName
+                                catName = matPrefix & floorPar & "_" & catName & "_" & sName
                             Else
-                                catName = "AreaMat_" & floorPar & "_Default" & "_" & sName
+                                catName = matPrefix & floorPar & "_Default" & "_" & sName
                             End If
                             ' There is one material per parameter value, value-parameter and
                             ' scheme. An existing material is reused, so equal values keep the
