@@ -72,7 +72,7 @@ Public Class copyLegendForm
                     Exit Function
                 Else
                     ' Every sheet is listed with its own first title block, blank when it has none.
-                    thisInst = TryCast(New FilteredElementCollector(MYactiveDoc.doc, vSheet.Id).OfCategory(BuiltInCategory.OST_TitleBlocks).WhereElementIsNotElementType.FirstElement, FamilyInstance)
+                    thisInst = getTblockFamily(vSheet)
                     sheetitems(count, 0) = vSheet.Name()
                     sheetitems(count, 1) = vSheet.SheetNumber
                     sheetitems(count, 2) = GetSetParVal(vSheet, "Scale", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
