@@ -194,8 +194,6 @@ Partial Public Class Utils
       Try
         vp = ViewPlan.Create(doc, vdID, levelID)
       Catch ex As Exception
-        If leaveTransRunning = False Then transStop(False, False, False)
-        Return Nothing
       End Try
 
     End If
