@@ -492,10 +492,6 @@ Partial Public Class Utils
                     ' In a family the parameter is added directly, so associateToCats is not
                     ' used here.
                     localdoc.FamilyManager.AddParameter(pardef, parGroup, asInstance)
-
-                    If useZentadexSharedParFile Then setSharedParameterFileToZentaDex(True, False, False)
-
-                    transStop(False, False, False)
                 Else 'not a family document
 
                     Dim sharedParDisFilename = "ZentaDex"
@@ -533,12 +529,11 @@ Partial Public Class Utils
                     Else
                         ParameterAssociateToCategories(pardef, acatSet, asInstance, localdoc, parGroup) ' asinstance=true, so instance parameter else type
                     End If
-
-                    ' Switch back from the ZentaDex shared parameter file.
-                    If useZentadexSharedParFile Then setSharedParameterFileToZentaDex(True, False, False)
-
-                    transStop(False, False, False)
                 End If
+
+                ' Switch back from the ZentaDex shared parameter file.
+                If useZentadexSharedParFile Then setSharedParameterFileToZentaDex(True, False, False)
+                transStop(False, False, False)
                 ' Reaching here means a new parameter was added. existsInProject stays False.
                 res = "Parameter " & myWrap(parName, """", False, False) & " added"
                 Return True
