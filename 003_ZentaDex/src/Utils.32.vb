@@ -64,9 +64,6 @@ Partial Public Class Utils
         Dim sp As SketchPlane
         Try
             If Not dir.Normalize.nearlyequals(XYZ.BasisZ, 0.001, False, True, -1) Then
-                ' Keeps the end point's X and Y but drops it to pt's height, giving the horizontal
-                ' part of dir.
-                Dim pt2 As XYZ = New XYZ(pt.Add(dir).X, pt.Add(dir).Y, pt.Z)
                 pOri = Plane.CreateByOriginAndBasis(pt, ml.Direction, ml.Direction.CrossProduct(XYZ.BasisZ).Normalize)
                 sp = SketchPlane.Create(MYactiveDoc.doc, pOri)
                 modelLineatPoint = TryCast(MYactiveDoc.doc.Create.NewModelCurve(ml, sp), ModelLine)
