@@ -306,7 +306,7 @@ Partial Public Class Utils
                     Dim gs As GraphicsStyle = getLineStyle(s, Nothing, False)
                     If StIDl.myGetElement(Nothing).Name.Equals(catFrom.Name) Then
                         gs = getLineStyle(If(catTo Is Nothing, ownerCat.Name, catTo.Name), Nothing, False)
-                        dl.get_Parameter(BuiltInParameter.FAMILY_CURVE_GSTYLE_PLUS_INVISIBLE).Set(getLineStyle(If(catTo Is Nothing, ownerCat.Name, catTo.Name), Nothing, False).Id)
+                        dl.get_Parameter(BuiltInParameter.FAMILY_CURVE_GSTYLE_PLUS_INVISIBLE).Set(gs.Id)
                     End If
                 End If
 n:
