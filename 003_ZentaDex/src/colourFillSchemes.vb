@@ -221,10 +221,9 @@ Public Class colourFillSchemes
             Dim paramID = cfs.CategoryId
             Dim catLst = Utils.getAllofCategoryInstances(Utils.getCatbyID(CType(paramID.IntegerValue, BuiltInCategory), Nothing), False, Nothing, Nothing)
             If Not catLst Is Nothing AndAlso catLst.Count > 0 Then
-                Dim firstInstance = Utils.getAllofCategoryInstances(Utils.getCatbyID(CType(paramID.IntegerValue, BuiltInCategory), Nothing), False, Nothing, Nothing).First
                 ' Built-in ids read the parameter by its built-in id. Other ids read it through
                 ' the parameter element's definition. The first instance that has it is used.
-                Dim myPar = firstInstance.Parameter(CType(catID.IntegerValue, BuiltInParameter))
+                Dim myPar As Parameter = Nothing
                 Dim parEl As ParameterElement = Nothing
                 If catID.IntegerValue > 0 Then parEl = TryCast(myGetElement(catID, Nothing), ParameterElement)
                 For Each inst In catLst
