@@ -38,8 +38,8 @@ Public Class ViewPrinter
             myRevPrintManager.SelectNewPrintDriver(PrintMgrForm.mySelectedPrinter)
             myRevPrintManager.Apply()
             myRevPrintManager = myDocument.PrintManager
-            Command.batchMode = False
         Catch ex As Exception
+        Finally
             Command.batchMode = False
         End Try
 
