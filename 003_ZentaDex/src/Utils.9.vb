@@ -394,7 +394,7 @@ loop1:
         End If
         Dim maxRow As Long = vals.GetUpperBound(0)
         ' Anything but two columns is rejected. The first column is the key and the second the value.
-        If vals.GetUpperBound(1) > 1 OrElse vals.GetUpperBound(1) < 1 Then
+        If vals.GetUpperBound(1) <> 1 Then
             MsgBox("Excel file must have two columns")
             doc.Close()
             Return (Nothing)
