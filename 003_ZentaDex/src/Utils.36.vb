@@ -177,11 +177,7 @@ getViews:
                 selectedPars = UTILS.stringToSingleArray(sPars, "{")
             End If
         End If
-        sPars = ""
-        For Each s In selectedPars
-            sPars &= s & "{"
-        Next
-        sPars = trimEnd(sPars, "{")
+        sPars = String.Join("{", selectedPars)
         Dim picklist() As String = {"FALSE", "TRUE"}
         For Each v As Level In lvls
             For Each par In selectedPars
@@ -319,12 +315,8 @@ getViews:
                 selectedPars = UTILS.stringToSingleArray(sPars, "{")
             End If
         End If
-        sPars = ""
-        For Each s In selectedPars
-            ' Every name gets a header column, so the header matches the row values.
-            sPars &= s & "{"
-        Next
-        sPars = trimEnd(sPars, "{")
+        ' Every name gets a header column, so the header matches the row values.
+        sPars = String.Join("{", selectedPars)
         For Each v As Autodesk.Revit.DB.View In vl
             For Each par In selectedPars
                 userSelectedPar &= GETSETPARVAL(v, par, "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False) & "{"
