@@ -295,12 +295,7 @@ Partial Public Class Utils
     Public Shared Function ListViewtoStringSingle(ByRef lView As ListView) As String
         Dim rowCount As Long = lView.Items.Count
 
-        'Exit if no data
-        If rowCount = 0 Then Return ""
-
-        Dim colCount = lView.Items(0).SubItems.Count
-
-        Dim retStr As String
+        Dim retStr As String = ""
         For i As Integer = 0 To rowCount - 1
             ' Only the first column is kept, trimmed and followed by a comma; items "A" and " B "
             ' give "A,B,".
