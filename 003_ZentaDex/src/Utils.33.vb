@@ -471,27 +471,21 @@ app:
             MYactiveApp.app.SharedParametersFilename = sharedParFile
             sdf = MYactiveApp.app.OpenSharedParameterFile
         End If
-        If sdf Is Nothing Then
-            If Not originalSharedParFile Is Nothing Then
-                'reset original file
-                MYactiveApp.app.SharedParametersFilename = originalSharedParFile
-            End If
-            Return Nothing
-        End If
-
-        Dim sdg As DefinitionGroups = sdf.Groups
-        For Each sdgs In sdg
-            For Each s2 As ExternalDefinition In sdgs.Definitions
-                ' GUIDs are compared as lower-case strings.
-                If s2.GUID.ToString.ToLower.Equals(findGuid.ToString.ToLower) Then
-                    If Not originalSharedParFile Is Nothing Then
-                        'reset original file
-                        MYactiveApp.app.SharedParametersFilename = originalSharedParFile
+        If sdf IsNot Nothing Then
+            Dim sdg As DefinitionGroups = sdf.Groups
+            For Each sdgs In sdg
+                For Each s2 As ExternalDefinition In sdgs.Definitions
+                    ' GUIDs are compared as lower-case strings.
+                    If s2.GUID.ToString.ToLower.Equals(findGuid.ToString.ToLower) Then
+                        If Not originalSharedParFile Is Nothing Then
+                            'reset original file
+                            MYactiveApp.app.SharedParametersFilename = originalSharedParFile
+                        End If
+                        Return s2
                     End If
-                    Return s2
-                End If
+                Next
             Next
-        Next
+        End If
         ' When no file was attached before the call, sharedParFile stays attached.
         If Not originalSharedParFile Is Nothing Then
             'reset original file
