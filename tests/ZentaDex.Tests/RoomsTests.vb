@@ -702,21 +702,6 @@ Public Class RoomsTests
                                                     PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
                                                     press(f, "cmdImport")
                                                 End Sub)
-        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        PluginSession.WhenShown("AddRoomsForm", Sub(f) press(f, "cmdCancel"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
-        Assert.Equal({"Board Room", "Meeting"}, {14, 15}.Select(Function(i) par(doc, i, "Name")))
-    End Sub
-
-    <Fact>
-    Public Sub AddRoomsImportReportsARowWhoseUniqueIdIsNotFound()
-        PluginSession.Open()
-        Dim list = Path.Combine(Path.GetTempPath(), "rooms-" & Guid.NewGuid().ToString("N") & ".csv")
-        File.WriteAllText(list, "UniqueID,Name" & vbCrLf & "nowhere,Lost" & vbCrLf)
-        PluginSession.WhenShown("AddRoomsForm", Sub(f)
-                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
-                                                    press(f, "cmdImport")
-                                                End Sub)
         Dim logged As New List(Of String)
         PluginSession.WhenShown("dataViewGridForm", Sub(f)
                                                         logged.AddRange(PluginSession.Ctl(Of DataGridView)(f, "DataGridView").Rows.Cast(Of DataGridViewRow)().
@@ -725,6 +710,7 @@ Public Class RoomsTests
                                                     End Sub)
         PluginSession.WhenShown("AddRoomsForm", Sub(f) press(f, "cmdCancel"))
         Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddRooms"))
+        Assert.Equal({"Board Room", "Meeting"}, {14, 15}.Select(Function(i) par(doc, i, "Name")))
         Assert.Contains("nowhere", logged)
     End Sub
 End Class
