@@ -630,7 +630,6 @@ Public Class ViewsTests
         Assert.Equal("Sheet1", doc.GetElement(New ElementId(21)).Name)
     End Sub
 
-    ' The south face of the south wall (10 feet high) is clicked.
     ' No level at 0: levels at 4 and 14 feet move up by 4 and 14.
     <Fact>
     Public Sub Explode3dWorksWhenNoLevelIsAtZero()
@@ -644,6 +643,7 @@ Public Class ViewsTests
         Assert.Equal({"x=0 0 4", "x=0 0 14"}, Saved(doc, "DisplacementElement").Select(Function(l) l.Substring(l.LastIndexOf("x="))))
     End Sub
 
+    ' The south face of the south wall (10 feet high) is clicked.
     <Fact>
     Public Sub SectionFromFaceLooksAtThePickedWallFace()
         Dim doc = Open("Document	title=sample	activeview=20	x.facepicks:s=7f3bdae4-cebb-4523-d777-2b0674a318d5-00000005:2:SURFACE", Section)
