@@ -72,6 +72,22 @@ Public Class ViewsTests
         Return PluginSession.Ctl(Of DataGridView)(f, grid).Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value & ""))).ToList()
     End Function
 
+    ' The Add Sheets dialog importing the file, its log read and applied, the dialog closed when it comes back: the log's rows.
+    Private Shared Function SheetImport(list As String) As List(Of String)
+        Dim log As List(Of String) = Nothing
+        PluginSession.WhenShown("AddSheetsForm", Sub(f)
+                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                    Press(f, "cmdImport")
+                                                End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                       log = Rows(f, "DataGridView")
+                                                       Press(f, "cmdOK")
+                                                   End Sub)
+        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Return log
+    End Function
+
     Private Shared Sub Check(f As Form, ParamArray boxes() As String)
         For Each b In boxes
             PluginSession.Ctl(Of CheckBox)(f, b.TrimStart("-"c)).Checked = Not b.StartsWith("-")
@@ -679,17 +695,7 @@ Public Class ViewsTests
         Dim doc = Open(Sheets)
         Dim list = Path.Combine(dir, "project-sheets.csv")
         File.WriteAllText(list, "UniqueID,Sheet Name,Sheet Number" & vbCrLf & doc.GetElement(New ElementId(97)).UniqueId & ",Second Floor Plan (Revised),A102" & vbCrLf & "uid-999,Lost,Z1" & vbCrLf)
-        Dim log As List(Of String) = Nothing
-        PluginSession.WhenShown("AddSheetsForm", Sub(f)
-                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
-                                                    Press(f, "cmdImport")
-                                                End Sub)
-        PluginSession.WhenShown("dataViewGridForm", Sub(f)
-                                                       log = Rows(f, "DataGridView")
-                                                       Press(f, "cmdOK")
-                                                   End Sub)
-        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        Dim log = SheetImport(list)
         Assert.Equal("Second Floor Plan (Revised)", doc.GetElement(New ElementId(97)).Name)
         Assert.Equal("Ground Floor Plan", doc.GetElement(New ElementId(21)).Name)
         Assert.Equal({"Updated Second Floor Plan (Revised)||", "-- Updated Sheet Name|Second Floor Plan (Revised)|", "FAILED - Sheet of UniqueID uid-999 not found.||"}, log)
@@ -700,13 +706,7 @@ Public Class ViewsTests
         Dim doc = Open(Sheets.Replace("ownerview=97" & vbTab & "loc=P 0 0 0 0", "ownerview=97" & vbTab & "loc=P 0 0 0 0" & vbTab & "p:Drawn By:s=AB"))
         Dim list = Path.Combine(dir, "project-sheets-tblock.csv")
         File.WriteAllText(list, "UniqueID,TBlock:Drawn By" & vbCrLf & doc.GetElement(New ElementId(97)).UniqueId & ",CD" & vbCrLf)
-        PluginSession.WhenShown("AddSheetsForm", Sub(f)
-                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
-                                                    Press(f, "cmdImport")
-                                                End Sub)
-        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
-        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        SheetImport(list)
         Assert.Equal("CD", doc.GetElement(New ElementId(98)).LookupParameter("Drawn By").AsString())
     End Sub
 
@@ -722,13 +722,7 @@ Public Class ViewsTests
             ws.Cell(2, 2).FormulaA1 = "100+2"
             wb.SaveAs(list, New ClosedXML.Excel.SaveOptions With {.EvaluateFormulasBeforeSaving = True})
         End Using
-        PluginSession.WhenShown("AddSheetsForm", Sub(f)
-                                                    PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
-                                                    Press(f, "cmdImport")
-                                                End Sub)
-        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
-        PluginSession.WhenShown("AddSheetsForm", Sub(f) Press(f, "cmdCancel"))
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddSheets"))
+        SheetImport(list)
         Assert.Equal("102", DirectCast(doc.GetElement(New ElementId(97)), ViewSheet).SheetNumber)
     End Sub
 
