@@ -49,6 +49,12 @@ Public Class FilesTests
         Return File.ReadAllText(Path.Combine(Path.GetDirectoryName(GetType(FilesTests).Assembly.Location), "sample.model"))
     End Function
 
+    ' The door family "Door A.rfa" in the folder (its plan view Ref. Level), with more lines ("|" for a tab, "\n" for a line end).
+    Private Shared Sub doorAFamily(fams As String, Optional more As String = "")
+        File.WriteAllText(Path.Combine(fams, "Door A.rfa"), ("Document|title=Door A|family=1\nFamily|id=1|name=|x.ownerfamily:b=1|x.familycategory:e=-2000023\n" &
+                          "ViewPlan|id=2|name=Ref. Level|x.viewtype:s=FloorPlan\n" & more).Replace("|", vbTab).Replace("\n", vbLf))
+    End Sub
+
     Private Shared Function room(doc As Document, number As String) As Element
         Return New FilteredElementCollector(doc).OfCategory(BuiltInCategory.OST_Rooms).First(Function(r) r.LookupParameter("Number").AsString() = number)
     End Function
@@ -333,8 +339,7 @@ Public Class FilesTests
         PluginSession.Open()
         Dim dir = tempDir(), fams = Path.Combine(dir, "fams"), spf = Path.Combine(dir, "shared.txt")
         Directory.CreateDirectory(fams)
-        File.WriteAllText(Path.Combine(fams, "Door A.rfa"), ("Document|title=Door A|family=1\nFamily|id=1|name=|x.ownerfamily:b=1|x.familycategory:e=-2000023\n" &
-                          "ViewPlan|id=2|name=Ref. Level|x.viewtype:s=FloorPlan\n").Replace("|", vbTab).Replace("\n", vbLf))
+        doorAFamily(fams)
         File.WriteAllText(spf, ("*META|VERSION|MINVERSION\nMETA|2|1\n*GROUP|ID|NAME\nGROUP|1|Doors\n*PARAM|GUID|NAME|DATATYPE|DATACATEGORY|GROUP|VISIBLE|DESCRIPTION|USERMODIFIABLE\n" &
                           "PARAM|1b2c3d4e-0000-4000-8000-000000000009|Hardware Set|TEXT||1|1||1\n").Replace("|", vbTab).Replace("\n", vbCrLf))
         Using wb As New XLWorkbook()
@@ -372,8 +377,7 @@ Public Class FilesTests
         PluginSession.Open()
         Dim dir = tempDir(), fams = Path.Combine(dir, "fams")
         Directory.CreateDirectory(fams)
-        File.WriteAllText(Path.Combine(fams, "Door A.rfa"), ("Document|title=Door A|family=1\nFamily|id=1|name=|x.ownerfamily:b=1|x.familycategory:e=-2000023\n" &
-                          "ViewPlan|id=2|name=Ref. Level|x.viewtype:s=FloorPlan\nCategory|id=900|name=Doors|parent=OST_Doors\n").Replace("|", vbTab).Replace("\n", vbLf))
+        doorAFamily(fams, "Category|id=900|name=Doors|parent=OST_Doors\n")
         PluginSession.WhenShown("ProcessFilesForm", Sub(f)
                                                          For Each c In Descendants(f).OfType(Of CheckBox)()
                                                              c.Checked = {"cbDet1", "cbDet2"}.Contains(c.Name)
