@@ -273,7 +273,7 @@ Public Class AnnotationTests
         ' The plug-in's save folder (its SaveTo setting, read at start and changed by any file dialog since): a folder of
         ' this test's own.
         Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "zentadex-text-" & Guid.NewGuid().ToString("N"))).FullName & "/"
-        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ZentaDex").GetType("ZentaDex.Command").GetField("arSaveTo").SetValue(Nothing, folder)
+        PluginSession.SetCommandField("arSaveTo", folder)
         Dim book = folder & "textnotes.txt"
         ' Opening the workbook in its default program (Process.Start on the file) needs a desktop, which this machine
         ' lacks: the command stops there, after writing it.

@@ -181,4 +181,11 @@ Public Class PluginSession
         If failure IsNot Nothing Then Throw New Exception("a form's driver failed: " & failure.Message & vbLf & output.ToString(), failure)
         Return output.ToString()
     End Function
+
+    ''' <summary>
+    ''' Sets a shared field of the plug-in's Command module, as its settings would.
+    ''' </summary>
+    Public Shared Sub SetCommandField(name As String, value As Object)
+        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ZentaDex").GetType("ZentaDex.Command").GetField(name).SetValue(Nothing, value)
+    End Sub
 End Class

@@ -255,7 +255,7 @@ Public Class UtilitiesTests
     Public Sub UserCommandFillsEveryProjectInformationFieldOfItsFileName()
         PluginSession.Open()
         Dim name = String.Concat(Enumerable.Repeat("{Project Number{-{Project Name{-", 3))
-        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "ZentaDex").GetType("ZentaDex.Command").GetField("userAddins").SetValue(Nothing, New String(,) {{"", "", ""}, {"file", "Brief", name & ".pdf"}})
+        PluginSession.SetCommandField("userAddins", New String(,) {{"", "", ""}, {"file", "Brief", name & ".pdf"}})
         Dim output = PluginSession.Run("ZentaDex.userAddin1")
         Assert.Contains("File " & String.Concat(Enumerable.Repeat("2024-001-Sample Office-", 3)) & ".pdf does not exist.", output)
         Assert.Contains("userAddin1: Succeeded", output)
