@@ -517,11 +517,11 @@ Imports Autodesk.Revit.DB
                             Next
                     End Select
                     ' Keeps the previous template if the new type still offers it, otherwise falls
-                    ' back to the first entry.
+                    ' back to the first entry (an empty list leaves the cell as it is).
                     If cellA.Items.Contains(selectedItem) Then
                         cellA.Value = selectedItem
-                    Else
-                        If cellA.Items.Count > 0 Then cellA.Value = cellA.Items(0)
+                    ElseIf cellA.Items.Count > 0 Then
+                        cellA.Value = cellA.Items(0)
                     End If
                     dgViews.CommitEdit(DataGridViewDataErrorContexts.Commit)
                     Dim dr As DataGridViewRow = cell.OwningRow
