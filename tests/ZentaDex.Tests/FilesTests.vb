@@ -672,6 +672,19 @@ Public Class FilesTests
         Assert.Equal("1|0", rows("Families"))
         Assert.True(File.Exists(Path.Combine(Path.ChangeExtension(doc.PathName, Nothing) & "-HealthCheckFamilies", "Single-Flush.rfa")))
     End Sub
+    ' The multi-model health check run on the folder named, every check unticked and no families.
+    Private Shared Sub multiHealthCheck(folder As String)
+        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = folder
+                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
+                                                                 c.Checked = False
+                                                             Next
+                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
+                                                             press(f, "cmdAll")
+                                                         End Sub)
+        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+    End Sub
+
     ' Each model of a folder checked in turn, the measures of all written to healthchk.xlsx in that folder (the run
     ' ends where the plug-in opens the workbook in Excel, which needs a desktop).
     <Fact>
@@ -680,15 +693,7 @@ Public Class FilesTests
         Dim dir = tempDir()
         File.WriteAllText(Path.Combine(dir, "a.rvt"), sampleModel())
         File.WriteAllText(Path.Combine(dir, "b.rvt"), sampleModel() & "Architecture.Room" & vbTab & "id=30" & vbTab & "name=" & vbTab & "cat=OST_Rooms" & vbTab & "level=3" & vbTab & "p.ROOM_NUMBER@Number:s=202" & vbLf)
-        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
-                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = winPath(dir)
-                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
-                                                                 c.Checked = False
-                                                             Next
-                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
-                                                             press(f, "cmdAll")
-                                                         End Sub)
-        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+        multiHealthCheck(winPath(dir))
         Dim rows = sheetRows(Path.Combine(dir, "healthchk.xlsx"))
         Assert.Equal({"Category", "Total Items", "Issue Items"}, rows(0).Take(3))
         Assert.Equal({"a.rvt", "b.rvt"}, rows.Where(Function(r) r(0) = "File").Select(Function(r) Path.GetFileName(r(1))))
@@ -700,15 +705,7 @@ Public Class FilesTests
         Dim doc = PluginSession.Open()
         Dim dir = tempDir()
         PluginSession.OnUi(Sub() doc.SaveAs(Path.Combine(dir, "a.rvt")))
-        PluginSession.WhenShown("healthCheckMultiForm", Sub(f)
-                                                             PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = dir
-                                                             For Each c In Descendants(f).OfType(Of CheckBox)()
-                                                                 c.Checked = False
-                                                             Next
-                                                             PluginSession.Ctl(Of RadioButton)(f, "rbNoFams").Checked = True
-                                                             press(f, "cmdAll")
-                                                         End Sub)
-        Assert.Contains("openFileInDefApp", PluginSession.Run("ZentaDex.healthCheckMulti"))
+        multiHealthCheck(dir)
         Assert.True(doc.IsValidObject)
         Assert.Equal({"3|0"}, sheetRows(Path.Combine(dir, "healthchk.xlsx")).Where(Function(r) r(0) = "Rooms").Select(Function(r) r(1) & "|" & r(2)))
     End Sub
