@@ -78,7 +78,7 @@ Module extensionsModule
         Dim result(endcol - startcol) As String
 
         For a As Integer = startcol To endcol
-            result(a - startcol) = CStr(value(row, a))
+            result(a - startcol) = value(row, a)
         Next
 
         Return result

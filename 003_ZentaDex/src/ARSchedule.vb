@@ -2344,8 +2344,7 @@ ReName:     If System.Windows.Forms.DialogResult.OK = form1.ShowDialog() Then
     Public Shared Function ARcreateDetailLine(p1 As XYZ, p2 As XYZ) As DetailCurve
         Dim dLine As Line = Line.CreateBound(p1, p2)
 
-        Dim detailLine As DetailCurve = MYactiveDoc.doc.Create.NewDetailCurve(MYactiveDoc.doc.ActiveView, dLine)
-        Return detailLine
+        Return MYactiveDoc.doc.Create.NewDetailCurve(MYactiveDoc.doc.ActiveView, dLine)
     End Function
 
     ''' <summary>

@@ -309,14 +309,14 @@ Imports Autodesk.Revit.DB
             l.Name = arr(x, 0)
             l.ViewTemplate = arr(x, 1)
             l.LegendType = arr(x, 2)
-            l.xSpacing = unitsProjtoNative(CStr(arr(x, 3)), Nothing)
-            l.ySpacing = unitsProjtoNative(CStr(arr(x, 4)), Nothing)
-            l.xGap = unitsProjtoNative(CStr(arr(x, 5)), Nothing)
-            l.yGap = unitsProjtoNative(CStr(arr(x, 6)), Nothing)
+            l.xSpacing = unitsProjtoNative(arr(x, 3), Nothing)
+            l.ySpacing = unitsProjtoNative(arr(x, 4), Nothing)
+            l.xGap = unitsProjtoNative(arr(x, 5), Nothing)
+            l.yGap = unitsProjtoNative(arr(x, 6), Nothing)
 
             l.SheetSize = arr(x, 7)
             l.dimension = CBool(arr(x, 8))
-            l.DimOffset = unitsProjtoNative(CStr(arr(x, 9)), Nothing)
+            l.DimOffset = unitsProjtoNative(arr(x, 9), Nothing)
 
             l.SortBy = arr(x, 10)
             l.DimStyle = arr(x, 11)
@@ -326,8 +326,8 @@ Imports Autodesk.Revit.DB
             Dim pc As Integer
             If Not newParFormat Then
                 l.OnGrid = CBool(arr(x, 14))
-                l.pageWidth = unitsProjtoNative(CStr(arr(x, 15)), Nothing)
-                l.pageHeight = unitsProjtoNative(CStr(arr(x, 16)), Nothing)
+                l.pageWidth = unitsProjtoNative(arr(x, 15), Nothing)
+                l.pageHeight = unitsProjtoNative(arr(x, 16), Nothing)
                 l.Filter = arr(x, 18)
                 Try
                     l.wrapText = CBool(arr(x, 19))

@@ -291,7 +291,7 @@ Public Class AddRooms
         ' WherePasses narrows the collector itself, so the query below sees only rooms. The first
         ' match is returned, or Nothing if there is none.
         myRmCollect.WherePasses(myRmFilter).ToElements()
-        Dim myRoom1 = From element In myRmCollect Where DirectCast(TryCast(element, Room), Room).Number = number Select element
+        Dim myRoom1 = From element In myRmCollect Where TryCast(element, Room).Number = number Select element
         For Each elem As Room In myRoom1
             Return elem
         Next

@@ -120,9 +120,9 @@ Public Class AddViews : Implements IExternalCommand
                 Dim vUp As New XYZ(vVals(i, p), vVals(i, p + 1), vVals(i, p + 2))
                 p = 14
                 Dim vDir As New XYZ(vVals(i, p), vVals(i, p + 1), vVals(i, p + 2))
-                Dim vFarDist As String = CStr(vVals(i, 20))
-                Dim vFarClipActive As String = CStr(vVals(i, 21))
-                Dim vScale As String = CStr(vVals(i, 22))
+                Dim vFarDist As String = vVals(i, 20)
+                Dim vFarClipActive As String = vVals(i, 21)
+                Dim vScale As String = vVals(i, 22)
 
                 Dim trans As Transform = Transform.Identity
                 trans.Origin = vOrigin
