@@ -544,24 +544,24 @@ onex:
                 transgroup.Assimilate()
                 Dim failmsg As String = logtxt
                 Dim Tmsg As String = "Mass Creation Log. Created " & i & " areas"
-                Dim msgType As String = "OK"
-                Dim presel As String = "{"
-                Dim postsel As String = "}"
-                Dim showbut As String = "Description{Information}"
-                Dim limit As Boolean = False
-                Dim headerString As String = "AREA MASSES"
-                Dim ctrl As Boolean = False
-                Dim fontMult As Double = 1
-                Dim preSelev As Integer = 0
-                Dim postSelev As Integer = 0
-                Dim shad As Boolean = False
-                Dim log As Boolean = True
-                Dim xrefs As String() = Nothing
-                Dim opentxt As Boolean = True
-                Dim catnm As String = ""
-                Dim btnPickDictfail As Boolean = False
-                Dim ssbtnDict As dynamicCMS = Nothing
-                Call advancedErrorlogbox(failmsg, Tmsg, msgType, presel, postsel, showbut, limit, headerString, ctrl, fontMult, preSelev, postSelev, Nothing, shad, log, xrefs, True, True, opentxt, catnm, btnPickDictfail, False, ssbtnDict, False, Nothing, False)
+                Dim cmdButton As String = "OK"
+                Dim fieldSplitChar As String = "{"
+                Dim rowSplitChar As String = "}"
+                Dim header As String = "Description{Information}"
+                Dim returnSelection As Boolean = False
+                Dim helpReference As String = "AREA MASSES"
+                Dim hideId As Boolean = False
+                Dim widthMultiplier As Double = 1
+                Dim sortCol As Integer = 0
+                Dim timerSecs As Integer = 0
+                Dim horizScroll As Boolean = False
+                Dim sortable As Boolean = True
+                Dim widths As String() = Nothing
+                Dim sortReturnValues As Boolean = True
+                Dim saveSuffix As String = ""
+                Dim addPickParsCmd As Boolean = False
+                Dim addedCMS As dynamicCMS = Nothing
+                Call advancedErrorlogbox(failmsg, Tmsg, cmdButton, fieldSplitChar, rowSplitChar, header, returnSelection, helpReference, hideId, widthMultiplier, sortCol, timerSecs, Nothing, horizScroll, sortable, widths, True, True, sortReturnValues, saveSuffix, addPickParsCmd, False, addedCMS, False, Nothing, False)
 
 
                 Dim newerView As String = "Area Masses-" & floorPar
