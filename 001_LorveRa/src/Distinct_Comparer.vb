@@ -19,8 +19,8 @@ Class myProjectTimerProjectComparer
     ''' decide by Equals alone.
     ''' </summary>
     Public Overloads Function GetHashCode(ByVal obj As myProjectTimerClass) As Integer Implements IEqualityComparer(Of myProjectTimerClass).GetHashCode
-        Dim hashProductName As Integer
-        Return hashProductName
+        Dim hashCode As Integer
+        Return hashCode
     End Function
 End Class
 
@@ -34,8 +34,8 @@ Class myProjectTimerUserProjectComparer
         Return ((x.User = y.User) And (x.Project = y.Project))
     End Function
     Public Overloads Function GetHashCode(ByVal obj As myProjectTimerClass) As Integer Implements IEqualityComparer(Of myProjectTimerClass).GetHashCode
-        Dim hashProductName As Integer
-        Return hashProductName
+        Dim hashCode As Integer
+        Return hashCode
     End Function
 End Class
 
@@ -49,8 +49,8 @@ Class myProjectTimerUserProjectDateComparer
         Return ((x.User = y.User) And (x.Project = y.Project) And (x.RecordTime.Date = y.RecordTime.Date))
     End Function
     Public Overloads Function GetHashCode(ByVal obj As myProjectTimerClass) As Integer Implements IEqualityComparer(Of myProjectTimerClass).GetHashCode
-        Dim hashProductName As Integer
-        Return hashProductName
+        Dim hashCode As Integer
+        Return hashCode
     End Function
 End Class
 
@@ -70,7 +70,7 @@ Class myProjectTimerUserProjectWeekComparer
         End If
     End Function
     Public Overloads Function GetHashCode(ByVal obj As myProjectTimerClass) As Integer Implements IEqualityComparer(Of myProjectTimerClass).GetHashCode
-        Dim hashProductName As Integer
-        Return hashProductName
+        Dim hashCode As Integer
+        Return hashCode
     End Function
 End Class

@@ -288,7 +288,7 @@ Partial Public Class Utils
 
         Dim retln As Long = -1
         Dim enln As Long = 0
-        Dim hadmet As Boolean = False
+        Dim digitSeen As Boolean = False
         If str.Length < 1 Then
             Return Nothing
         End If
@@ -297,15 +297,15 @@ Partial Public Class Utils
             ' And binds tighter than Or, so a digit always matches but a period matches only after
             ' a digit has been seen. "v.3" gives "3", "ab12.5cd" gives "12.5", and "1.2.3" or
             ' "12." come back whole.
-            If str.Chars(i) Like "#" Or str.Chars(i) = "." And hadmet Then
-                If hadmet = False Then
-                    hadmet = True
+            If str.Chars(i) Like "#" Or str.Chars(i) = "." And digitSeen Then
+                If digitSeen = False Then
+                    digitSeen = True
                     retln = i
                     enln = i
                 End If
                 enln = i
             Else
-                If hadmet Then Exit For
+                If digitSeen Then Exit For
             End If
         Next
         If retln >= 0 Then

@@ -233,9 +233,9 @@ Partial Public Class ARCWSchedule
                         plele.Elev = elevElem
                         Dim cwEtag As IndependentTag = Nothing
                         ' When no elevation tag type is chosen, the wall tag is skipped.
-                        Dim ciat As Boolean = (CWSettings.ElevTag Is Nothing)
+                        Dim noTagType As Boolean = (CWSettings.ElevTag Is Nothing)
                         Try
-                            If Not ciat Then
+                            If Not noTagType Then
                                 pbar.label.Text = "Processing - " & mk & " - Tagging Elevation"
                                 Application.DoEvents()
                                 Dim bbelev As BoundingBoxXYZ = Nothing
@@ -358,7 +358,7 @@ Partial Public Class ARCWSchedule
 
                         transStart("Place Text")
                         Dim planTg As IndependentTag = Nothing
-                        Dim ciat As Boolean = (CWSettings.PlanTag Is Nothing)
+                        Dim noTagType As Boolean = (CWSettings.PlanTag Is Nothing)
 
                         Dim edgeCurves = faceUtils.curveloopAscurveList(dupview.GetCropRegionShapeManager.GetCropShape.First)
 
@@ -416,7 +416,7 @@ Partial Public Class ARCWSchedule
 
                         ' Plan tag failures are ignored, and the rotated copy is kept untagged.
                         Try
-                            If Not ciat Then planTg = IndependentTag.Create(dupview.Document, dupview.Id, cwcl.Ref, False, TagMode.TM_ADDBY_CATEGORY, TagOrientation.Horizontal, uvgpoint)
+                            If Not noTagType Then planTg = IndependentTag.Create(dupview.Document, dupview.Id, cwcl.Ref, False, TagMode.TM_ADDBY_CATEGORY, TagOrientation.Horizontal, uvgpoint)
                             If Not planTg Is Nothing AndAlso planTg.GetTypeId.IntegerValue <> CWSettings.PlanTag.Id.IntegerValue Then
                                 planTg.ChangeTypeId(CWSettings.PlanTag.Id)
                             End If

@@ -58,7 +58,7 @@ Partial Public Class ARCWSchedule
             Dim vpinfo(,) As String
             Dim SizeUpdated As Boolean
             Dim tempSheet As Autodesk.Revit.DB.ViewSheet
-            Dim pgsortro As List(Of pageSorterClass)
+            Dim pagePlacements As List(Of pageSorterClass)
             Dim sht As Autodesk.Revit.DB.ViewSheet = Nothing
 
             If Not Utils.chkViewExists_Delete(shtName, delExisting, sht, ViewType.Undefined, Nothing, False, Nothing, Nothing, Nothing) Then
@@ -213,18 +213,18 @@ Partial Public Class ARCWSchedule
             vn.Document.Delete(tempSheet.Id)
             Utils.transStop(True, False, False)
 
-            pgsortro = New List(Of pageSorterClass)
+            pagePlacements = New List(Of pageSorterClass)
 
-            ' sortToPages fills pgsortro with page, row, position and size per view. An empty
-            ' result makes pgsortro(0) throw.
-            vpinfo = pageSorter.sortToPages(vpinfo, Xclr, Yclr, diaSpacingX, diaSpacingy, grp, pgsortro)
+            ' sortToPages fills pagePlacements with page, row, position and size per view. An empty
+            ' result makes pagePlacements(0) throw.
+            vpinfo = pageSorter.sortToPages(vpinfo, Xclr, Yclr, diaSpacingX, diaSpacingy, grp, pagePlacements)
 
             If Sheets Is Nothing Then Sheets = New List(Of ElementId)
 
             Dim tblockname As String
-            Dim startSht As Integer = pgsortro(0).Page
-            Dim startRw As Integer = pgsortro(0).Row
-            Dim sheetHt As Double = pgsortro(0).RowHeight
+            Dim startSht As Integer = pagePlacements(0).Page
+            Dim startRw As Integer = pagePlacements(0).Row
+            Dim sheetHt As Double = pagePlacements(0).RowHeight
             Utils.transStart("ZentaDex", False)
 
             Dim curSheet As ViewSheet = Nothing
@@ -282,15 +282,15 @@ Partial Public Class ARCWSchedule
             End If
             Using pb As ProgressForm = Utils.progressBar(vpinfo.GetUpperBound(0), "Placing Views on sheets", True)
                 Dim failoverMessage As Boolean = False
-                For i As Integer = 0 To pgsortro.Count - 1
+                For i As Integer = 0 To pagePlacements.Count - 1
 
-                    Dim pgSrt As pageSorterClass = pgsortro(i)
+                    Dim pgSrt As pageSorterClass = pagePlacements(i)
                     Dim curView As Autodesk.Revit.DB.View = myGetElement(pgSrt.viewId, Nothing)
                     Dim cwc As myCurtainWallClass = myGetByViewId(myCWCs, curView)
 
                     pb.label.Text = "Sheet " & pgSrt.Page & ": Placing View " & curView.Name
                     pb.pBar.PerformStep()
-                    ' pgsortro is expected in page then row order. sheetHt changes only when a
+                    ' pagePlacements is expected in page then row order. sheetHt changes only when a
                     ' new row or page starts.
                     If startRw <> pgSrt.Row Then
                         startRw = pgSrt.Row
@@ -358,7 +358,7 @@ Partial Public Class ARCWSchedule
                     End If
                     pgSrt.viewPort = vp
 
-                    Dim priorVp As pageSorterClass = myGetPreviousViewport(pgsortro, pgSrt)
+                    Dim priorVp As pageSorterClass = myGetPreviousViewport(pagePlacements, pgSrt)
 
                     Dim priorViewport As Viewport = Nothing
                     If Not priorVp Is Nothing Then priorViewport = priorVp.viewPort

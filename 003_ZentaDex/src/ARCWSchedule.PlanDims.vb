@@ -67,8 +67,8 @@ Partial Public Class ARCWSchedule
         Dim el As Element
         Dim thisMullion As Mullion
         Dim thisPanel As Panel
-        For Each Idk As ElementId In list
-            el = Idk.myGetElement(w.Document)
+        For Each compId As ElementId In list
+            el = compId.myGetElement(w.Document)
             thisMullion = TryCast(el, Mullion)
             thisPanel = Nothing
             If thisMullion Is Nothing Then
@@ -83,7 +83,7 @@ Partial Public Class ARCWSchedule
                         ' elevation, so horizontal mullions and those above or below the cut are
                         ' left out.
                         If mLoc.Direction.nearlyEquals(XYZ.BasisZ, 0.001, False, True, -1.0) AndAlso mLoc.myVerticalLineSpansRL(viewCutElev) Then
-                            VertsIn.Add(Idk)
+                            VertsIn.Add(compId)
                         End If
                     End If
                 End If
@@ -93,7 +93,7 @@ Partial Public Class ARCWSchedule
                     Dim tline As Line = mycreateline(linkTrans.OfPoint(bb1.Min), linkTrans.OfPoint(bb1.Min.Add(New XYZ(0, 0, bb1.Max.Z - bb1.Min.Z))))
                     If tline IsNot Nothing Then
                         If tline.myVerticalLineSpansRL(viewCutElev) Then
-                            VertsIn.Add(Idk)
+                            VertsIn.Add(compId)
                         End If
                     End If
                 End If
@@ -101,8 +101,8 @@ Partial Public Class ARCWSchedule
         Next
         Dim mullionsFound As Boolean = listNdx.Count > 0 AndAlso VertsIn.Count > 0
         If Not mullionsFound Then
-            For Each Idk As ElementId In cgrd.GetPanelIds
-                Dim thisPanel1 As Panel = TryCast(Idk.myGetElement(w.Document), Panel)
+            For Each compId As ElementId In cgrd.GetPanelIds
+                Dim thisPanel1 As Panel = TryCast(compId.myGetElement(w.Document), Panel)
                 If thisPanel1 IsNot Nothing Then
                     Dim bb2 As BoundingBoxXYZ = thisPanel1.BoundingBox(v)
                     If bb2 IsNot Nothing Then
@@ -111,7 +111,7 @@ Partial Public Class ARCWSchedule
                         ' Panels are tested against the cut elevation in host coordinates, after the
                         ' link transform is applied to their view bounding box.
                         If viewCutElev <= maxT.Z AndAlso viewCutElev >= minT.Z Then
-                            VertsIn.Add(Idk)
+                            VertsIn.Add(compId)
                         End If
                     End If
                 End If

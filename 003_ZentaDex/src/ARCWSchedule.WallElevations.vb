@@ -210,7 +210,7 @@ Partial Public Class ARCWSchedule
         transStart("VTemplate", False)
         ElementTransformUtils.MoveElement(pDoc, eMarker.Id, translationVector)
         ' This removes the slot 3 helper view and leaves the marker holding nsec1.
-        Dim rthing As List(Of ElementId) = pDoc.Delete(aElev.Id)
+        Dim deletedIds As List(Of ElementId) = pDoc.Delete(aElev.Id)
         Dim opt = New Options() With {.View = nsec1, .ComputeReferences = False, .IncludeNonVisibleObjects = True}
         Dim wallFaceSegs As List(Of Line) = Nothing
         Dim wallSolid As Solid = faceUtils.GetSolid(w, opt, linkTrans, wallFaceSegs, False, Nothing)
@@ -228,16 +228,16 @@ Partial Public Class ARCWSchedule
         If WallV3 Is Nothing Then
             If vBounds Is Nothing Then
                 If wallFaceSegs IsNot Nothing AndAlso wallFaceSegs.Count > 3 Then
-                    Dim tcux As New List(Of Curve)
+                    Dim faceCurves As New List(Of Curve)
                     For Each ln As Curve In wallFaceSegs
-                        tcux.Add(ln)
+                        faceCurves.Add(ln)
                     Next
                     Try
-                        vBounds = CurveLoop.Create(tcux)
+                        vBounds = CurveLoop.Create(faceCurves)
                     Catch ex As Exception
                     End Try
                     If vBounds IsNot Nothing Then
-                        WallV3crv = tcux
+                        WallV3crv = faceCurves
                         archFix = True
                     End If
                 End If

@@ -375,7 +375,7 @@ Partial Public Class ARCWSchedule
         Dim parSelectString As String
         Dim wallcolmod As List(Of Wall) = New List(Of Wall)
         Dim addedIDs As New List(Of ElementId)
-        Dim nanMod As List(Of Reference) = New List(Of Reference)
+        Dim filteredRefs As List(Of Reference) = New List(Of Reference)
         Dim idCompare As New elementIDComparer()
 
         If filterRule = "(Pick)" Then
@@ -423,20 +423,20 @@ Partial Public Class ARCWSchedule
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(idType)
                     wallcolmod.Add(wall)
-                    nanMod.Add(wallRef)
+                    filteredRefs.Add(wallRef)
                 End If
             Else
                 If ImportExportFormatted.complexRule(myGetElement(wall.GetTypeId), filterRule) Then
                     'the rule check has already been done. this is for remebering typeids for same type as already processed and excluded
                     addedIDs.Add(wall.Id)
                     wallcolmod.Add(wall)
-                    nanMod.Add(wallRef)
+                    filteredRefs.Add(wallRef)
                 End If
             End If
 
         Next
 
-        Return nanMod
+        Return filteredRefs
 
     End Function
     Public Shared Function filterCurtainWallsbyParameter(ByVal walls As List(Of Wall), ByVal filterRule As String, Optional filterElement As Boolean = False) As IList(Of Wall)

@@ -66,33 +66,33 @@ Public Class AddSheetsForm
 
     Private Sub UseProjectFolderToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseProjectFolderToolStripMenuItem.Click
         Dim c As String = getFileNameOrPath(MYactiveDoc.doc.PathName, True, False)
-        Dim africle As String = getFileNameOrPath(tbFile.Text, False, False)
+        Dim fileName As String = getFileNameOrPath(tbFile.Text, False, False)
         ' Keeps the current file name and replaces only its folder with the model's folder.
-        tbFile.Text = addSlashtoFolder(c) & africle
+        tbFile.Text = addSlashtoFolder(c) & fileName
     End Sub
 
     Private Sub UseCentralPathToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseCentralPathToolStripMenuItem.Click
         Dim c As String = getFileNameOrPath(getFullRevitProjectPath(MYactiveDoc.doc), True, False)
-        Dim africle As String = getFileNameOrPath(tbFile.Text, False, False)
-        tbFile.Text = addSlashtoFolder(c) & africle
+        Dim fileName As String = getFileNameOrPath(tbFile.Text, False, False)
+        tbFile.Text = addSlashtoFolder(c) & fileName
     End Sub
 
     Private Sub UseProjectFolderExportsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseProjectFolderExportsToolStripMenuItem.Click
         Dim s As String = addSlashtoFolder(getFileNameOrPath(MYactiveDoc.doc.PathName, True, False))
-        Dim africle As String = getFileNameOrPath(tbFile.Text, False, False)
+        Dim fileName As String = getFileNameOrPath(tbFile.Text, False, False)
         s = s & "exports\"
         ' If the folder cannot be created, tbFile keeps its old path and only a message is shown.
         If Not Directory.Exists(s) Then
             Try
                 Dim di As DirectoryInfo = Directory.CreateDirectory(s)
                 If Not di Is Nothing Then
-                    tbFile.Text = s & africle
+                    tbFile.Text = s & fileName
                 End If
             Catch ex As Exception
                 MsgBox("Unable to access/create directory: " & s)
             End Try
         Else
-            tbFile.Text = s & africle
+            tbFile.Text = s & fileName
         End If
 
 
@@ -100,19 +100,19 @@ Public Class AddSheetsForm
 
     Private Sub UseCentralPathExportsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UseCentralPathExportsToolStripMenuItem.Click
         Dim s As String = addSlashtoFolder(getFileNameOrPath(getFullRevitProjectPath(MYactiveDoc.doc), True, False))
-        Dim africle As String = getFileNameOrPath(tbFile.Text, False, False)
+        Dim fileName As String = getFileNameOrPath(tbFile.Text, False, False)
         s = s & "exports\"
         If Not Directory.Exists(s) Then
             Try
                 Dim di As DirectoryInfo = Directory.CreateDirectory(s)
                 If Not di Is Nothing Then
-                    tbFile.Text = s & africle
+                    tbFile.Text = s & fileName
                 End If
             Catch ex As Exception
                 MsgBox("Unable to access/create directory: " & s)
             End Try
         Else
-            tbFile.Text = s & africle
+            tbFile.Text = s & fileName
         End If
 
     End Sub

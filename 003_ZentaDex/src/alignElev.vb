@@ -52,8 +52,8 @@ Public Class alignElev
 
             Dim el = MYactiveDoc.doc.GetElement(pickRef)
             ' A face that is not planar is skipped and the face pick is repeated.
-            Dim doginal = TryCast(el.GetGeometryObjectFromReference(pickRef), PlanarFace)
-            If doginal Is Nothing Then Continue While
+            Dim pickedFace = TryCast(el.GetGeometryObjectFromReference(pickRef), PlanarFace)
+            If pickedFace Is Nothing Then Continue While
 
             Dim emk = pickAnElement("Select the elevation marker", New elevationPointerSelectionFilter)
             If emk Is Nothing Then
@@ -87,7 +87,7 @@ Public Class alignElev
                 Dim trident = Transform.Identity
                 ' The elevation should look into the face, which is opposite the face's outward
                 ' normal.
-                Dim emDesiredViewDir As XYZ = doginal.FaceNormal.Negate
+                Dim emDesiredViewDir As XYZ = pickedFace.FaceNormal.Negate
                 Dim ang_is = myAngle(emDesiredViewDir)
                 Dim ang_rev_Is = myAngle(vs.ViewDirection.Negate)
                 Dim rotAng = ang_is - ang_rev_Is
@@ -113,7 +113,7 @@ Public Class alignElev
                     If Command.debugAr Then viewSectionInfo(vs, "After Rotation")
                 End If
                 ' The cut plane is moved even when no rotation was needed.
-                moveViewSectionCutPlane(vs, doginal, elevOffset)
+                moveViewSectionCutPlane(vs, pickedFace, elevOffset)
             End If
             If tg.HasStarted Then
                 tg.Assimilate()

@@ -64,20 +64,20 @@ Public Class areaMassesForm
 
         If mode = True Then
 
-            Dim blah As String = ""
+            Dim selectedPars As String = ""
             ' Each name is followed by "{", e.g. "Department{Level{"; splitting leaves an empty
             ' last piece, and names not in the list are skipped.
             For Each itm As String In lbPars.CheckedItems
-                blah &= itm & "{"
+                selectedPars &= itm & "{"
             Next
 
-            getSetStrVar("areaMasses", blah, "SelectedPars", mode, "")
+            getSetStrVar("areaMasses", selectedPars, "SelectedPars", mode, "")
 
         Else
 
-            Dim blah As String = ""
-            getSetStrVar("areaMasses", blah, "SelectedPars", mode, "")
-            Dim parItems() As String = blah.Split("{"c)
+            Dim selectedPars As String = ""
+            getSetStrVar("areaMasses", selectedPars, "SelectedPars", mode, "")
+            Dim parItems() As String = selectedPars.Split("{"c)
 
             For i As Integer = 0 To parItems.GetUpperBound(0)
                 If lbPars.Items.Contains(parItems(i)) = True Then
