@@ -388,9 +388,7 @@ Partial Public Class Utils
     End Function
 
     Public Shared Function ArNotepad(fname As String) As Boolean
-        Dim ts As Integer = 0
-        ts = Shell("notepad " & wrap(fname, False, False, ","), AppWinStyle.NormalFocus)
-        Return ts
+        Return Shell("notepad " & wrap(fname, False, False, ","), AppWinStyle.NormalFocus)
     End Function
     Public Shared Function ExcelOpen(ByVal fname As String, Optional ByVal newFile As Boolean = False, Optional ByVal waitForClose As Boolean = False) As Integer
         'returns taskhandle of the app
