@@ -316,9 +316,8 @@ Public Class ARSchedule : Implements IExternalCommand
                 fi = mf2.myGetElement(Nothing)
                 mf &= "Requires placement{" & fi.myGetFamilyName("NotSet", False) & "{" & fi.Name & "}"
             Next
-            Dim message As String = mf
             Dim caption As String = "Missing Items requiring rectification"
-            Call Utils.advancedErrorlogbox(message, caption, "OK", "{", "}", "Message{Family{Type", False, "ARLEGEND", False, 2.0, 2, 0, Nothing, False, True, Nothing, True, True, True, "", False, False, Nothing, False, Nothing, False)
+            Call Utils.advancedErrorlogbox(mf, caption, "OK", "{", "}", "Message{Family{Type", False, "ARLEGEND", False, 2.0, 2, 0, Nothing, False, True, Nothing, True, True, True, "", False, False, Nothing, False, Nothing, False)
         End If
     End Function
 
@@ -360,12 +359,12 @@ Public Class ARSchedule : Implements IExternalCommand
         res = Utils.checkForDuplicates(res)
 
         Dim cat As Integer = 0
-        Dim par_today As Boolean = True
+        Dim keepFirst As Boolean = True
         If res(0) = "UniqueID" Then cat = 1 'first par is UniqueID
         If res(0) = "Category" Then cat = 3 'in this case no elements are empty means none are in links
 
         If pickPars = True Then
-            res = Utils.parsSelect(res, par_today, cat, False, "|", "impExp")
+            res = Utils.parsSelect(res, keepFirst, cat, False, "|", "impExp")
         End If
         Return res
     End Function
