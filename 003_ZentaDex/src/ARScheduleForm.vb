@@ -245,8 +245,8 @@ Imports Autodesk.Revit.DB
         setvars(True)
     End Sub
     Private Sub cmdControlFile_Click(sender As Object, e As EventArgs, Optional ByRef retCancel As Boolean = False) Handles cmdBrowse.Click
-        Dim filter As String = "File for excel import/export"
-        Dim sval As String = browseForExcelFile(tbControlFile.Text, Nothing, False, filter, False, True, False)
+        Dim message As String = "File for excel import/export"
+        Dim sval As String = browseForExcelFile(tbControlFile.Text, Nothing, False, message, False, True, False)
         ' Picking the same file again does not reload it. retCancel is set only when no file is
         ' chosen.
         If Not sval Is Nothing Then
@@ -261,8 +261,8 @@ Imports Autodesk.Revit.DB
     End Sub
 
     Private Sub cmdSaveAs_Click(sender As Object, e As EventArgs) Handles cmdSaveAs.Click
-        Dim filter As String = "File for excel import/export"
-        Dim sval As String = browseForExcelFile(tbControlFile.Text, Nothing, False, filter, True, False, False)
+        Dim message As String = "File for excel import/export"
+        Dim sval As String = browseForExcelFile(tbControlFile.Text, Nothing, False, message, True, False, False)
         If Not sval Is Nothing Then
             tbControlFile.Text = sval
             ' Forcing changed makes setvars write the current legends to the new path before they

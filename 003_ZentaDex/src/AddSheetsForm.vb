@@ -8,10 +8,10 @@ Imports System.IO
 Public Class AddSheetsForm
     Private Sub cmdDir_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDir.Click
         Dim strIn As String = tbFile.Text
-        Dim strXL As Boolean = True
+        Dim fileTypeIsCSV As Boolean = True
         Dim strTitle As String = "File for excel import/export"
         ' A result of Nothing leaves the current path in tbFile unchanged.
-        Dim newStr As String = browseForExcelFile(strIn, Nothing, strXL, strTitle, False, False, False)
+        Dim newStr As String = browseForExcelFile(strIn, Nothing, fileTypeIsCSV, strTitle, False, False, False)
         If Not IsNothing(newStr) Then
             tbFile.Text = newStr
         End If
