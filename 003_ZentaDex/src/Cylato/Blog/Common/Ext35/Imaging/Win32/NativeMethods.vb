@@ -129,7 +129,7 @@ End Interface
 ''' are released through Free.
 ''' </summary>
 <Guid("00000002-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), ComImport()> _
-Friend Interface IMallocddd
+Friend Interface IMalloc
     <PreserveSig()> _
     Function Alloc(cb As Integer) As IntPtr
     <PreserveSig()> _
