@@ -470,7 +470,7 @@ Public Class dimTextFit : Implements IExternalCommand
             fstyle += FontStyle.Underline
         End If
 
-        Return New System.Drawing.Font(fontname, CDbl(fontsize * 100), fstyle, GraphicsUnit.Inch)
+        Return New System.Drawing.Font(fontname, fontsize * 100, fstyle, GraphicsUnit.Inch)
 
     End Function
 

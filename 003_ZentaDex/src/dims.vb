@@ -708,7 +708,7 @@ skipLevel:
         ' picking. Only straight walls parallel to the first straight wall add crossing walls and
         ' grids.
         For Each wall As Wall In pickedWalls
-            Dim curve As Curve = CType(CType(wall.Location, LocationCurve).Curve, Curve)
+            Dim curve As Curve = CType(wall.Location, LocationCurve).Curve
             If TypeOf curve Is Line Then
 
                 Dim curve2 As Line = TryCast(curve, Line)
@@ -1612,7 +1612,7 @@ nf1:         'This is ok here as being sorted later on.
             For Each e As ElementId In elements
 
                 Dim w As Wall = CType(myGetElement(e), Wall)
-                Dim wLine As Curve = CType(CType(w.Location, LocationCurve).Curve, Curve)
+                Dim wLine As Curve = CType(w.Location, LocationCurve).Curve
                 Dim line As Line = TryCast(wLine, Line)
                 If TypeOf wLine Is Line Then
 
