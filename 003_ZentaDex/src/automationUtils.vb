@@ -247,8 +247,7 @@ Public Class automationUtils
         Dim wintop = UAfindAutoElementbyName(winMain, ControlType.Pane, "RibbonHostWindow", False)
         ' custom without a name ??
         Dim custZentaDex = UAfindAutoElementbyName(wintop, ControlType.Custom, "zentadex", False)
-        Dim combo = UAfindAutoElementbyName(custZentaDex, ControlType.Custom, val, False)
-        Return combo
+        Return UAfindAutoElementbyName(custZentaDex, ControlType.Custom, val, False)
     End Function
 
     Public Shared Function samplepressButton(ByVal winName As String, ByVal buttonName As String _

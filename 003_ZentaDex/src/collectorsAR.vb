@@ -127,8 +127,7 @@ Public Class collectorsAR
         Dim wallInstances = New FilteredElementCollector(MYactiveDoc.doc).WherePasses(catFilter).ToElements
         Dim invcatFilter As ElementParameterFilter = New ElementParameterFilter(ruleValue)
 
-        Dim InvInstances = New FilteredElementCollector(MYactiveDoc.doc).WherePasses(invcatFilter).ToElements
-        Return InvInstances
+        Return New FilteredElementCollector(MYactiveDoc.doc).WherePasses(invcatFilter).ToElements
     End Function
     Shared Function collectionByParameterGreaterThanValue(builtinPar As BuiltInParameter, ByVal Value As Double, Optional inverted As Boolean = False) As ICollection(Of Element)
         Dim paramValueProvider As ParameterValueProvider = New ParameterValueProvider(New ElementId(builtinPar))
