@@ -777,9 +777,9 @@ Public Class copySheetsBetweenProj
                 If c.Parent IsNot Nothing Then
                     Try
                         Debug.Print(c.Parent.Name)
-                        Dim vly = v2.Document.Settings.Categories(c.Parent.Name)
-                        If Not vly Is Nothing Then
-                            newcat = vly.SubCategories.Item(c.Name)
+                        Dim parentCat = v2.Document.Settings.Categories(c.Parent.Name)
+                        If Not parentCat Is Nothing Then
+                            newcat = parentCat.SubCategories.Item(c.Name)
                         Else
                             Debug.Print("hi")
                         End If

@@ -389,10 +389,10 @@ Public Class deleteProtect
     ' failing item.
     Try
 
-      Dim rols As String() = IDs.Split(",")
-        For i As Integer = 0 To UBound(rols)
+      Dim idStrings As String() = IDs.Split(",")
+        For i As Integer = 0 To UBound(idStrings)
 
-          deleteProtectedIds.Add(New ElementId(CInt(rols(i))))
+          deleteProtectedIds.Add(New ElementId(CInt(idStrings(i))))
         Next
     Catch ex As Exception
 

@@ -1108,9 +1108,9 @@ skipLevel:
                 wOr = wOr.Negate
             End If
 
-            Dim lineCroword As XYZ = XYZMath.FindMidPoint(l1, l2)
-            Dim p1 As XYZ = lineCroword.Subtract(mevec2d.Multiply(wline.Length / 2 + offset)).Subtract(wOr.Multiply(offset))
-            Dim p2 As XYZ = lineCroword.Add(mevec2d.Multiply(wline.Length / 2 + offset)).Add(wOr.Multiply(offset))
+            Dim lineMidPoint As XYZ = XYZMath.FindMidPoint(l1, l2)
+            Dim p1 As XYZ = lineMidPoint.Subtract(mevec2d.Multiply(wline.Length / 2 + offset)).Subtract(wOr.Multiply(offset))
+            Dim p2 As XYZ = lineMidPoint.Add(mevec2d.Multiply(wline.Length / 2 + offset)).Add(wOr.Multiply(offset))
             Dim bbox As Outline = pointsAsOutline(p1, p2)
 
             '2 Create current Ideal Outline and search for walls" that intersect with it. only check list of walls as will be equal or smaller than element list

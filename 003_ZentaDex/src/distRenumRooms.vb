@@ -337,17 +337,17 @@ Public Class distRenumRooms
 
                         activeView.Name = repString(activeView.Name, oldNum, newNum)
                         If activeView.Name <> oldViewName Then log = log & "View Name" & fieldsplit & oldViewName & fieldsplit & activeView.Name & rowsplit
-                        Dim stos As String
+                        Dim titleOnSheet As String
                         ' Title on sheet is only checked for views whose name contained the old
                         ' number.
-                        stos = GetSetParVal(ViewElement, "title on sheet")
+                        titleOnSheet = GetSetParVal(ViewElement, "title on sheet")
 
-                        If stos.Contains(oldNum) Then
-                            Dim sefe As String = repString(stos, oldNum, newNum)
+                        If titleOnSheet.Contains(oldNum) Then
+                            Dim replacedTitle As String = repString(titleOnSheet, oldNum, newNum)
 
-                            Dim newTitle As String = GetSetParVal(ViewElement, "title on sheet", sefe)
+                            Dim newTitle As String = GetSetParVal(ViewElement, "title on sheet", replacedTitle)
 
-                            log = log & "Title on Sheet" & fieldsplit & stos & fieldsplit & newTitle & rowsplit
+                            log = log & "Title on Sheet" & fieldsplit & titleOnSheet & fieldsplit & newTitle & rowsplit
                         End If
                     End If
                 Next
@@ -481,13 +481,13 @@ Public Class roomRefVisibility
     Public Function isControlledByTemplate() As Boolean
         ' -1 is the invalid element id, meaning the view has no template.
         If activeView.ViewTemplateId.IntegerValue <> -1 Then
-            Dim cuur = CType(myGetElement(activeView.ViewTemplateId, activeView.Document), View).GetNonControlledTemplateParameterIds
+            Dim nonControlledIds = CType(myGetElement(activeView.ViewTemplateId, activeView.Document), View).GetNonControlledTemplateParameterIds
             Dim hi As String = ""
 
             ' If VIS_GRAPHICS_MODEL is among the non-controlled parameters, the template does not
             ' own model visibility, so the view counts as not controlled.
             ' ItemsNotControlledByTemplate is only filled when it is controlled.
-            For Each ei In cuur
+            For Each ei In nonControlledIds
                 Dim lo = getBuiltInParameterName(ei.IntegerValue)
                 hi = hi & lo & ", "
                 If lo = "VIS_GRAPHICS_MODEL" Then
