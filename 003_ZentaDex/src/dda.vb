@@ -91,15 +91,15 @@ Public Class dda
 
             ' With Option Strict Off these strings are later used as Booleans and Doubles; a value
             ' that cannot convert throws.
-            Dim property1 As String = GetSetParVal(dr, "DDA_IntLatch")
-            Dim property2 As String = GetSetParVal(dr, "DDA_IntHinge")
-            Dim property3 As String = GetSetParVal(dr, "DDA_IntFront")
-            Dim property4 As String = GetSetParVal(dr, "DDA_ExtLatch")
-            Dim property5 As String = GetSetParVal(dr, "DDA_ExtHinge")
-            Dim property6 As String = GetSetParVal(dr, "DDA_ExtFront")
+            Dim intLatch As String = GetSetParVal(dr, "DDA_IntLatch")
+            Dim intHinge As String = GetSetParVal(dr, "DDA_IntHinge")
+            Dim intFront As String = GetSetParVal(dr, "DDA_IntFront")
+            Dim extLatch As String = GetSetParVal(dr, "DDA_ExtLatch")
+            Dim extHinge As String = GetSetParVal(dr, "DDA_ExtHinge")
+            Dim extFront As String = GetSetParVal(dr, "DDA_ExtFront")
             Dim CWidth As String = GetSetParVal(dr, "ClearWidth")
-            Dim property7 As String = GetSetParVal(dr, "WallThickness")
-            WallTHickness = CDbl(property7)
+            Dim storedWallThickness As String = GetSetParVal(dr, "WallThickness")
+            WallTHickness = CDbl(storedWallThickness)
             Dim ahost As Double = getwallThickness(dr.Host)
             ' A host thickness of zero leaves the stored WallThickness unchanged. Any other
             ' difference overwrites it, so ddaVals uses the host value.
@@ -124,37 +124,37 @@ Public Class dda
             ' Hinge plus latch wins as Mode 3 and clears the front flag on the door; otherwise the
             ' priority is hinge, then latch, then front.
             Dim Mode As Integer = 0
-            If property5 And property4 Then
+            If extHinge And extLatch Then
                 Mode = 3
                 Dim dumx As String = GetSetParVal(dr, "DDA_ExtFront", "0")
-                property6 = dumx
-            ElseIf property5 Then
+                extFront = dumx
+            ElseIf extHinge Then
                 Mode = 1
-            ElseIf property4 Then
+            ElseIf extLatch Then
                 Mode = 2
-            ElseIf property6 Then
+            ElseIf extFront Then
                 Mode = 4
             End If
             ' IntExt False selects the external table; the internal block below passes True.
-            If property5 Or property4 Or property6 Then
+            If extHinge Or extLatch Or extFront Then
                 ddaVals(CWidth, False, Mode, slide)
                 log &= "External{Mode " & Mode.ToString & "{" & CWidth.ToString & "{" & L.ToString & "{" & WH.ToString & "{" & WL.ToString & vbNewLine
                 Dim dumx As Boolean = GetSetParVal(dr, "DDA_WL", WL)
                 dumx = GetSetParVal(dr, "DDA_WH", WH)
                 dumx = GetSetParVal(dr, "DDA_LExt", L)
             End If
-            If property2 And property1 Then
+            If intHinge And intLatch Then
                 Mode = 3
                 Dim dumx As String = GetSetParVal(dr, "DDA_IntFront", "0")
-                property3 = dumx
-            ElseIf property2 Then
+                intFront = dumx
+            ElseIf intHinge Then
                 Mode = 1
-            ElseIf property1 Then
+            ElseIf intLatch Then
                 Mode = 2
-            ElseIf property3 Then
+            ElseIf intFront Then
                 Mode = 4
             End If
-            If property2 Or property1 Or property3 Then
+            If intHinge Or intLatch Or intFront Then
                 ddaVals(CWidth, True, Mode, slide)
                 log &= "Internal{Mode " & Mode.ToString & "{" & CWidth.ToString & "{" & L.ToString & "{" & WH.ToString & "{" & WL.ToString & vbNewLine
                 Dim dumx As String = GetSetParVal(dr, "DDA_WLint", WL)
