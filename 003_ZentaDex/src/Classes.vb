@@ -299,10 +299,8 @@ Public Class projParClass
         Get
             ' Without a definition, the ForgeTypeId text is returned.
             If mDefinition Is Nothing Then
-                Dim strval As String
                 Try
-                    strval = ParameterType.ToString
-                    Return strval
+                    Return ParameterType.ToString
                 Catch ex As Exception
                 End Try
             End If

@@ -142,8 +142,7 @@ Public Class collectorsAR
         ' With inverted set to True, the result is the elements that fail the rule instead of
         ' those that pass it.
         Dim InvcatFilter As ElementParameterFilter = New ElementParameterFilter(paramFilterRule, inverted)
-        Dim wallInvInstances = New FilteredElementCollector(MYactiveDoc.doc).WherePasses(InvcatFilter).ToElements
 
-        Return wallInvInstances
+        Return New FilteredElementCollector(MYactiveDoc.doc).WherePasses(InvcatFilter).ToElements
     End Function
 End Class
