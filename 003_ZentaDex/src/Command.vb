@@ -397,13 +397,13 @@ proceed:
             arHelpFile = arInstall & "help\zentadexMelrolinVP.chm"
             Dim rc As windowUtils.myWindowRect
             windowUtils.windowLocation("revit", rc)
-            Dim xxf As New melrolinLogoForm(5)
+            Dim logoForm As New melrolinLogoForm(5)
             ' Centres the logo form on the host window. For example, a window from (0,0) to
             ' (1920,1080) and a 400x300 form give the point (760,390).
-            Dim ptx As System.Drawing.Point = New System.Drawing.Point(CInt((rc.Left + rc.Right) / 2 - xxf.Width / 2), CInt((rc.Top + rc.Bottom) / 2 - xxf.Height / 2))
-            xxf.Location = ptx
+            Dim ptx As System.Drawing.Point = New System.Drawing.Point(CInt((rc.Left + rc.Right) / 2 - logoForm.Width / 2), CInt((rc.Top + rc.Bottom) / 2 - logoForm.Height / 2))
+            logoForm.Location = ptx
             melrolinLogoForm.myLoc = ptx
-            xxf.ShowDialog()
+            logoForm.ShowDialog()
         Else
             ' If the host throws InvalidOperationException, the catch creates every panel with the
             ' single-argument overload, which places them on the host's default add-ins tab. Menu

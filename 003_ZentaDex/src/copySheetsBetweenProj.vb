@@ -933,14 +933,14 @@ Public Class copySheetsBetweenProj
     ''' </summary>
     Public Shared Function getViewTypebyName(ByVal ViewType As String, ByVal localdoc As Document) As ElementType
 
-        Dim FBUS1 As New ElementIsElementTypeFilter
+        Dim typeFilter As New ElementIsElementTypeFilter
 
 
-        Dim FE1 As New FilteredElementCollector(localdoc)
-        FE1.WherePasses(FBUS1)
-        Dim FUT = FE1.ToElements
+        Dim typeCollector As New FilteredElementCollector(localdoc)
+        typeCollector.WherePasses(typeFilter)
+        Dim allTypes = typeCollector.ToElements
         ViewType = ViewType.ToLower
-        For Each e As Element In FUT
+        For Each e As Element In allTypes
             If e.Name.ToLower = ViewType Then Return e
         Next
 

@@ -1079,13 +1079,13 @@ skipLevel:
 
             Dim l1 As XYZ = wline.GetEndPoint(0)
             Dim l2 As XYZ = wline.GetEndPoint(1)
-            Dim mValecPlan As ViewPlan = TryCast(setActiveView(), ViewPlan)
-            If mValecPlan Is Nothing Then
+            Dim planView As ViewPlan = TryCast(setActiveView(), ViewPlan)
+            If planView Is Nothing Then
                 MsgBox("Get Interesecting walls only works in plan views.")
                 Return Nothing
             End If
 
-            Dim z As Double = myGetPlanCutPlane(mValecPlan, planviewplane:=PlanViewPlane.CutPlane)
+            Dim z As Double = myGetPlanCutPlane(planView, planviewplane:=PlanViewPlane.CutPlane)
 
             'to convert lines to account for elovattion level
             l1 = mySetZ(l1, z)
