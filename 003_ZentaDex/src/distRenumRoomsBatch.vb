@@ -203,11 +203,11 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
             Exit Sub
         End If
         Dim rmform As RenumRoomsBatchForm = New RenumRoomsBatchForm
-        Dim blah As Room
-        For Each blah In rooms
+        Dim listedRoom As Room
+        For Each listedRoom In rooms
             ' The item text must keep the "Number:" prefix because the selection loop parses the
             ' number back out of it.
-            rmform.lbRms.Items.Add(blah.Number & ":" & blah.Name.Replace(" " & blah.Number, ""))
+            rmform.lbRms.Items.Add(listedRoom.Number & ":" & listedRoom.Name.Replace(" " & listedRoom.Number, ""))
         Next
         rmform.lbRms.ColumnWidth = "100,100"
         If DialogResult.OK = rmform.ShowDialog Then
