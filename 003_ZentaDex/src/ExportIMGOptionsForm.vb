@@ -406,7 +406,7 @@ Public Class ExportIMGOptionsForm
                     wrap("None", False, False, ",")
                     Exit For
                 Case Else
-                    Dim t As String = GetSetParVal(cView, CStr(par(i)), "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
+                    Dim t As String = GetSetParVal(cView, par(i), "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                     If Not String.IsNullOrWhiteSpace(t) Then ok = True
                     ss = ss & t & suf(i)
             End Select

@@ -41,7 +41,7 @@ Partial Module ExtensionsModule
         ' rms is ByVal, so rooms fetched here replace only the local reference and never the
         ' caller's list.
         If rms Is Nothing OrElse rms.Count = 0 Then
-            rms = getrooms(CType(doc, Document))
+            rms = getrooms(doc)
         End If
         ' If the document has no rooms, the function returns before nameBuilder or retRoom are
         ' touched, so both keep the caller's values.
@@ -415,7 +415,7 @@ Partial Module ExtensionsModule
     Public Function rotateVectorByDegrees(ByVal vec As XYZ, Optional ByVal ang As Double = 90) As XYZ
 
         ' ang is in degrees and defaults to 90.
-        Return angletoVector(ang + CDbl(XYZMath.vectorToAngle(vec, False, False, False, Nothing, False)), True)
+        Return angletoVector(ang + XYZMath.vectorToAngle(vec, False, False, False, Nothing, False), True)
 
     End Function
 

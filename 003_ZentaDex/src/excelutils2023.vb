@@ -364,7 +364,7 @@ Partial Public Class ExcelUtils
             cellxx.CellReference = newCellReference
         Next
 
-        prevrow = CType(sheetData.Elements(Of Row).Last, Row)
+        prevrow = sheetData.Elements(Of Row).Last
         ' The copy always goes after the last row element, with RowIndex lastRow + 1.
         sheetData.InsertAfter(row, prevrow)
         worksheetPart.Worksheet.Save()
@@ -1470,7 +1470,7 @@ Partial Public Class ExcelUtils
             For Each rowxxx In rows
                 Dim cellsxx = rowxxx.Descendants(Of Cell).ToList
                 If cellsxx.Count > 0 Then
-                    tempcolval = getCellColumnIndex(CType(cellsxx.Last, Cell))
+                    tempcolval = getCellColumnIndex(cellsxx.Last)
                     If tempcolval > lastcolval Then
                         lastcolval = tempcolval
                     End If
