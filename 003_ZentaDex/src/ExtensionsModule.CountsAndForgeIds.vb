@@ -24,11 +24,9 @@ Partial Friend Module ExtensionsModule
         If Not ref.LinkedElementId.Equals(ElementId.InvalidElementId) Then
             Dim link_instance As RevitLinkInstance = TryCast(ref.ElementId.myGetElement(Nothing), RevitLinkInstance)
             linkedDoc = link_instance.GetLinkDocument
-            Dim retelem As Element = ref.LinkedElementId.myGetElement(linkedDoc)
-            Return retelem
+            Return ref.LinkedElementId.myGetElement(linkedDoc)
         Else
-            Dim retelem As Element = ref.ElementId.myGetElement(Nothing)
-            Return retelem
+            Return ref.ElementId.myGetElement(Nothing)
         End If
 
     End Function

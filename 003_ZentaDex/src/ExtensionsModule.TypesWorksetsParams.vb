@@ -360,8 +360,7 @@ Partial Module ExtensionsModule
         Dim v1 As XYZ = bb.Max
         ' Min and Max are in the box's own coordinates. The midpoint is mapped through
         ' bb.Transform into model coordinates, which myMidPoint does not do.
-        Dim midtr As XYZ = bb.Transform.OfPoint((v0 + v1) / 2)
-        Return midtr
+        Return bb.Transform.OfPoint((v0 + v1) / 2)
     End Function
 
     <System.Runtime.CompilerServices.Extension>
