@@ -601,7 +601,7 @@ Partial Module ExtensionsModule
     <Extension()> _
     Public Function myGetRoom(fi As FamilyInstance, roomType As roomType,
                               Optional anyRoomType As Boolean = False,
-                              Optional ignoreDoorsWins As Boolean = True) As Architecture.Room
+                              Optional includeDoorsWins As Boolean = True) As Architecture.Room
 
         ' ToRoom/FromRoom may return nothing.
         ' If either are set, return the From/ToRoom
@@ -611,7 +611,7 @@ Partial Module ExtensionsModule
         If fi Is Nothing Then Return Nothing
         If fi.ViewSpecific Then Return Nothing
 
-        If ignoreDoorsWins = False Then
+        If includeDoorsWins = False Then
             Select Case fi.Category.Id.IntegerValue
                 ' Category ids are compared directly with BuiltInCategory values, since a built-in
                 ' category's Id integer equals its enum value.
