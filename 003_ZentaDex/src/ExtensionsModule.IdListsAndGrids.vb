@@ -462,8 +462,8 @@ Public Function growElevation(ByRef vs As ViewSection, dist As Double) As Boolea
     Dim vcrsm As ViewCropRegionShapeManager = vs.GetCropRegionShapeManager
     Dim clp As CurveLoop = vcrsm.GetCropShape.First
     'grow the crop shape
-    Dim moveOutside As Boolean = dist < 0
-    Dim pushingOut As Boolean = False
+    Dim shrink As Boolean = dist < 0
+    Dim growFailed As Boolean = False
     'make sure the height of the crop region allows the shrinking
     Dim newcrshp As CurveLoop = Nothing
     ' When half the height or width is not more than dist, the grow is tried and, if it throws,
@@ -471,9 +471,9 @@ Public Function growElevation(ByRef vs As ViewSection, dist As Double) As Boolea
     If clp.GetRectangularHeight(clp.GetPlane) / 2 <= dist Or
         clp.GetRectangularWidth(clp.GetPlane) / 2 <= dist Then
         Try
-            newcrshp = curveloopGrow(clp, dist, moveOutside, pushingOut, False)
+            newcrshp = curveloopGrow(clp, dist, shrink, growFailed, False)
         Catch ex As Exception
-            newcrshp = curveloopGrow(clp, -dist, moveOutside, pushingOut, False)
+            newcrshp = curveloopGrow(clp, -dist, shrink, growFailed, False)
         End Try
     Else
         newcrshp = curveloopGrow(clp, dist, False, False, False)
@@ -483,9 +483,9 @@ Public Function growElevation(ByRef vs As ViewSection, dist As Double) As Boolea
         ' The sign convention of curveloopGrow is checked against the perimeter. If a positive
         ' dist shortened the loop, or a negative one lengthened it, the grow is redone with the
         ' opposite sign.
-        If newcrshp.GetExactLength < clp.GetExactLength Then newcrshp = curveloopGrow(clp, -dist, moveOutside, pushingOut, False)
+        If newcrshp.GetExactLength < clp.GetExactLength Then newcrshp = curveloopGrow(clp, -dist, shrink, growFailed, False)
     Else
-        If newcrshp.GetExactLength > clp.GetExactLength Then newcrshp = curveloopGrow(clp, -dist, moveOutside, pushingOut, False)
+        If newcrshp.GetExactLength > clp.GetExactLength Then newcrshp = curveloopGrow(clp, -dist, shrink, growFailed, False)
     End If
     ' An invalid shape returns False before any transaction, so the view is left unchanged.
     If vcrsm.IsCropRegionShapeValid(newcrshp) = False Then
