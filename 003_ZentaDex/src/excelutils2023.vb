@@ -1233,13 +1233,13 @@ Partial Public Class ExcelUtils
                 Case CellValues.[String]
                     acell = thecell.CellValue.InnerText
                 Case CellValues.SharedString
-                    Dim intsareStringPart As SharedStringTablePart = wbpart.GetPartsOfType(Of SharedStringTablePart)().FirstOrDefault
-                    If intsareStringPart Is Nothing Then
+                    Dim sharedStringPart As SharedStringTablePart = wbpart.GetPartsOfType(Of SharedStringTablePart)().FirstOrDefault
+                    If sharedStringPart Is Nothing Then
                         Exit Select
                     End If
                     ' The cell text is the zero-based position of the item in the shared string
                     ' table. With no table part, the raw number is returned.
-                    acell = intsareStringPart.SharedStringTable.ElementAt(Integer.Parse(acell)).InnerText
+                    acell = sharedStringPart.SharedStringTable.ElementAt(Integer.Parse(acell)).InnerText
                 Case CellValues.Boolean
                     ' A Boolean cell stores "0" or "1". Anything other than "0" reads as TRUE.
                     If acell = "0" Then
