@@ -38,10 +38,10 @@ Public Class FileCase
         Dim app As Autodesk.Revit.ApplicationServices.Application = commandData.Application.Application
         Dim edoc As Document = commandData.Application.ActiveUIDocument.Document
         mdoc = commandData.Application.ActiveUIDocument
-        gy()
+        showFileCaseDialog()
     End Function
 
-    Public Sub gy()
+    Public Sub showFileCaseDialog()
 
         ' A new form is built on every pass. The dialog keeps reopening after each run until it is
         ' closed with anything but OK.
