@@ -923,7 +923,7 @@ writeExport:
                         uid = ""
                         If allids1.Contains(a.Symbol.Id) Then Continue For
                         allids1.Add(a.Symbol.Id)
-                        For i = 0 To CInt(AddtlList.Count) - 1
+                        For i = 0 To AddtlList.Count - 1
                             uid &= AddtlList(i) & ","
                         Next
                         If cbType Then
@@ -1483,7 +1483,7 @@ writeExport:
                         ' the merge, the firstItem exit and the Abort check.
                         If allids1.Contains(a.Symbol.Id) Then Continue For
                         allids1.Add(a.Symbol.Id)
-                        For i = 0 To CInt(AddtlList.Count) - 1
+                        For i = 0 To AddtlList.Count - 1
                             uid &= AddtlList(i) & ","
                         Next
                         ' Worked example: if ListPars returns "Width,Height", temp is
@@ -2191,7 +2191,7 @@ firstItemExport:
                                             ' Elements that are neither instances, symbols nor
                                             ' HostObjects log each prefixed column to writelog.
                                             If fT Is Nothing Then
-                                                writelog("Failed hostobject conversion for " & CType(et, Element).GetType.Name.ToString)
+                                                writelog("Failed hostobject conversion for " & et.GetType.Name.ToString)
                                             Else
                                                 Select Case fihead.ToLower
                                                     Case "type"

@@ -245,7 +245,7 @@ Public Class formControls
         Dim sdg As SortedDataGridView = TryCast(dgv, SortedDataGridView)
         If sdg IsNot Nothing Then
             For Each so As DataGridComparer.SortColDefn In sdg.SortedColumns
-                dgvGetColumnOrder &= CInt(so.colNum) & fieldsplit & CStr(so.ascending) & fieldsplit
+                dgvGetColumnOrder &= so.colNum & fieldsplit & CStr(so.ascending) & fieldsplit
             Next
             dgvGetColumnOrder = dgvGetColumnOrder.TrimEnd(fieldsplit) & rowsplit
         ElseIf dgv.SortedColumn IsNot Nothing Then

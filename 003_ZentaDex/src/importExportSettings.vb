@@ -574,7 +574,7 @@ Public Class importExportSettings
 					ReDim Preserve result(result.GetUpperBound(0), pars.GetUpperBound(0))
 				End If
 				For i = 0 To pars.GetUpperBound(0)
-					result(n, i) = CStr(pars(i))
+					result(n, i) = pars(i)
 				Next
 				n += 1
 				typeOld = ty
