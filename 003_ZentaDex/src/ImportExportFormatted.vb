@@ -753,14 +753,14 @@ startAgain:
                     'sort out the room data
                     Dim myMaster As List(Of myMasterRoomFamilies) = New List(Of myMasterRoomFamilies)
                     Dim roomRefs As List(Of Autodesk.Revit.DB.Reference) = Nothing
-                    Dim casParameters As List(Of Element) = roomData.getrooms(MYactiveDoc.doc, True, Nothing, Nothing,
+                    Dim allRooms As List(Of Element) = roomData.getrooms(MYactiveDoc.doc, True, Nothing, Nothing,
                                                                               False, True, roomRefs, False)
                     ' When no "room:" filter is given, or no room passes it, every room is
                     ' used.
                     Dim rmsfiltered As List(Of Room) = New List(Of Room)
                     'Apply filter
                     If Not String.IsNullOrEmpty(filters) AndAlso filters.ToLower.Contains("room:") Then
-                        For Each rm As Room In casParameters
+                        For Each rm As Room In allRooms
                             ' The "room:" prefix is removed before the rule is applied to each
                             ' room. Only rooms that evaluate to 1 are kept.
                             If complexRule(rm, myReplaceCaseInsensitive(filters, "room:", ""), Nothing) = 1 Then
@@ -770,7 +770,7 @@ startAgain:
                     End If
                     'if no room filter is found, use all rooms
                     If rmsfiltered.Count = 0 Then
-                        For Each rm As Room In casParameters
+                        For Each rm As Room In allRooms
                             rmsfiltered.Add(rm)
                         Next
                     End If
@@ -1928,7 +1928,7 @@ nxtrep:
             End If
         Next
         If Not qMulti Then Return conditionCheck(ele, multi, pars, rm, "\")
-        Dim preterminus As Boolean = False 'negate
+        Dim inQuotes As Boolean = False 'negate
         Dim rulearray As New List(Of String)
         Dim thisstring As String = ""
         'break up into a string of
@@ -1936,11 +1936,11 @@ nxtrep:
             Dim thisChar As Char = multi(i)
             ' Operator characters inside double quotes are kept as text and do not split the
             ' rule.
-            If mymatchchars(thisChar, brac) And preterminus = False Then
+            If mymatchchars(thisChar, brac) And inQuotes = False Then
                 rulearray.Add(thisstring)
                 thisstring = ""
             ElseIf thisChar.Equals(""""c) Then
-                preterminus = Not preterminus
+                inQuotes = Not inQuotes
             Else
                 thisstring &= thisChar
             End If
@@ -1966,10 +1966,10 @@ nxtrep:
             segsResult(i) = -1
         Next
         Dim segsOp(4) As String
-        preterminus = False
+        inQuotes = False
         For i = 0 To multi.Length - 1
             Dim thisChar As Char = multi(i)
-            If brac.Contains(thisChar) And preterminus = False Then
+            If brac.Contains(thisChar) And inQuotes = False Then
                 Select Case thisChar
                     Case "'"c
                     Case "("c
@@ -2011,7 +2011,7 @@ nxtrep:
                         segsOp(currentDepth) = "OR"
                 End Select
             Else
-                If thisChar.Equals(""""c) Then preterminus = Not preterminus
+                If thisChar.Equals(""""c) Then inQuotes = Not inQuotes
                 segment &= thisChar
             End If
         Next
@@ -2048,33 +2048,33 @@ nxtrep:
             End If
         Next
         If Not qMulti Then Return conditionCheck(ele, multi, "\", rm)
-        Dim preterminus As Boolean = False 'negate
+        Dim inQuotes As Boolean = False 'negate
         Dim rulearray As New List(Of String)
-        Dim qpretQue As Integer = -1
+        Dim quoteStart As Integer = -1
         Dim thisstring As String = ""
         'break up into a string of
         For i = 0 To multi.Length - 1
             Dim thisChar As Char = multi(i)
-            If mymatchchars(thisChar, brac) And preterminus = False Then
+            If mymatchchars(thisChar, brac) And inQuotes = False Then
                 rulearray.Add(thisstring)
                 thisstring = ""
             ElseIf thisChar.Equals(""""c) Then
                 ' Quotes are put back around a quoted part of a piece, so the piece still
                 ' reads as a literal after the split.
-                If preterminus Then
+                If inQuotes Then
                     'adjust for the fact, that there could be a (strled) & to the end (or start)
-                    If qpretQue <> -1 Then thisstring = thisstring.Insert(qpretQue, """")
+                    If quoteStart <> -1 Then thisstring = thisstring.Insert(quoteStart, """")
                     thisstring &= """"
-                    qpretQue = -1
+                    quoteStart = -1
                 Else
-                    qpretQue = thisstring.Length
+                    quoteStart = thisstring.Length
                 End If
-                preterminus = Not preterminus
+                inQuotes = Not inQuotes
             Else
                 thisstring &= thisChar
             End If
         Next
-        If preterminus Then 'only true if the character is last in the string, or it means that the string is not terminated. Add to the front
+        If inQuotes Then 'only true if the character is last in the string, or it means that the string is not terminated. Add to the front
             thisstring = """" & thisstring & """"
         End If
         rulearray.Add(thisstring)
@@ -2096,12 +2096,12 @@ nxtrep:
             segsResult(i) = -1
         Next
         Dim segsOp(4) As String
-        preterminus = False
+        inQuotes = False
         ' Second pass: a quote toggles literal mode, so & | ( ) inside quoted values stay part
         ' of the segment.
         For i = 0 To multi.Length - 1
             Dim thisChar As Char = multi(i)
-            If brac.Contains(thisChar) And preterminus = False Then
+            If brac.Contains(thisChar) And inQuotes = False Then
                 Select Case thisChar
                     Case "'"c
                     Case "("c
@@ -2146,7 +2146,7 @@ nxtrep:
                         segsOp(currentDepth) = "OR"
                 End Select
             Else
-                If thisChar.Equals(""""c) Then preterminus = Not preterminus
+                If thisChar.Equals(""""c) Then inQuotes = Not inQuotes
                 segment &= thisChar
             End If
         Next

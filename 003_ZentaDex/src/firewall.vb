@@ -182,7 +182,7 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                 If b.Name.Equals(f.cmdUpdAll.Name) Then
                     searchalldocs = True
                 End If
-                Dim della As New List(Of ElementId)
+                Dim deleteIds As New List(Of ElementId)
                 Dim groupsProcessed As New List(Of ElementId)
                 Dim report As String = ""
                 Dim codefams As Boolean = False
@@ -229,7 +229,7 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                             Next
                         Else
                             If f.cbDelete.Checked Then
-                                della.Add(fgr1.Id)
+                                deleteIds.Add(fgr1.Id)
                                 numDeleted += 1
                             End If
                             Continue For
@@ -358,7 +358,7 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                                     Dim valOld = delval(2)
                                     report &= "Deleting unhosted item{" & parType & parToUse & "-" & valOld & "}"
                                 End If
-                                della.Add(fgr1.Id)
+                                deleteIds.Add(fgr1.Id)
                                 ' For a grouped point, the group's first detail curve and the
                                 ' group itself are queued as well, so deleting the points leaves
                                 ' no bare curve behind.
@@ -366,8 +366,8 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                                     Dim delLines As List(Of Element) = collectorsAR.collectorElemInView(doc.ActiveView.Id, Nothing).OfCategory(BuiltInCategory.OST_Lines).ToElements
                                     For Each grO As DetailCurve In delLines
                                         If grO.GroupId.Equals(fgr1.GroupId) Then
-                                            della.Add(grO.Id)
-                                            della.Add(fgr1.GroupId)
+                                            deleteIds.Add(grO.Id)
+                                            deleteIds.Add(fgr1.GroupId)
                                             Exit For
                                         End If
                                     Next
@@ -444,7 +444,7 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                     Next
                 Next
 
-                doc.Delete(della)
+                doc.Delete(deleteIds)
 
                 transStop(False, False, False)
                 Dim rslt = report
@@ -484,8 +484,8 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
 
                     fireFilter = New BoundingBoxIntersectsFilter(fireOutline)
 
-                    Dim sdf = Math.Min(cLeft.Z, cRight.Z)
-                    Dim sdf1 = Math.Max(cLeft.Z, cRight.Z)
+                    Dim minZ = Math.Min(cLeft.Z, cRight.Z)
+                    Dim maxZ = Math.Max(cLeft.Z, cRight.Z)
                 End If
 
                 ' Categories and the tape subcategories are made visible inside the placing
@@ -737,9 +737,9 @@ nextpick:
                                 ' The group's type name is parType, parToUse, "Group-" and the
                                 ' wall id, for example "WallType-Fire RatingGroup-123". The update
                                 ' pass relies on the points' GroupId to find the curve.
-                                Dim naut As Group = doc.Create.NewGroup(ellpoints)
+                                Dim tapeGroup As Group = doc.Create.NewGroup(ellpoints)
 
-                                Dim linetype As GroupType = naut.GroupType
+                                Dim linetype As GroupType = tapeGroup.GroupType
                                 linetype.Name = parType & parToUse & "Group-" & w.Id.ToString
                             ElseIf typl = GetType(Autodesk.Revit.DB.Line) Then
                                 Dim lo As Autodesk.Revit.DB.Line = crv
@@ -1009,8 +1009,8 @@ nextpick:
                     Next
                 End If
                 doc.Regenerate()
-                Dim naut = doc.Create.NewGroup(ellpoints)
-                Dim linetype = naut.GroupType
+                Dim tapeGroup = doc.Create.NewGroup(ellpoints)
+                Dim linetype = tapeGroup.GroupType
                 linetype.Name = parType & parToUse & "Group-" & w.Id.ToString
 
             ElseIf cT = GetType(Autodesk.Revit.DB.Line) Then

@@ -509,11 +509,11 @@ skiprest:
         Dim l1 As CurveLoop = listLooper
 
         Dim linelist As List(Of Curve) = faceUtils.curveloopAscurveList(curveloopGrow(l1, 1, False, False, False))
-        Dim listLooperPooler As CurveLoop = listLooper
+        Dim cropShapeLoop As CurveLoop = listLooper
         ' The temporary crop sits two units outside the original, while the trim curves use one
         ' unit. The trimmed ends therefore fall outside the original crop but inside the view
         ' while it is enlarged.
-        Dim llpp As CurveLoop = curveloopGrow(listLooperPooler, 2, False, False, False)
+        Dim llpp As CurveLoop = curveloopGrow(cropShapeLoop, 2, False, False, False)
 
         Utils.transStart("Recrop")
 

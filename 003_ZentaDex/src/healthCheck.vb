@@ -115,7 +115,7 @@ Public Class healthCheck
                 If cancelled Then Return "Failed"
 
 
-                Dim weirdCounter As Integer = 0
+                Dim enabledIndex As Integer = 0
                 ' Row 0 is the header. Columns 0 to 5 are required. Columns 6 to 8 are read
                 ' only when the sheet is that wide.
                 For i As Integer = 1 To ConfigData.GetUpperBound(0)
@@ -134,8 +134,8 @@ Public Class healthCheck
                         If meth.isDisabled = False Then
                             ' Only enabled rows get an Index, so indices stay contiguous
                             ' whatever blank or disabled rows appear in between.
-                            meth.Index = weirdCounter
-                            weirdCounter += 1
+                            meth.Index = enabledIndex
+                            enabledIndex += 1
                             If ConfigData.GetUpperBound(1) >= 6 Then meth.FileSize = ConfigData(i, 6)
                             If ConfigData.GetUpperBound(1) >= 7 Then meth.LibraryFolder = ConfigData(i, 7)
                             If ConfigData.GetUpperBound(1) >= 8 Then meth.FamilyExcluderRule = ConfigData(i, 8)

@@ -129,11 +129,11 @@ Public Class levelisolator
                         v3View.HideElements([set])
                     End If
                     [set].Clear()
-                    Dim asaEs As New List(Of Element)
+                    Dim hideableElems As New List(Of Element)
                     For Each eid In newIds
                         If myGetElement(eid).CanBeHidden(v3View) Then
                             [set].Add(eid)
-                            asaEs.Add(myGetElement(eid))
+                            hideableElems.Add(myGetElement(eid))
                         End If
                     Next
                     If [set].Count = 0 Then

@@ -84,12 +84,12 @@ Public Class makeSect
 
         Dim distBotToBot As Double = XYZMath.FindDistance(minSectCrop, pt2, False)
         Dim sectDepth As Double = mm2f(100)
-        Dim cymLength As Double = cpt2.Z - cpt1.Z
+        Dim faceHeight As Double = cpt2.Z - cpt1.Z
         Dim sectMult As Double = 0.6
         ' 0.6 is applied to each half, so the crop is 1.2 times the face: with distBotToBot 10 and
-        ' cymLength 8, X runs -6 to 6 and Y -4.8 to 4.8.
-        Dim sectMax As XYZ = New XYZ(distBotToBot * sectMult, cymLength * sectMult, 0)
-        Dim sectMin As XYZ = New XYZ(-distBotToBot * sectMult, -cymLength * sectMult, -sectDepth)
+        ' faceHeight 8, X runs -6 to 6 and Y -4.8 to 4.8.
+        Dim sectMax As XYZ = New XYZ(distBotToBot * sectMult, faceHeight * sectMult, 0)
+        Dim sectMin As XYZ = New XYZ(-distBotToBot * sectMult, -faceHeight * sectMult, -sectDepth)
 
         Dim sectCrop As New BoundingBoxXYZ
         sectCrop.Enabled = True

@@ -77,12 +77,12 @@ Public Class desoptsRequestHandler
             ' Records are separated by Chr(13). Record 0 is the header. For Delete, record 1 holds
             ' view ids. Otherwise record 1 is the view table and record 2 holds the override
             ' settings.
-            Dim tday As String() = desoptsRequest.Take().Split(Chr(13))
-            If tday(0).Contains("Delete") Then
+            Dim requestLines As String() = desoptsRequest.Take().Split(Chr(13))
+            If requestLines(0).Contains("Delete") Then
                 Dim errs As String = ""
                 Dim failwaring As Boolean = False
                 ' Blank entries, such as one after a trailing "{", are skipped below.
-                Dim parts As String() = Utils.stringToSingleArray(tday(1), "{")
+                Dim parts As String() = Utils.stringToSingleArray(requestLines(1), "{")
                 Utils.transStart("Delete Views", False)
                 For i = 0 To parts.GetUpperBound(0)
                     If Not String.IsNullOrWhiteSpace(parts(i)) Then
@@ -116,8 +116,8 @@ Public Class desoptsRequestHandler
             End If
 
             ' Header fields after "{": 1 currentView, 2 ignorePrimary, 3 hideMain, 4 removeOvers.
-            Dim parts0 As String() = tday(0).Split("{"c)
-            Dim overlist As List(Of OverrideGraphicSettings) = desOptsForm.simpleStringToOgs(Utils.stringToArray(tday(2), False, "}", "{", -1, -1))
+            Dim parts0 As String() = requestLines(0).Split("{"c)
+            Dim overlist As List(Of OverrideGraphicSettings) = desOptsForm.simpleStringToOgs(Utils.stringToArray(requestLines(2), False, "}", "{", -1, -1))
             Dim views As String(,)
             ' In current-view mode, a one-row table is built in the same column layout as the
             ' listing rows. Only column 5, the active view id, is read from it.
@@ -125,7 +125,7 @@ Public Class desoptsRequestHandler
                 views = Utils.stringToArray("Opset{Option{VName{Vtype{-1{" & MYactiveDoc.doc.ActiveView.Id.ToString & "{255:255:255",
                                             False, vbNewLine, "{", -1, -1)
             Else
-                views = Utils.stringToArray(tday(1), False, "}", "{", -1, -1)
+                views = Utils.stringToArray(requestLines(1), False, "}", "{", -1, -1)
             End If
             Dim s As String(,) = listOverrideDesignOptions(True, "{", "}", True, overlist, False,
                                                         CBool(parts0(1)), CBool(parts0(2)), CBool(parts0(3)), False, views, CBool(parts0(4)))
