@@ -33,12 +33,12 @@ Public Class findItemViews : Implements IExternalCommand
 
         myDocInit(commandData)
         timedLicenseCheck.regularCheckLicense()
-        ez()
+        RunMain()
         transStop(True, False, breakOutOfCommand)
         Return Result.Succeeded
     End Function
 
-    Public Shared Function ez()
+    Public Shared Function RunMain()
         Dim items As List(Of Element)
         Dim re As Reference, el As Element
         Try
