@@ -67,10 +67,10 @@ Public Class grpsProc
         ' An empty path means the Groups folder could not be made, so nothing is launched.
         If Not String.IsNullOrEmpty(dd) Then
             Dim strExe As String = Command.arInstall & "\rvtGroups.exe"
-            Dim iconstring As String = wrap(grpcroplist, False, False, ",")
+            Dim groupsArg As String = wrap(grpcroplist, False, False, ",")
             ' The folder follows /p and is passed without its trailing backslash.
             Dim diStr As String = wrap("/p" & trimEnd(dd, "\"), False, False, ",")
-            Shell(strExe & " " & iconstring & " " & diStr, AppWinStyle.NormalFocus)
+            Shell(strExe & " " & groupsArg & " " & diStr, AppWinStyle.NormalFocus)
             uiapp.PostCommand(postCmd)
         End If
     End Sub
@@ -82,12 +82,12 @@ Public Class grpsProc
         If doc Is Nothing Then
             doc = MYactiveDoc.doc
         End If
-        Dim fecDgns As New FilteredElementCollector(doc)
+        Dim groupCollector As New FilteredElementCollector(doc)
 
-        fecDgns.OfClass(GetType(Group))
+        groupCollector.OfClass(GetType(Group))
         Dim idList As New List(Of ElementId)
 
-        Return fecDgns.ToElements
+        Return groupCollector.ToElements
     End Function
 
 End Class
@@ -150,12 +150,12 @@ Public Class reloadgrpsProc
         Dim dd As String = createGroupsDir()
         If Not String.IsNullOrEmpty(dd) Then
             Dim strExe As String = Command.arInstall & "\rvtGroups.exe"
-            Dim iconstring As String = wrap(grpcroplist, False, False, ",")
+            Dim groupsArg As String = wrap(grpcroplist, False, False, ",")
             Dim diStr As String = wrap("/p" & trimEnd(dd, "\"), False, False, ",")
             ' /r is the only extra argument compared with grpsProc, and it selects reloading in
             ' the external tool.
             Dim reloadstr As String = wrap("/r", False, False, ",")
-            Shell(strExe & " " & iconstring & " " & diStr & " " & reloadstr, AppWinStyle.NormalFocus)
+            Shell(strExe & " " & groupsArg & " " & diStr & " " & reloadstr, AppWinStyle.NormalFocus)
             uiapp.PostCommand(postCmd)
         End If
 
@@ -187,12 +187,12 @@ Public Class reloadgrpsProc
         If doc Is Nothing Then
             doc = MYactiveDoc.doc
         End If
-        Dim fecDgns As New FilteredElementCollector(doc)
+        Dim groupCollector As New FilteredElementCollector(doc)
 
-        fecDgns.OfClass(GetType(Group))
+        groupCollector.OfClass(GetType(Group))
         Dim idList As New List(Of ElementId)
 
-        Return fecDgns.ToElements
+        Return groupCollector.ToElements
     End Function
 
 End Class
