@@ -436,7 +436,7 @@ startAgain:
                 Dim wsPart As WorksheetPart = workbookPart.GetPartById(sheet.Id)
                 Dim ss As Stylesheet = workbookPart.WorkbookStylesPart.Stylesheet
                 Dim filters As String = Nothing
-                Dim qfilters As Boolean = True
+                Dim qrevisions As Boolean = True
                 Dim fullBuild As Boolean = False
 
                 Dim cellsFromTemplate(6) As Cell
@@ -562,10 +562,10 @@ startAgain:
                             Case Is = "revisions"
                                 Dim filtercell As Cell = getCell(i, 2, wsPartBase, False, Nothing)
                                 Dim qrev As String = getCellValue(filtercell, workbookPart, True)
-                                ' qfilters starts as True. Only a non-blank revisions value
+                                ' qrevisions starts as True. Only a non-blank revisions value
                                 ' changes it, through isTrue, and it decides whether changes
                                 ' are highlighted.
-                                If Not String.IsNullOrWhiteSpace(qrev) Then qfilters = isTrue(qrev)
+                                If Not String.IsNullOrWhiteSpace(qrev) Then qrevisions = isTrue(qrev)
                                 myFirstAutoGenRow = i
                             Case Is = "extrafamilies"
                                 Dim filtercell As Cell = getCell(i, 2, wsPartBase, False, Nothing)
@@ -1146,7 +1146,7 @@ startAgain:
                 updateFormula(workbookPart)
                 numrowsncols = getRowsandColumns(wsPartBase, True)
                 'Color changes to Excel
-                If qfilters Then
+                If qrevisions Then
                     ' Change highlighting runs only when the revisions control row allows it.
                     progress.pBar.Value = progress.pBar.Minimum
                     progress.Text = "Highlighting changes in Excel file"

@@ -42,16 +42,16 @@ Public Class gridsAndLevels
 
         Dim grids As List(Of Grid) = getGrids(v.Document, v.Id)
         Dim levels As List(Of Level) = getLevels(v.Document, v.Id)
-        Dim matchDimensionsForm As New gridsForm
+        Dim gridsDialog As New gridsForm
 ' Cancelling the line pick, or picking something that yields no curve, comes back here and shows
 ' the dialog again. The trim loops have no other exit.
 showForm:
-        If matchDimensionsForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+        If gridsDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             ' Which button closed the dialog is told apart by which control has focus.
-            If matchDimensionsForm.ActiveControl.Name = matchDimensionsForm.cmdTrim.Name Or matchDimensionsForm.ActiveControl.Name = matchDimensionsForm.cmdTrim2D.Name Then
+            If gridsDialog.ActiveControl.Name = gridsDialog.cmdTrim.Name Or gridsDialog.ActiveControl.Name = gridsDialog.cmdTrim2D.Name Then
                 Dim grow3d As Boolean = False
                 ' grow3d is set only for cmdTrim2D.
-                If matchDimensionsForm.ActiveControl.Name = matchDimensionsForm.cmdTrim2D.Name Then
+                If gridsDialog.ActiveControl.Name = gridsDialog.cmdTrim2D.Name Then
                     grow3d = True
                 End If
                 Do
@@ -273,7 +273,7 @@ losertwo:
             Do
                 Dim dpList As New List(Of DatumPlane)
                 If wh = 1 Then
-                    If matchDimensionsForm.cbGrids.Checked = True Then
+                    If gridsDialog.cbGrids.Checked = True Then
                         If grids.Count <> 0 Then
                             For Each l As DatumPlane In grids
                                 dpList.Add(l)
@@ -285,7 +285,7 @@ losertwo:
                         GoTo skiprest
                     End If
                 Else
-                    If matchDimensionsForm.cbLevels.Checked = True Then
+                    If gridsDialog.cbLevels.Checked = True Then
                         If levels.Count <> 0 Then
                             For Each l As DatumPlane In levels
                                 dpList.Add(l)
@@ -301,19 +301,19 @@ losertwo:
                 For Each dplane As DatumPlane In dpList
 
 
-                    If Not matchDimensionsForm.rbNoChange.Checked Then
+                    If Not gridsDialog.rbNoChange.Checked Then
 
                         Dim dem As DatumExtentType = DatumExtentType.ViewSpecific
 
-                        If matchDimensionsForm.rb3dExtent.Checked Then
+                        If gridsDialog.rb3dExtent.Checked Then
                             dem = DatumExtentType.Model
                         End If
                         dplane.SetDatumExtentType(DatumEnds.End0, v, dem)
                         dplane.SetDatumExtentType(DatumEnds.End1, v, dem)
                     End If
 
-                    If Not matchDimensionsForm.rbBubNoChange.Checked Then
-                        If matchDimensionsForm.rbNone.Checked Then
+                    If Not gridsDialog.rbBubNoChange.Checked Then
+                        If gridsDialog.rbNone.Checked Then
                             ' Each bubble call is wrapped separately, so an end that refuses the
                             ' change does not stop the other end or the remaining datums. The left
                             ' option shows End0.
@@ -330,7 +330,7 @@ losertwo:
 
                             End Try
 
-                        ElseIf matchDimensionsForm.rbLeft.Checked Then
+                        ElseIf gridsDialog.rbLeft.Checked Then
                             Try
                                 dplane.ShowBubbleInView(DatumEnds.End0, v)
                             Catch ex As Exception
@@ -343,7 +343,7 @@ losertwo:
 
                             End Try
 
-                        ElseIf matchDimensionsForm.rbRight.Checked Then
+                        ElseIf gridsDialog.rbRight.Checked Then
                             Try
                                 dplane.HideBubbleInView(DatumEnds.End0, v)
                             Catch ex As Exception
@@ -356,7 +356,7 @@ losertwo:
 
                             End Try
 
-                        ElseIf matchDimensionsForm.rbBoth.Checked Then
+                        ElseIf gridsDialog.rbBoth.Checked Then
                             Try
                                 dplane.ShowBubbleInView(DatumEnds.End0, v)
                             Catch ex As Exception
@@ -371,7 +371,7 @@ losertwo:
                         End If
                     End If
 
-                    If matchDimensionsForm.cbProp.Checked Then
+                    If gridsDialog.cbProp.Checked Then
                         Dim viewlist As ISet(Of ElementId) = dplane.GetPropagationViews(v)
                         Dim vList As New List(Of View)
                         For Each item As ElementId In viewlist
@@ -382,7 +382,7 @@ losertwo:
                         dplane.PropagateToViews(v, viewlist)
                     End If
                     ' Both ends are switched to model extent first, then maximised.
-                    If matchDimensionsForm.cbMax.Checked Then
+                    If gridsDialog.cbMax.Checked Then
 
                         Dim dem As DatumExtentType = Autodesk.Revit.DB.DatumExtentType.Model
                         dplane.SetDatumExtentType(DatumEnds.End0, v, dem)

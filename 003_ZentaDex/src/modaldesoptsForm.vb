@@ -584,7 +584,7 @@ Public Class viewtest
                             As Autodesk.Revit.UI.Result _
                             Implements Autodesk.Revit.UI.IExternalCommand.Execute
         Utils.myDocInit(commandData)
-        Dim qmsg = [Enum].GetValues(GetType(ExportUnit))
+        Dim exportUnits = [Enum].GetValues(GetType(ExportUnit))
         Utils.generateParameterisedViewName(Utils.getViewByName("Sheet1", Nothing, ViewType.Undefined, False, False), "mystart<Sheet Number>-[<Current Revision>]-<Sheet Name>myend", False)
 
     End Function
