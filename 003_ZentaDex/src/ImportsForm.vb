@@ -131,7 +131,7 @@ Public Class ImportsForm
     ''' The same handler receives both events. A click starts the timer, and a double click cancels
     ''' it so that only the open-view action runs.
     ''' </summary>
-    Private Sub ev(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles dgImports.MouseDoubleClick, dgImports.MouseClick
+    Private Sub dgImports_MouseClicks(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles dgImports.MouseDoubleClick, dgImports.MouseClick
         If e.Clicks = 1 And e.Button = MouseButtons.Left Then
             firstClickTime = Now
             tmrDoubleClicks.Start()
