@@ -2417,9 +2417,7 @@ completeMe:
                     t.Add(thisType)
                 End If
             Next
-            Dim sortedList As IList(Of Type) = t
-            Dim SortedElements As IEnumerable(Of Type) = sortedList.OrderBy(Function(a) a.Name, New CompareStrings)
-            Return SortedElements
+            Return t.OrderBy(Function(a) a.Name, New CompareStrings)
         End If
     End Function
 

@@ -663,8 +663,7 @@ skiprest:
 
 
     Shared Function getViewSectionsMarkersInView(Optional localdoc As Document = Nothing, Optional viewId As ElementId = Nothing) As List(Of Element)
-        Dim Sects As List(Of Element) = Utils.getAllofCategoryInstances(CType(-2000278, BuiltInCategory), False, myGetElement(viewId, localdoc))
-        Return Sects
+        Return Utils.getAllofCategoryInstances(CType(-2000278, BuiltInCategory), False, myGetElement(viewId, localdoc))
 
     End Function
 

@@ -1012,8 +1012,7 @@ skip:
 			If curElem.Name.ToLower.Equals(stripQuote(typeName).ToLower) _
 			  AndAlso (curElem.GetType.Name = eleType _
 			  Or eleType = "NA") Then
-				Dim fType2 As ElementType = curElem
-				Return fType2
+				Return curElem
 			End If
 		Next
 		Return Nothing
@@ -1035,7 +1034,6 @@ skip:
 				typeList.Add(typ)
 			End If
 		Next
-		Dim sorted = typeList.OrderBy(Function(a) a.Name, New CompareStrings)
-		Return sorted
+		Return typeList.OrderBy(Function(a) a.Name, New CompareStrings)
 	End Function
 End Class
