@@ -75,10 +75,10 @@ Public Class myFavourites
                         flForm.Hide()
                         Select Case flForm.cMenuItem
                             Case 1 'Remove from Favs List
-                                Dim nryno As Integer = flForm.lvFind.SelectedItems.Count
-                                Dim nryct As Integer = flForm.lvFind.Columns.Count
-                                Dim sLine(nryno - 1) As String
-                                Dim y As Integer = nryno - 1
+                                Dim selectedCount As Integer = flForm.lvFind.SelectedItems.Count
+                                Dim columnCount As Integer = flForm.lvFind.Columns.Count
+                                Dim sLine(selectedCount - 1) As String
+                                Dim y As Integer = selectedCount - 1
                                 cnt = 0
                                 Do Until cnt > y
                                     Dim sinputline As String = ""
@@ -104,9 +104,9 @@ Public Class myFavourites
                                 ' Resets the menu choice before the dialog is shown again.
                                 flForm.cMenuItem = 0
                             Case 3 'Open family'
-                                Dim nryno As Integer = flForm.lvFind.SelectedItems.Count
+                                Dim selectedCount As Integer = flForm.lvFind.SelectedItems.Count
                                 cnt = 0
-                                Do Until cnt > nryno - 1
+                                Do Until cnt > selectedCount - 1
                                     ' Only the first selected entry is acted on, because every
                                     ' path out of this loop leaves after one pass.
                                     Dim elemid As String = flForm.lvFind.SelectedItems(0).SubItems(2).Text
