@@ -79,11 +79,11 @@ Public Class pageSorterClass
                 clCP = clCenter
             Else 'viewsection
                 Dim mybb = mySec.BoundingBox(Nothing)
-                Dim wallCideaName = ""
+                Dim cropMidLog = ""
                 Dim vBB As BoundingBoxXYZ = Nothing
                 ' For sections the reference point comes from myViewMidPtandBB instead of the crop
                 ' box midpoint.
-                cropOffset = myViewMidPtandBB(mySec, wallCideaName, vBB, 0)
+                cropOffset = myViewMidPtandBB(mySec, cropMidLog, vBB, 0)
                 psOffSet = psPt.Subtract(vpGraphicOffset)
             End If
 
@@ -108,9 +108,9 @@ Public Class pageSorterClass
             Dim mySec As ViewSection = TryCast(myView, ViewSection)
             If mySec IsNot Nothing Then
                 Dim mybb = mySec.BoundingBox(Nothing)
-                Dim wallCideaName = ""
+                Dim cropMidLog = ""
                 Dim vBB As BoundingBoxXYZ = Nothing
-                cropOffset = myViewMidPtandBB(mySec, wallCideaName, vBB, 0)
+                cropOffset = myViewMidPtandBB(mySec, cropMidLog, vBB, 0)
             End If
 
             Dim msOffSet As XYZ = msPt.Subtract(cropOffset)
