@@ -493,7 +493,7 @@ Public Class parameterRenamer
                                     ' Leaving through the cleanup restores
                                     ' Command.suspendUpdater and Command.batchMode and closes
                                     ' any open transaction.
-                                    GoTo endoftheraininthespainstaysmainlyinthe
+                                    GoTo endCommand
                                 End If
                             Else
                                 'Separate definitions can have the same GUID and the same NAME.
@@ -503,7 +503,7 @@ Public Class parameterRenamer
                                         Continue For
                                     Else
                                         MsgBox("Unable to find matching parameter item")
-                                        GoTo endoftheraininthespainstaysmainlyinthe
+                                        GoTo endCommand
                                     End If
                                 End If
                             End If
@@ -559,20 +559,20 @@ gotit:
                                 Dim retval As String = advancedErrorlogbox(a1, msg, "OK", "{", "Name{Found in{Is Type{Parameter Type{Is Shared{Is Visible", True, 1, "}", True, Nothing, False, 0, False, Nothing, True, True, False, Nothing, False, True, False, Nothing, Nothing, Nothing, False, "", Nothing, False)
                                 ' A return of "2" abandons the copy, just as the family
                                 ' selectors below treat it as an abort.
-                                If retval = "2" Then GoTo endoftherainwefreeze
+                                If retval = "2" Then GoTo endOfRow
                                 ' The name is the first field of the first returned row.
                                 Dim newName As String = stringToArray(retval, False, "}", "{", -1, -1)(0, 0)
                                 If newName = "<New Name>" Then
                                     Dim ok As DialogResult = System.Windows.Forms.DialogResult.Abort
                                     newName = getUserInput("New parameter name", "Name", cfparName & "-Copy", ok, False, 0, 10)
-                                    If ok <> System.Windows.Forms.DialogResult.OK Then GoTo endoftherainwefreeze
+                                    If ok <> System.Windows.Forms.DialogResult.OK Then GoTo endOfRow
                                 End If
                                 Dim newPPC As projParClass = Nothing
                                 Dim newVal As String = Nothing
                                 ' With cbUpdVals checked, every element receives the grid
                                 ' value of the source row instead of its own value.
                                 If parmanagerform.cbUpdVals.Checked Then newVal = pc.Value
-                                If Not copySharedParameter(cfparName, newName, Nothing, newPPC, newVal) Then GoTo endoftherainwefreeze
+                                If Not copySharedParameter(cfparName, newName, Nothing, newPPC, newVal) Then GoTo endOfRow
                                 ' The new parameter and any new SharedParameterElements are
                                 ' merged into l1 and the grid is refilled, so the new row
                                 ' shows without a rescan.
@@ -627,7 +627,7 @@ gotit:
                                             "This may / may not match your PROJECT family." & myRepeat(vbCrLf, 2) &
                                             "Continue?", MsgBoxStyle.YesNo) Then
                                             fdoc_shared.Close(False)
-                                            GoTo endoftheraininthespainstaysmainlyinthe
+                                            GoTo endCommand
                                         End If
                                         showexistingFamilyparameterEditor = False
                                         ' Only the file on disk is opened below; the in-memory
@@ -727,7 +727,7 @@ gotit:
                                         ' Cancel leaves the whole loop for the cleanup. The
                                         ' cleanup closes the transaction opened above and ends
                                         ' the command.
-                                        If result = MsgBoxResult.Cancel Then GoTo endoftheraininthespainstaysmainlyinthe
+                                        If result = MsgBoxResult.Cancel Then GoTo endCommand
                                         If Not deleteParameter(pc.Definition, embedded) Then
                                             errstr &= "FAILED: Parameter deletion for{" & firstparname & "}"
                                         Else
@@ -1009,7 +1009,7 @@ gotit:
 
                         End Select
 
-endoftherainwefreeze:
+endOfRow:
                         If liststillexists Then l1 = Nothing
                     End If
                 Next
@@ -1018,8 +1018,8 @@ endoftherainwefreeze:
                     dgStuffer(ProjList1, parmanagerform.dgview, False)
                 End If
                 pickedFamilies = Nothing
-                Dim wwww1() As String = {"100", "150", "150", "150"}
-                advancedErrorlogbox(errstr, "Parameter Manager Result", "OK", "{", "}", "Message{Parameter{Extra Detail", False, Nothing, False, 2, 0, 0, Nothing, False, True, wwww1, True, True, True, "", False, True, Nothing, True, Nothing, False)
+                Dim colWidths() As String = {"100", "150", "150", "150"}
+                advancedErrorlogbox(errstr, "Parameter Manager Result", "OK", "{", "}", "Message{Parameter{Extra Detail", False, Nothing, False, 2, 0, 0, Nothing, False, True, colWidths, True, True, True, "", False, True, Nothing, True, Nothing, False)
                 ' After an error-free OpenFamily the loop ends, so the family document just
                 ' opened stays active.
                 If md(0, 0) = "OpenFamily" And Not errorEncountered Then Exit While
@@ -1139,7 +1139,7 @@ skipfamily:
                 dgStuffer(l1, parmanagerform.dgview, True)
             End If
         End While
-endoftheraininthespainstaysmainlyinthe:
+endCommand:
 
         ' Closes any open transaction and restores the updater and batch flags before the
         ' command ends.
@@ -1258,7 +1258,7 @@ endoftheraininthespainstaysmainlyinthe:
                     End Try
                     writelog("Opened Family: " & fam.Name, "", False, False, False, False, False, False)
                     ' One transaction per family document. It is committed at
-                    ' takecarofsttaskfirst whatever happened to the parameters.
+                    ' commitFamily whatever happened to the parameters.
                     Dim tt As New Transaction(fDoc_local, "Process " & fam.Name)
                     tt.Start()
                     If fam.Name <> "" Then
@@ -1325,19 +1325,19 @@ endoftheraininthespainstaysmainlyinthe:
                                                         ' This ends work on this family: the remaining
                                                         ' parameters are skipped, but the transaction is
                                                         ' still committed and the family reloaded.
-                                                        GoTo takecarofsttaskfirst
+                                                        GoTo commitFamily
                                                     Else
                                                         A1 &= errstr & "Shared Parameter created in definition file{" & s3 & "}"
                                                         If Not AddSharedParameter(s3, s4, isUserModifiable, fDoc_local, b3) Then
                                                             A1 &= errstr & "FAILED: Unable to add Shared Parameter{" & s3 & "}"
-                                                            GoTo takecarofsttaskfirst
+                                                            GoTo commitFamily
                                                         Else
                                                             A1 &= errstr & "Added Shared Parameter{" & s3 & "}"
                                                         End If
                                                     End If
                                                 Else
                                                     A1 &= errstr & "FAILED: Shared Parameter not in definition file{" & s3 & "}"
-                                                    GoTo takecarofsttaskfirst
+                                                    GoTo commitFamily
                                                 End If
                                             Else
                                                 A1 &= errstr & "FAILED: Unable to add Shared Parameter definition{" & s3 & "}"
@@ -1352,19 +1352,19 @@ endoftheraininthespainstaysmainlyinthe:
                                                 Dim dgvv As String(,) = paramManagerForm.pardGViewtoStringArray(dgv, True)
                                                 If Not textFileWrite(MYactiveApp.app.SharedParametersFilename, dgvv, True, True, True, True, vbTab, vbCrLf) Then
                                                     A1 &= errstr & "FAILED: Shared Parameter creation{" & s3 & "}"
-                                                    GoTo takecarofsttaskfirst
+                                                    GoTo commitFamily
                                                 Else
                                                     A1 &= errstr & "Shared Parameter created in definition file{" & s3 & "}"
                                                     If Not AddSharedParameter(s3, s4, isUserModifiable, fDoc_local, b3) Then
                                                         A1 &= errstr & "FAILED: Unable to add Shared Parameter{" & s3 & "}"
-                                                        GoTo takecarofsttaskfirst
+                                                        GoTo commitFamily
                                                     Else
                                                         A1 &= errstr & "Added Shared Parameter{" & s3 & "}"
                                                     End If
                                                 End If
                                             Else
                                                 A1 &= errstr & "FAILED: Shared Parameter not in definition file{" & s3 & "}"
-                                                GoTo takecarofsttaskfirst
+                                                GoTo commitFamily
                                             End If
 
                                         End If
@@ -1441,7 +1441,7 @@ endoftheraininthespainstaysmainlyinthe:
                             End If
                         Next
                     End If
-takecarofsttaskfirst:
+commitFamily:
                     tt.Commit()
                     System.Windows.Forms.Application.DoEvents()
                     If fDoc_local IsNot Nothing Then
