@@ -171,19 +171,19 @@ Public Class ParsSelectOrderForm
         ' Growth is measured against the size recorded in the constructor. Widening by 100 gives
         ' each list 50 more width, moves the right list by 50 and moves the Up, Down, OK and
         ' Cancel buttons by 100.
-        Dim gw As Integer = CInt(Me.Width - w)
-        Dim gh As Integer = CInt(Me.Height - h)
+        Dim gw As Integer = Me.Width - w
+        Dim gh As Integer = Me.Height - h
 
         lvAll.Width = CInt(130 + gw / 2)
         lvSelected.Width = CInt(130 + gw / 2)
-        lvAll.Height = CInt(329 + gh)
-        lvSelected.Height = CInt(329 + gh)
+        lvAll.Height = 329 + gh
+        lvSelected.Height = 329 + gh
         lvSelected.Location = New Point(CInt(219 + gw / 2), lvSelected.Location.Y)
-        cmdUp.Location = New Point(CInt(355 + gw), 87)
-        cmdDown.Location = New Point(CInt(355 + gw), 116)
+        cmdUp.Location = New Point(355 + gw, 87)
+        cmdDown.Location = New Point(355 + gw, 116)
         Panel1.Location = New Point(CInt(154 + gw / 2), 87)
-        cmdCancel.Location = New Point(CInt(273 + gw), CInt(377 + gh))
-        cmdOK.Location = New Point(CInt(273 + gw), CInt(406 + gh))
+        cmdCancel.Location = New Point(273 + gw, 377 + gh)
+        cmdOK.Location = New Point(273 + gw, 406 + gh)
         Label1.Location = New Point(CInt(217 + gw / 2), 10)
     End Sub
 End Class
