@@ -148,7 +148,7 @@ Public Class myCellFont
             ' Converts points to millimetres and then scales by 0.65. For example, Height 11 gives
             ' 11 / 72 * 25.4 * 0.65 ≈ 2.522, which is formatted as "2.5 mm" (one decimal, current
             ' culture).
-            Dim a1 As Double = CDbl(Me.Height) / 72 * 25.4 * 0.65
+            Dim a1 As Double = Me.Height / 72 * 25.4 * 0.65
             Return String.Format("{0:N1}", a1) & " mm"
         End Get
     End Property
