@@ -90,8 +90,7 @@ Public Class pageSorterClass
             ' OfVector rotates without translating. Example: a 0.02 ft sheet offset at scale 100
             ' becomes 2 ft in the model.
             Dim msOffSet As XYZ = myView.CropBox.Transform.OfVector(psOffSet.Multiply(scale))
-            Dim msPt As XYZ = cropOffset.Add(msOffSet)
-            Return msPt
+            Return cropOffset.Add(msOffSet)
         Else
             Return Nothing
         End If
@@ -121,8 +120,7 @@ Public Class pageSorterClass
             ' Dividing by the scale undoes psToMS, e.g. 2 ft at scale 100 gives 0.02 ft on the
             ' sheet.
             Dim psOffSet As XYZ = myView.CropBox.Transform.Inverse.OfVector(msOffSet.Multiply(1 / scale))
-            Dim psPt As XYZ = vpGraphicOffset.Add(psOffSet)
-            Return psPt
+            Return vpGraphicOffset.Add(psOffSet)
         Else
             Return Nothing
         End If
@@ -150,8 +148,7 @@ Public Class pageSorterClass
     ''' </summary>
     ReadOnly Property viewCentre As XYZ
         Get
-            Dim modelCP As XYZ = (Me.modelView.CropBox.Min + Me.modelView.CropBox.Max) / 2
-            Return modelCP
+            Return (Me.modelView.CropBox.Min + Me.modelView.CropBox.Max) / 2
         End Get
     End Property
 
