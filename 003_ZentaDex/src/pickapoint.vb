@@ -81,9 +81,9 @@ Public Class autopurge : Implements IExternalCommand
         Dim log = ""
         Dim cnt1 = purgeAll(doc, t1, cnt, log)
         Dim noCheck1 As Boolean = True
-        Dim tru As Boolean = False
-        Dim noTFire As Boolean = False
-        Utils.transStop(noCheck1, tru, noTFire)
+        Dim onlySubTrans As Boolean = False
+        Dim refFailed As Boolean = False
+        Utils.transStop(noCheck1, onlySubTrans, refFailed)
     End Function
     ''' <summary>
     ''' Repeats purge passes until one returns zero. fullcnt and fullLog are ByRef and only ever
