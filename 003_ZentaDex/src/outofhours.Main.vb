@@ -812,11 +812,11 @@ IFCFound:
                                         Case "move"
                                             Try
                                                 'delete file if it exists
-                                                Dim IIIdest As String = toFolder + "\" + foundFile.Name
+                                                Dim destPath As String = toFolder + "\" + foundFile.Name
                                                 ' FileInfo.MoveTo does not overwrite, so an existing
                                                 ' file at the destination is deleted first. Copy
                                                 ' passes overwrite True instead.
-                                                If File.Exists(IIIdest) Then File.Delete(IIIdest)
+                                                If File.Exists(destPath) Then File.Delete(destPath)
                                                 foundFile.MoveTo(toFolder + "\" + foundFile.Name)
                                                 myLog += "Information{Operation{" + _
                                                     mArray(i, 0) + "{" + foundFile.Name + "{" + _
