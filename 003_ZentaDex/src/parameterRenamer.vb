@@ -1841,10 +1841,10 @@ finishFamily:
         If localDoc Is Nothing Then localDoc = MYactiveDoc.doc
         If ProcessFiles.getSharedParameterDefinitionFromCurrentSharedParFile(parName, "") Is Nothing Then Return False
         Dim t1 As New Transaction(localDoc, "Add Shared Parameter " & parName)
-        Dim trust As Boolean = False
+        Dim t1Started As Boolean = False
         ' A transaction is started only when none is open.
         If Not localDoc.IsModifiable Then
-            t1.Start() : trust = True
+            t1.Start() : t1Started = True
         End If
         For Each grp As DefinitionGroup In getSharedParsFile(Nothing, False).Groups
             For Each def As ExternalDefinition In grp.Definitions
@@ -1915,7 +1915,7 @@ finishFamily:
                 End If
             Next
         Next
-        If trust Then t1.Commit()
+        If t1Started Then t1.Commit()
         Return True
     End Function
     ''' <summary>
