@@ -304,15 +304,13 @@ Partial Public Class RoomDataForm
 
     End Function
     Private Function getRDSNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSName.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSName.xlsx")
     End Function
     Private Sub cmdRDSName_Click(sender As Object, e As EventArgs) Handles cmdRDSName.Click
         viewnameClick("RoomDataR", "RDSName.xlsx", tbRDSName, tbRDSNameDD)
     End Sub
     Private Function getPlanNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSPlan.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSPlan.xlsx")
     End Function
     Private Sub cmdPlanName_Click(sender As Object, e As EventArgs) Handles cmdPlanName.Click
         viewnameClick("RoomDataP", "RDSPlan.xlsx", tbPlanName, tbPlanNameDD)
@@ -341,44 +339,38 @@ Partial Public Class RoomDataForm
         Return Nothing
     End Function
     Private Function getElevNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSElev.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSElev.xlsx")
     End Function
     Private Sub cmdElevName_Click(sender As Object, e As EventArgs) Handles cmdElevName.Click
         viewnameClick("RoomDataE", "RDSElev.xlsx", tbElevName, tbElevNameDD)
     End Sub
     Private Function get3dNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDS3D.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDS3D.xlsx")
     End Function
     Private Sub cmd3dName_Click(sender As Object, e As EventArgs) Handles cmd3DName.Click
         viewnameClick("RoomData3D", "RDS3D.xlsx", tb3DName, tb3DNameDD)
     End Sub
     Private Function getSheetNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSSheet.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSSheet.xlsx")
     End Function
     Private Sub cmdSheetName_Click(sender As Object, e As EventArgs) Handles cmdSheetName.Click
         viewnameClick("RoomDataSht", "RDSSheet.xlsx", tbSheetName, tbSheetNameDD)
     End Sub
 
     Private Function getSchedNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSsched.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSsched.xlsx")
     End Function
     Private Sub cmdSchedName_Click(sender As Object, e As EventArgs) Handles cmdSchedName.Click
         viewnameClick("RoomDataS", "RDSsched.xlsx", tbSchedName, tbSchedNameDD)
     End Sub
     Private Function getElevOnSheetNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSElevSht.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSElevSht.xlsx")
     End Function
     Private Sub cmdElevOnSht_Click(sender As Object, e As EventArgs) Handles cmdElevOnSht.Click
         viewnameClick("RoomDataESht", "RDSElevSht.xlsx", tbElevShtName, tbElevShtNameDD)
     End Sub
     Private Function getPlanOnSheetNameString() As String
-        Dim s As String = getNameTemplateFromFile("RDSPlanSht.xlsx")
-        Return s
+        Return getNameTemplateFromFile("RDSPlanSht.xlsx")
     End Function
     Private Sub cmdPlanShtName_Click(sender As Object, e As EventArgs) Handles cmdPlanShtName.Click
         viewnameClick("RoomDataPSht", "RDSPlanSht.xlsx", tbPlanShtName, tbPlanShtNameDD)
