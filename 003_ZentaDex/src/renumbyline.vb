@@ -198,7 +198,7 @@ Public Class renumbyline
         Dim dist As Double = Math.Abs(XYZMath.FindDistance(p1, p2, False))
         Dim eids As New List(Of ElementId)
         For i = 0 To allrefs.Count - 1
-            Dim refr As ReferenceWithContext = CType(allrefs(i), ReferenceWithContext)
+            Dim refr As ReferenceWithContext = allrefs(i)
             Dim refrence As Reference = refr.GetReference
             ' Find casts an unbounded ray from p1. Hits farther than the segment length are
             ' dropped, so only the picked segment counts.
