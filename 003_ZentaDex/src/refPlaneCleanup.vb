@@ -41,16 +41,14 @@ Public Class refPlaneCleanup
         If MsgBox("Delete all unnamed and non hosting reference planes?", MsgBoxStyle.YesNoCancel) = vbYes Then
 
             Dim lstRef As List(Of Element) = (New FilteredElementCollector(MYactiveDoc.doc).OfClass(GetType(ReferencePlane)).ToElements)
-            Dim refcount As Integer = 0
-            ' Despite the names, delcount counts planes kept and refcount counts planes deleted,
-            ' matching the labels in the final message.
-            Dim delcount As Integer = 0
+            Dim deletedCount As Integer = 0
+            Dim keptCount As Integer = 0
             Dim lstOfUnNamed As New List(Of ElementId)
             For Each specialPlane As ReferencePlane In lstRef
                 ' A plane with any name other than blank or the default "Reference Plane" is kept
                 ' without trying to delete it.
                 If specialPlane.Name <> "" And specialPlane.Name <> "Reference Plane" Then
-                    delcount += 1
+                    keptCount += 1
                     Continue For
                 End If
                 lstOfUnNamed.Add(specialPlane.Id)
@@ -76,7 +74,7 @@ Public Class refPlaneCleanup
             For Each refPlaneID As ElementId In lstOfUnNamed
                 Dim refP As ReferencePlane = MYactiveDoc.doc.GetElement(refPlaneID)
                 If refP.Name <> "" And refP.Name <> "Reference Plane" Then
-                    delcount = delcount + 1
+                    keptCount = keptCount + 1
                     Continue For
                 End If
 
@@ -94,25 +92,25 @@ Public Class refPlaneCleanup
                     If removeable Is Nothing Or changeHappened Then
                         t.RollBack()
                         trg.RollBack()
-                        delcount = 1 + delcount
+                        keptCount = 1 + keptCount
                     ElseIf removeable.Count > 1 Then
                         t.RollBack()
                         trg.RollBack()
-                        delcount += 1
+                        keptCount += 1
                     Else
                         t.Commit()
                         ' The updater runs during the commit. Any elements it saw modified mean
                         ' the plane hosted something, so the whole group is rolled back.
                         If changeHappened = True Then
                             trg.RollBack()
-                            delcount = delcount + 1
+                            keptCount = keptCount + 1
                         Else
                             trg.Commit()
-                            refcount = refcount + 1
+                            deletedCount = deletedCount + 1
                         End If
                     End If
                 Catch ex As Exception
-                    delcount = delcount + 1
+                    keptCount = keptCount + 1
                     If Not t.HasEnded Then
                         t.RollBack()
                     End If
@@ -124,7 +122,7 @@ Public Class refPlaneCleanup
             ' Unregistered only after all planes are processed, so the flag is live for every
             ' delete.
             UpdaterRegistry.UnregisterUpdater(rpu.GetUpdaterId)
-            MsgBox("Reference Planes" & vbCrLf & " --    Kept: " & delcount & vbCrLf & " -- Deleted: " & refcount)
+            MsgBox("Reference Planes" & vbCrLf & " --    Kept: " & keptCount & vbCrLf & " -- Deleted: " & deletedCount)
         End If
     End Sub
 End Class
