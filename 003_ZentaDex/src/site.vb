@@ -918,8 +918,7 @@ NextPt:
     ''' Length of p taken as a vector.
     ''' </summary>
     Private Function Modulus(p As XYZ) As Double
-        Dim m As Double = Math.Sqrt(p.X * p.X + p.Y * p.Y + p.Z * p.Z)
-        Return m
+        Return Math.Sqrt(p.X * p.X + p.Y * p.Y + p.Z * p.Z)
     End Function
 
     ''' <summary>

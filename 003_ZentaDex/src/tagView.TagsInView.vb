@@ -427,22 +427,19 @@ Partial Public Class tagView
             ' matches the view's right direction, the corners are already in left-to-right order.
             Dim angle = (New XYZ(bbmaxbb.X, bbmaxbb.Y, bbminbb.Z).Subtract(bbminbb).Normalize)
             If angle.nearlyequals(v.RightDirection) Then
-                Dim ret As BoundingBoxXYZ = New BoundingBoxXYZ With {.Min = bbminbb, .Max = bbmaxbb}
-                Return ret
+                Return New BoundingBoxXYZ With {.Min = bbminbb, .Max = bbmaxbb}
             Else
                 ' The instance faces the other way, so X and Y are swapped between the corners to
                 ' keep Min on the view's left. Z is reordered separately so Min.Z stays at or
                 ' below Max.Z.
-                Dim ret As BoundingBoxXYZ = New BoundingBoxXYZ With {.Min = New XYZ(bbmaxbb.X, bbmaxbb.Y, Math.Min(bbminbb.Z, bbmaxbb.Z)), .Max = New XYZ(bbminbb.X, bbminbb.Y, Math.Max(bbmaxbb.Z, bbminbb.Z))}
-                Return ret
+                Return New BoundingBoxXYZ With {.Min = New XYZ(bbmaxbb.X, bbmaxbb.Y, Math.Min(bbminbb.Z, bbmaxbb.Z)), .Max = New XYZ(bbminbb.X, bbminbb.Y, Math.Max(bbmaxbb.Z, bbminbb.Z))}
             End If
         Else
             ' In views whose up direction is not Z, the transformed corners are returned as they
             ' are, without reordering.
             Dim bbmin = fi.GetTotalTransform.OfPoint(box.Min)
             Dim bbmax = fi.GetTotalTransform.OfPoint(box.Max)
-            Dim ret As BoundingBoxXYZ = New BoundingBoxXYZ With {.Min = bbmin, .Max = bbmax}
-            Return ret
+            Return New BoundingBoxXYZ With {.Min = bbmin, .Max = bbmax}
         End If
     End Function
 End Class

@@ -623,8 +623,7 @@ stringFormat)
             startOarc.Add(center.Negate).Normalize.Multiply(offset))
             Dim newPmid = middlepoint.Add(
               middlepoint.Add(center.Negate).Normalize.Multiply(offset))
-            Dim newArc = Autodesk.Revit.DB.Arc.Create(newPStart, newPEnd, newPmid)
-            Return newArc
+            Return Autodesk.Revit.DB.Arc.Create(newPStart, newPEnd, newPmid)
         ElseIf typeC = GetType(Autodesk.Revit.DB.Ellipse) Then
             Dim rarc = TryCast(c, Autodesk.Revit.DB.Ellipse)
             Dim Center = rarc.Center
@@ -643,8 +642,7 @@ stringFormat)
                 startParameter += 2 * Math.PI
             End If
             ' Both radii grow by the same offset.
-            Dim newEllipse As Autodesk.Revit.DB.Ellipse = Autodesk.Revit.DB.Ellipse.CreateCurve(Center, radiusX + offset, radiusY + offset, xDirection, yDirection, startParameter, endParameter)
-            Return newEllipse
+            Return Autodesk.Revit.DB.Ellipse.CreateCurve(Center, radiusX + offset, radiusY + offset, xDirection, yDirection, startParameter, endParameter)
         ElseIf typeC = GetType(Autodesk.Revit.DB.HermiteSpline) Then
             Dim HS1 = TryCast(c, Autodesk.Revit.DB.HermiteSpline)
             ' Splines are offset by pushing each tessellation point along the in-view
@@ -663,8 +661,7 @@ stringFormat)
                 paramList.Add(1)
             Next
 
-            Dim newHS = Autodesk.Revit.DB.HermiteSpline.Create(tangentList, False)
-            Return newHS
+            Return Autodesk.Revit.DB.HermiteSpline.Create(tangentList, False)
         ElseIf typeC = GetType(Autodesk.Revit.DB.NurbSpline) Then
             Dim HS1 = TryCast(c, Autodesk.Revit.DB.NurbSpline)
             Dim tessList = HS1.Tessellate
@@ -682,8 +679,7 @@ stringFormat)
             Next
 
             ' A NurbSpline input also comes back as a HermiteSpline.
-            Dim newHS = Autodesk.Revit.DB.HermiteSpline.Create(tangentList, False)
-            Return newHS
+            Return Autodesk.Revit.DB.HermiteSpline.Create(tangentList, False)
         ElseIf typeC = GetType(Autodesk.Revit.DB.Line) Then
             Dim rarc = TryCast(c, Autodesk.Revit.DB.Line)
             Dim locD = rarc.ComputeDerivatives(0, True)
@@ -693,8 +689,7 @@ stringFormat)
             Dim startPnt As XYZ = rarc.GetEndPoint(0).Add(preBuffer)
             Dim endPnt As XYZ = rarc.GetEndPoint(1).Add(preBuffer)
 
-            Dim newLine = Autodesk.Revit.DB.Line.CreateBound(startPnt, endPnt)
-            Return newLine
+            Return Autodesk.Revit.DB.Line.CreateBound(startPnt, endPnt)
         End If
     End Function
     Private Function getFamiliesInView(ByVal fam As Family,

@@ -811,8 +811,7 @@ GotIt:
 
     Public Shared Function drawLine(ByVal p1 As XYZ, ByVal p2 As XYZ) As DetailCurve
         Dim segment As Line = Line.CreateBound(p1, p2)
-        Dim detailLine As DetailCurve = doc.Create.NewDetailCurve(doc.ActiveView, segment)
-        Return detailLine
+        Return doc.Create.NewDetailCurve(doc.ActiveView, segment)
     End Function
     ''' <summary>
     ''' Only the first solid in the geometry is used, and fNo indexes its faces. Returns Nothing

@@ -40,8 +40,7 @@ Public Class wallPaint
         mdoc = commandData.Application.ActiveUIDocument
 
         'Get database and document info
-        Dim comData = commandData
-        myDocInit(comData)
+        myDocInit(commandData)
         Call timedLicenseCheck.regularCheckLicense()
 
         RunMain()
@@ -486,7 +485,7 @@ getItems:
             l = trimEnd(l, ",")
         End If
 
-        Return CType(l, String)
+        Return l
 
     End Function
 
