@@ -141,7 +141,7 @@ SingleRoom:
                 transStop()
             End If
             Dim ignoredRoomMsg As String = ""
-            Dim ignoreList As Integer = 0
+            Dim ignoredCount As Integer = 0
             Dim unboundRooms As String = ""
             Dim unboundCount As Integer = 0
             Dim heightCount As Integer = 0
@@ -196,7 +196,7 @@ SingleRoom:
                     End If
                     If GetSetParVal(curRoom, disablePar, "NotSet") = "1" Then
                         ignoredRoomMsg &= curRoom.Name & vbCrLf
-                        ignoreList += 1
+                        ignoredCount += 1
                         Continue For
                     End If
 
@@ -475,8 +475,8 @@ cont1:
             If badResult.Length > 0 Then
                 badResult = arrayToString(checkForDuplicates(stringToSingleArray(badResult, vbCrLf)), vbCrLf, False)
             End If
-            If ignoreList > 0 Or unboundCount > 0 Or badResult.Length > 0 Then
-                advancedErrorlogbox("Ignored " & ignoreList.ToString & " rooms with DisableFinishUpdate_ZentaDex enabled." & vbCrLf & ignoredRoomMsg & vbCrLf & "Ignored " & unboundCount.ToString & " unbounded rooms." & vbCrLf & unboundRooms & vbCrLf & badResult, "Room Height Log", "OK", ",", vbCrLf, , , "ROOM HEIGHTS")
+            If ignoredCount > 0 Or unboundCount > 0 Or badResult.Length > 0 Then
+                advancedErrorlogbox("Ignored " & ignoredCount.ToString & " rooms with DisableFinishUpdate_ZentaDex enabled." & vbCrLf & ignoredRoomMsg & vbCrLf & "Ignored " & unboundCount.ToString & " unbounded rooms." & vbCrLf & unboundRooms & vbCrLf & badResult, "Room Height Log", "OK", ",", vbCrLf, , , "ROOM HEIGHTS")
             Else
                 MsgBox("All rooms are up to date")
             End If

@@ -74,9 +74,9 @@ Public Class updateReferences
         getSetStrVar("UpdRef", newPath, "NewPath", True)
 
         Dim msg As String = ""
-        Dim dissocialIDG As String = ""
+        Dim logTitle As String = ""
 
-        dissocialIDG = "Reference Update"
+        logTitle = "Reference Update"
         ' The whole target folder tree is listed once and reused for every chosen file.
         Dim fi As FileInfo() = Utils.findfiles(newPath, "*", IO.SearchOption.AllDirectories, True, True)
 
@@ -89,7 +89,7 @@ Public Class updateReferences
 
         ' Each report row uses "{" between fields and "}" at its end, matching the four column
         ' headers given here.
-        Utils.advancedErrorlogbox(msg, dissocialIDG, "OK", "{", "}", "Message{Exi Ref{Info{New Ref", False, "CHANGE LINK LOCATION", False, 2, 0, 0, "No references were updated", False, True, Nothing, True, False, True, "AELResult", False, False, Nothing, False, Nothing, False)
+        Utils.advancedErrorlogbox(msg, logTitle, "OK", "{", "}", "Message{Exi Ref{Info{New Ref", False, "CHANGE LINK LOCATION", False, 2, 0, 0, "No references were updated", False, True, Nothing, True, False, True, "AELResult", False, False, Nothing, False, Nothing, False)
 
     End Sub
 
