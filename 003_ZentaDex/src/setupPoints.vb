@@ -149,13 +149,13 @@ Public Class setupPoints
     ' without ".") then its minor points.
     Private Function renumber() As String
         Dim all = markers()
-        Dim majorOf = Function(m As FamilyInstance) CStr(GetSetParVal(m, "Mark")).Split("."c)(0)
+        Dim majorOf = Function(m As FamilyInstance) GetSetParVal(m, "Mark").Split("."c)(0)
         Dim n As Integer = Val(frm.tbStartNo.Text)
         transStart("Renumber Setout Points")
         For Each grp In all.GroupBy(majorOf).ToList()
             Dim k As Integer = 1
-            For Each m In grp.OrderBy(Function(x) CStr(GetSetParVal(x, "Mark")).Contains("."))
-                Dim isMajor = Not CStr(GetSetParVal(m, "Mark")).Contains(".")
+            For Each m In grp.OrderBy(Function(x) GetSetParVal(x, "Mark").Contains("."))
+                Dim isMajor = Not GetSetParVal(m, "Mark").Contains(".")
                 GetSetParVal(m, "Mark", If(isMajor, label(n), label(n, k)))
                 If Not isMajor Then k += 1
             Next

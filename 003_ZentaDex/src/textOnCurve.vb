@@ -561,7 +561,7 @@ skipIt2:
                                     If tof.ActiveControl.Name = tof.cmdupdateStyle.Name Then
                                         GetSetParVal(curTag, "Depth", tof.tbModelTextDepth.Text, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                         GetSetParVal(curTag, "Size", tof.tbModelTextHeight.Text, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
-                                        Dim curFam = CType(curTag, FamilyInstance)
+                                        Dim curFam = curTag
                                         Dim newphase = GetSetParVal(orig, "Phase", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                         curFam.CreatedPhaseId = getPhaseByName(newphase, MYactiveDoc.doc).Id
                                     End If
