@@ -1351,9 +1351,9 @@ Public Class Text
                 prefixVal = prefixVal.ToLower
                 replWith = replWith.ToLower
             Case 3
-                tVal = StrConv(sVal, 3)
-                prefixVal = StrConv(prefixVal, 3)
-                replWith = StrConv(replWith, 3)
+                tVal = StrConv(sVal, VbStrConv.ProperCase)
+                prefixVal = StrConv(prefixVal, VbStrConv.ProperCase)
+                replWith = StrConv(replWith, VbStrConv.ProperCase)
             Case 4
                 tVal = sVal
                 prefixVal = prefixVal
@@ -1416,9 +1416,9 @@ Public Class Text
                 prefixVal = prefixVal.ToLower
                 Text.tbTo = Text.tbTo.ToLower
             Case 3
-                tVal = StrConv(sVal, 3)
-                prefixVal = StrConv(prefixVal, 3)
-                Text.tbTo = StrConv(Text.tbTo, 3)
+                tVal = StrConv(sVal, VbStrConv.ProperCase)
+                prefixVal = StrConv(prefixVal, VbStrConv.ProperCase)
+                Text.tbTo = StrConv(Text.tbTo, VbStrConv.ProperCase)
             Case 4
                 tVal = sVal
         End Select

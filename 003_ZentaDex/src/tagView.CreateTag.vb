@@ -57,8 +57,7 @@ Partial Public Class tagView
         Dim allelepts As XYZ
 
 
-        ' The value 0 is TagOrientation.Horizontal.
-        Dim op As TagOrientation = 0
+        Dim op As TagOrientation = TagOrientation.Horizontal
         Dim obo As myBoundingboxOriginsandVectors = Nothing
         Dim tbo As myBoundingboxOriginsandVectors = Nothing
         Dim gT As Autodesk.Revit.DB.Transform

@@ -119,10 +119,10 @@ Public Class userAddin1
 
 
                 If strCmd = strCmdRev Then
-                    Return Shell(strCmdRev & " " & csf, 1)   '1 = AppWinStyle.NormalFocus)
+                    Return Shell(strCmdRev & " " & csf, AppWinStyle.NormalFocus)
 
                 Else
-                    Return Shell(strCmdRev, 1)  '1 = AppWinStyle.NormalFocus)
+                    Return Shell(strCmdRev, AppWinStyle.NormalFocus)
 
                 End If
 
