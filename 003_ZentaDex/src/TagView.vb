@@ -299,8 +299,8 @@ Partial Public Class tagView
                                 Dim newLoc As XYZ = cT.OfPoint(bb.myMidPoint)
                                 Dim p1 As XYZ = cT.OfPoint(bb.Max)
                                 Dim p2 As XYZ = cT.OfPoint(bb.Min)
-                                Dim demo3 As New UV(p1.X - p2.X + p1.Y - p2.Y, newLoc.Z)
-                                Dim newTg As RoomTag = v.Document.Create.NewRoomTag(elId, demo3, v.Id)
+                                Dim provisionalUV As New UV(p1.X - p2.X + p1.Y - p2.Y, newLoc.Z)
+                                Dim newTg As RoomTag = v.Document.Create.NewRoomTag(elId, provisionalUV, v.Id)
                                 If newTg IsNot Nothing Then
                                     tagList.Add(newTg)
                                     newTg.myRotateTag(tagRotation)
@@ -331,8 +331,8 @@ Partial Public Class tagView
                                 Dim newLoc As XYZ = cT.OfPoint(bb.myMidPoint)
                                 Dim p1 As XYZ = cT.OfPoint(bb.Max)
                                 Dim p2 As XYZ = cT.OfPoint(bb.Min)
-                                Dim demo3 As New UV(p1.X - p2.X + p1.Y - p2.Y, newLoc.Z)
-                                Dim newTg As RoomTag = v.Document.Create.NewRoomTag(elId, demo3, v.Id)
+                                Dim provisionalUV As New UV(p1.X - p2.X + p1.Y - p2.Y, newLoc.Z)
+                                Dim newTg As RoomTag = v.Document.Create.NewRoomTag(elId, provisionalUV, v.Id)
                                 If newTg IsNot Nothing Then
                                     tagList.Add(newTg)
                                     newTg.myRotateTag(tagRotation)
