@@ -908,8 +908,8 @@ GotIt:
                     Dim elitems2 As ElementCategoryFilter = New ElementCategoryFilter(BuiltInCategory.OST_Lines)
                     ' The first detail line in the family is copied in place to become this type's
                     ' line.
-                    Dim prevCurveId As DetailLine = New FilteredElementCollector(newdoc).WherePasses(elitems2).WhereElementIsNotElementType.ToElements.First
-                    Dim copy1 As List(Of ElementId) = ElementTransformUtils.CopyElement(newdoc, prevCurveId.Id, New XYZ(0, 0, 0))
+                    Dim firstLine As DetailLine = New FilteredElementCollector(newdoc).WherePasses(elitems2).WhereElementIsNotElementType.ToElements.First
+                    Dim copy1 As List(Of ElementId) = ElementTransformUtils.CopyElement(newdoc, firstLine.Id, New XYZ(0, 0, 0))
                     Dim mycurve As DetailLine = newdoc.GetElement(copy1.Item(0))
                     newdoc.FamilyManager.AssociateElementParameterToFamilyParameter(mycurve.Parameter(BuiltInParameter.IS_VISIBLE_PARAM), detcrvvis)
                     newdoc.Regenerate()
