@@ -43,7 +43,7 @@ Partial Public Class Utils
         isADirectory = 3
     End Enum
 
-#If False Then ' duplicate of Utils.includeImportedCategories in Utils.12.vb (built there)
+#If False Then ' duplicate of Utils.includeImportedCategories in Utils.GetAllElements.vb (built there)
     ''' <summary>
     ''' Values are implicit (0, 1, 2), so inserting or reordering members changes their numbers.
     ''' </summary>
