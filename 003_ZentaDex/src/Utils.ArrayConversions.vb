@@ -198,17 +198,17 @@ Partial Public Class Utils
     Public Shared Function arraytoCSVstring(str() As String) As String
         arraytoCSVstring = ""
         For iii As Integer = 0 To str.GetUpperBound(0)
-            Dim ttttt As String = ""
+            Dim field As String = ""
             ' Embedded quotes are doubled for CSV. A Nothing entry becomes an empty field.
-            If str(iii) IsNot Nothing Then ttttt = str(iii).Replace("""", """""")
+            If str(iii) IsNot Nothing Then field = str(iii).Replace("""", """""")
             ' Quoting is triggered by a comma, a quote or a line break. The quotes are already
             ' doubled, so the field is only wrapped.
-            If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) OrElse ttttt.Contains("""") OrElse ttttt.Contains(vbLf) Then ttttt = """" & ttttt & """"
+            If field.Contains(",") OrElse field.Contains(vbCr) OrElse field.Contains(vbCrLf) OrElse field.Contains("""") OrElse field.Contains(vbLf) Then field = """" & field & """"
             ' No comma follows the last field, and no line ending is added.
             If iii = str.GetUpperBound(0) Then
-                arraytoCSVstring &= ttttt
+                arraytoCSVstring &= field
             Else
-                arraytoCSVstring = arraytoCSVstring & ttttt & ","
+                arraytoCSVstring = arraytoCSVstring & field & ","
             End If
         Next
     End Function
@@ -217,16 +217,16 @@ Partial Public Class Utils
         arraytoCSVstring = ""
         For iii As Integer = 0 To str.GetUpperBound(0)
             For jjj As Integer = 0 To str.GetUpperBound(1)
-                Dim ttttt As String = ""
-                If str(iii, jjj) IsNot Nothing Then ttttt = str(iii, jjj).Replace("""", """""")
-                If ttttt.Contains(",") OrElse ttttt.Contains(vbCr) OrElse ttttt.Contains(vbCrLf) OrElse ttttt.Contains("""") OrElse ttttt.Contains(vbLf) Then
-                    ttttt = """" & ttttt & """"
+                Dim field As String = ""
+                If str(iii, jjj) IsNot Nothing Then field = str(iii, jjj).Replace("""", """""")
+                If field.Contains(",") OrElse field.Contains(vbCr) OrElse field.Contains(vbCrLf) OrElse field.Contains("""") OrElse field.Contains(vbLf) Then
+                    field = """" & field & """"
                 End If
                 ' Every row ends with vbCrLf, including the last.
                 If jjj = str.GetUpperBound(1) Then
-                    arraytoCSVstring = arraytoCSVstring & ttttt & vbCrLf
+                    arraytoCSVstring = arraytoCSVstring & field & vbCrLf
                 Else
-                    arraytoCSVstring = arraytoCSVstring & ttttt & ","
+                    arraytoCSVstring = arraytoCSVstring & field & ","
                 End If
             Next
         Next

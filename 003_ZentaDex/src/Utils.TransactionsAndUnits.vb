@@ -286,7 +286,7 @@ Partial Public Class Utils
                 Return Nothing
             End If
         End If
-        Dim tctive As Boolean = isTransActive()
+        Dim transActive As Boolean = isTransActive()
         Dim neg As Boolean = False
         ' Only a leading '-' is remembered and restored. Every '-' is removed for the first write,
         ' so inner hyphens are lost.
@@ -298,7 +298,7 @@ Partial Public Class Utils
         End If
         ' A transaction is opened only when none is active and closed only in that case, so a
         ' caller's transaction stays running.
-        If Not tctive Then
+        If Not transActive Then
             Call transStart("ValueHandler", False)
         End If
         Dim p As Element = GetProjectInfoElem(MYactiveDoc.doc, MYactiveApp.app)
@@ -313,7 +313,7 @@ Partial Public Class Utils
         Call GetSetParVal(p, s, val, False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
         Dim f As String = GetSetParVal(p, s, "NotSet", False, Nothing, True, Nothing, False, -1, False, False, Nothing, False, False)
 
-        If Not tctive Then
+        If Not transActive Then
             Call transStop(False, False, False)
         End If
         Return f
