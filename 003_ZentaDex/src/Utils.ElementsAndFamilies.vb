@@ -354,7 +354,7 @@ Partial Public Class Utils
             Dim Filter As ElementClassFilter = New ElementClassFilter(GetType(Family))
             Dim Collector As FilteredElementCollector = New FilteredElementCollector(localdoc)
             Dim ef As ICollection(Of Element) = Collector.WherePasses(Filter).ToElements()
-            For Each f As Family In CType(Collector, FilteredElementCollector)
+            For Each f As Family In Collector
                 ' Ids are compared as strings. A category listed twice in cats adds its families
                 ' twice.
                 If f.FamilyCategoryId.ToString.Equals(tmpCat.Id.ToString) Then
@@ -393,7 +393,7 @@ Partial Public Class Utils
 
         Dim ef As ICollection(Of Element) = Collector.ToElements()
 
-        For Each f As Family In CType(ef, ICollection(Of Element))
+        For Each f As Family In ef
             If f.Name.ToLower = fName.ToLower Then Return f
         Next
         Return Nothing

@@ -640,7 +640,7 @@ Partial Public Class Utils
                     Dim t As TextNote = TryCast(elem, TextNote)
                     If t Is Nothing Then Exit Select
                     If newValue <> "NotSet" Then
-                        t.Text = CStr(newValue)
+                        t.Text = newValue
                         retUpdated = True
                         answer = newValue
                     Else

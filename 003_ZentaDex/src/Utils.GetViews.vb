@@ -282,8 +282,7 @@ Partial Public Class Utils
                 tr.Commit()
             End If
             Dim vss As ViewSheetSetting = pm.ViewSheetSetting
-            Dim myVs = pm.ViewSheetSetting.InSession.Views
-            Return myVs
+            Return pm.ViewSheetSetting.InSession.Views
         End If
         ' Named sets are copied into a new ViewSet. Returns Nothing when no set has that name,
         ' compared case-insensitively.
@@ -304,7 +303,7 @@ Partial Public Class Utils
     ''' legends and schedules.
     ''' </summary>
     Public Shared Function getViewsonSheets(ByVal vs As ViewSheet, Optional ignoreLegendsAndSchedules As Boolean = True) As List(Of View)
-        Dim phvs = CType(vs.GetAllPlacedViews(), ISet(Of ElementId))
+        Dim phvs = vs.GetAllPlacedViews()
         If Not ignoreLegendsAndSchedules Then
             Dim viewsOfsheet As New List(Of View)
             For Each vid As ElementId In phvs

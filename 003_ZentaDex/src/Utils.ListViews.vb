@@ -550,8 +550,7 @@ Partial Public Class Utils
 
     Public Shared Function mm2f(Value As Double) As Double
         ' Revit stores lengths in feet and a foot is 304.8 mm; 3048 mm gives 10.0.
-        Dim i As Double = Value / 304.8
-        Return i
+        Return Value / 304.8
     End Function
 
     ''' <summary>

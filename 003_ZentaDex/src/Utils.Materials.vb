@@ -135,8 +135,7 @@ Partial Public Class Utils
             Catch ex As Exception
                 transStart("GetMaterial", False)
                 Try
-                    Dim res As String = localDoc.GetElement(id).Name
-                    Return res
+                    Return localDoc.GetElement(id).Name
                 Finally
                     transStop(False, False, False)
                 End Try
@@ -256,7 +255,7 @@ Partial Public Class Utils
     End Function
     Public Shared Function getMultiCatTagFamilies(Optional localdoc As Document = Nothing) As List(Of FamilySymbol)
         If localdoc Is Nothing Then localdoc = MYactiveDoc.doc
-        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
+        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(BuiltInCategory.OST_MultiCategoryTags).WhereElementIsElementType().ToElements().ToList()
         Dim cTypes As New List(Of FamilySymbol)
         For Each t As ElementType In types
             cTypes.Add(t)
@@ -265,7 +264,7 @@ Partial Public Class Utils
     End Function
     Public Shared Function getMultiCatTagFamily(mcName As String, Optional localdoc As Document = Nothing) As FamilySymbol
         If localdoc Is Nothing Then localdoc = MYactiveDoc.doc
-        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(CType(BuiltInCategory.OST_MultiCategoryTags, BuiltInCategory)).WhereElementIsElementType().ToElements().ToList()
+        Dim types As List(Of Element) = (New FilteredElementCollector(localdoc)).OfCategory(BuiltInCategory.OST_MultiCategoryTags).WhereElementIsElementType().ToElements().ToList()
         Dim cTypes As New List(Of FamilySymbol)
         For Each t As FamilySymbol In types
             ' Exact, case-sensitive match. The first tag type found wins.

@@ -82,8 +82,7 @@ Partial Public Class Utils
     ''' </summary>
     Public Shared Function modelLineatPoint(pt As XYZ, dir As XYZ, sp As SketchPlane) As ModelLine
         Dim ml As Line = Line.CreateBound(pt, pt.Add(dir))
-        Dim sl As ModelLine = TryCast(MYactiveDoc.doc.Create.NewModelCurve(ml, sp), ModelLine)
-        Return sl
+        Return TryCast(MYactiveDoc.doc.Create.NewModelCurve(ml, sp), ModelLine)
     End Function
 
     ''' <summary>

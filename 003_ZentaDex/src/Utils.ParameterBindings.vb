@@ -60,13 +60,11 @@ Partial Public Class Utils
     End Function
     Public Shared Function padNum(i As Long, sPlaces As Integer) As String
         ' PadLeft never truncates; e.g. 7 with 3 places gives "007", 1234 stays "1234".
-        Dim s As String = i.ToString.PadLeft(sPlaces, "0"c)
-        Return s
+        Return i.ToString.PadLeft(sPlaces, "0"c)
     End Function
 
     Public Shared Function padNum(i As String, sPlaces As Integer) As String
-        Dim s As String = i.PadLeft(sPlaces, "0"c)
-        Return s
+        Return i.PadLeft(sPlaces, "0"c)
     End Function
 
 

@@ -290,8 +290,7 @@ Partial Public Class Utils
 
             Dim f As New ElementCategoryFilter(BuiltInCategory.OST_SharedBasePoint)
 
-            Dim BasePoint As Element = (New FilteredElementCollector(doc)).WherePasses(f).ToElements.First
-            Return BasePoint
+            Return (New FilteredElementCollector(doc)).WherePasses(f).ToElements.First
         End If
     End Function
 

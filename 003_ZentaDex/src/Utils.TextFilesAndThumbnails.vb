@@ -324,8 +324,7 @@ Partial Public Class Utils
     ''' <param name="v">The view the text is placed in</param>
     ''' <returns>Returns the width of the text</returns>
     Public Shared Function textNoteWidth(ByVal tnote As TextNote, Optional ByVal v As Autodesk.Revit.DB.View = Nothing) As Double
-        Dim currentSize As Double = tnote.Width
-        Return currentSize
+        Return tnote.Width
     End Function
     ''' <summary>
     '''Produces an icon for a number of element types
@@ -365,8 +364,7 @@ Partial Public Class Utils
                         encoder.Save(fileStr)
                         fileStr.Position = 0
                         Using img As Image = Image.FromStream(fileStr)
-                            Dim imgsrc As Bitmap = New Bitmap(img)
-                            Return imgsrc
+                            Return New Bitmap(img)
                         End Using
                     End Using
 
@@ -385,8 +383,7 @@ Partial Public Class Utils
                         encoder.Save(fileStr)
                         fileStr.Position = 0
                         Using img As Image = Image.FromStream(fileStr)
-                            Dim imgsrc As Bitmap = New Bitmap(img)
-                            Return imgsrc
+                            Return New Bitmap(img)
                         End Using
                     End Using
                 ' Only the first symbol of the family is used. If it has no preview a blank bitmap
