@@ -281,7 +281,7 @@ Public Class Text
                                 Dim vName As String = v.Name
                                 Dim sCase As String = ""
                                 Try
-                                    sCase = chCase(v.Name, caseMode)
+                                    sCase = chCase((v.Name), caseMode)
                                 Catch ex As Exception
                                     failLog = failLog & "View Title" & splitChar & vName & splitChar & "Failed" & rowSplit
                                     Continue For
@@ -302,7 +302,7 @@ Public Class Text
                                     Try
                                         ' The type name is cased like the view name. A view whose
                                         ' type cannot be read is skipped entirely.
-                                        chViewType = chViewType & chCase(mdoc.Document.GetElement(v.GetTypeId).Name, caseMode, True) & "_"
+                                        chViewType = chViewType & chCase((mdoc.Document.GetElement(v.GetTypeId).Name), caseMode, True) & "_"
                                     Catch ex As Exception
                                         Continue For
                                     End Try
@@ -412,7 +412,7 @@ Public Class Text
                                 Dim vName As String = fi.Name
                                 Dim sCase As String = ""
                                 Try
-                                    sCase = chCase(fi.Name, caseMode)
+                                    sCase = chCase((fi.Name), caseMode)
                                 Catch ex As Exception
                                     failLog = failLog & fi.Id.ToString & splitChar & "ElementType" & splitChar & vName & ":" & fi.GetType().ToString & splitChar & "Failed" & rowSplit
                                     Continue For
@@ -469,7 +469,7 @@ Public Class Text
                                 Dim vName As String = eF.Name
                                 Dim sCase As String = ""
                                 Try
-                                    sCase = chCase(eF.Name, caseMode)
+                                    sCase = chCase((eF.Name), caseMode)
                                 Catch ex As Exception
                                     failLog = failLog & eF.Id.ToString & splitChar & "Family" & splitChar & vName & ":" & eF.GetType().ToString & splitChar & "Failed" & rowSplit
                                     Continue For
@@ -525,7 +525,7 @@ Public Class Text
                                     pF.pBar.PerformStep()
                                     pF.label.Text = mat.Name
                                     Dim notCap As String = mat.Name
-                                    Dim newcap As String = chCase(mat.Name, caseMode)
+                                    Dim newcap As String = chCase((mat.Name), caseMode)
                                     Dim myMark As String = GetSetParVal(mat, "Mark", "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)
                                     If tf.cbAddMatCode.Checked Or cbMatName Then
                                         ' The name becomes "Mark - Description", and the case mode
@@ -539,7 +539,7 @@ Public Class Text
                                             ' set: mark "c01", name "Concrete", lower mode gives
                                             ' "C01_concrete".
                                             If InStr(UCase(notCap), UCase(myMark)) <> 1 And Not myMark Is "" Then
-                                                newcap = chCase(myMark, 1) & "_" & chCase(mat.Name, caseMode)
+                                                newcap = chCase(myMark, 1) & "_" & chCase((mat.Name), caseMode)
                                             End If
                                         End If
                                     End If

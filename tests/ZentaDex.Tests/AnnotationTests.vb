@@ -433,6 +433,20 @@ Public Class AnnotationTests
     End Sub
 
     <Fact>
+    Public Sub TextCaseLeadsViewNamesWithTheirTypeAndLeavesTheTypeName()
+        Dim doc = PluginSession.Open(model())
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseUpper", "cbViews", "cbViewType", "-cbScale", "-cbRooms", "-cbNotes", "-cbMaterials", "-cbFamilyNames", "-cbPars", "-cbPrefix",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName")
+                                               press(f, "OK")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf all)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("Text")
+        Assert.Equal({"FLOOR PLAN_LEVEL 1", "Floor Plan"}, {20, 17}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
+    End Sub
+
+    <Fact>
     Public Sub BatchTextTiesTheFindTextToTheStartWithACaret()
         Dim doc = PluginSession.Open(model("Element	id=30	name=Note	cat=OST_GenericModel	p:Comments:s=Non-Generic	p:Description:s=Generic finish"))
         PluginSession.WhenShown("batchTextForm", Sub(f)
