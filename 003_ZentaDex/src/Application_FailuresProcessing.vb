@@ -16,10 +16,10 @@ Public Class Application_FailuresProcessing
 		' sessions keep the normal warning dialogs.
 		If Not Command.suspendUpdater AndAlso Command.batchMode Then
 			Dim accessor As Autodesk.Revit.DB.FailuresAccessor = e.GetFailuresAccessor
-			' The message list is read before the warnings are deleted. It is kept as it was when
-			' taken.
-			Dim foundList As IList(Of Autodesk.Revit.DB.FailureMessageAccessor) = accessor.GetFailureMessages
 				accessor.DeleteAllWarnings()
+			' The message list is read after the warnings are deleted, so only what is left is
+			' resolved.
+			Dim foundList As IList(Of Autodesk.Revit.DB.FailureMessageAccessor) = accessor.GetFailureMessages
 				' An empty list skips ResolveFailures, so a transaction with no messages passes
 				' through unchanged.
 				If foundList.Count > 0 Then
