@@ -1629,7 +1629,7 @@ nf1:         'This is ok here as being sorted later on.
 
             If dimSettings.Grids Then
                 Dim ip As XYZ = IntEndPoint
-                If Not la.Equals(lineAngle.Free) Then ip = IntEndPoint.Add(dimDirection) 'offset to one slice in the axis direction
+                If Not la.Equals(lineAngle.Free) AndAlso dimDirection IsNot Nothing Then ip = IntEndPoint.Add(dimDirection) 'offset to one slice in the axis direction
                 Dim wOut As Outline = pointsAsOutline(lstartPoint, ip)
                 Dim fBbox As New BoundingBoxIntersectsFilter(wOut)
 

@@ -216,6 +216,20 @@ Public Class AnnotationTests
     End Sub
 
     <Fact>
+    Public Sub DimsCrossingWallsWithGridsDimensionsTheGridsOfALineThatCrossesNoWall()
+        Dim doc = PluginSession.Open(model(dimType, "Grid	id=30	name=A	cat=OST_Grids	loc=C Line -5 -5 0 -5 25 0",
+                                           "Grid	id=31	name=B	cat=OST_Grids	loc=C Line 45 -5 0 45 25 0").Replace("activeview=20", "activeview=20	x.picks:s=-10 23 0;50 23 0"))
+        dimSettings("5")
+        PluginSession.WhenShown("dimSettingsForm", Sub(f)
+                                                      check(f, "cbGrids")
+                                                      ok(f)
+                                                  End Sub)
+        run("dimSettings")
+        run("dimsCrossingWalls")
+        Assert.Equal({30, 31}, dims(doc).Single().References.Cast(Of Reference)().Select(Function(r) r.ElementId.IntegerValue))
+    End Sub
+
+    <Fact>
     Public Sub DimTextFitMovesTheTextOfASegmentTooShortForIt()
         Dim doc = PluginSession.Open(model(dimType,
             "Dimension	id=41	cat=OST_Dimensions	type=40	ownerview=20	loc=C Line -5 10 0 45 10 0	x.refs:E=8 8 9 9	x.refgeo:s=2:SURFACE;4:SURFACE;4:SURFACE;2:SURFACE	p.DIM_LEADER:i=0	sel=1"))
