@@ -844,8 +844,8 @@ Public Class copyLegend
         End If
 
         ' The detail checkbox is read only outside recreate mode, so recreated elevations and
-        ' sections are always duplicated as dependents.
-        Dim detOption As ViewDuplicateOption = ViewDuplicateOption.AsDependent
+        ' sections are always duplicated with their detailing.
+        Dim detOption As ViewDuplicateOption = ViewDuplicateOption.WithDetailing
         Dim resultMsg As String = ""
         Dim pSheet As ViewSheet = Nothing
         Dim sheetNm As String = ""

@@ -186,6 +186,8 @@ Namespace Autodesk.Revit.DB
                 SelectedIds.Remove(id)
                 For Each e In Store.Values
                     If id = e.HostId OrElse id = e.OwnerViewIdValue OrElse id = e.LevelIdValue OrElse id = e.TypeId OrElse id = e.GroupId Then queue.Enqueue(e.IdValue)
+                    ' A deleted primary view takes its dependent views with it.
+                    If id.Equals(e.GetProp("primary")) Then queue.Enqueue(e.IdValue)
                     ' A deleted filter leaves every view that applies it.
                     If TypeOf e Is View AndAlso DirectCast(e, View).GetFilters().Contains(id) Then DirectCast(e, View).RemoveFilter(id)
                 Next

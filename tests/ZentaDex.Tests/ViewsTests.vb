@@ -408,6 +408,38 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetManagerRecreateElevationsReplacesTheSheetsSectionByACopyWithItsDetailing()
+        Dim doc = Open(Sheets, Section, "Viewport	id=99	name=	cat=OST_Viewports	host=41	ownerview=21	loc=P 1.5 1 0 0",
+                       "TextNote	id=100	cat=OST_TextNotes	ownerview=41	loc=P 5 0 5 0	x.text:s=Note")
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdDuplicate"))
+        PluginSession.WhenShown("viewCopyForm", Sub(f) Press(f, "cmdRecreate"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdCancel"))
+        PluginSession.Run("ZentaDex.copyLegend")
+        Assert.Null(doc.GetElement(New ElementId(41)))
+        Dim port = DirectCast(doc.GetElement(New ElementId(21)), ViewSheet).GetAllViewports().Select(Function(p) DirectCast(doc.GetElement(p), Viewport)).Single(Function(p) TypeOf doc.GetElement(p.ViewId) Is ViewSection)
+        Assert.Equal("Section A", doc.GetElement(port.ViewId).Name)
+        Assert.Single(Owned(doc, port.ViewId.IntegerValue).OfType(Of TextNote))
+    End Sub
+
+    <Fact>
+    Public Sub SheetManagerDuplicateSheetWithDetailingCopiesItsDraftingViewWithItsNotes()
+        Dim doc = Open(Sheets, "ViewDrafting	id=101	name=Detail 1	cat=OST_Views	type=74	x.viewtype:s=DraftingView	p.VIEW_SCALE:i=10",
+                       "Viewport	id=99	name=	cat=OST_Viewports	host=101	ownerview=21	loc=P 1.5 1 0 0",
+                       "TextNote	id=100	cat=OST_TextNotes	ownerview=101	loc=P 1 1 0 0	x.text:s=Note")
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdDuplicate"))
+        PluginSession.WhenShown("viewCopyForm", Sub(f)
+                                                   Check(f, "cbWithDetail")
+                                                   Press(f, "cmdOK")
+                                               End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdCancel"))
+        PluginSession.Run("ZentaDex.copyLegend")
+        Dim copy = Elements(Of ViewDrafting)(doc).Single(Function(v) v.Id.IntegerValue <> 101)
+        Assert.Single(Owned(doc, copy.Id.IntegerValue).OfType(Of TextNote))
+    End Sub
+
+    <Fact>
     Public Sub ViewFilterManagerCountsEachFiltersViewsAndTemplatesAndDeletesThePickedFilters()
         Dim doc = Open("ParameterFilterElement	id=110	name=Fire Walls	x.categories:E=-2100072", "ParameterFilterElement	id=111	name=Unused	x.categories:E=-2100072",
                        "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.filters:E=110",
