@@ -166,9 +166,9 @@ Partial Public Class Utils
         'remove items from list
         Dim t As Integer
         ' Removal goes from the highest index so lower indices stay valid. Selected items leave
-        ' lbFrom even when lbTo already had them.
+        ' lbFrom even when lbTo already had them, unless keepSelected keeps them there, selected.
         For t = lbFrom.SelectedIndices.Count - 1 To 0 Step -1
-            lbFrom.Items.RemoveAt(lbFrom.SelectedIndices(t))
+            If Not keepSelected Then lbFrom.Items.RemoveAt(lbFrom.SelectedIndices(t))
         Next t
 
         If Not keepSelected Then lbFrom.SelectedItems.Clear()

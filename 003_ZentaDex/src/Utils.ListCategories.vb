@@ -329,9 +329,8 @@ Partial Public Class Utils
 
         For i = lbFrom.SelectedIndices.Count - 1 To 0 Step -1
             ' Removing from the highest selected index down keeps the lower indices valid.
-            ' Selected items always leave lbFrom; keepSelected only decides whether the
-            ' selection is cleared afterwards.
-            lbFrom.Items.RemoveAt(lbFrom.SelectedIndices(i))
+            ' With keepSelected the selected items stay in lbFrom, still selected.
+            If keepSelected = False Then lbFrom.Items.RemoveAt(lbFrom.SelectedIndices(i))
         Next
         If keepSelected = False Then
 
