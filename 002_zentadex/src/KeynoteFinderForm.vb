@@ -514,7 +514,7 @@ Public Class KeynoteFinderForm
             Dim srcVal As String = searchDG.Rows(i).Cells(col).Value
             If String.IsNullOrWhiteSpace(srcVal) = False Then
                 If srcVal.ToLower = codeToSearch Then
-                    For ii As Integer = 0 To searchDG.SelectedRows.Count - 1
+                    For ii As Integer = searchDG.SelectedRows.Count - 1 To 0 Step -1
                         searchDG.SelectedRows(ii).Selected = False
                     Next
                     ' Counting down keeps the indexes valid as deselected cells drop out of the

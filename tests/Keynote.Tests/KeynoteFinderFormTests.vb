@@ -113,6 +113,21 @@ Public Class KeynoteFinderFormTests
         End Using
     End Sub
 
+    ' Clicking a code selects that code's row alone in the other grid, however many rows were selected there.
+    <Fact>
+    Public Sub ClickingACodeSelectsItInTheOtherGrid()
+        Using f = Start(fileA, fileA)
+            f.Show()
+            Dim g1 = Grid(f, "dgv1"), g2 = Grid(f, "dgv2")
+            g2.Rows(0).Selected = True
+            g2.Rows(1).Selected = True
+            g1.CurrentCell = g1.Rows(4).Cells(0)
+            GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(g1, {New DataGridViewCellEventArgs(0, 4)})
+            Assert.Equal({"08 11 13"}, g2.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)))
+            f.Close()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub RestoresSettingsAndColumnWidthsAtTheNextStart()
         Dim widths As String
