@@ -309,6 +309,7 @@ Public Class ImportsForm
                 If isLinkLoaded = "Loaded" Then isloaded = True
 
                 viewId = ""
+                loaded = "FALSE"
                 Dim fileInfo As String() = getFileSizeandWriteTime(location)
 
                 ' Imports that are not view-specific have no owner view, so the view id stays

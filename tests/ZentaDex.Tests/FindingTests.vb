@@ -180,6 +180,21 @@ Public Class FindingTests
         Assert.Null(doc.GetElement(New ElementId(50)))
     End Sub
 
+    ' An import of no view, listed after one hidden in its view, is not hidden.
+    <Fact>
+    Public Sub ListImportsShowsAnImportOfNoViewNotHidden()
+        PluginSession.Open(Model("Category	id=60	name=survey.dwg", "ElementType	id=50	name=survey.dwg", "ImportInstance	id=51	name=survey.dwg	cat=60	type=50	ownerview=20",
+                                 "ImportInstance	id=52	name=survey.dwg	cat=60	type=50").Replace("name=Level 1	cat=OST_Views", "name=Level 1	cat=OST_Views	x.hidden:E=51"))
+        Assert.Contains("modalListImportsForm: Succeeded", PluginSession.Run("ZentaDex.modalListImportsForm"))
+        Dim listed As String = Nothing
+        Work("ImportsForm", Sub(f)
+                                listed = Rows(PluginSession.Ctl(Of DataGridView)(f, "dgImports"))
+                                PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick()
+                            End Sub)
+        Assert.Contains("survey.dwg;51;False;True;True;NA;20;", listed)
+        Assert.Contains("survey.dwg;52;False;True;False;NA;;is global;", listed)
+    End Sub
+
     <Fact>
     Public Sub DesignOptionsColourTheirElementsInTheCurrentView()
         Dim doc = PluginSession.Open(Model("Element	id=50	name=Entrance", "FillPatternElement	id=49	name=Solid fill",
