@@ -52,17 +52,17 @@ Partial Public Class tagView
 
                 Case textOrigin.TopRight
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
-                    Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
-                    Dim vecy As XYZ = rightPt.Subtract(topPt)
+                    Dim bottomPt As XYZ = fampts(textOrigin.BottomCenter).OriginPt
+                    Dim vecy As XYZ = rightPt.Subtract(bottomPt)
 
-                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
+                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.BottomCenter).VerticalDirection.Multiply(y))
 
                 Case textOrigin.TopLeft
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
-                    Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
-                    Dim vecy As XYZ = leftPt.Subtract(topPt)
+                    Dim bottomPt As XYZ = fampts(textOrigin.BottomCenter).OriginPt
+                    Dim vecy As XYZ = leftPt.Subtract(bottomPt)
 
-                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
+                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.BottomCenter).VerticalDirection.Multiply(y))
 
                 Case textOrigin.BottomRight
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
@@ -109,17 +109,17 @@ Partial Public Class tagView
 
                 Case textOrigin.TopRight
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
-                    Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
-                    Dim vecy As XYZ = leftPt.Subtract(topPt)
+                    Dim bottomPt As XYZ = fampts(textOrigin.BottomCenter).OriginPt
+                    Dim vecy As XYZ = leftPt.Subtract(bottomPt)
 
-                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
+                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleLeft).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.BottomCenter).VerticalDirection.Multiply(y))
 
                 Case textOrigin.TopLeft
                     Dim rightPt As XYZ = fampts(textOrigin.MiddleRight).OriginPt
-                    Dim topPt As XYZ = fampts(textOrigin.TopCenter).OriginPt
-                    Dim vecy As XYZ = rightPt.Subtract(topPt)
+                    Dim bottomPt As XYZ = fampts(textOrigin.BottomCenter).OriginPt
+                    Dim vecy As XYZ = rightPt.Subtract(bottomPt)
 
-                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.TopCenter).VerticalDirection.Multiply(y))
+                    rPt = pt.Add(vecy).Add(fampts(textOrigin.MiddleRight).HorizontalDirection.Negate.Multiply(x)).Add(fampts(textOrigin.BottomCenter).VerticalDirection.Multiply(y))
 
                 Case textOrigin.BottomRight
                     Dim leftPt As XYZ = fampts(textOrigin.MiddleLeft).OriginPt
