@@ -307,8 +307,11 @@ Public Class ExportIMGOptionsForm
 
         ' Set up image size options and compression option.
         If m_exportOptions.ZoomType = Autodesk.Revit.DB.ZoomFitType.FitToPage Then
-            ' pixelValue must hold a whole number; Integer.Parse throws otherwise.
-            m_exportOptions.PixelSize = Integer.Parse(pixelValue.Text)
+            ' pixelValue must hold a whole number; otherwise the dialog stays open to correct it.
+            If Not Integer.TryParse(pixelValue.Text, m_exportOptions.PixelSize) Then
+                MsgBox("The image size must be a whole number of pixels.")
+                Exit Sub
+            End If
         ElseIf m_exportOptions.ZoomType = Autodesk.Revit.DB.ZoomFitType.Zoom Then
             m_exportOptions.Zoom = Convert.ToInt32(zoomSize.Value)
             ' RIQCom's item order (72, 150, 300, 600) must match the ImageResolution enum order,

@@ -550,6 +550,32 @@ Public Class FilesTests
         End Using
     End Sub
 
+    ' The image size left empty: OK says so and keeps the options dialog open; with a size typed, OK exports the view.
+    <Fact>
+    Public Sub ImageExportAsksForThePixelSizeLeftEmpty()
+        PluginSession.Open()
+        Dim dir = tempDir()
+        SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
+        SaveSetting("ZentaDex", "ExportName", "Par1", "View Name")
+        PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
+                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "Image"
+                                                              press(f, "cmdOK")
+                                                          End Sub)
+        PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
+                                                             PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
+                                                             PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
+                                                             PluginSession.Ctl(Of RadioButton)(f, "fitToOption").Checked = True
+                                                             PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = ""
+                                                             press(f, "okButton")
+                                                             Assert.True(f.Visible)
+                                                             PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = "300"
+                                                             press(f, "okButton")
+                                                         End Sub)
+        Dim shown = PluginSession.Run("ZentaDex.ImportExport")
+        Assert.Contains("whole number of pixels", shown)
+        Assert.True(File.Exists(Path.Combine(dir, "IMG-Level 1.jpg")))
+    End Sub
+
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
     ' file (saved in 2019), sets its preview to its first sheet and saves it in this version. Scanned with version info,
     ' it lists the host's compound files by the release their BasicFileInfo stream names: one saved in 2019 or later by
