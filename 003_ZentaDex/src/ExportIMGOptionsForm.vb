@@ -345,11 +345,12 @@ Public Class ExportIMGOptionsForm
 
                 'Make sure it can export.
                 Try
-                    ' If the name cannot be built, the dialog closes and the remaining views are
-                    ' not exported.
-                    m_exportOptions.FilePath = folder & myValidFileName(generateParameterisedName(view, lblTemplate.Text, False, False), "-")
+                    ' The name is built from the template alone (preview, rebuilt by setvars above),
+                    ' not from the label, which begins with the template's name. If the name cannot
+                    ' be built, the dialog closes and the remaining views are not exported.
+                    m_exportOptions.FilePath = folder & myValidFileName(generateParameterisedName(view, preview, False, False), "-")
                 Catch ex As Exception
-                    MsgBox(wrap(folder & myValidFileName(generateParameterisedName(view, lblTemplate.Text, False, False), "-"), False, False, ",") & " is invalid for some reason.")
+                    MsgBox(wrap(folder & myValidFileName(generateParameterisedName(view, preview, False, False), "-"), False, False, ",") & " is invalid for some reason.")
                     Me.Close()
                     Exit Sub
                 End Try
