@@ -350,7 +350,7 @@ Public Class ExportIMGOptionsForm
                     ' be built, the dialog closes and the remaining views are not exported.
                     m_exportOptions.FilePath = folder & myValidFileName(generateParameterisedName(view, preview, False, False), "-")
                 Catch ex As Exception
-                    MsgBox(wrap(folder & myValidFileName(generateParameterisedName(view, preview, False, False), "-"), False, False, ",") & " is invalid for some reason.")
+                    MsgBox(wrap(folder & preview, False, False, ",") & " is invalid for some reason.")
                     Me.Close()
                     Exit Sub
                 End Try

@@ -576,36 +576,43 @@ Public Class FilesTests
         Assert.True(File.Exists(Path.Combine(dir, "IMG-Level 1.jpg")))
     End Sub
 
-    ' Selected views: each view's image is named by the name template (a prefix, then the view's name).
+    ' Selected views: each view's image is named by the name template (a prefix, then the view's name); a template that
+    ' gives no name (a prefix alone, holding an inch mark) is reported and nothing is exported.
     <Fact>
     Public Sub ImageExportNamesEachSelectedViewByTheTemplate()
         PluginSession.Open()
-        Dim dir = tempDir()
         SaveSetting("ZentaDex", "ExportName", "comboDrop", "Plots")
-        SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
-        SaveSetting("ZentaDex", "ExportName", "Par1", "View Name")
-        PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
-                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "Image"
-                                                              press(f, "cmdOK")
-                                                          End Sub)
-        PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
-                                                             PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
-                                                             PluginSession.Ctl(Of RadioButton)(f, "radioButtonSelectView").Checked = True
-                                                             f.BeginInvoke(Sub()
-                                                                               press(f, "selectRange")
-                                                                               press(f, "okButton")
+        Dim export = Function(pre As String, par1 As String, dir As String) As String
+                         SaveSetting("ZentaDex", "ExportName", "Pre", pre)
+                         SaveSetting("ZentaDex", "ExportName", "Par1", par1)
+                         PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
+                                                                               PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "Image"
+                                                                               press(f, "cmdOK")
                                                                            End Sub)
-                                                         End Sub)
-        PluginSession.WhenShown("viewSheetSetForm", Sub(f)
-                                                         Descendants(f).OfType(Of CheckBox)().Single().Checked = True
-                                                         For Each r As DataGridViewRow In Descendants(f).OfType(Of DataGridView)().Single().Rows
-                                                             r.Selected = CStr(r.Cells(1).Value) = "Level 1"
-                                                         Next
-                                                         Descendants(f).OfType(Of Button)().Single().PerformClick()
-                                                     End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExport"))
+                         PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
+                                                                              PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
+                                                                              PluginSession.Ctl(Of RadioButton)(f, "radioButtonSelectView").Checked = True
+                                                                              f.BeginInvoke(Sub()
+                                                                                                press(f, "selectRange")
+                                                                                                press(f, "okButton")
+                                                                                            End Sub)
+                                                                          End Sub)
+                         PluginSession.WhenShown("viewSheetSetForm", Sub(f)
+                                                                          Descendants(f).OfType(Of CheckBox)().Single().Checked = True
+                                                                          For Each r As DataGridViewRow In Descendants(f).OfType(Of DataGridView)().Single().Rows
+                                                                              r.Selected = CStr(r.Cells(1).Value) = "Level 1"
+                                                                          Next
+                                                                          Descendants(f).OfType(Of Button)().Single().PerformClick()
+                                                                      End Sub)
+                         Return PluginSession.Run("ZentaDex.ImportExport")
+                     End Function
+        Dim named = tempDir(), unnamed = tempDir()
+        Assert.Contains("Succeeded", export("IMG-", "View Name", named))
+        Assert.Equal({"IMG-Level 1.jpg"}, Directory.GetFiles(named).Select(Function(x) Path.GetFileName(x)))
+        Dim shown = export("Plot 12""", "None", unnamed)
         DeleteSetting("ZentaDex", "ExportName", "comboDrop")
-        Assert.Equal({"IMG-Level 1.jpg"}, Directory.GetFiles(dir).Select(Function(x) Path.GetFileName(x)))
+        Assert.Contains("is invalid for some reason", shown)
+        Assert.Empty(Directory.GetFiles(unnamed))
     End Sub
 
     ' The scanner lists the projects and families of a folder (not backups, not other files); Update opens the chosen
