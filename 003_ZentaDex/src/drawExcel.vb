@@ -249,7 +249,7 @@ Public Class drawExcel
                     If count > 0 Then
                         ' Answering No stops all remaining pages; the transaction group is
                         ' still assimilated below.
-                        If deleteExistingSheets = True Or MsgBoxResult.Yes = MsgBox("Delete existing elements in view(s): " & XLSheetName, MsgBoxStyle.YesNo) Then
+                        If deleteExistingSheets = True OrElse MsgBoxResult.Yes = MsgBox("Delete existing elements in view(s): " & XLSheetName, MsgBoxStyle.YesNo) Then
                             Utils.transStart("Delete Elements", False)
 
                             ARSchedule.deleteVisibleItemsfromView(xlSheet, False)

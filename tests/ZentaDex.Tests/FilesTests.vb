@@ -190,6 +190,38 @@ Public Class FilesTests
         Assert.NotEmpty(lines)
         Assert.Contains(lines, Function(l) l.LineStyle.Name = "XL-Thin-0-0-0")
     End Sub
+    ' Split into pages drawn in views of their own that already hold elements: the first page's deletion is confirmed,
+    ' and the later pages' views are cleared without asking again.
+    <Fact>
+    Public Sub DrawExcelAsksOnceToClearThePagesViews()
+        Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
+            "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
+            "ViewDrafting" & vbTab & "id=30" & vbTab & "name=XL-sheet-Doors-(1)" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p.VIEW_SCALE:i=1" & vbLf &
+            "ViewDrafting" & vbTab & "id=31" & vbTab & "name=XL-sheet-Doors-(2)" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p.VIEW_SCALE:i=1" & vbLf &
+            "TextNote" & vbTab & "id=32" & vbTab & "ownerview=30" & vbLf & "TextNote" & vbTab & "id=33" & vbTab & "ownerview=31" & vbLf &
+            "TextNoteType" & vbTab & "id=35" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbLf &
+            "FillPatternElement" & vbTab & "id=36" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
+            "FilledRegionType" & vbTab & "id=37" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=36" & vbLf)
+        Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
+        Using wb As New XLWorkbook()
+            Dim ws = wb.AddWorksheet("Doors")
+            ws.Cell(1, 1).Value = "D1"
+            ws.Cell(2, 1).Value = "D2"
+            wb.SaveAs(xlsx)
+        End Using
+        PluginSession.WhenShown("drawExcelForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
+                                                      For Each c In {"cbHeaders", "cbPickPt", "cbAutosplit", "cbCreateSheets"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c.Length > 9
+                                                      Next
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbSplitRows").Text = "1"
+                                                      press(f, "cmdAddUpd")
+                                                  End Sub)
+        Dim shown = PluginSession.Run("ZentaDex.drawExcel")
+        Assert.Contains("Succeeded", shown)
+        Assert.Equal(1, shown.Split({"Delete existing elements"}, StringSplitOptions.None).Length - 1)
+        Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Where(Function(t) t.Id.IntegerValue < 34))
+    End Sub
     ' The chosen schedules as sheets of one workbook (title row, headings, rows), with the creation log; the run ends
     ' where the plug-in shows the workbook in Explorer (no desktop shell here).
     <Fact>
