@@ -59,6 +59,8 @@ Public Class nwcRequestHandler
         myDocInit(app)
         Dim doc As Document = MYactiveDoc.doc
         Dim errorStr As String
+        ' The request's progress bars, held here so that a failure can close them.
+        Dim prgBar As ProgressForm = Nothing, pBar As ProgressForm = Nothing
         Try
             Dim nwcData(,) As String
             ' Row 0 is a header: column 0 holds the mode and later columns hold options. Rows 1
@@ -148,7 +150,6 @@ Public Class nwcRequestHandler
                     ' Reset so that a cancel from an earlier run does not stop this one.
                     Abort = False
 
-                    Dim prgBar As ProgressForm
                     ' viewGen stops after its first clash, so only viewFind shows a progress bar.
                     If chkAuto = False Then
                         prgBar = Utils.progressBar(nwcDataTrimmed.GetUpperBound(0), "Generating Views", True)
@@ -422,7 +423,7 @@ Public Class nwcRequestHandler
                     Dim viewMargin As Double = sheetWidth * 0.05
 
 
-                    Dim pBar As ProgressForm = Utils.progressBar(ptSize.GetUpperBound(0), "Placing Views on sheets", True)
+                    pBar = Utils.progressBar(ptSize.GetUpperBound(0), "Placing Views on sheets", True)
 
                     For i As Integer = 0 To ptSize.GetUpperBound(0)
                         pBar.label.Text = "Sheet " & newSheet.Name &
@@ -511,6 +512,10 @@ Public Class nwcRequestHandler
                     errorLog(errorStr, "Errors for this file.", True, False, 0, Nothing, Nothing)
             End Select
         Catch ex As Exception
+            ' What the request had started is undone and its progress bars closed.
+            transRollBack(True)
+            If prgBar IsNot Nothing Then prgBar.Dispose()
+            If pBar IsNot Nothing Then pBar.Dispose()
             MsgBox(ex.Message & vbCrLf & ex.StackTrace)
         Finally
             ' Runs after every request, including the early Exit Sub paths and failures.

@@ -719,6 +719,28 @@ Public Class FilesTests
         Assert.Equal({"A1 Title:A1", "A1 metric:A1"}, sheets)
         Assert.Equal({"2.5mm Arial"}, styles)
     End Sub
+    ' Views with a note asked for a listed clash (the request that the Views button sends) in a model with no text style:
+    ' the failure is reported, and the transaction that the request had started is rolled back and its progress bar
+    ' closed.
+    <Fact>
+    Public Sub NavisWorksReviewRollsBackAFailedRequest()
+        Dim doc = PluginSession.Open()
+        For Each other In doc.Application.Documents.Cast(Of Document)().Where(Function(d) d IsNot doc).ToList()
+            other.Close(False)
+        Next
+        PluginSession.Run("ZentaDex.nwcReview")
+        PluginSession.Drive("nwcform", Sub(f)
+                                           f.GetType().GetMethod("nwcMakeRequest", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                                               Invoke(f, {"viewFind{{True{True{True{50{True{True{}5{"})
+                                       End Sub)
+        Dim open = False, progress = False
+        PluginSession.OnUi(Sub()
+                               open = doc.IsModifiable
+                               progress = Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "ProgressForm")
+                               Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "nwcform").Single().Close()
+                           End Sub)
+        Assert.Equal({False, False}, {open, progress})
+    End Sub
     ' A script submitted to the server's folder: the job file carries its owner, start and priority, then the script.
     ' The submission then starts the log watcher ooWatcher.exe, which is no part of the project (it throws here). A run
     ' of the script (Process) looks for the host's process "Revit", which this session is not: RevitHostTests runs one.
