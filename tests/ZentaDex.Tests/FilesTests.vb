@@ -598,6 +598,7 @@ Public Class FilesTests
                                                              PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
                                                              PluginSession.Ctl(Of RadioButton)(f, "fitToOption").Checked = True
                                                              PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = ""
+                                                             PluginSession.Ctl(Of ComboBox)(f, "noShadedCom").Text = "PNG"
                                                              press(f, "okButton")
                                                              Assert.True(f.Visible)
                                                              PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = "300"
@@ -605,7 +606,7 @@ Public Class FilesTests
                                                          End Sub)
         Dim shown = PluginSession.Run("ZentaDex.ImportExport")
         Assert.Contains("whole number of pixels", shown)
-        Assert.True(File.Exists(Path.Combine(dir, "IMG-Level 1.jpg")))
+        Assert.True(File.Exists(Path.Combine(dir, "IMG-Level 1.png")))
     End Sub
 
     ' Selected views: each view's image is named by the name template (a prefix, then the view's name); a template that
@@ -624,6 +625,7 @@ Public Class FilesTests
                          PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
                                                                               PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
                                                                               PluginSession.Ctl(Of RadioButton)(f, "radioButtonSelectView").Checked = True
+                                                                              PluginSession.Ctl(Of ComboBox)(f, "noShadedCom").Text = "PNG"
                                                                               f.BeginInvoke(Sub()
                                                                                                 press(f, "selectRange")
                                                                                                 press(f, "okButton")
@@ -640,7 +642,7 @@ Public Class FilesTests
                      End Function
         Dim named = tempDir(), unnamed = tempDir()
         Assert.Contains("Succeeded", export("IMG-", "View Name", named))
-        Assert.Equal({"IMG-Level 1.jpg"}, Directory.GetFiles(named).Select(Function(x) Path.GetFileName(x)))
+        Assert.Equal({"IMG-Level 1.png"}, Directory.GetFiles(named).Select(Function(x) Path.GetFileName(x)))
         Dim shown = export("Plot 12""", "None", unnamed)
         DeleteSetting("ZentaDex", "ExportName", "comboDrop")
         Assert.Contains("is invalid for some reason", shown)
