@@ -203,6 +203,7 @@ Public Class MatImportExport
                             ' ColorBlue all found at columns 11 to 13, addcount is 2, so c becomes
                             ' 13 and the loop's own step moves on to 14. Each channel that is not
                             ' found lowers the skip by one, so the next column is not swallowed.
+                            ' With no channel found nothing is skipped, and the loop moves on.
                             Dim addcount As Integer = 2 ' if all three color values were found
                             If red = -1 Then addcount -= 1
                             If blue = -1 Then addcount -= 1
@@ -331,7 +332,7 @@ getout3:
                             ' Only runs when the colour branch did not throw. If a channel value
                             ' fails to convert, the Catch moves on with c unchanged, so the next
                             ' colour column starts a new colour group.
-                            c += addcount
+                            c += Math.Max(addcount, 0)
                         ElseIf parUltraLower.Equals("cutforegroundpatternid") Then
                             ' get pattern named element
                             If Not String.IsNullOrWhiteSpace(matvals(r, c)) Then

@@ -462,6 +462,18 @@ Public Class FamiliesTests
         Assert.Contains("-- Would be deleted|Brick", log)
     End Sub
 
+    ' A colour column without red, green or blue next to it changes nothing, and the columns after it are still read.
+    <Fact>
+    Public Sub MatImportExportReadsTheColumnsAfterAColourColumnWithoutChannels()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Color,Mark", "Plaster,,P9"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True)
+        whenGrid()
+        run("MatImportExport")
+        Assert.Equal("P9", param(doc.GetElement(New ElementId(40)), "Mark"))
+    End Sub
+
     <Fact>
     Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
         ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
