@@ -111,6 +111,7 @@ Public Class MatImportExport
         ' already holds an open transaction therefore has its changes made inside that
         ' transaction, and commit happens only for a transaction started here.
         If Not localDoc.IsModifiable Then tg.Start()
+        Dim addDefault As Boolean = add, deleteDefault As Boolean = delete
         ' Row 0 is the header row, so data starts at 1.
         For r = 1 To UBound(matvals, 1)
             'Going row by row 
@@ -123,17 +124,17 @@ Public Class MatImportExport
 
             ' capture delete, after delete nothing else happens
             If dcol > -1 Then ' if there is a delete column
-                ' When the delete column's header mentions "add", adding is switched off at the
-                ' start of every row, and only a 2 in that row turns it back on.
+                ' Each row starts from the caller's add and delete. When the delete column's
+                ' header mentions "add", adding is switched off at the start of every row, and
+                ' only a 2 in that row turns it back on.
+                add = addDefault : delete = deleteDefault
                 If matvals(0, dcol).ToLower.Contains("add") Then add = False
-                ' Blank or 0 clears deleting for this row, 1 deletes and 2 adds. add and delete
-                ' are the parameters themselves, so a value set here carries into later rows
-                ' unless a later row sets it again.
+                ' Blank or 0 clears deleting for this row, 1 deletes and 2 adds without deleting.
                 If matvals(r, dcol) = "0" Or String.IsNullOrWhiteSpace(matvals(r, dcol)) Then
                     delete = False ' override default if blank in delete col
                 End If
                 If matvals(r, dcol) = "1" Then delete = True ' override default if delete in delete col
-                If matvals(r, dcol) = "2" Then add = True ' override default if add in delete tag
+                If matvals(r, dcol) = "2" Then add = True : delete = False ' override default if add in delete tag
             Else ' if not delete col found
                 delete = False
             End If 'done with delete checking

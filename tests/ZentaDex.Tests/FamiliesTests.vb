@@ -462,6 +462,23 @@ Public Class FamiliesTests
         Assert.Contains("-- Would be deleted|Brick", log)
     End Sub
 
+    ' Each row's Delete cell stands for that row alone: Oak (2) is added though Brick above it was deleted, Pine (0) is
+    ' not, as Add is not ticked.
+    <Fact>
+    Public Sub MatImportExportTakesEachRowsDeleteCellForThatRowAlone()
+        Dim doc = PluginSession.Open(withMaterials(""))
+        Dim csv = tempFile(".csv")
+        File.WriteAllLines(csv, {"Name,Mark,Delete", "Brick,B2,1", "Oak,T1,2", "Pine,X1,0"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = False
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = False
+                                     End Sub)
+        whenGrid()
+        run("MatImportExport")
+        Assert.Equal({"Oak", "Plaster"}, New FilteredElementCollector(doc).OfClass(GetType(Material)).Select(Function(m) m.Name).OrderBy(Function(n) n))
+    End Sub
+
     ' A colour column without red, green or blue next to it changes nothing, and the columns after it are still read.
     <Fact>
     Public Sub MatImportExportReadsTheColumnsAfterAColourColumnWithoutChannels()
