@@ -223,9 +223,9 @@ ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
             ' A positive increment walks the selection from last to first so a room is never moved
             ' onto a number still waiting to be processed. With 101 and 102 selected and an
             ' increment of 1, the order is 102→103 and then 101→102. Going forward, 101→102 would
-            ' leave two rooms numbered 102, and renumARoom might pick the wrong one. The increment
-            ' text must convert to an integer here, and this line is outside the per-room Try.
-            If CInt(rmform.tbInc.Text) > 0 Then
+            ' leave two rooms numbered 102, and renumARoom might pick the wrong one. Increment text
+            ' that is no number counts as 0 here; each room then fails in the per-room Try below.
+            If Val(rmform.tbInc.Text) > 0 Then
                 start = rmform.lbRms.SelectedItems.Count - 1
                 finish = 0
                 step1 = -1

@@ -67,6 +67,20 @@ Public Class RoomsTests
         Assert.Equal({"102-1", "103-1"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
     End Sub
 
+    ' The increment left empty: the review lists each room as not renumbered, and the command ends with the rooms as they were.
+    <Fact>
+    Public Sub BatchRenumberWithAnEmptyIncrementMovesNoRoom()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("RenumRoomsBatchForm", Sub(f)
+                                                           PluginSession.Ctl(Of ListBox)(f, "lbRms").SetSelected(0, True)
+                                                           PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = ""
+                                                           press(f, "cmdProcess")
+                                                       End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumRoomsBatch"))
+        Assert.Equal({"101", "102", "201"}, {14, 15, 16}.Select(Function(i) par(doc, i, "Number")))
+    End Sub
+
     <Fact>
     Public Sub BatchRenumberAnythingMovesTheChosenValuesOfThePickedCategory()
         ' Door 31's number 1 also stands after its dash: only the first is moved.
