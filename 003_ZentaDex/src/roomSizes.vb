@@ -186,15 +186,16 @@ Public Class roomSizes
 
                 Dim v As View = setActiveView(Nothing, Nothing)
                 Dim sy As FamilySymbol = TryCast(fam.Symbols.First.myGetElement(Nothing), FamilySymbol)
-                Dim fins As List(Of FamilyInstance) = getFamilyInstances(doc, v, sy)
+                Dim fins As List(Of IndependentTag) = tagView.getTagsinView(v).Where(Function(t) t.GetTypeId.Equals(sy.Id) AndAlso
+                                                                                        rooms.Any(Function(r) t.GetTaggedLocalElementIds.Contains(r.Id))).ToList
 
-                'create a list of familyInstance elementIDs that we can delete
+                'create a list of tag elementIDs that we can delete
                 Dim del As New List(Of ElementId)
-                For Each fin As FamilyInstance In fins
+                For Each fin As IndependentTag In fins
                     del.Add(fin.Id)
                 Next
-                ' Existing instances of this tag type are removed first so rerunning does not
-                ' stack tags.
+                ' Existing tags of this type on these rooms are removed first so rerunning does not
+                ' stack tags; other rooms keep theirs.
                 doc.Delete(del)
 
                 For Each rm As Room In rooms

@@ -563,6 +563,18 @@ Public Class RoomsTests
         ' Each room tagged (Yes) with the plug-in's Room Tag-WithSizes, which the model lacked.
         Assert.Equal(3, New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Where(Function(t) DirectCast(doc.GetElement(t.GetTypeId()), FamilySymbol).Family.Name = "Room Tag-WithSizes").Count())
     End Sub
+    ' Process Room on 101 after a full run: 101 gets its tag anew, the other rooms keep theirs, one tag each.
+    <Fact>
+    Public Sub RoomSizesOnAPickedRoomRetagsThatRoomAlone()
+        Dim doc = PluginSession.Open(model({14}))
+        PluginSession.WhenShown("roomSizesForm", Sub(f) press(f, "cmdOK"))
+        PluginSession.Run("ZentaDex.roomSizes")
+        PluginSession.WhenShown("roomSizesForm", Sub(f) press(f, "cmdRoom"))
+        PluginSession.WhenShown("roomSizesForm", Sub(f) press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.roomSizes"))
+        Assert.Equal({14, 15, 16}, New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().
+            SelectMany(Function(t) t.GetTaggedLocalElementIds()).Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
+    End Sub
     <Fact>
     Public Sub AreaCropsMakesADependentViewOfTheActivePlanForEachAreaOfTheTickedTypes()
         Dim doc = PluginSession.Open(model({},
