@@ -91,7 +91,7 @@ Partial Public Class RoomDataForm
 
             tagViewForm.clashDetect = tbTagClashDetectPlan.Text
             tagViewForm.tagRotation = tbTagRotationPlan.Text
-            tagViewForm.tagOrigin = getEnumVal(tagViewForm.tagOrigin, tbTagOriginPlan.Text)
+            tagViewForm.tagOrigin = tbTagOriginPlan.Text
             tagViewForm.withLeader = tbwithLeaderPlan.Text
             ' If the text cannot be assigned, the box takes the current shared value instead.
             Try
@@ -114,7 +114,7 @@ Partial Public Class RoomDataForm
             tbTagCatsPlanString.Text = arrayToString(tagCatsPlan.ToArray, "\", False)
             tbTagMultiCatFamPlan.Text = tRoomDataForm.lbMultiCat.Text
             tbTagRotationPlan.Text = CInt(tagViewForm.tagRotation)
-            tbTagOriginPlan.Text = tagView.textOrigin.BottomLeft
+            tbTagOriginPlan.Text = CInt(tagViewForm.tagOrigin)
             tbTagClashDetectPlan.Text = tagViewForm.clashDetect
             tbwithLeaderPlan.Text = False
             tbTagSubFamsPlan.Text = tagViewForm.subFams

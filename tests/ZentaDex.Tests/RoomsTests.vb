@@ -305,6 +305,35 @@ Public Class RoomsTests
             SelectMany(Function(t) t.GetTaggedLocalElementIds()).Select(Function(i) i.IntegerValue).OrderBy(Function(i) i))
     End Sub
 
+    ' Create Views' tag options as a user opens them (its Auto Tag box right-clicked), the option named clicked (if any) and
+    ' the dialog closed: what the form then holds in the setting's box.
+    Private Shared Function tagOptions(autoTag As String, click As String, box As String) As String
+        PluginSession.Open(model({}))
+        Dim value As String = Nothing
+        ' Clicked once this driver is done, so that the options dialog it shows is driven too.
+        PluginSession.WhenShown("RoomDataForm", Sub(f) f.BeginInvoke(Sub()
+                                                                         GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                                                                             Invoke(PluginSession.Ctl(Of CheckBox)(f, autoTag), {New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0)})
+                                                                         value = PluginSession.Ctl(Of TextBox)(f, box).Text
+                                                                         f.Close()
+                                                                     End Sub))
+        PluginSession.WhenShown("tagViewForm", Sub(f)
+                                                   If click IsNot Nothing Then GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                                                       Invoke(PluginSession.Ctl(Of CheckBox)(f, click), {EventArgs.Empty})
+                                                   f.Close()
+                                               End Sub)
+        PluginSession.Run("ZentaDex.roomData")
+        Return value
+    End Function
+
+    ' The plan's middle-centre origin (the one it offers) clicked: the plan's settings take that origin (5), and keep it when
+    ' the options are opened again and closed as shown.
+    <Fact>
+    Public Sub RoomDataPlanTagOptionsKeepTheChosenOrigin()
+        Assert.Equal("5", tagOptions("cbAutoTagPlan", "cbMC", "tbTagOriginPlan"))
+        Assert.Equal("5", tagOptions("cbAutoTagPlan", Nothing, "tbTagOriginPlan"))
+    End Sub
+
     ' The lab with other outlines: 10 x 16 feet, its long side north–south, and an L (30 x 24 without its north-east 15 x 12).
     Private Shared ReadOnly northSouth As String = lab.Replace("-10 0", "-16 0")
     Private Shared ReadOnly lShaped As String = lab.Replace("Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0",
