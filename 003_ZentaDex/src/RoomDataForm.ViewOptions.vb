@@ -155,7 +155,7 @@ Partial Public Class RoomDataForm
             End If
 
             tagViewForm.clashDetect = tbTagClashDetectElev.Text
-            tagViewForm.tagRotation = getEnumVal(tagViewForm.tagRotation, tbTagRotationElev.Text)
+            tagViewForm.tagRotation = tbTagRotationElev.Text
             tagViewForm.tagOrigin = tbTagOriginElev.Text
             tagViewForm.withLeader = tbWithLeaderElev.Text
 

@@ -334,6 +334,12 @@ Public Class RoomsTests
         Assert.Equal("5", tagOptions("cbAutoTagPlan", Nothing, "tbTagOriginPlan"))
     End Sub
 
+    ' The elevations' options closed as shown (Free, the rotation it keeps from before): the elevations' settings keep it (2).
+    <Fact>
+    Public Sub RoomDataElevationTagOptionsKeepTheShownRotation()
+        Assert.Equal("2", tagOptions("cbAutoTagElev", Nothing, "tbTagRotationElev"))
+    End Sub
+
     ' The lab with other outlines: 10 x 16 feet, its long side north–south, and an L (30 x 24 without its north-east 15 x 12).
     Private Shared ReadOnly northSouth As String = lab.Replace("-10 0", "-16 0")
     Private Shared ReadOnly lShaped As String = lab.Replace("Line 0 -10 0 10 -10 0;Line 10 -10 0 10 0 0;Line 10 0 0 0 0 0;Line 0 0 0 0 -10 0",
