@@ -169,9 +169,9 @@ Top:
         Dim dIn As Integer
         Dim dOut As Integer
         Dim delta As Integer
-        ' Keys are ordered by eleDict's string comparer, not by number. An increment of zero falls
-        ' into the ascending branch.
-        If CInt(thisForm.tbInc.Text) > 0 Then
+        ' Keys are ordered by eleDict's string comparer, not by number. An increment of zero, or
+        ' text that is no number, falls into the ascending branch.
+        If Val(thisForm.tbInc.Text) > 0 Then
             'highest first
             dIn = eleDict.Count - 1
             dOut = 0

@@ -96,6 +96,19 @@ Public Class RoomsTests
     End Sub
 
     <Fact>
+    Public Sub BatchRenumberAnythingWithAnEmptyIncrementMovesNoValue()
+        Dim doc = PluginSession.Open(model({12}))
+        PluginSession.WhenShown("distRenumAllBatchForm", Sub(f)
+                                                             PluginSession.Ctl(Of DataGridView)(f, "dgNos").SelectAll()
+                                                             PluginSession.Ctl(Of TextBox)(f, "tbInc").Text = ""
+                                                             press(f, "cmdProcess")
+                                                         End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.distRenumAllBatch"))
+        Assert.Equal({"101-1", "102-1"}, {12, 13}.Select(Function(i) par(doc, i, "Mark")))
+    End Sub
+
+    <Fact>
     Public Sub RenumberDoorsNumbersThePickedDoorsAfterThePickedRoom()
         Dim doc = PluginSession.Open(model({12, 13, 14}))
         PluginSession.WhenShown("RenumDoorsForm", Sub(f)
