@@ -382,7 +382,7 @@ endwhile:
     ''' <summary>
     ''' Tries up to eight positions around a fixture, taken from its fampts origin points. It
     ''' returns the first position whose outline clears all tags, spatial tags and fixtures,
-    ''' ignoring the tag itself and what it tags. A ninth clash returns pt with retClashMvFailed
+    ''' ignoring the tag itself and what it tags. An eighth clash returns pt with retClashMvFailed
     ''' set. Unlike the plan routines, it writes no log on either outcome.
     ''' </summary>
     Public Shared Function clashDetect(v As View, pt As XYZ, it As IndependentTag, fampts As SortedList(Of textOrigin, myBoundingboxOriginsandVectors), allfams As List(Of FamilyInstance), ByRef retClashMvFailed As Boolean) As XYZ
@@ -435,8 +435,8 @@ endwhile:
         While True
             ' countIncrement is passed as the ind argument and compared against textOrigin
             ' values. Candidate spots are therefore tried in the enum's numeric order, from 1
-            ' up to 8. Any value that matches no case makes movePtUsingOriginPts return
-            ' Nothing.
+            ' up to 9, skipping MiddleCenter (5), the one value that matches no case and would
+            ' make movePtUsingOriginPts return Nothing.
             Dim newminpt As XYZ = movePtUsingOriginPts(minpt, fampts, countIncrement, tagWidth / 2 + 0.1, tagHeight / 2 + 0.1, wdir)
             Dim newmaxpt As XYZ = movePtUsingOriginPts(maxpt, fampts, countIncrement, tagWidth / 2 + 0.1, tagHeight / 2 + 0.1, wdir)
 
@@ -471,7 +471,8 @@ endwhile:
                     If elebb.Intersects(tagOutline, 0.05 * tagWidth) Then
                         Debug.Print("Clash with: " + ele.Name)
                         countIncrement += 1
-                        If countIncrement > 8 Then
+                        If countIncrement = textOrigin.MiddleCenter Then countIncrement += 1
+                        If countIncrement > textOrigin.TopRight Then
                             retClashMvFailed = True
                             Return pt
                         End If
