@@ -557,34 +557,10 @@ Public Class FilesTests
     End Sub
 
     ' Image chosen: its options dialog exports the current view to the folder given, named by the name template that
-    ' the naming dialog saved (a prefix, then the view's name), as an image of the size asked in the type chosen.
+    ' the naming dialog saved (a prefix, then the view's name), as an image of the size asked in the type chosen. With
+    ' the size left empty, OK says so and keeps the dialog open.
     <Fact>
     Public Sub NamedExportExportsTheCurrentViewAsAnImageNamedByTheTemplate()
-        PluginSession.Open()
-        Dim dir = tempDir()
-        SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
-        SaveSetting("ZentaDex", "ExportName", "Par1", "View Name")
-        PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
-                                                              PluginSession.Ctl(Of ComboBox)(f, "comboBox1").Text = "Image"
-                                                              press(f, "cmdOK")
-                                                          End Sub)
-        PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
-                                                             PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
-                                                             PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
-                                                             PluginSession.Ctl(Of RadioButton)(f, "fitToOption").Checked = True
-                                                             PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = "300"
-                                                             PluginSession.Ctl(Of ComboBox)(f, "noShadedCom").Text = "PNG"
-                                                             press(f, "okButton")
-                                                         End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.ImportExport"))
-        Using img = Drawing.Image.FromFile(Path.Combine(dir, "IMG-Level 1.png"))
-            Assert.Equal({300, 300}, {img.Width, img.Height})
-        End Using
-    End Sub
-
-    ' The image size left empty: OK says so and keeps the options dialog open; with a size typed, OK exports the view.
-    <Fact>
-    Public Sub ImageExportAsksForThePixelSizeLeftEmpty()
         PluginSession.Open()
         Dim dir = tempDir()
         SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
@@ -605,8 +581,11 @@ Public Class FilesTests
                                                              press(f, "okButton")
                                                          End Sub)
         Dim shown = PluginSession.Run("ZentaDex.ImportExport")
+        Assert.Contains("Succeeded", shown)
         Assert.Contains("whole number of pixels", shown)
-        Assert.True(File.Exists(Path.Combine(dir, "IMG-Level 1.png")))
+        Using img = Drawing.Image.FromFile(Path.Combine(dir, "IMG-Level 1.png"))
+            Assert.Equal({300, 300}, {img.Width, img.Height})
+        End Using
     End Sub
 
     ' Selected views: each view's image is named by the name template (a prefix, then the view's name); a template that
