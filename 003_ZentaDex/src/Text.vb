@@ -302,7 +302,7 @@ Public Class Text
                                     Try
                                         ' The type name is cased like the view name. A view whose
                                         ' type cannot be read is skipped entirely.
-                                        chViewType = chViewType & chCase((mdoc.Document.GetElement(v.GetTypeId).Name), caseMode, True) & "_"
+                                        chViewType = chViewType & chCase((mdoc.Document.GetElement(v.GetTypeId).Name), caseMode) & "_"
                                     Catch ex As Exception
                                         Continue For
                                     End Try
