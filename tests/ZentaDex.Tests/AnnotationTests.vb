@@ -537,6 +537,8 @@ Public Class AnnotationTests
                                                       cats.SetItemChecked(i, cats.Items(i).ToString() = "Doors")
                                                   Next
                                                   check(f, "-cbDelExi", "cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
+                                                  ' The middle-centre origin clicked: the session keeps the origin that an earlier dialog left.
+                                                  GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(PluginSession.Ctl(Of CheckBox)(f, "cbMC"), {EventArgs.Empty})
                                                   press(f, "cmdOK")
                                               End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
