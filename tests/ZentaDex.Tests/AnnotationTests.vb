@@ -538,7 +538,7 @@ Public Class AnnotationTests
                                                   Next
                                                   check(f, "-cbDelExi", "cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
                                                   ' The middle-centre origin clicked: the session keeps the origin that an earlier dialog left.
-                                                  GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(PluginSession.Ctl(Of CheckBox)(f, "cbMC"), {EventArgs.Empty})
+                                                  PluginSession.Click(PluginSession.Ctl(Of CheckBox)(f, "cbMC"))
                                                   press(f, "cmdOK")
                                               End Sub)
         PluginSession.WhenShown("dataViewGridForm", AddressOf ok)

@@ -183,6 +183,13 @@ Public Class PluginSession
     End Function
 
     ''' <summary>
+    ''' Clicks a control as the mouse does (its Click event), for the controls that have no PerformClick.
+    ''' </summary>
+    Public Shared Sub Click(c As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
     ''' Sets a shared field of the plug-in's Command module, as its settings would.
     ''' </summary>
     Public Shared Sub SetCommandField(name As String, value As Object)

@@ -249,7 +249,7 @@ Public Class RoomsTests
         Next
         PluginSession.Ctl(Of TextBox)(f, "tbSheetName").Text = "<Number>-<Name>"
         Dim grids = PluginSession.Ctl(Of ComboBox)(f, "lbGridFam")
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(grids, {EventArgs.Empty})
+        PluginSession.Click(grids)
         grids.SelectedItem = "Grid_ZentaDex"
     End Sub
 
@@ -331,8 +331,7 @@ Public Class RoomsTests
                                                                          f.Close()
                                                                      End Sub))
         PluginSession.WhenShown("tagViewForm", Sub(f)
-                                                   If click IsNot Nothing Then GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
-                                                       Invoke(PluginSession.Ctl(Of CheckBox)(f, click), {EventArgs.Empty})
+                                                   If click IsNot Nothing Then PluginSession.Click(PluginSession.Ctl(Of CheckBox)(f, click))
                                                    f.Close()
                                                End Sub)
         PluginSession.Run("ZentaDex.roomData")
