@@ -157,17 +157,21 @@ Public Class WallImport : Implements IExternalCommand
                                     kind = WallKind.Unknown
                             End Select
 
-                            wt2 = getsetWallType(wtName, mdoc.Document, True, kind, True).Duplicate(wtName)
+                            wt2 = getsetWallType(wtName, mdoc.Document, True, kind, True)?.Duplicate(wtName)
                             If wt2 Is Nothing Then
                                 Log += "-- Unable to create}" & "No existing wall of this kind}"
+                                errorText += Log
                                 Continue For
                             End If
                             Log += "Created Wall Type{" & wtName & "}"
                             kindOK = True
                             ' The default layer is 0.2 in Revit internal units (feet), about 61
-                            ' mm. It uses the material of the duplicated type's first layer.
-                            newLayer = New CompoundStructureLayer(0.2, MaterialFunctionAssignment.Structure, wt2.GetCompoundStructure.GetLayers.First.MaterialId)
-                            defLayers.Add(newLayer)
+                            ' mm. It uses the material of the duplicated type's first layer. A
+                            ' curtain or stacked type has no layers and gets none.
+                            If wt2.GetCompoundStructure IsNot Nothing Then
+                                newLayer = New CompoundStructureLayer(0.2, MaterialFunctionAssignment.Structure, wt2.GetCompoundStructure.GetLayers.First.MaterialId)
+                                defLayers.Add(newLayer)
+                            End If
                         End If
 
                         'Update - keep it disconnected from the create process to avoid duplication of code.

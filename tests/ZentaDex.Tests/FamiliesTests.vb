@@ -494,7 +494,7 @@ Public Class FamiliesTests
     <Fact>
     Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
         ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
-        Dim doc = PluginSession.Open(withMaterials("").Replace("WallType" & vbTab & "id=4" & vbTab,
+        Dim doc = PluginSession.Open(withMaterials("", ln("WallType", "id=50", "name=Storefront", "cat=OST_Walls", "x.kind:i=2")).Replace("WallType" & vbTab & "id=4" & vbTab,
             ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "").TrimEnd(ControlChars.Lf)))
         Dim csv = tempFile(".csv")
         Dim layer = Function(n As Integer) String.Join(",", {"Material Name", "Function", "Thickness", "Material Code(RO)", "IsCore", "Wraps"}.Select(Function(h) "Layer" & n & h))
@@ -512,6 +512,13 @@ Public Class FamiliesTests
         ' Layers run from the exterior: the finish stays the exterior shell.
         Assert.DoesNotContain(log, Function(l) l.Contains("Core boundary changed"))
         Assert.Equal(1, DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetFirstCoreLayerIndex())
+        ' Added: a curtain type (no layers) from the model's curtain type; a stacked one, of which the model has none, is reported.
+        File.WriteAllLines(csv, {"Name,Kind", "Glazing,Curtain", "Tall,Stacked"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True)
+        log = whenGrid()
+        run("WallImport")
+        Assert.Equal(WallKind.Curtain, New FilteredElementCollector(doc).OfClass(GetType(WallType)).Cast(Of WallType)().Single(Function(t) t.Name = "Glazing").Kind)
+        Assert.Contains(log, Function(l) l.StartsWith("-- Unable to create"))
     End Sub
 
     <Fact>
