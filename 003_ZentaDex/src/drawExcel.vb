@@ -64,10 +64,10 @@ Public Class drawExcel
     Public Shared cellHeightFac As Double = 0.3529204164460914
     Public Shared solidFillPatternElement As Autodesk.Revit.DB.FillPatternElement
     ''' <summary>
-    ''' Runs once, before the first use of any shared member. The solid pattern is therefore
-    ''' looked up in the document active at that moment and kept for later runs.
+    ''' Execute calls it on each run, after myDocInit, so the solid pattern is looked up in the
+    ''' document that the run draws in.
     ''' </summary>
-    Shared Sub New()
+    Shared Sub findSolidFillPattern()
         Dim solidFillPatName As String = "solid"
         solidFillPatternElement = Utils.getFillPatternElementByName(solidFillPatName, MYactiveDoc.doc, False, Autodesk.Revit.DB.FillPatternTarget.Drafting, True, False)
     End Sub
@@ -81,6 +81,7 @@ Public Class drawExcel
         mdoc = commandData.Application.ActiveUIDocument
 
         Utils.myDocInit(commandData)
+        findSolidFillPattern()
         timedLicenseCheck.regularCheckLicense()
 
         ActiveView = Utils.setActiveView(Nothing, Nothing)

@@ -159,12 +159,13 @@ Public Class FilesTests
     ' right, rows downwards), the grid as detail lines, bordered edges in a line style named after the border.
     <Fact>
     Public Sub DrawExcelDrawsTheSheetInTheDraftingView()
-        Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
+        Dim model = sampleModel().Replace("activeview=20", "activeview=30") &
             "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
             "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p.VIEW_SCALE:i=1" & vbLf &
             "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbTab & "p.TEXT_STYLE_BOLD:i=0" & vbTab & "p.TEXT_STYLE_ITALIC:i=0" & vbTab & "p.TEXT_STYLE_UNDERLINE:i=0" & vbTab & "p.LINE_COLOR@Color:i=0" & vbLf &
             "FillPatternElement" & vbTab & "id=32" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
-            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=32" & vbLf)
+            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=32" & vbLf
+        Dim doc = PluginSession.Open(model)
         Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
         Using wb As New XLWorkbook()
             Dim ws = wb.AddWorksheet("Doors")
@@ -173,16 +174,24 @@ Public Class FilesTests
             ws.Cell(2, 1).Value = "D1"
             ws.Cell(2, 2).Value = 900
             ws.Range("A1:B2").Style.Border.OutsideBorder = XLBorderStyleValues.Thin
+            ws.Cell(1, 1).Style.Fill.SetPatternType(XLFillPatternValues.LightGray).Fill.SetPatternColor(XLColor.Black).Fill.SetBackgroundColor(XLColor.Yellow)
             wb.SaveAs(xlsx)
         End Using
-        PluginSession.WhenShown("drawExcelForm", Sub(f)
-                                                      PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
-                                                      For Each c In {"cbHeaders", "cbPickPt", "cbAutosplit", "cbCreateSheets"}
-                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
-                                                      Next
-                                                      press(f, "cmdAddUpd")
-                                                  End Sub)
-        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.drawExcel"))
+        Dim draw = Function(d As Document)
+                       PluginSession.WhenShown("drawExcelForm", Sub(f)
+                                                                     PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
+                                                                     For Each c In {"cbHeaders", "cbPickPt", "cbAutosplit", "cbCreateSheets"}
+                                                                         PluginSession.Ctl(Of CheckBox)(f, c).Checked = False
+                                                                     Next
+                                                                     press(f, "cmdAddUpd")
+                                                                 End Sub)
+                       Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.drawExcel"))
+                       ' The hatched cell's yellow background is solid: the model's own solid pattern.
+                       Return New FilteredElementCollector(d).OfClass(GetType(FilledRegionType)).Cast(Of FilledRegionType)().Single(Function(t) t.BackgroundPatternColor IsNot Nothing AndAlso t.BackgroundPatternColor.Green - t.BackgroundPatternColor.Blue = 255).BackgroundPatternId.IntegerValue
+                   End Function
+        Assert.Equal(32, draw(doc))
+        ' Again in another model, whose solid pattern has another id.
+        Assert.Equal(34, draw(PluginSession.Open(model.Replace("id=32", "id=34").Replace("e=32", "e=34"))))
         Dim notes = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)().ToDictionary(Function(t) t.Text, Function(t) t.Coord)
         Assert.Equal({"900", "D1", "Door", "Width"}, notes.Keys.OrderBy(Function(k) k))
         Assert.True(notes("Door").X < notes("Width").X AndAlso notes("Door").Y > notes("D1").Y)
