@@ -121,7 +121,10 @@ Public Class WallImport : Implements IExternalCommand
                                 defDelete += 1
                                 Formatrow += "-- Deleted " & wtName & vbCrLf
                                 Log += "-- Deleted" & "}"
+                                errorText += ("Wall Type " & wtName & "{" & Log)
                             End If
+                            ' A row marked for deletion is neither updated nor added.
+                            Continue For
                         End If
 
                         Dim wt2 As WallType = getsetWallType(wtName, mdoc.Document, False, WallKind.Basic, True)

@@ -494,7 +494,7 @@ Public Class FamiliesTests
     <Fact>
     Public Sub WallImportSetsTheLayersOfTheWallTypesOfASheet()
         ' The wall type has a finish of plaster and a core of brick; the sheet makes both thicker and the finish brick.
-        Dim doc = PluginSession.Open(withMaterials("", ln("WallType", "id=50", "name=Storefront", "cat=OST_Walls", "x.kind:i=2")).Replace("WallType" & vbTab & "id=4" & vbTab,
+        Dim doc = PluginSession.Open(withMaterials("", ln("WallType", "id=50", "name=Storefront", "cat=OST_Walls", "x.kind:i=2") & ln("WallType", "id=51", "name=Old", "cat=OST_Walls", "x.layers:s=1 0.6 41 1")).Replace("WallType" & vbTab & "id=4" & vbTab,
             ln("WallType", "id=4", "x.layers:s=4 0.05 40 1;1 0.6 41 1", "x.shell.Exterior:i=1", "").TrimEnd(ControlChars.Lf)))
         Dim csv = tempFile(".csv")
         Dim layer = Function(n As Integer) String.Join(",", {"Material Name", "Function", "Thickness", "Material Code(RO)", "IsCore", "Wraps"}.Select(Function(h) "Layer" & n & h))
@@ -512,13 +512,18 @@ Public Class FamiliesTests
         ' Layers run from the exterior: the finish stays the exterior shell.
         Assert.DoesNotContain(log, Function(l) l.Contains("Core boundary changed"))
         Assert.Equal(1, DirectCast(doc.GetElement(New ElementId(4)), WallType).GetCompoundStructure().GetFirstCoreLayerIndex())
-        ' Added: a curtain type (no layers) from the model's curtain type; a stacked one, of which the model has none, is reported.
-        File.WriteAllLines(csv, {"Name,Kind", "Glazing,Curtain", "Tall,Stacked"})
-        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True)
+        ' Added: a curtain type (no layers) from the model's curtain type; a stacked one, of which the model has none, is reported;
+        ' Old is deleted, not made again.
+        File.WriteAllLines(csv, {"Name,Kind,Delete", "Glazing,Curtain,0", "Tall,Stacked,0", "Old,Basic,1"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbDelete").Checked = True
+                                     End Sub)
         log = whenGrid()
         run("WallImport")
-        Assert.Equal(WallKind.Curtain, New FilteredElementCollector(doc).OfClass(GetType(WallType)).Cast(Of WallType)().Single(Function(t) t.Name = "Glazing").Kind)
+        Assert.Equal({"Generic - 200mm|Basic", "Glazing|Curtain", "Storefront|Curtain"}, New FilteredElementCollector(doc).OfClass(GetType(WallType)).Cast(Of WallType)().Select(Function(t) t.Name & "|" & t.Kind.ToString()).OrderBy(Function(n) n))
         Assert.Contains(log, Function(l) l.StartsWith("-- Unable to create"))
+        Assert.Contains("Wall Type Old|-- Deleted|", log)
     End Sub
 
     <Fact>
