@@ -168,6 +168,7 @@ Public Class MatImportExport
                             Dim id As ElementId = Material.Create(localDoc, matName)
                             matel = localDoc.GetElement(id)
                             tmpstr &= prefix & "Added{" & matName & "}"
+                            itemChged = True
                             ' Refreshes the material list so later renames in the same import see
                             ' the new name as taken.
                             matelems = getAllMats(localDoc)
@@ -670,6 +671,7 @@ getout3:
                                     GetSetParVal(matel, parname, matvals(r, c), retUpdated:=itemchged2)
                                     If itemchged2 Then
                                         tmpstr &= prefix & "Updated " & parname & "{" & matvals(r, c) & "}"
+                                        itemChged = True
                                     End If
                                 Else
                                     Dim temppar = GetSetParVal(matel, parname, "NotSet")
@@ -683,9 +685,11 @@ getout3:
                                                     IsNumeric(matvals(r, c)) Then
                                                 If CDbl(temppar) <> CDbl(matvals(r, c)) Then
                                                     tmpstr &= prefix & parname & " Differs{" & matvals(r, c) & "}"
+                                                    itemChged = True
                                                 End If
                                             Else
                                                 tmpstr &= prefix & parname & " Differs{" & matvals(r, c) & "}"
+                                                itemChged = True
                                             End If
 
                                     End Select

@@ -460,6 +460,12 @@ Public Class FamiliesTests
         Assert.Equal("P1", param(doc.GetElement(New ElementId(40)), "Mark"))
         Assert.Contains("-- Would be Added|Oak", log)
         Assert.Contains("-- Would be deleted|Brick", log)
+        ' A material that differs only in a plain parameter is reported too.
+        File.WriteAllLines(csv, {"Name,Mark", "Plaster,P9"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = False)
+        log = whenGrid()
+        run("MatImportExport")
+        Assert.Contains("-- Mark Differs|P9", log)
     End Sub
 
     ' Each row's Delete cell stands for that row alone: Oak (2) is added though Brick above it was deleted, Pine (0) is
@@ -484,11 +490,16 @@ Public Class FamiliesTests
     Public Sub MatImportExportReadsTheColumnsAfterAColourColumnWithoutChannels()
         Dim doc = PluginSession.Open(withMaterials(""))
         Dim csv = tempFile(".csv")
-        File.WriteAllLines(csv, {"Name,Color,Mark", "Plaster,,P9"})
-        whenImpExp(csv, "cmdAddUpd", Sub(f) PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True)
-        whenGrid()
+        File.WriteAllLines(csv, {"Name,Color,Mark", "Plaster,,P9", "Oak,,T1"})
+        whenImpExp(csv, "cmdAddUpd", Sub(f)
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbUpd").Checked = True
+                                         PluginSession.Ctl(Of CheckBox)(f, "cbAdd").Checked = True
+                                     End Sub)
+        Dim log = whenGrid()
         run("MatImportExport")
         Assert.Equal("P9", param(doc.GetElement(New ElementId(40)), "Mark"))
+        ' Rows that change only plain parameters are logged.
+        Assert.Equal({"-- Updated Mark|P9", "-- Added|Oak", "-- Updated Mark|T1"}, log.Where(Function(l) l.StartsWith("--")))
     End Sub
 
     <Fact>
