@@ -313,17 +313,17 @@ Partial Friend Module ExtensionsModule
     End Function
 
     ''' <summary>
-    ''' This shifts by PI, not 2PI, so each step also reverses the direction. Example: 4.0
-    ''' becomes 4.0 - 3.1416 = 0.858. Values within 1e-8 of PI or -PI are left as they are.
+    ''' Each step shifts by 2PI, so the direction is kept. Example: 4.0 becomes 4.0 - 6.2832 =
+    ''' -2.283. Values within 1e-8 of PI or -PI are left as they are.
     ''' </summary>
     <Runtime.CompilerServices.Extension()>
     Public Function myDoubleasPIRounded(d As Double) As Double 'd must be in rads
         'returns between >-3.14 and <= +3.14
         While myGreaterThan(d, Math.PI)
-            d -= Math.PI
+            d -= Math.PI * 2
         End While
         While myLessThan(d, -Math.PI)
-            d += Math.PI
+            d += Math.PI * 2
         End While
 
         Return d
