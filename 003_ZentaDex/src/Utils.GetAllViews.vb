@@ -473,7 +473,7 @@ Partial Public Class Utils
     ''' AppearanceAssetElement is created from the first library asset found, so the document must
     ''' be open for modification. An unknown name returns Nothing.
     ''' </summary>
-    Public Shared Function getAppearanceAssetInDocument(name As String, Optional ByVal doc As Document = Nothing, Optional ByRef count As Integer = 0, Optional ByRef retMultimatch As List(Of PropertySetElement) = Nothing, Optional rescanMaterials As Boolean = True) As AppearanceAssetElement
+    Public Shared Function getAppearanceAssetInDocument(name As String, Optional ByVal doc As Document = Nothing, Optional ByRef count As Integer = 0, Optional ByRef retMultimatch As List(Of AppearanceAssetElement) = Nothing, Optional rescanMaterials As Boolean = True) As AppearanceAssetElement
         If doc Is Nothing Then
             doc = MYactiveDoc.doc
         End If
@@ -510,7 +510,7 @@ Partial Public Class Utils
             ' With several matches, retMultimatch is replaced by a list of all of them and the
             ' returned element is the last one enumerated, not the first.
             Case Else
-                retMultimatch = New List(Of PropertySetElement)
+                retMultimatch = New List(Of AppearanceAssetElement)
                 retVal = query.First
 
                 For Each e As Element In query
