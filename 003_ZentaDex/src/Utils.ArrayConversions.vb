@@ -347,7 +347,7 @@ Partial Public Class Utils
     Public Shared Function ArTypeCollector(ByVal tName As String, doc As Document, eleOnly As Boolean,
                                            Optional ByVal SearchString As String = "") As IList(Of Element)
         ArTypeCollector = Nothing
-        Dim catFilt As ElementCategoryFilter
+        Dim catFilt As ElementFilter
         Dim taggingfilter As ElementOwnerViewFilter
         Dim secondaryFilt As String = ""
 
@@ -372,7 +372,7 @@ Partial Public Class Utils
                 catFilt = New Autodesk.Revit.DB.ElementCategoryFilter(BuiltInCategory.OST_FillPatterns)
 
             Case "linepatterns"
-                catFilt = New Autodesk.Revit.DB.ElementCategoryFilter(BuiltInCategory.OST_FillPatterns)
+                catFilt = New Autodesk.Revit.DB.ElementClassFilter(GetType(LinePatternElement))
             Case "filledregion"
                 catFilt = New Autodesk.Revit.DB.ElementCategoryFilter(BuiltInCategory.OST_FilledRegion)
                 taggingfilter = New ElementOwnerViewFilter(doc.ActiveView.Id)
