@@ -466,7 +466,7 @@ Partial Public Class Utils
                             els.Add(el)
                         End If
                     Next
-                    dataViewGridForm.dgFilters = New dgAddFiltersNew(dg.DataGridView, allparsIn, defaultParsIn, elementsToUse, True, True, 40, False, True, getCallingRoutine(3), True)
+                    dataViewGridForm.dgFilters = New dgAddFiltersNew(dg.DataGridView, allparsIn, defaultParsIn, els, True, True, 40, False, True, getCallingRoutine(3), True)
                 End If
             End If
         End If
