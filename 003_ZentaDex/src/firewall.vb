@@ -784,8 +784,8 @@ nextpick:
                 If tagOnly Then GoTo nextpick
 
                 transStop(True, False, False)
-                ' The log reports how many walls were collected.
-                msgs = "Processed " & wallColl.Count & " walls." & "}}"
+                ' The log reports how many walls were collected, then the problems found.
+                msgs = "Processed " & wallColl.Count & " walls." & "}}" & msgs
                 Dim rstring = msgs
                 Call advancedErrorlogbox(rstring, "Missing " & parToUse & " line types", "OK", "{", "}", "Error", False, "FIREWALL TAPE", False, 1, 0, 0, Nothing, False, True, Nothing, True, True, True, "", False, False, Nothing, False, Nothing, False)
 

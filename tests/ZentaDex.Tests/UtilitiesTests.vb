@@ -193,7 +193,14 @@ Public Class UtilitiesTests
     <Fact>
     Public Sub WallTapeTagsEveryWallOfTheViewWithItsRating()
         Dim doc = PluginSession.Open(TapeModel)
+        ' The log that follows: what was missing is listed below the count.
+        Dim log As String = Nothing
+        PluginSession.WhenShown("dataViewGridForm", Sub(f)
+                                                        log = Rows(PluginSession.Ctl(Of DataGridView)(f, "DataGridView"))
+                                                        PickRows(f)
+                                                    End Sub)
         Tape("cmdTagAll")
+        Assert.Contains("No matching 'LINE STYLE' in PROJECT for Fire Rating", log)
         Dim made = Tapes(doc)
         Assert.Equal({5, 6, 7, 8, 9}, made.Select(Function(t) CInt(Param(t, "EleId").Split("{"c)(0))).OrderBy(Function(i) i))
         Assert.All(made, Sub(t) Assert.Equal("WallType-Fire Rating-60", t.Symbol.Name))
