@@ -250,7 +250,7 @@ Public Class firewall : Implements Autodesk.Revit.UI.IExternalCommand
                                 If parType.Contains("stance") Then
                                     etype = wall
                                 Else
-                                    etype = doc.GetElement(wall.GetTypeId)
+                                    etype = wall.Document.GetElement(wall.GetTypeId)
                                 End If
 
                                 Dim val = GetSetParVal(etype, parToUse, "NotSet", False, Nothing, False, Nothing, False, -1, False, False, Nothing, False, False)

@@ -209,12 +209,21 @@ Public Class UtilitiesTests
 
     <Fact>
     Public Sub WallTapeUpdateRetypesTheTapeOfWallsWhoseRatingChanged()
-        Dim doc = PluginSession.Open(TapeModel)
+        ' The model links a copy of itself whose walls are rated 120, loaded as the host loads its links.
+        Dim link = Path.Combine(Path.GetTempPath(), "zentadex-link-" & Guid.NewGuid().ToString("N") & ".model")
+        File.WriteAllText(link, TapeModel.Replace("Fire Rating:s=60", "Fire Rating:s=120"))
+        Dim doc = PluginSession.Open(TapeModel & "RevitLinkType	id=30	name=link	x.extpath:s=" & link & "	p.LINK_TEXT_IN_PROJECT_BROWSER:s=link.rvt" & vbLf &
+                                     "RevitLinkInstance	id=31	type=30	x.linkpath:s=" & link & vbLf)
+        Dim linked = DirectCast(doc.GetElement(New ElementId(31)), RevitLinkInstance).GetLinkDocument()
         Tape("cmdTagAll")
         Change(doc, Sub() doc.GetElement(New ElementId(4)).LookupParameter("Fire Rating").Set("90"))
         Tape("cmdUpdView")
         Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType-Fire Rating-90", t.Symbol.Name))
         Assert.All(Tapes(doc), Sub(t) Assert.Equal("WallType{Fire Rating{90", Param(t, "ElePars")))
+        ' A tape of wall 5 of the link takes the rating of that wall's type in the link.
+        Change(doc, Sub() Tapes(doc)(0).LookupParameter("EleId").Set("5{0{" & linked.Title))
+        Tape("cmdUpdView")
+        Assert.Equal("WallType-Fire Rating-120", Tapes(doc)(0).Symbol.Name)
     End Sub
 
     ' ---- finding ----
