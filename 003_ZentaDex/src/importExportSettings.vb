@@ -105,15 +105,13 @@ Public Class importExportSettings
 					dssi.Reset()
 					Do While dssi.MoveNext
 						logstr += dssi.Current.Key.ToString & "}"
-						For j = 0 To dss.GetSizeCount(DuctShape.Round) - 1
-							Dim sizes = dss(CType(j, DuctShape)).GetDuctSizeIterator()
-							sizes.Reset()
-							Do While sizes.MoveNext
-								' Nested sizes pass "," as the row split, so each size's
-								' properties stay on one log line.
-								prop(sizes.Current, pref, ",")
-							Loop
-						Next
+						Dim sizes = dssi.Current.Value.GetDuctSizeIterator()
+						sizes.Reset()
+						Do While sizes.MoveNext
+							' Nested sizes pass "," as the row split, so each size's
+							' properties stay on one log line.
+							prop(sizes.Current, pref, ",")
+						Loop
 					Loop
 				ElseIf typ = GetType(List(Of Double)) Then
 					Dim lst = TryCast(obj, List(Of Double))
