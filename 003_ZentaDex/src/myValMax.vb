@@ -153,8 +153,9 @@ Public Class myValMax
             If String.IsNullOrEmpty(ExtendedSummary) Then
                 Return ""
             Else
-                ' "{" and "}" would break the save format, so they are stored as "*" and "**".
-                Return ExtendedSummary.Replace("{", "*").Replace("}", "**")
+                ' "{" and "}" would break the save format, so they are stored as "|(" and "|)", and "|"
+                ' and "*" as "||" and "|*".
+                Return ExtendedSummary.Replace("|", "||").Replace("*", "|*").Replace("{", "|(").Replace("}", "|)")
             End If
         End Get
     End Property
@@ -162,7 +163,9 @@ Public Class myValMax
         If String.IsNullOrEmpty(input) Then
             Return Nothing
         End If
-        ' "**" must be replaced before "*". Otherwise each "}" would come back as "{{".
+        ' Each "|" marks the character after it. Saves with no "|" stored "{" as "*" and "}" as "**":
+        ' there "**" must be replaced before "*". Otherwise each "}" would come back as "{{".
+        If input.Contains("|") Then Return System.Text.RegularExpressions.Regex.Replace(input, "\|(.)", Function(m) m.Groups(1).Value.Replace("(", "{").Replace(")", "}"))
         Return input.Replace("**", "}").Replace("*", "{")
     End Function
     Public ReadOnly Property SummaryVal As String
