@@ -168,7 +168,7 @@ Public Class AddViews : Implements IExternalCommand
                     Try
                         MYactiveDoc.doc.GetElement(sv.Id).ChangeTypeId(getViewTypebyName("Building Section").Id)
                     Catch exx As Exception
-                        MsgBox("Unable to change view type of " & wrap(sv.Name, False, False, ",") & " to " & vFT.Name & ". Need to change it manually.")
+                        MsgBox("Unable to change view type of " & wrap(sv.Name, False, False, ",") & " to " & If(vFT Is Nothing, vVals(i, 1).Split(":"c)(0), vFT.Name) & ". Need to change it manually.")
                     End Try
                 End Try
                 Return sv

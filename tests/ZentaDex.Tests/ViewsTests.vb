@@ -149,6 +149,19 @@ Public Class ViewsTests
         Dim made = Elements(Of ViewSection)(doc).Single(Function(v) v.Id.IntegerValue <> 41)
         Assert.Equal("Section A1", made.Name)
         Assert.Equal(50, made.Scale)
+        ' Into a model with neither the saved type nor a Building Section: the view is made and keeps its type.
+        doc = Open("ViewFamilyType	id=73	name=Wall Section	x.viewfamily:s=Section")
+        PluginSession.WhenShown("AddViewsForm", Sub(f)
+                                                   PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = list
+                                                   Press(f, "cmdViewImport")
+                                               End Sub)
+        PluginSession.WhenShown("multipickForm", Sub(f)
+                                                    PluginSession.Ctl(Of ListBox)(f, "lbMulti").SelectedIndex = 0
+                                                    Press(f, "cmdOK")
+                                                End Sub)
+        PluginSession.WhenShown("AddViewsForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.AddViews"))
+        Assert.Equal(73, Elements(Of ViewSection)(doc).Single().GetTypeId().IntegerValue)
     End Sub
 
     <Fact>
