@@ -1037,8 +1037,9 @@ Public Class copyLegend
                         If matchTemplate Is Nothing Then
                             If checkTemplate.CanViewBeDuplicated(ViewDuplicateOption.Duplicate) Then
                                 matchTemplate = myGetElement(checkTemplate.Duplicate(ViewDuplicateOption.Duplicate), Nothing)
-                                matchTemplate.Scale = matchTemplate.Scale * scalefctr
+                                matchTemplate.Scale = matchTemplate.Scale / scalefctr
                                 matchTemplate.Name = templateScaleName
+                                dupView.ViewTemplateId = matchTemplate.Id
                                 resultMsg += "Created new view template{" & matchTemplate.Name & "}"
                             Else
                                 resultMsg += "Unable to find appropriate view template{" & templateScaleName & "}"

@@ -439,10 +439,13 @@ Public Class ViewsTests
     Public Sub SheetManagerDuplicateSheetWithDetailingCopiesItsDraftingViewWithItsNotes()
         Dim doc = Open(Sheets, "ViewDrafting	id=101	name=Detail 1	cat=OST_Views	type=74	x.viewtype:s=DraftingView	p.VIEW_SCALE:i=10",
                        "Viewport	id=99	name=	cat=OST_Viewports	host=101	ownerview=21	loc=P 1.5 1 0 0",
-                       "TextNote	id=100	cat=OST_TextNotes	ownerview=101	loc=P 1 1 0 0	x.text:s=Note")
+                       "TextNote	id=100	cat=OST_TextNotes	ownerview=101	loc=P 1 1 0 0	x.text:s=Note",
+                       "ViewPlan	id=120	name=Plan Template	cat=OST_Views	type=17	x.viewtype:s=FloorPlan	x.template:b=1	p.VIEW_SCALE:i=100",
+                       "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	p.VIEW_TEMPLATE:e=120")
         PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdDuplicate"))
         PluginSession.WhenShown("viewCopyForm", Sub(f)
                                                    Check(f, "cbWithDetail")
+                                                   PluginSession.Ctl(Of TextBox)(f, "tbScale").Text = "2"
                                                    Press(f, "cmdOK")
                                                End Sub)
         PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
@@ -450,6 +453,9 @@ Public Class ViewsTests
         PluginSession.Run("ZentaDex.copyLegend")
         Dim copy = Elements(Of ViewDrafting)(doc).Single(Function(v) v.Id.IntegerValue <> 101)
         Assert.Single(Owned(doc, copy.Id.IntegerValue).OfType(Of TextNote))
+        ' The plan's template sets its scale: twice as large on the sheet is a template at 1:50, which its copy takes.
+        Dim scaled = Elements(Of ViewPlan)(doc).Single(Function(v) v.Name = "Plan Template-Scaled-50")
+        Assert.Equal({50, scaled.Id.IntegerValue}, {scaled.Scale, Elements(Of ViewPlan)(doc).Single(Function(v) Not v.IsTemplate AndAlso v.Id.IntegerValue <> 20).ViewTemplateId.IntegerValue})
     End Sub
 
     <Fact>
