@@ -302,7 +302,7 @@ Public Class copyLegend
         Dim transfs As IList(Of TransformWithBoundary) = vw.GetModelToProjectionTransforms()
         For Each transfb As TransformWithBoundary In transfs
             Dim t21 As Transform = transfb.GetModelToProjectionTransform
-            Return t11.Inverse.OfPoint(t21.Inverse.OfPoint(pt))
+            Return t21.Inverse.OfPoint(t11.Inverse.OfPoint(pt))
         Next
     End Function
 
