@@ -183,7 +183,7 @@ Public Class AddViews : Implements IExternalCommand
         For Each e As ElevationMarker In em
             If e.HasElevations Then
                 Try
-                    For i As Integer = 0 To 6
+                    For i As Integer = 0 To 3
                         If e.GetViewId(i) = v.Id Then
                             returnIndex = i
                             Return e
