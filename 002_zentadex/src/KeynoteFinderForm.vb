@@ -318,7 +318,7 @@ Public Class KeynoteFinderForm
     End Function
 
     ''' <summary>
-    ''' Rebuilds mList and errlog from f1. A group is kept only when f1 has exactly three columns
+    ''' Rebuilds mList and errlog from f1. A group is kept only when f1 has at least three columns
     ''' and the group cell is not blank; otherwise it is "". Each errlog line reads
     ''' "code{message{description{group".
     ''' </summary>
@@ -330,7 +330,7 @@ Public Class KeynoteFinderForm
         mList.Clear()
         errlog = ""
         For i As Integer = 0 To f1.GetUpperBound(0)
-            If f1.GetUpperBound(1) = 2 AndAlso Not String.IsNullOrWhiteSpace(f1(i, 2)) Then
+            If f1.GetUpperBound(1) >= 2 AndAlso Not String.IsNullOrWhiteSpace(f1(i, 2)) Then
                 Dim tmpRow As New myKeyClass()
                 tmpRow.Name = f1(i, 0)
                 tmpRow.Des1 = f1(i, 1)
@@ -363,15 +363,15 @@ Public Class KeynoteFinderForm
             If mList.ContainsKey(f2(i, 0)) AndAlso Not mList(f2(i, 0)).KeyMatched Then
                 Dim kRow As myKeyClass = mList(f2(i, 0))
                 kRow.KeyMatched = True
-                kRow.matched = kRow.Des1 = f2(i, 1) AndAlso kRow.grp1 = If(f2.GetUpperBound(1) = 2, f2(i, 2), "")
+                kRow.matched = kRow.Des1 = f2(i, 1) AndAlso kRow.grp1 = If(f2.GetUpperBound(1) >= 2, f2(i, 2), "")
             End If
         Next
 
     End Function
     ''' <summary>
     ''' The grid is cleared before the empty-data checks, so loading nothing still empties it.
-    ''' CreateCells sizes each row to the grid's columns, so impList must not have more columns than
-    ''' dGrid.
+    ''' CreateCells sizes each row to the grid's columns, so only impList's first maxCols columns
+    ''' are shown.
     ''' </summary>
     Private Function dataGridViewStuffer(impList(,) As String, ByRef dGrid As DataGridView, Optional NoClear As Boolean = False, Optional iconsize As Integer = 64, Optional maxCols As Integer = -1, Optional headers As String() = Nothing) As Boolean
 
@@ -405,7 +405,7 @@ Public Class KeynoteFinderForm
                 End If
                 Dim kMatched As Boolean = iRow.matched
                 Dim kNotChanged As Boolean = iRow.KeyMatched
-                For x As Integer = 0 To impList.GetUpperBound(1)
+                For x As Integer = 0 To Math.Min(impList.GetUpperBound(1), maxCols - 1)
 
                     tmpRow.Cells(x).Value = impList(i, x)
                     If Not kMatched Then

@@ -111,6 +111,10 @@ Public Class KeynoteFinderFormTests
             Assert.Equal(Color.GreenYellow, ColourOf(g2, "01 20 00"))
             Assert.Equal(Color.PaleVioletRed, ColourOf(g2, "08 71 00"))
         End Using
+        ' Lines with a fourth field: three columns are shown, and the groups still compared.
+        Using f = Start(Keynotes("c.txt", "A10" & vbTab & "Door" & vbTab & "G1" & vbTab & "note"), Keynotes("d.txt", "A10" & vbTab & "Door" & vbTab & "G2" & vbTab & "note"))
+            Assert.Equal(Color.LightBlue, ColourOf(Grid(f, "dgv1"), "A10"))
+        End Using
     End Sub
 
     ' Clicking a code selects that code's row alone in the other grid, however many rows were selected there.
