@@ -326,8 +326,9 @@ Public Class AnalyseForm
         filename = getFileNameOrPath(filename, False, False)
 
         Dim index = filename.ToLower.IndexOf("-timetracker")
-        ' Names with hyphens at positions 4 and 7 have their first 11 characters skipped. The name
-        ' must contain "-timetracker"; otherwise index is -1 and Substring throws.
+        ' Names with hyphens at positions 4 and 7 have their first 11 characters skipped. A name
+        ' without "-timetracker" gives the user's name up to its end.
+        If index < 0 Then index = filename.Length
         If filename.IndexOf("-") = 4 And filename.IndexOf("-", 5) = 7 Then
             usr = filename.Substring(11, index - 11)
         Else

@@ -46,6 +46,11 @@ Public Class AnalyseTests
         AnalyseForm.logfile = logs
         AnalyseForm.readData()
         Assert.Equal({"asmith", "jdoe", "jdoe", "jdoe", "jdoe"}, AnalyseForm.dlis.Select(Function(d) d.User).OrderBy(Function(u) u))
+
+        ' A log renamed without the tracker's marker is read under its file name.
+        AnalyseForm.logfile = writeLog("jdoe-march.csv", row("ACTIVE Usage of file", #3/12/2024 10:00:00 AM#, "1234", "600", "C:\jobs\b.rvt"))
+        AnalyseForm.readData()
+        Assert.Equal("jdoe-march.csv", AnalyseForm.dlis.Single.User)
     End Sub
 
     <Fact>
