@@ -31,9 +31,9 @@ Partial Public Class Utils
                 End If
                 arrayList = arrayList & ","
             Next
-            ' Trailing empty cells are trimmed, so a row can come back with fewer fields than it
-            ' went in with.
-            arrayList = arrayList.TrimEnd(",") & vbNewLine
+            ' Only the comma after the last cell is cut, so a row keeps its trailing empty cells
+            ' and has every field that a sort field can name.
+            arrayList = Left(arrayList, arrayList.Length - 1) & vbNewLine
 
         Next
 
@@ -127,9 +127,13 @@ Optional ByVal fieldSplitChar As String = ",", Optional ByVal keyed As Boolean =
                     End If
                 Next
                 ' Each field's sort value is followed by ":", then the raw line, so ties fall back
-                ' on the whole line. Identical lines give the same key: Add throws, and the Catch
-                ' drops the copy. Any line whose field lookup throws is dropped the same way.
-                sl.Add(sortstr & arr(j), arr(j).Trim)
+                ' on the whole line. Identical lines give the same key and are kept under it, in
+                ' input order. A line whose field lookup throws is dropped by the Catch.
+                If Not sl.ContainsKey(sortstr & arr(j)) Then
+                    sl.Add(sortstr & arr(j), arr(j).Trim)
+                Else
+                    sl(sortstr & arr(j)) &= splitChar & arr(j).Trim
+                End If
             Catch ex As Exception
             End Try
         Next
