@@ -667,8 +667,8 @@ skipLevel:
     ''' <summary>
     ''' Asks for a location point, then creates up to three stacked dimensions: the main chain, an
     ''' openings chain if Openings is set, and an overall dimension if OverallDim is set. It returns
-    ''' False only for an empty selection. It also returns True after a cancelled pick or a failed
-    ''' main dimension.
+    ''' False only for an empty selection. It also returns True after a cancelled pick, in a view
+    ''' that is not a plan, or after a failed main dimension.
     ''' </summary>
     Public Shared Function dimAlongWalls(pickedWalls As List(Of Element), Optional doc As Document = Nothing, Optional allWallLayers As Boolean = False, Optional ByVal offsetSmallDims As Boolean = False, Optional ByVal minimumOffsetDimsUp As Boolean = False, Optional ByVal leaders As Boolean = True, Optional coreLayers As Boolean = False) As Boolean
 
@@ -724,7 +724,13 @@ skipLevel:
                     'line needed for grid comparison
 
                     Dim myWalls As New List(Of Element)
-                    For Each wallsNew As Wall In getIntersectingWalls(wall, myWalls)
+                    ' Nothing outside plan views, after its message: the dimension stops there.
+                    Dim crossingWalls As List(Of Element) = getIntersectingWalls(wall, myWalls)
+                    If crossingWalls Is Nothing Then
+                        Utils.transStop()
+                        Return True
+                    End If
+                    For Each wallsNew As Wall In crossingWalls
                         allwalls.Add(wallsNew)
                     Next
 

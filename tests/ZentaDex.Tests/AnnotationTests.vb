@@ -194,6 +194,10 @@ Public Class AnnotationTests
         Assert.Contains(chain.Segments.Cast(Of DimensionSegment)(), Function(g) Math.Abs(g.Value.Value - 0.656167979) < 0.000001)
         Assert.Equal({chain.References.Item(0).ElementId, chain.References.Item(chain.References.Size - 1).ElementId}, overall.References.Cast(Of Reference)().Select(Function(r) r.ElementId))
         Assert.Equal(2, dims(doc).Count)
+        ' A 3D view looking down is no plan: the command says so and dimensions nothing.
+        doc = PluginSession.Open(pickedWall().Replace("activeview=20", "activeview=60") & vbLf & "View3D	id=60	name=Top	cat=OST_Views	type=18	x.viewtype:s=ThreeD	p.VIEW_SCALE:i=100")
+        Assert.Contains("only works in plan views", run("dimsAlongWall"))
+        Assert.Empty(dims(doc))
     End Sub
 
     <Fact>
