@@ -163,7 +163,7 @@ Partial Public Class tagView
         End If
 
         ' The tag box is taken into the crop box's local frame before its width and height are
-        ' measured.
+        ' measured; its outline is stepped in world coordinates, as the elements' boxes are.
         Dim minpt = v.CropBox.Transform.Inverse.OfPoint(bboxworld.Min)
         Dim maxpt = v.CropBox.Transform.Inverse.OfPoint(bboxworld.Max)
 
@@ -193,8 +193,8 @@ Partial Public Class tagView
         Dim countMult As Integer = 1
 
         While True
-            Dim newminpt As XYZ = moveWallTagPlanPt(minpt, it, v, countIncrement, c)
-            Dim newmaxpt As XYZ = moveWallTagPlanPt(maxpt, it, v, countIncrement, c)
+            Dim newminpt As XYZ = moveWallTagPlanPt(bboxworld.Min, it, v, countIncrement, c)
+            Dim newmaxpt As XYZ = moveWallTagPlanPt(bboxworld.Max, it, v, countIncrement, c)
 
             Debug.Print("Min: " + strXYZ(newminpt, False, ",", True))
             Debug.Print("Max: " + strXYZ(newmaxpt, False, ",", True))
@@ -318,8 +318,8 @@ endwhile:
         Dim countIncrement As Integer = 0
 
         While True
-            Dim newminpt As XYZ = moveTagPlanPt(minpt, it, v, countIncrement)
-            Dim newmaxpt As XYZ = moveTagPlanPt(maxpt, it, v, countIncrement)
+            Dim newminpt As XYZ = moveTagPlanPt(bboxworld.Min, it, v, countIncrement)
+            Dim newmaxpt As XYZ = moveTagPlanPt(bboxworld.Max, it, v, countIncrement)
 
             Dim tagOutline As New Outline(newminpt, newmaxpt)
             If Command.debugAr = True Then
@@ -396,8 +396,8 @@ endwhile:
         If bboxworld Is Nothing Then
             Return pt
         End If
-        ' Here the tag box stays in world coordinates, while the plan routines measure in
-        ' crop-box local coordinates.
+        ' Here the tag box stays in world coordinates, while the plan routines measure its width
+        ' and height in crop-box local coordinates.
         Dim minpt = bboxworld.Transform.OfPoint(bboxworld.Min)
         Dim maxpt = bboxworld.Transform.OfPoint(bboxworld.Max)
         Dim tagWidth As Double = myBBWidth(bboxworld, False)
