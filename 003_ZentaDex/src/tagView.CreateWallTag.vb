@@ -180,9 +180,9 @@ Partial Public Class tagView
                 wallCrv = ln.Curve
                 Dim crvMid As XYZ
                 crvMid = ln.Curve.Evaluate(0.5, True)
-                ' The shift is measured from tagLoc, not from the tag head. For example, tagLoc
-                ' (5,0,0) and a midpoint of (5,2,0) move the tag by (0,2,0).
-                ElementTransformUtils.MoveElement(newTag.Document, newTag.Id, crvMid.Subtract(tagLoc))
+                ' The shift is measured from the tag head. For example, a head at (5,0,0) and a
+                ' midpoint of (5,2,0) move the tag by (0,2,0).
+                ElementTransformUtils.MoveElement(newTag.Document, newTag.Id, crvMid.Subtract(newTag.TagHeadPosition))
                 Dim vNorm As XYZ
                 ' Offsets the tag perpendicular to the wall by 0.6 times its larger side so it
                 ' sits beside the wall instead of on it. For example, a 2 x 0.5 tag moves 1.2
