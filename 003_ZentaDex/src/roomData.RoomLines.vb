@@ -90,6 +90,8 @@ Partial Public Class roomData
         ' found.
         Dim endPoint As XYZ = markerPt.Add(dir.Multiply(1000))
         Dim ln As Curve = Line.CreateBound(markerPt, endPoint)
+        Dim retunVect As XYZ = Nothing
+        Dim nearest As Double = Double.MaxValue
 
         For i = 0 To room.GetBoundarySegments(boundaryOptions).Count - 1
             For j = 0 To room.GetBoundarySegments(boundaryOptions)(i).Count - 1
@@ -102,24 +104,25 @@ Partial Public Class roomData
                 Dim resultArray As IntersectionResultArray
 
                 ln.Intersect(rmline, resultArray)
-                ' The first segment in boundary order that the ray crosses wins, which is not
-                ' necessarily the nearest one. rmIntersectLine and retSeg are set only on a hit.
+                ' The nearest segment that the ray crosses wins. rmIntersectLine and retSeg are set
+                ' only on a hit.
                 If Not resultArray Is Nothing Then
                     Dim interPoint As XYZ
                     Dim intersectionResult As IntersectionResult
                     intersectionResult = resultArray(0)
                     interPoint = intersectionResult.XYZPoint
-                    rmIntersectLine = rmline
                     Dim wallofstMarker As Double = XYZMath.FindDistance(markerPt, interPoint, False)
+                    If wallofstMarker >= nearest Then Continue For
+                    nearest = wallofstMarker
                     ' Example: a wall 10 from the marker with offset 0.5 gives a vector of length
                     ' 9.5 along dir.
-                    Dim retunVect As XYZ = dir.Normalize.Multiply(wallofstMarker - offset)
+                    retunVect = dir.Normalize.Multiply(wallofstMarker - offset)
+                    rmIntersectLine = rmline
                     retSeg = bs2
-                    Return retunVect
                 End If
             Next
         Next
-        Return Nothing
+        Return retunVect
 
     End Function
 
