@@ -535,37 +535,32 @@ Public Class AnnotationTests
             "ViewSection	id=50	name=Section A	cat=OST_Views	x.viewtype:s=Section	x.origin:x=10 5 0	x.right:x=-1 0 0	x.up:x=0 0 1	x.viewdir:x=0 1 0	x.crop.min:x=-15 -1 -10	x.crop.max:x=15 12 0	p.VIEWER_CROP_REGION:i=1	p.VIEWER_BOUND_OFFSET_FAR:d=10	p.VIEW_PHASE@Phase:e=1",
             "IndependentTag	id=51	cat=OST_MultiCategoryTags	ownerview=50	loc=P 10 0 -0.5 0	x.tagged:e=5	x.bbmin:x=7 -1 -1	x.bbmax:x=13 1 -0.05",
             "IndependentTag	id=52	cat=OST_MultiCategoryTags	ownerview=50	loc=P 12 0 3.5 0	x.tagged:e=5	x.bbmin:x=11.4 -1 2	x.bbmax:x=13 1 5"}).ToArray()).Replace("activeview=20", "activeview=50"))
-        Dim tagged = {"Doors"}, origin = "cbMC"
-        Dim tagCats = Sub(f As Form)
-                           Dim cats = PluginSession.Ctl(Of CheckedListBox)(f, "cblCats")
-                           For i = 0 To cats.Items.Count - 1
-                               cats.SetItemChecked(i, tagged.Contains(cats.Items(i).ToString()))
-                           Next
-                           check(f, "-cbDelExi", "cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
-                           ' The origin clicked: the session keeps the origin that an earlier dialog left.
-                           PluginSession.Click(PluginSession.Ctl(Of CheckBox)(f, origin))
-                           press(f, "cmdOK")
-                       End Sub
-        PluginSession.WhenShown("tagViewForm", tagCats)
-        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        PluginSession.WhenShown("tagViewForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
-        run("tagView")
-        Dim tag = New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().Single(Function(t) t.GetTaggedLocalElementIds()(0).IntegerValue = 12)
-        Assert.InRange(tag.TagHeadPosition.X, 8.3, 8.5)
-        Assert.Equal(3.5, tag.TagHeadPosition.Z, 6)
+        Dim tagView = Sub(tagged As String(), origin As String)
+                          PluginSession.WhenShown("tagViewForm", Sub(f)
+                                                                     Dim cats = PluginSession.Ctl(Of CheckedListBox)(f, "cblCats")
+                                                                     For i = 0 To cats.Items.Count - 1
+                                                                         cats.SetItemChecked(i, tagged.Contains(cats.Items(i).ToString()))
+                                                                     Next
+                                                                     check(f, "-cbDelExi", "cbClashDetect", "-cbIncLinks", "-cbSubFamilies", "-cbSideTag")
+                                                                     ' The origin clicked: the session keeps the origin that an earlier dialog left.
+                                                                     PluginSession.Click(PluginSession.Ctl(Of CheckBox)(f, origin))
+                                                                     press(f, "cmdOK")
+                                                                 End Sub)
+                          PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+                          PluginSession.WhenShown("tagViewForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
+                          run("tagView")
+                      End Sub
+        Dim tagOf = Function(id As Integer) New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().Single(Function(t) t.GetTaggedLocalElementIds()(0).IntegerValue = id)
+        tagView({"Doors"}, "cbMC")
+        Assert.InRange(tagOf(12).TagHeadPosition.X, 8.3, 8.5)
+        Assert.Equal(3.5, tagOf(12).TagHeadPosition.Z, 6)
         ' A plan whose crop box is offset from the model's origin, with 102-1's tag dragged onto 101-1: 101-1's tag steps off it.
         ' Walls tagged from the middle-left origin: wall 5's tag stays at its midpoint.
-        tagged = {"Doors", "Walls"} : origin = "cbML"
         doc = PluginSession.Open(model(roomsAndDoors.Concat({"IndependentTag	id=51	cat=OST_MultiCategoryTags	ownerview=20	loc=P 10 0.05 0 0	x.tagged:e=13	x.bbmin:x=9.9 -0.05 0	x.bbmax:x=10.1 0.15 5"}).ToArray()).
                                  Replace("x.crop.min:x=-10 -10 -10	x.crop.max:x=50 30 10", "x.origin:x=30 0 0	x.crop.min:x=-40 -10 -10	x.crop.max:x=20 30 10"))
-        PluginSession.WhenShown("tagViewForm", tagCats)
-        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
-        PluginSession.WhenShown("tagViewForm", Sub(f) PluginSession.Ctl(Of Button)(f, "cmdCancel").PerformClick())
-        run("tagView")
-        tag = New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().Single(Function(t) t.GetTaggedLocalElementIds()(0).IntegerValue = 12)
-        Assert.Equal("(10, -0.1, 3.5)", tag.TagHeadPosition.ToString())
-        tag = New FilteredElementCollector(doc).OfClass(GetType(IndependentTag)).Cast(Of IndependentTag)().Single(Function(t) t.GetTaggedLocalElementIds()(0).IntegerValue = 5)
-        Assert.Equal("(20, 0, 0)", tag.TagHeadPosition.ToString())
+        tagView({"Doors", "Walls"}, "cbML")
+        Assert.Equal("(10, -0.1, 3.5)", tagOf(12).TagHeadPosition.ToString())
+        Assert.Equal("(20, 0, 0)", tagOf(5).TagHeadPosition.ToString())
     End Sub
 
     ' Two markers of each of two major points, numbered from 7 with their marks out of order.
