@@ -696,6 +696,9 @@ Public Class Text
                         End If
                         pFm.Close()
                     End If
+                    ' The material parameter step switched prefixing off. It is restored so the
+                    ' next pass prefixes views, types and families as this one did.
+                    addPrefix = prefixBNSpace
 
                     If Not transPush Then
                         ' An empty preview reopens the same dialog, with the previous settings

@@ -465,6 +465,21 @@ Public Class AnnotationTests
     End Sub
 
     <Fact>
+    Public Sub TextCasePrefixesTheViewsAndTypesPickedWithMaterialParametersOn()
+        Dim doc = PluginSession.Open(model())
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseNone", "cbViews", "cbFamilyNames", "cbMaterials", "cbPars", "cbPrefix", "-cbRooms", "-cbNotes", "-cbScale", "-cbViewType",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName")
+                                               PluginSession.Ctl(Of TextBox)(f, "tbPrefix").Text = "P_"
+                                               press(f, "OK")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf all)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("Text")
+        Assert.Equal({"P_Level 1", "P_Generic - 200mm"}, {20, 4}.Select(Function(i) doc.GetElement(New ElementId(i)).Name))
+    End Sub
+
+    <Fact>
     Public Sub BatchTextTiesTheFindTextToTheStartWithACaret()
         Dim doc = PluginSession.Open(model("Element	id=30	name=Note	cat=OST_GenericModel	p:Comments:s=Non-Generic	p:Description:s=Generic finish"))
         PluginSession.WhenShown("batchTextForm", Sub(f)
