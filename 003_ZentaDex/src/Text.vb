@@ -1203,7 +1203,7 @@ Public Class Text
                         If Not getWSIsEditable(elem.WorksetId, Nothing) Then
                             failLog = failLog & "Parameter" & splitChar & "Workset is not available for editting. Currently owned by " & getWSIsEditable("Materials", True, Nothing) & rowSplit
                         Else
-                            ParsChCase(elem, caseMode)
+                            ParsChCase(elem, caseMode, True)
                             '_ Check if the application is not responding. Exit if true
                             Application.DoEvents()
                             If Abort = True Then

@@ -480,6 +480,20 @@ Public Class AnnotationTests
     End Sub
 
     <Fact>
+    Public Sub TextCaseInTheCurrentViewWritesTheParametersItLists()
+        Dim doc = PluginSession.Open(model("Architecture.Room	id=14	name=	cat=OST_Rooms	level=2	loc=P 10 10 0 0	p.ROOM_NUMBER@Number:s=101	p.ROOM_NAME@Name:s=office	p:Comments:s=north side"))
+        PluginSession.WhenShown("TextForm", Sub(f)
+                                               check(f, "rbCaseUpper", "cbRooms", "cbPars", "-cbNotes", "-cbViews", "-cbMaterials", "-cbFamilyNames", "-cbPrefix",
+                                                     "-cbSelectViews", "-cbStartUpper", "-cbReplace", "-cbAddMatCode", "-cbMatName", "-cbScale", "-cbViewType")
+                                               press(f, "cmdCurView")
+                                           End Sub)
+        PluginSession.WhenShown("dataViewGridForm", AddressOf ok)
+        run("Text")
+        Dim room = doc.GetElement(New ElementId(14))
+        Assert.Equal({"OFFICE", "NORTH SIDE"}, {room.Name, room.LookupParameter("Comments").AsString()})
+    End Sub
+
+    <Fact>
     Public Sub BatchTextTiesTheFindTextToTheStartWithACaret()
         Dim doc = PluginSession.Open(model("Element	id=30	name=Note	cat=OST_GenericModel	p:Comments:s=Non-Generic	p:Description:s=Generic finish"))
         PluginSession.WhenShown("batchTextForm", Sub(f)
