@@ -192,7 +192,7 @@ Public Class ExportIMGOptionsForm
 
         getSetStrVar("ExportName", myFileNamePreview, "Preview", mode, "None")
         getSetStrVar("ExportName", preview, "Preview", mode, "None")
-        getSetStrVar("ExportName", textboxSaveAs.Text, "SaveAsPath", mode, MYactiveDoc.doc.PathName)
+        getSetStrVar("ExportName", textboxSaveAs.Text, "SaveAsPath", mode, getFileNameOrPath(MYactiveDoc.doc.PathName, True, False))
         getSetStrVar("ExportName", lblTemplate.Text, "TemplateString", mode, "None")
         getSetStrVar("ExportName", radioButtonSelectView.Checked, "SelectedViews", mode, True)
         getSetStrVar("ExportName", visiblePortionOption.Checked, "VisiblePortion", mode, False)

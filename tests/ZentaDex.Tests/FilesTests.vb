@@ -565,13 +565,13 @@ Public Class FilesTests
         Assert.Equal(dir, GetSetting("ZentaDex", "ExportName", "SaveAsPath"))
     End Sub
 
-    ' Image chosen: its options dialog exports the current view to the folder given, named by the name template that
-    ' the naming dialog saved (a prefix, then the view's name), as an image of the size asked in the type chosen. With
-    ' the size left empty, OK says so and keeps the dialog open.
+    ' Image chosen: its options dialog exports the current view, at first use to the model's folder, named by the name
+    ' template that the naming dialog saved (a prefix, then the view's name), as an image of the size asked in the type
+    ' chosen. With the size left empty, OK says so and keeps the dialog open.
     <Fact>
     Public Sub NamedExportExportsTheCurrentViewAsAnImageNamedByTheTemplate()
-        PluginSession.Open()
-        Dim dir = tempDir()
+        Dim dir = Path.GetDirectoryName(PluginSession.Open().PathName)
+        If GetSetting("ZentaDex", "ExportName", "SaveAsPath") <> "" Then DeleteSetting("ZentaDex", "ExportName", "SaveAsPath")
         SaveSetting("ZentaDex", "ExportName", "Pre", "IMG-")
         SaveSetting("ZentaDex", "ExportName", "Par1", "View Name")
         PluginSession.WhenShown("InputLineFormDropDown", Sub(f)
@@ -579,7 +579,6 @@ Public Class FilesTests
                                                               press(f, "cmdOK")
                                                           End Sub)
         PluginSession.WhenShown("ExportIMGOptionsForm", Sub(f)
-                                                             PluginSession.Ctl(Of TextBox)(f, "textboxSaveAs").Text = dir
                                                              PluginSession.Ctl(Of RadioButton)(f, "radioButtonCurrentView").Checked = True
                                                              PluginSession.Ctl(Of RadioButton)(f, "fitToOption").Checked = True
                                                              PluginSession.Ctl(Of TextBox)(f, "pixelValue").Text = ""
