@@ -826,9 +826,9 @@ skipLevel:
                     End If
                 End If
 
-                ' allWallFaces is passed as False, so each wall gives at most its two outer faces
-                ' in dimDirection.
-                wallFaceList = getAllWallFacesOfDirection(w, dimDirection, myOpt3d, allWallLayers1, False, Nothing, Nothing, False) 'should not need to go through all walls (except foe curtain) as we already have the face list that matches the first wall
+                ' allWallLayers1 is passed as allWallFaces: with it each wall gives every face in
+                ' dimDirection, else at most its two outer faces.
+                wallFaceList = getAllWallFacesOfDirection(w, dimDirection, myOpt3d, False, False, Nothing, Nothing, allWallLayers1) 'should not need to go through all walls (except foe curtain) as we already have the face list that matches the first wall
 
                 For Each fnew As Face In wallFaceList
                     If Not facemultilist.myFacesListContains(fnew, Nothing) Then
