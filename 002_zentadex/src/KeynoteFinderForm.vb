@@ -634,7 +634,8 @@ Public Class KeynoteFinderForm
             If usedSels.ContainsKey(si) Then Continue For
             usedSels.Add(si, si)
 
-            Dim tmp As String = selDG.Rows(cell.RowIndex).Cells(0).Value
+            ' An empty code cell (Nothing, or DBNull once cleared) reads as "", which matches no row.
+            Dim tmp As String = selDG.Rows(cell.RowIndex).Cells(0).Value & ""
             di = findValInDataGrid(destDG, 0, tmp, True, False)
             If di = -1 Then
                 di = firstRow
