@@ -508,7 +508,8 @@ showLog:
         End Try
     End Function
     ''' <summary>
-    ''' Writes one block per requested kind (Basic, Curtain, Stacked), each with its own header row.
+    ''' Writes one block per requested kind (Basic, Curtain, Stacked) that the document has wall
+    ''' types of, each with its own header row.
     ''' The import relies on these repeated Name rows to re-read headings.
     ''' </summary>
     Shared Sub ExportWalls(basic As Boolean, cwall As Boolean, stacked As Boolean)
@@ -551,7 +552,7 @@ showLog:
             ' create header row
 
             Dim rowIndex As Integer = 0
-            Dim CS As SortedList(Of String, String)
+            Dim CS As SortedList(Of String, String) = Nothing
             ' Parameter columns for a kind are taken from the first wall type of that kind in the
             ' sorted list.
             For Each wt In allTypes.Values
@@ -560,6 +561,7 @@ showLog:
                     Exit For
                 End If
             Next
+            If CS Is Nothing Then Continue For
 
             ' These headings are dropped so they are neither exported nor re-imported as parameter
             ' columns.

@@ -537,6 +537,23 @@ Public Class FamiliesTests
         Assert.Contains("Wall Type Old|-- Deleted|", log)
     End Sub
 
+    ' All three kinds asked for in a model with basic and stacked wall types, no curtain type: a block for each kind it has.
+    <Fact>
+    Public Sub WallImportExportsABlockForEachKindTheModelHas()
+        PluginSession.Open(sample({}, ln("WallType", "id=50", "name=Tall", "cat=OST_Walls", "x.kind:i=3")))
+        Dim xlsx = tempFile(".xlsx")
+        whenImpExp(xlsx, "cmdExport", Sub(f)
+                                          For Each cb In {"cbBasic", "cbCwall", "cbStack"}
+                                              PluginSession.Ctl(Of CheckBox)(f, cb).Checked = True
+                                          Next
+                                      End Sub)
+        runStopsAt("WallImport", "openFileInDefApp")
+        Using wb As New ClosedXML.Excel.XLWorkbook(xlsx)
+            Dim sheet = wb.Worksheet(1)
+            Assert.Equal({"Name|Kind", "Generic - 200mm|Basic", "Name|Kind", "Tall|Stacked"}, sheet.RowsUsed().Select(Function(r) r.Cell(1).GetString() & "|" & r.Cell(2).GetString()))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub FillPatternsImportAddsAndDeletesTheFillPatternsOfASheet()
         Dim doc = PluginSession.Open(sample({}, ln("FillPatternElement", "id=50", "name=Old Hatch", "x.target:i=0", "x.grids:s=0 0.01")))
