@@ -98,9 +98,11 @@ Public Class WallImport : Implements IExternalCommand
                 Dim paramChanged As Boolean = False
 
                 ' All rows run in one transaction. It is stopped after the last row, or at
-                ' nextWType on abort or a missing material.
+                ' nextWType on abort or a missing material. A row that throws ends the import
+                ' there: its failure is logged and the transaction stopped as after the last row.
                 transStart("Updating Wall Types", False)
                 'Walls
+                Try
                 For i = 1 To UBound(dataArray)
                     Dim wtName As String = dataArray(i, 0)
                     If wtName.ToLower = "name" Then
@@ -456,6 +458,9 @@ nextWType:
                         End If
                     End If ' not wtName.tolower = "name"
                 Next 'next dataArray row	1 To ubound(dataarray)
+                Catch ex As Exception
+                    errorText += Log & "-- Import FAILED{" & ex.Message & "}"
+                End Try
                 transStop(True, False, False)
                 prog.Close()
 

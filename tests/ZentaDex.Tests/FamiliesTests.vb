@@ -535,6 +535,15 @@ Public Class FamiliesTests
         Assert.Equal({"Generic - 200mm|Basic", "Glazing|Curtain", "Storefront|Curtain"}, New FilteredElementCollector(doc).OfClass(GetType(WallType)).Cast(Of WallType)().Select(Function(t) t.Name & "|" & t.Kind.ToString()).OrderBy(Function(n) n))
         Assert.Contains(log, Function(l) l.StartsWith("-- Unable to create"))
         Assert.Contains("Wall Type Old|-- Deleted|", log)
+        ' A wraps cell that is neither True nor False: the failure is logged, the transaction stopped, the progress closed.
+        File.WriteAllLines(csv, {"Name,Delete," & layer(1), "Generic - 200mm,0,Brick,Finish1,20,,False,Maybe"})
+        whenImpExp(csv, "cmdAddUpd")
+        log = whenGrid()
+        run("WallImport")
+        Assert.Contains(log, Function(l) l.StartsWith("-- Import FAILED"))
+        Dim left As Boolean() = Nothing
+        PluginSession.OnUi(Sub() left = {doc.IsModifiable, Application.OpenForms.Cast(Of Form)().Any(Function(f) f.GetType().Name = "ProgressForm")})
+        Assert.Equal({False, False}, left)
     End Sub
 
     ' All three kinds asked for in a model with basic and stacked wall types, no curtain type: a block for each kind it has.
