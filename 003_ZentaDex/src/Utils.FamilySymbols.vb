@@ -478,7 +478,8 @@ Partial Public Class Utils
     End Function
 
     ''' <summary>
-    ''' Nothing is returned for a missing folder or for no matches only when quiet is False.
+    ''' Nothing is returned for a missing folder or for no matches only when quiet is False; when
+    ''' quiet is True both give an empty list.
     ''' ignoreWild is a VB Like pattern, and matching file names are left out, e.g. "~*" drops names
     ''' starting with "~".
     ''' </summary>
@@ -490,6 +491,7 @@ Partial Public Class Utils
             MsgBox("The folder " & folder & " doesn't exist." & vbLf, , )
             Return Nothing
         End If
+        If Not Directory.Exists(folder) Then Return New FileInfo() {}
 
         Dim di As New DirectoryInfo(folder)
         Dim so As System.IO.SearchOption = SearchOption.AllDirectories

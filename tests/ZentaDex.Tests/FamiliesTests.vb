@@ -673,9 +673,16 @@ Public Class FamiliesTests
                                                          press(f, "cmdReloadLib")
                                                      End Sub)
         Dim log = whenGrid()
+        ' Then from a library folder that is not there: nothing to reload.
+        PluginSession.WhenShown("reloadFamiliesForm", Sub(f)
+                                                         PluginSession.Ctl(Of TextBox)(f, "tbDir").Text = library & "-moved"
+                                                         press(f, "cmdReloadLib")
+                                                     End Sub)
+        Dim missing = whenGrid()
         PluginSession.WhenShown("reloadFamiliesForm", Sub(f) press(f, "cmdCancel"))
         run("reloadFamiliesClass")
         Assert.Equal(Path.Combine(library, "Doors", "Single-Flush.rfa") & "|Single-Flush|Reloaded", log.Single())
+        Assert.Equal("No families found to reload||", missing.Single())
         Dim types = New FilteredElementCollector(doc).OfClass(GetType(FamilySymbol)).Cast(Of FamilySymbol)().Where(Function(t) t.Family.Name = "Single-Flush")
         Assert.Equal({"0813 x 2134mm", "0915 x 2134mm"}, types.Select(Function(t) t.Name).OrderBy(Function(n) n))
         Dim door = DirectCast(doc.GetElement(New ElementId(12)), FamilyInstance)
