@@ -230,6 +230,8 @@ Public Class importExportSettings
 	Public Sub main()
 		transStart("ImportExport", False)
 		Dim frm As New ImportExportAnythingForm
+		' The form has loaded its saved categories into ImportExportAnything's tickedCats.
+		tickedCats = ImportExportAnything.tickedCats
 		If frm.tbFile.Text = "" Then
 			frm.tbFile.Text = Command.arSaveTo & excelFileName("importAnything")
 		End If
