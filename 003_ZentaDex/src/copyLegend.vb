@@ -351,7 +351,7 @@ Public Class copyLegend
 
     Public Shared Sub moveLabels(vs As ViewSheet)
         If vs Is Nothing Then
-            vs = TryCast(setActiveView(Nothing, Nothing), ViewSheet) : If vs Is Nothing Then MsgBox("Active view must be a sheet")
+            vs = TryCast(setActiveView(Nothing, Nothing), ViewSheet) : If vs Is Nothing Then MsgBox("Active view must be a sheet") : Exit Sub
         End If
         ' The While exists only as a target for Continue While. Exit While at the end leaves after
         ' one run of the form.

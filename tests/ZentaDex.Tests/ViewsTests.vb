@@ -459,6 +459,15 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetManagerLabelsStopWhereTheActiveViewIsNoSheet()
+        PluginSession.Open()
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdLabels"))
+        PluginSession.WhenShown("vportLabelForm", Sub(f) Press(f, "cmdSheet"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+    End Sub
+
+    <Fact>
     Public Sub ViewFilterManagerCountsEachFiltersViewsAndTemplatesAndDeletesThePickedFilters()
         Dim doc = Open("ParameterFilterElement	id=110	name=Fire Walls	x.categories:E=-2100072", "ParameterFilterElement	id=111	name=Unused	x.categories:E=-2100072",
                        "ViewPlan	id=20	name=Level 1	cat=OST_Views	type=17	level=2	x.viewtype:s=FloorPlan	p.VIEW_SCALE:i=100	x.filters:E=110",
