@@ -882,10 +882,12 @@ Public Class copyLegend
             pSheet = sht
         End If
 
-        ' Both sheets must carry a title block past this point, because their bounding boxes give
-        ' the reference points for repositioning.
+        ' The title blocks' bounding boxes give the reference points for repositioning. A source
+        ' sheet without one (a title block chosen in the dialog) is measured from the new sheet's,
+        ' so its views keep their places.
         Dim prvTblock As FamilyInstance = getTblockFamily(sht, False)
         Dim newTBlock As FamilyInstance = getTblockFamily(pSheet, False)
+        If prvTblock Is Nothing Then prvTblock = newTBlock
         Dim oldTblkPnt As XYZ = XYZMath.FindOriPoint(prvTblock.BoundingBox(sht), 7).Add(New XYZ(0.1, -0.1, 0))
         Dim newTblkPoint As XYZ = XYZMath.FindOriPoint(newTBlock.BoundingBox(pSheet), 7).Add(New XYZ(0.1, -0.1, 0))
 

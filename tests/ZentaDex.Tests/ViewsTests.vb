@@ -459,6 +459,24 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetManagerDuplicatesASheetWithoutTitleBlockOntoTheChosenOne()
+        Dim doc = PluginSession.Open()
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdMultiDuplicate"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Ground Floor Plan"))
+        PluginSession.WhenShown("viewCopyForm", Sub(f)
+                                                   PluginSession.Ctl(Of ComboBox)(f, "lbTblock").SelectedItem = "A1 metric:A1"
+                                                   PluginSession.Ctl(Of TextBox)(f, "tbScale").Text = "1"
+                                                   Press(f, "cmdOK")
+                                               End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+        ' The sheet had no title block to measure from: its viewport keeps its place on the new one.
+        Dim copy = Elements(Of ViewSheet)(doc).Single(Function(s) s.Id.IntegerValue <> 21)
+        Assert.True(DirectCast(doc.GetElement(copy.GetAllViewports().Single()), Viewport).GetBoxCenter().IsAlmostEqualTo(New XYZ(1.4, 0.9, 0)))
+    End Sub
+
+    <Fact>
     Public Sub SheetManagerLabelsStopWhereTheActiveViewIsNoSheet()
         PluginSession.Open()
         PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdLabels"))
