@@ -711,7 +711,7 @@ Public Class copyLegend
                 Else
                     If wid < lineLength AndAlso ll = LblLineLength.LineToLabelFixedMin Then wid = lineLength
                     vp.LabelLineLength = wid
-                    Dim midOutLine As Double = myOutLineWidth(vp.GetLabelOutline)
+                    Dim midOutLine As Double = myOutLineHeight(vp.GetLabelOutline)
                     Dim errorDiff As Double = midOutLine - wid
                     vp.LabelLineLength = wid - errorDiff
                     Return success
