@@ -1164,7 +1164,7 @@ Public Class copyLegend
             End If
         End If
 
-        If tagid Is Nothing AndAlso Not String.IsNullOrWhiteSpace(revTag) Then
+        If (tagid Is Nothing OrElse tagid = ElementId.InvalidElementId) AndAlso Not String.IsNullOrWhiteSpace(revTag) Then
             Dim allTagsOnSheet As List(Of Element) = getAllofCategoryTypes(getCatbyID(BuiltInCategory.OST_RevisionCloudTags, Nothing), False, Nothing)
             For Each tag As Element In allTagsOnSheet
                 If tag.Name = revTag Then
@@ -1173,9 +1173,9 @@ Public Class copyLegend
             Next
         End If
 
-        ' With no tagid and a blank revTag, the first revision cloud tag type in the document is
-        ' used.
-        If tagid Is Nothing Then
+        ' With no valid tagid and no tag type named revTag, the first revision cloud tag type in the
+        ' document is used.
+        If tagid Is Nothing OrElse tagid = ElementId.InvalidElementId Then
             tagid = getAllofCategoryTypes(getCatbyID(BuiltInCategory.OST_RevisionCloudTags, Nothing), False, Nothing).FirstOrDefault.Id
         End If
 
