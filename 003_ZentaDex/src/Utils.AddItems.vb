@@ -52,8 +52,8 @@ Partial Public Class Utils
     End Function
     ''' <summary>
     ''' Uses the shared definition named parName, or when no name is given or found, the one in the
-    ''' shared parameters file with fampar's GUID. Log entries are prefixed with errFiller, separate
-    ''' fields with { and end with }.
+    ''' shared parameters file with fampar's GUID (a shared fampar only). Log entries are prefixed
+    ''' with errFiller, separate fields with { and end with }.
     ''' </summary>
     Public Shared Function replaceSharedFamilyParWithExternalDefinitionSharedParameter(
                 fampar As FamilyParameter,
@@ -74,7 +74,7 @@ Partial Public Class Utils
         If fampar.IsShared Then
             existingGUID = fampar.GUID.ToString
         End If
-        If newPar Is Nothing Then
+        If newPar Is Nothing AndAlso fampar.IsShared Then
             Debug.Print(fampar.Definition.Name)
             newPar = ParameterGetSharedDefinitionbyGuid(fampar.GUID, getSharedParsFile(Nothing, False).Filename)
             If newPar IsNot Nothing Then log &= errFiller & "Retrieved Shared parameter by GUID{Parameter is now named{" & newPar.Name & "}"
