@@ -824,8 +824,9 @@ Public Class copyLegend
         End If
 
         ' Needs either a title block already on the sheet or one chosen in the dialog, since the
-        ' new sheet is created from that type.
-        If vfindTblock Is Nothing AndAlso tblockfam Is Nothing Then
+        ' new sheet is created from that type. Recreate makes no new sheet and measures from the
+        ' sheet's own title block, so it needs that one.
+        If vfindTblock Is Nothing AndAlso (tblockfam Is Nothing OrElse recreate) Then
             MsgBox("Unable to duplicate sheet with no title block. Aborted!")
             Return Nothing
         End If

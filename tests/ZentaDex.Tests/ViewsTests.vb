@@ -477,6 +477,20 @@ Public Class ViewsTests
     End Sub
 
     <Fact>
+    Public Sub SheetManagerRecreateElevationsStopsAtASheetWithoutTitleBlock()
+        PluginSession.Open()
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdMultiDuplicate"))
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) PickFromList(f, "Ground Floor Plan"))
+        PluginSession.WhenShown("viewCopyForm", Sub(f)
+                                                   PluginSession.Ctl(Of ComboBox)(f, "lbTblock").SelectedItem = "A1 metric:A1"
+                                                   Press(f, "cmdRecreate")
+                                               End Sub)
+        PluginSession.WhenShown("dataViewGridForm", Sub(f) Press(f, "cmdOK"))
+        PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdCancel"))
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.copyLegend"))
+    End Sub
+
+    <Fact>
     Public Sub SheetManagerLabelsStopWhereTheActiveViewIsNoSheet()
         PluginSession.Open()
         PluginSession.WhenShown("copyLegendForm", Sub(f) Press(f, "cmdLabels"))
