@@ -607,8 +607,8 @@ nextpick:
                                     p1 = pf.Evaluate(New UV((cBox.Min.U + cBox.Max.U) / 2, cBox.Min.V))
                                     p2 = pf.Evaluate(New UV((cBox.Min.U + cBox.Max.U) / 2, cBox.Max.V))
                                 Else
-                                    p1 = pf.Evaluate(New UV((cBox.Min.V + cBox.Max.V) / 2, cBox.Min.U))
-                                    p2 = pf.Evaluate(New UV((cBox.Min.V + cBox.Max.V) / 2, cBox.Max.U))
+                                    p1 = pf.Evaluate(New UV(cBox.Min.U, (cBox.Min.V + cBox.Max.V) / 2))
+                                    p2 = pf.Evaluate(New UV(cBox.Max.U, (cBox.Min.V + cBox.Max.V) / 2))
                                 End If
                                 ' For views looking along plus or minus Y, the face pointing the
                                 ' other way is also evaluated. X and Z are taken from that face
@@ -621,8 +621,8 @@ nextpick:
                                         p3 = pf2.Evaluate(New UV((cBox2.Min.U + cBox2.Max.U) / 2, cBox2.Min.V))
                                         p4 = pf2.Evaluate(New UV((cBox2.Min.U + cBox2.Max.U) / 2, cBox2.Max.V))
                                     Else
-                                        p3 = pf2.Evaluate(New UV((cBox2.Min.V + cBox2.Max.V) / 2, cBox2.Min.U))
-                                        p4 = pf2.Evaluate(New UV((cBox2.Min.V + cBox2.Max.V) / 2, cBox2.Max.U))
+                                        p3 = pf2.Evaluate(New UV(cBox2.Min.U, (cBox2.Min.V + cBox2.Max.V) / 2))
+                                        p4 = pf2.Evaluate(New UV(cBox2.Max.U, (cBox2.Min.V + cBox2.Max.V) / 2))
                                     End If
                                     p1 = New XYZ(p3.X, p1.Y, p3.Z)
                                     p2 = New XYZ(p4.X, p2.Y, p4.Z)

@@ -226,6 +226,21 @@ Public Class UtilitiesTests
         Assert.Equal("WallType-Fire Rating-120", Tapes(doc)(0).Symbol.Name)
     End Sub
 
+    <Fact>
+    Public Sub WallTapeInASectionRunsAlongTheMiddleOfThePickedWallsFace()
+        ' Sections looking north at wall 5 (40 long, 10 high) and east at wall 6 (20 long), the wall picked in each: its
+        ' tape runs along the face that looks toward the viewer, at half its height.
+        For Each c In {(5, "x.right:x=1 0 0	x.viewdir:x=0 -1 0", New XYZ(0, -0.328, 5), New XYZ(40, -0.328, 5)),
+                       (6, "x.right:x=0 1 0	x.viewdir:x=1 0 0", New XYZ(40.328, 0, 5), New XYZ(40.328, 20, 5))}
+            Dim doc = PluginSession.Open(TapeModel.Replace("activeview=20", "activeview=50").Replace("id=" & c.Item1 & "	", "id=" & c.Item1 & "	sel=1	") &
+                "ViewSection	id=50	name=Section A	cat=OST_Views	type=73	x.viewtype:s=Section	x.origin:x=20 10 0	x.up:x=0 0 1	" & c.Item2 & vbLf)
+            Tape("cmdTag")
+            Dim line = DirectCast(Tapes(doc).Single().Location, LocationCurve).Curve
+            Assert.True(line.GetEndPoint(0).IsAlmostEqualTo(c.Item3, 0.001), line.GetEndPoint(0).ToString())
+            Assert.True(line.GetEndPoint(1).IsAlmostEqualTo(c.Item4, 0.001), line.GetEndPoint(1).ToString())
+        Next
+    End Sub
+
     ' ---- finding ----
 
     <Fact>
