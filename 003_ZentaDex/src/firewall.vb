@@ -843,7 +843,7 @@ nextpick:
             transStart("Wall Tape - Created Type", False)
             gslist = getLineStyles(parType & parToUse, Nothing, True, False, CategoryType.AnalyticalModel)
             ptfam = getFamilybyName(ptfamname, Nothing)
-            ptfamsym = getSymbol(getFamilySymbolSet(ptfam, Nothing, False), parType & parToUse & val)
+            ptfamsym = getSymbol(CType(getFamilySymbolSet(ptfam, Nothing, False), List(Of FamilySymbol)), parType & parToUse & val)
         End If
         myActivate(ptfamsym)
         Dim lsfound As Boolean = False
