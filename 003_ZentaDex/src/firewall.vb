@@ -885,8 +885,8 @@ nextpick:
                 p1 = pf.Evaluate(New UV((cBox.Min.U + cBox.Max.U) / 2, cBox.Min.V))
                 p2 = pf.Evaluate(New UV((cBox.Min.U + cBox.Max.U) / 2, cBox.Max.V))
             Else
-                p1 = pf.Evaluate(New UV((cBox.Min.V + cBox.Max.V) / 2, cBox.Min.U))
-                p2 = pf.Evaluate(New UV((cBox.Min.V + cBox.Max.V) / 2, cBox.Max.U))
+                p1 = pf.Evaluate(New UV(cBox.Min.U, (cBox.Min.V + cBox.Max.V) / 2))
+                p2 = pf.Evaluate(New UV(cBox.Max.U, (cBox.Min.V + cBox.Max.V) / 2))
             End If
             Dim plineb As Autodesk.Revit.DB.Line
             Dim minpt = XYZMath.FindSmallestPoint(p1, p2)

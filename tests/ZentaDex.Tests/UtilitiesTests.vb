@@ -242,14 +242,17 @@ Public Class UtilitiesTests
     End Sub
 
     <Fact>
-    Public Sub WallTapeTapesAnInPlaceWallPickedInASection()
+    Public Sub WallTapeTapesAnInPlaceWallPickedInASectionAlongTheMiddleOfItsFace()
         ' A section looking north at an in-place wall 20 long and 8 high, which is picked; its tape and text types are made.
         Dim doc = PluginSession.Open(TapeModel.Replace("activeview=20", "activeview=50") &
             "ViewSection	id=50	name=Section A	cat=OST_Views	type=73	x.viewtype:s=Section	x.origin:x=20 -10 0	x.right:x=1 0 0	x.up:x=0 0 1	x.viewdir:x=0 -1 0" & vbLf &
             "Family	id=51	name=Wall Niche	x.familycategory:e=-2000011" & vbLf & "FamilySymbol	id=52	name=Wall Niche	cat=OST_Walls	host=51	p:Fire Rating:s=90" & vbLf &
             "FamilyInstance	id=53	name=Wall Niche	cat=OST_Walls	type=52	level=2	x.bbmin:x=5 -3 0	x.bbmax:x=25 -2.5 8	sel=1" & vbLf)
         Tape("cmdTag")
-        Assert.Equal("WallType-Fire Rating90", Tapes(doc).Single().Symbol.Name)
+        Dim made = Tapes(doc).Single(), line = DirectCast(made.Location, LocationCurve).Curve
+        Assert.Equal("WallType-Fire Rating90", made.Symbol.Name)
+        Assert.True(line.GetEndPoint(0).IsAlmostEqualTo(New XYZ(5, -3, 4), 0.001), line.GetEndPoint(0).ToString())
+        Assert.True(line.GetEndPoint(1).IsAlmostEqualTo(New XYZ(25, -3, 4), 0.001), line.GetEndPoint(1).ToString())
     End Sub
 
     ' ---- finding ----
