@@ -957,9 +957,13 @@ nextpick:
                 Dim subT As New SubTransaction(doc)
                 Dim subFail As Boolean = False
                 subT.Start()
-                Using dcurve = doc.Create.NewDetailCurve(doc.ActiveView, ucrv)
-                    If dcurve Is Nothing Then subFail = True
-                End Using
+                Try
+                    Using dcurve = doc.Create.NewDetailCurve(doc.ActiveView, ucrv)
+                        If dcurve Is Nothing Then subFail = True
+                    End Using
+                Catch ex As Exception
+                    subFail = True
+                End Try
                 subT.RollBack()
                 Dim ldC As List(Of DetailCurve)
                 If Not subFail Then
