@@ -1037,6 +1037,7 @@ nextpick:
                         If ex.Message.ToLower.Contains("work") Then
                             MsgBox(ex.Message)
                             transStop(True, False, False)
+                            transStart("Wall Tape - Place", False)
                             Exit Function
                         Else
                             msgs &= "Unable to create line """ & parType & parToUse & val & """}"
