@@ -1021,19 +1021,21 @@ Public Class drawExcel
         Dim accent1col As DocumentFormat.OpenXml.Drawing.Color2Type = thSclr.Accent1Color
 
         ' Palette entries 0 to 11 follow the order added here, and a Theme attribute on a
-        ' colour indexes into it. Dark1 and Light1 are read as system colours and the rest as
-        ' RGB hex, so a theme that defines them otherwise leaves the property Nothing here.
+        ' colour indexes into it. A stylesheet numbers each light colour before its dark one
+        ' (0 Light1, 1 Dark1, 2 Light2, 3 Dark2), so default text, theme 1, is Dark1. Dark1 and
+        ' Light1 are read as system colours and the rest as RGB hex, so a theme that defines
+        ' them otherwise leaves the property Nothing here.
         Dim mycs As List(Of myColour) = New List(Of myColour)
-        Dim foundcolour As New myColour With {.Hex = thSclr.Dark1Color.SystemColor.LastColor}
+        Dim foundcolour As New myColour With {.Hex = thSclr.Light1Color.SystemColor.LastColor}
         foundcolour.convert()
         mycs.Add(foundcolour)
-        foundcolour = New myColour With {.Hex = thSclr.Light1Color.SystemColor.LastColor}
-        foundcolour.convert()
-        mycs.Add(foundcolour)
-        foundcolour = New myColour With {.Hex = thSclr.Dark2Color.RgbColorModelHex.Val}
+        foundcolour = New myColour With {.Hex = thSclr.Dark1Color.SystemColor.LastColor}
         foundcolour.convert()
         mycs.Add(foundcolour)
         foundcolour = New myColour With {.Hex = thSclr.Light2Color.RgbColorModelHex.Val}
+        foundcolour.convert()
+        mycs.Add(foundcolour)
+        foundcolour = New myColour With {.Hex = thSclr.Dark2Color.RgbColorModelHex.Val}
         foundcolour.convert()
         mycs.Add(foundcolour)
         foundcolour = New myColour With {.Hex = thSclr.Accent1Color.RgbColorModelHex.Val}

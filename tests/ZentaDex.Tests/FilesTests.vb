@@ -168,6 +168,7 @@ Public Class FilesTests
         Dim doc = PluginSession.Open(model)
         Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
         Using wb As New XLWorkbook()
+            wb.Style.Font.FontColor = XLColor.FromTheme(XLThemeColor.Text1)
             Dim ws = wb.AddWorksheet("Doors")
             ws.Cell(1, 1).Value = "Door"
             ws.Cell(1, 2).Value = "Width"
@@ -195,6 +196,8 @@ Public Class FilesTests
         Dim notes = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)().ToDictionary(Function(t) t.Text, Function(t) t.Coord)
         Assert.Equal({"900", "D1", "Door", "Width"}, notes.Keys.OrderBy(Function(k) k))
         Assert.True(notes("Door").X < notes("Width").X AndAlso notes("Door").Y > notes("D1").Y)
+        ' The workbook's font takes theme colour 1 (Text 1, the theme's first dark colour), as Excel's default: black text.
+        Assert.All(New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)), Sub(t) Assert.Equal(0, doc.GetElement(t.GetTypeId()).get_Parameter(BuiltInParameter.LINE_COLOR).AsInteger()))
         Dim lines = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
         Assert.NotEmpty(lines)
         Assert.Contains(lines, Function(l) l.LineStyle.Name = "XL-Thin-0-0-0")
