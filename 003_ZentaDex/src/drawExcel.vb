@@ -835,7 +835,7 @@ Public Class drawExcel
         Next
 
         If Not horLine Is Nothing Then
-            retBottomPt = horLine.GeometryCurve.GetEndPoint(0)
+            retBottomPt = New XYZ(0, -yPos, 0).Add(oriPt)
         End If
 
         Utils.transStop(True, False, False)

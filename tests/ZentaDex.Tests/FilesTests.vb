@@ -234,6 +234,40 @@ Public Class FilesTests
         Assert.Equal(1, shown.Split({"Delete existing elements"}, StringSplitOptions.None).Length - 1)
         Assert.Empty(New FilteredElementCollector(doc).OfClass(GetType(TextNote)).Where(Function(t) t.Id.IntegerValue < 34))
     End Sub
+    ' Split into pages of two rows, each headed by the two header rows (a title, then bordered headings): the second
+    ' page's rows are drawn below its headings.
+    <Fact>
+    Public Sub DrawExcelDrawsThePageRowsBelowTheHeaderRows()
+        Dim doc = PluginSession.Open(sampleModel().Replace("activeview=20", "activeview=30") &
+            "ViewFamilyType" & vbTab & "id=29" & vbTab & "name=Drafting View" & vbTab & "x.viewfamily:s=Drafting" & vbLf &
+            "ViewDrafting" & vbTab & "id=30" & vbTab & "name=Schedule Sheet" & vbTab & "cat=OST_Views" & vbTab & "type=29" & vbTab & "x.viewtype:s=DraftingView" & vbTab & "p.VIEW_SCALE:i=1" & vbLf &
+            "TextNoteType" & vbTab & "id=31" & vbTab & "name=2.5mm Arial" & vbTab & "p.TEXT_FONT:s=Arial" & vbTab & "p.TEXT_SIZE:d=0.0082" & vbLf &
+            "FillPatternElement" & vbTab & "id=32" & vbTab & "name=<Solid fill>" & vbTab & "cat=OST_FillPatterns" & vbLf &
+            "FilledRegionType" & vbTab & "id=33" & vbTab & "name=Solid Black" & vbTab & "x.fgpattern:e=32" & vbLf)
+        Dim xlsx = Path.Combine(tempDir(), "sheet.xlsx")
+        Using wb As New XLWorkbook()
+            Dim ws = wb.AddWorksheet("Doors")
+            ws.Cell(1, 1).Value = "Doors"
+            ws.Cell(2, 1).Value = "Door"
+            ws.Cell(2, 2).Value = "Width"
+            ws.Range("A2:B2").Style.Border.OutsideBorder = XLBorderStyleValues.Thin
+            ws.Cell(3, 1).Value = "D1"
+            ws.Cell(4, 1).Value = "D2"
+            wb.SaveAs(xlsx)
+        End Using
+        PluginSession.WhenShown("drawExcelForm", Sub(f)
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbFile").Text = xlsx
+                                                      For Each c In {"cbHeaders", "cbPickPt", "cbAutosplit", "cbCreateSheets"}
+                                                          PluginSession.Ctl(Of CheckBox)(f, c).Checked = c = "cbHeaders" OrElse c = "cbAutosplit"
+                                                      Next
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbHeaderRows").Text = "2"
+                                                      PluginSession.Ctl(Of TextBox)(f, "tbSplitRows").Text = "2"
+                                                      press(f, "cmdAddUpd")
+                                                  End Sub)
+        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.drawExcel"))
+        Dim notes = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)().ToList()
+        Assert.All(notes.Where(Function(t) t.Text = "Door"), Sub(t) Assert.True(t.Coord.Y > notes.Single(Function(n) n.Text = "D1").Coord.Y))
+    End Sub
     ' The chosen schedules as sheets of one workbook (title row, headings, rows), with the creation log; the run ends
     ' where the plug-in shows the workbook in Explorer (no desktop shell here).
     <Fact>
