@@ -1082,14 +1082,15 @@ Public Class drawExcel
                     ElseIf Not pf.ForegroundColor.Theme Is Nothing Then
 
                         Dim theme As UInteger = pf.ForegroundColor.Theme
-                        Dim themeColour As myColour = mycs.ElementAt(theme)
+                        Dim themeColour As New myColour With {.Hex = mycs.ElementAt(theme).Hex}
+                        themeColour.convert()
 
                         Dim tint As Double = 0
 
                         If Not pf.ForegroundColor.Tint Is Nothing Then
                             tint = pf.ForegroundColor.Tint
-                            ' The tint is applied to the palette entry before its RGB is
-                            ' taken.
+                            ' The tint is applied to a copy of the palette entry before its
+                            ' RGB is taken, so the entry stays as the theme gives it.
                             themeColour.Tint = tint
                             themeColour.convert()
 
@@ -1110,7 +1111,8 @@ Public Class drawExcel
                     ElseIf Not pf.BackgroundColor.Theme Is Nothing Then
 
                         Dim theme As UInteger = pf.BackgroundColor.Theme
-                        Dim themeColour As myColour = mycs.ElementAt(theme)
+                        Dim themeColour As New myColour With {.Hex = mycs.ElementAt(theme).Hex}
+                        themeColour.convert()
 
 
                         Dim tint As Double = 0
@@ -1147,7 +1149,8 @@ Public Class drawExcel
                 cellfont.Color = ExcelUtils.htmlHex2RGB(f.Color.Rgb.Value, ":")
             ElseIf Not f.Color.Theme Is Nothing Then
                 Dim theme As UInteger = f.Color.Theme
-                Dim themeColour As myColour = mycs.ElementAt(theme)
+                Dim themeColour As New myColour With {.Hex = mycs.ElementAt(theme).Hex}
+                themeColour.convert()
 
 
                 Dim tint As Double = 0

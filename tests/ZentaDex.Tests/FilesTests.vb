@@ -176,6 +176,8 @@ Public Class FilesTests
             ws.Cell(2, 2).Value = 900
             ws.Range("A1:B2").Style.Border.OutsideBorder = XLBorderStyleValues.Thin
             ws.Cell(1, 1).Style.Fill.SetPatternType(XLFillPatternValues.LightGray).Fill.SetPatternColor(XLColor.Black).Fill.SetBackgroundColor(XLColor.Yellow)
+            ' A heading in the theme's first accent colour on a fill of the same colour lightened.
+            ws.Cell(1, 2).Style.Fill.SetBackgroundColor(XLColor.FromTheme(XLThemeColor.Accent1, 0.8)).Font.SetFontColor(XLColor.FromTheme(XLThemeColor.Accent1))
             wb.SaveAs(xlsx)
         End Using
         Dim draw = Function(d As Document)
@@ -196,8 +198,9 @@ Public Class FilesTests
         Dim notes = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)().ToDictionary(Function(t) t.Text, Function(t) t.Coord)
         Assert.Equal({"900", "D1", "Door", "Width"}, notes.Keys.OrderBy(Function(k) k))
         Assert.True(notes("Door").X < notes("Width").X AndAlso notes("Door").Y > notes("D1").Y)
-        ' The workbook's font takes theme colour 1 (Text 1, the theme's first dark colour), as Excel's default: black text.
-        Assert.All(New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)), Sub(t) Assert.Equal(0, doc.GetElement(t.GetTypeId()).get_Parameter(BuiltInParameter.LINE_COLOR).AsInteger()))
+        ' The workbook's font takes theme colour 1 (Text 1, the theme's first dark colour), as Excel's default: black text;
+        ' the heading keeps the accent colour (4F81BD) untinted.
+        Assert.All(New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(TextNote)).Cast(Of TextNote)(), Sub(t) Assert.Equal(If(t.Text = "Width", &H4F + &H81 * 256 + &HBD * 65536, 0), doc.GetElement(t.GetTypeId()).get_Parameter(BuiltInParameter.LINE_COLOR).AsInteger()))
         Dim lines = New FilteredElementCollector(doc, New ElementId(30)).OfClass(GetType(CurveElement)).Cast(Of CurveElement)().ToList()
         Assert.NotEmpty(lines)
         Assert.Contains(lines, Function(l) l.LineStyle.Name = "XL-Thin-0-0-0")
