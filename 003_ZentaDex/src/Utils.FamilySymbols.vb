@@ -487,11 +487,11 @@ Partial Public Class Utils
                                     Optional ByVal cbsubdir As Boolean = True,
                                     Optional ByVal quiet As Boolean = False,
                                     Optional ByVal ignoreWild As String = Nothing) As IO.FileInfo()
-        If Not Directory.Exists(folder) And Not quiet Then
+        If Not Directory.Exists(folder) Then
+            If quiet Then Return New FileInfo() {}
             MsgBox("The folder " & folder & " doesn't exist." & vbLf, , )
             Return Nothing
         End If
-        If Not Directory.Exists(folder) Then Return New FileInfo() {}
 
         Dim di As New DirectoryInfo(folder)
         Dim so As System.IO.SearchOption = SearchOption.AllDirectories
