@@ -980,8 +980,8 @@ Public Class copyLegend
                 Dim vport As Viewport = myGetElement(port, Nothing)
                 Dim pView As View = myGetElement(vport.ViewId, Nothing)
 
-                ' For legends, dupView is the source legend itself, so the scale handling below
-                ' acts on that shared view.
+                ' For legends, dupView is the source legend itself, which other sheets share, so
+                ' the scale handling below leaves it as it is.
                 Dim dupView As View = pView
                 ' all views are duplicated except legends which can be placed on several sheets
                 If Not pView.ViewType.Equals(ViewType.Legend) Then
@@ -1007,7 +1007,9 @@ Public Class copyLegend
                 viewCenter = (newTblkPoint.Add(New XYZ(xBorderNew, -yBorderNew, 0))).Add(diff.Multiply(scalefctr))
 
                 ' scale - take existing scale and apply global scale factor
-                If dupView.ViewTemplateId.IntegerValue = -1 Then
+                If dupView Is pView Then
+                    ' a shared legend keeps its scale
+                ElseIf dupView.ViewTemplateId.IntegerValue = -1 Then
                     ' this is a view with no template
                     dupView.Scale = dupView.Scale / scalefctr
                     ' Dividing the scale number by the factor enlarges the view on the sheet by

@@ -453,6 +453,8 @@ Public Class ViewsTests
         PluginSession.Run("ZentaDex.copyLegend")
         Dim copy = Elements(Of ViewDrafting)(doc).Single(Function(v) v.Id.IntegerValue <> 101)
         Assert.Single(Owned(doc, copy.Id.IntegerValue).OfType(Of TextNote))
+        ' The legend is shared with the first sheet, and keeps its scale.
+        Assert.Equal(50, DirectCast(doc.GetElement(New ElementId(95)), Autodesk.Revit.DB.View).Scale)
         ' The plan's template sets its scale: twice as large on the sheet is a template at 1:50, which its copy takes.
         Dim scaled = Elements(Of ViewPlan)(doc).Single(Function(v) v.Name = "Plan Template-Scaled-50")
         Assert.Equal({50, scaled.Id.IntegerValue}, {scaled.Scale, Elements(Of ViewPlan)(doc).Single(Function(v) Not v.IsTemplate AndAlso v.Id.IntegerValue <> 20).ViewTemplateId.IntegerValue})
