@@ -1449,7 +1449,7 @@ Public Class drawExcel
                             If errorfill = True Then
                                 frt.get_Parameter(BuiltInParameter.ALL_MODEL_TYPE_COMMENTS).Set("Missing Fill pattern: " & fill.FrontName)
                             End If
-                            frt.get_Parameter(BuiltInParameter.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE).Set(0)
+                            frt.get_Parameter(BuiltInParameter.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE).Set(1)
 
                         End If
 

@@ -189,8 +189,10 @@ Public Class FilesTests
                                                                      press(f, "cmdAddUpd")
                                                                  End Sub)
                        Assert.Contains("Succeeded", PluginSession.Run("ZentaDex.drawExcel"))
-                       ' The hatched cell's yellow background is solid: the model's own solid pattern.
-                       Return New FilteredElementCollector(d).OfClass(GetType(FilledRegionType)).Cast(Of FilledRegionType)().Single(Function(t) t.BackgroundPatternColor IsNot Nothing AndAlso t.BackgroundPatternColor.Green - t.BackgroundPatternColor.Blue = 255).BackgroundPatternId.IntegerValue
+                       ' The hatched cell's yellow background is solid: the model's own solid pattern; the hatch shows over it.
+                       Dim hatched = New FilteredElementCollector(d).OfClass(GetType(FilledRegionType)).Cast(Of FilledRegionType)().Single(Function(t) t.BackgroundPatternColor IsNot Nothing AndAlso t.BackgroundPatternColor.Green - t.BackgroundPatternColor.Blue = 255)
+                       Assert.Equal(1, hatched.get_Parameter(BuiltInParameter.FILLED_REGION_FOREGROUND_PATTERN_VISIBLE).AsInteger())
+                       Return hatched.BackgroundPatternId.IntegerValue
                    End Function
         Assert.Equal(32, draw(doc))
         ' Again in another model, whose solid pattern has another id.
